@@ -1,0 +1,736 @@
+using GTA;
+using GTA.Native;
+using NativeUI;
+
+namespace Gestures
+{
+	public partial class Gestures : Script
+	{
+		private void RemoveBag()
+		{
+			// The three story characters carry the bag in component 9. Both freemode models use
+			// component 5, and any other model is left unchanged.
+			bool flag = Game.Player.Character.Model == PedHash.Franklin;
+			if (flag)
+			{
+				Function.Call((Hash)2750315038012726912L, new InputArgument[]
+				{
+					Game.Player.Character,
+					9,
+					0,
+					0,
+					2
+				});
+			}
+			bool flag2 = Game.Player.Character.Model == PedHash.Michael;
+			if (flag2)
+			{
+				Function.Call((Hash)2750315038012726912L, new InputArgument[]
+				{
+					Game.Player.Character,
+					9,
+					0,
+					0,
+					2
+				});
+			}
+			bool flag3 = Game.Player.Character.Model == PedHash.Trevor;
+			if (flag3)
+			{
+				Function.Call((Hash)2750315038012726912L, new InputArgument[]
+				{
+					Game.Player.Character,
+					9,
+					0,
+					0,
+					2
+				});
+			}
+			bool flag4 = Game.Player.Character.Model == PedHash.FreemodeMale01;
+			if (flag4)
+			{
+				Function.Call((Hash)2750315038012726912L, new InputArgument[]
+				{
+					Game.Player.Character,
+					5,
+					0,
+					0,
+					2
+				});
+			}
+			bool flag5 = Game.Player.Character.Model == PedHash.FreemodeFemale01;
+			if (flag5)
+			{
+				Function.Call((Hash)2750315038012726912L, new InputArgument[]
+				{
+					Game.Player.Character,
+					5,
+					0,
+					0,
+					2
+				});
+			}
+		}
+
+		/// <summary>
+		/// This stores the drawable (D) and texture (T) of components 0 to 11 in fields, one pair
+		/// per index. setOutit reads the same pairs back, so saveOutfit must run first or the
+		/// defaults are applied.
+		/// </summary>
+		private void saveOutfit(Ped ped)
+		{
+			this.D0 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			{
+				ped,
+				0
+			});
+			this.D1 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			{
+				ped,
+				1
+			});
+			this.D2 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			{
+				ped,
+				2
+			});
+			this.D3 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			{
+				ped,
+				3
+			});
+			this.D4 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			{
+				ped,
+				4
+			});
+			this.D5 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			{
+				ped,
+				5
+			});
+			this.D6 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			{
+				ped,
+				6
+			});
+			this.D7 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			{
+				ped,
+				7
+			});
+			this.D8 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			{
+				ped,
+				8
+			});
+			this.D9 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			{
+				ped,
+				9
+			});
+			this.D10 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			{
+				ped,
+				10
+			});
+			this.D11 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			{
+				ped,
+				11
+			});
+			// The texture values are read after all drawables, but each T field still matches its
+			// D field by component index.
+			this.T0 = Function.Call<int>((Hash)334205219021784294L, new InputArgument[]
+			{
+				ped,
+				0
+			});
+			this.T1 = Function.Call<int>((Hash)334205219021784294L, new InputArgument[]
+			{
+				ped,
+				1
+			});
+			this.T2 = Function.Call<int>((Hash)334205219021784294L, new InputArgument[]
+			{
+				ped,
+				2
+			});
+			this.T3 = Function.Call<int>((Hash)334205219021784294L, new InputArgument[]
+			{
+				ped,
+				3
+			});
+			this.T4 = Function.Call<int>((Hash)334205219021784294L, new InputArgument[]
+			{
+				ped,
+				4
+			});
+			this.T5 = Function.Call<int>((Hash)334205219021784294L, new InputArgument[]
+			{
+				ped,
+				5
+			});
+			this.T6 = Function.Call<int>((Hash)334205219021784294L, new InputArgument[]
+			{
+				ped,
+				6
+			});
+			this.T7 = Function.Call<int>((Hash)334205219021784294L, new InputArgument[]
+			{
+				ped,
+				7
+			});
+			this.T8 = Function.Call<int>((Hash)334205219021784294L, new InputArgument[]
+			{
+				ped,
+				8
+			});
+			this.T9 = Function.Call<int>((Hash)334205219021784294L, new InputArgument[]
+			{
+				ped,
+				9
+			});
+			this.T10 = Function.Call<int>((Hash)334205219021784294L, new InputArgument[]
+			{
+				ped,
+				10
+			});
+			this.T11 = Function.Call<int>((Hash)334205219021784294L, new InputArgument[]
+			{
+				ped,
+				11
+			});
+		}
+
+		/// <summary>
+		/// This writes components 0 to 11 back in index order from the pairs saved by saveOutfit.
+		/// </summary>
+		private void setOutit(Ped ped)
+		{
+			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			{
+				ped,
+				0,
+				this.D0,
+				this.T0,
+				1
+			});
+			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			{
+				ped,
+				1,
+				this.D1,
+				this.T1,
+				1
+			});
+			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			{
+				ped,
+				2,
+				this.D2,
+				this.T2,
+				1
+			});
+			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			{
+				ped,
+				3,
+				this.D3,
+				this.T3,
+				1
+			});
+			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			{
+				ped,
+				4,
+				this.D4,
+				this.T4,
+				1
+			});
+			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			{
+				ped,
+				5,
+				this.D5,
+				this.T5,
+				1
+			});
+			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			{
+				ped,
+				6,
+				this.D6,
+				this.T6,
+				1
+			});
+			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			{
+				ped,
+				7,
+				this.D7,
+				this.T7,
+				1
+			});
+			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			{
+				ped,
+				8,
+				this.D8,
+				this.T8,
+				1
+			});
+			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			{
+				ped,
+				9,
+				this.D9,
+				this.T9,
+				1
+			});
+			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			{
+				ped,
+				10,
+				this.D10,
+				this.T10,
+				1
+			});
+			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			{
+				ped,
+				11,
+				this.D11,
+				this.T11,
+				1
+			});
+		}
+
+		/// <summary>
+		/// This plays one blocking cash-grab scene at pos, with the clip named by type for the ped
+		/// and "bag_" + type for the bag. The method returns only when the scene ends.
+		/// </summary>
+		private void CreateCashCartBlockingGrabbingScene(Ped ped, PosInfo pos, string type, Prop cart = null)
+		{
+			int num = Function.Call<int>(unchecked((Hash)(-8351678148772176525L)), new InputArgument[]
+			{
+				pos.Position.X,
+				pos.Position.Y,
+				pos.Position.Z,
+				0f,
+				0f,
+				pos.Heading,
+				2
+			});
+			Function.Call(unchecked((Hash)(-1249422255215503276L)), new InputArgument[]
+			{
+				ped,
+				num,
+				this.LoadDict("anim@heists@ornate_bank@grab_cash"),
+				type,
+				8f,
+				-8f,
+				3341,
+				16,
+				1148846080,
+				0
+			});
+			Function.Call(unchecked((Hash)(-4073751461268206970L)), new InputArgument[]
+			{
+				this._bagProp,
+				num,
+				"bag_" + type,
+				this.LoadDict("anim@heists@ornate_bank@grab_cash"),
+				8f,
+				-8f,
+				0,
+				1148846080
+			});
+			// The pile prop and the cart animation only exist when a cart is passed. Without one,
+			// only the ped and the bag take part in the scene.
+			bool flag = cart != null;
+			if (flag)
+			{
+				Model model = new Model("hei_prop_heist_cash_pile");
+				// This waits up to 10000 ms for the model to load before the prop is created.
+				model.Request(10000);
+				// The pile is created hidden, frozen, without collision and invincible. It is then
+				// attached to the left hand, so it only shows between the cash events.
+				this._thermiteProp = World.CreateProp(model, Game.Player.Character.Position, false, false);
+				this._thermiteProp.FreezePosition = true;
+				this._thermiteProp.HasCollision = false;
+				this._thermiteProp.IsInvincible = true;
+				this._thermiteProp.IsVisible = false;
+				model.MarkAsNoLongerNeeded();
+				Function.Call((Hash)7753999234533660383L, new InputArgument[]
+				{
+					this._thermiteProp,
+					Game.Player.Character,
+					Game.Player.Character.GetBoneIndex(Bone.PH_L_Hand),
+					0f,
+					0f,
+					0f,
+					0f,
+					0f,
+					0f,
+					0,
+					0,
+					0,
+					0,
+					2,
+					1
+				});
+				Function.Call(unchecked((Hash)(-4073751461268206970L)), new InputArgument[]
+				{
+					cart,
+					num,
+					"cart_cash_dissapear",
+					this.LoadDict("anim@heists@ornate_bank@grab_cash"),
+					8f,
+					-8f,
+					0,
+					1148846080
+				});
+			}
+			Function.Call((Hash)4683160558567068594L, new InputArgument[]
+			{
+				this._bagProp
+			});
+			int num2 = 0;
+			bool flag2 = false;
+			// This blocks the calling script, yielding one frame per pass, until the scene phase
+			// reaches 1. It only returns once the scene finishes or the stall check below fires.
+			while (Function.Call<float>(unchecked((Hash)(-1971713855839374388L)), new InputArgument[]
+			{
+				num
+			}) < 1f)
+			{
+				Script.Yield();
+				bool flag3 = cart != null;
+				if (flag3)
+				{
+					bool flag4 = Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
+					{
+						Game.Player.Character,
+						Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[]
+						{
+							"CASH_APPEAR"
+						})
+					});
+					if (flag4)
+					{
+						bool flag5 = !this._thermiteProp.IsVisible;
+						if (flag5)
+						{
+							this._thermiteProp.IsVisible = true;
+						}
+					}
+					bool flag6 = Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
+					{
+						Game.Player.Character,
+						Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[]
+						{
+							"RELEASE_CASH_DESTROY"
+						})
+					});
+					if (flag6)
+					{
+						// The visibility flag is what makes each grab count once. The pile is
+						// hidden as soon as it is counted and is only shown again on the next
+						// CASH_APPEAR event, so repeated RELEASE_CASH_DESTROY frames cannot add
+						// twice.
+						bool isVisible = this._thermiteProp.IsVisible;
+						if (isVisible)
+						{
+							this._thermiteProp.IsVisible = false;
+							// Each counted grab adds 12777. For example, three grabs raise a take
+							// of 0 to 38331.
+							this._take += 12777;
+							// The old bar is removed before the new one is added, so the pool
+							// holds a single take bar showing the latest total.
+							this.myPool.Remove(this.myTextBar);
+							this.myTextBar = new TextTimerBar("TAKE:", "~g~$" + this._take.ToString());
+							this.myPool.Add(this.myTextBar);
+							Function.Call((Hash)3423943577717663365L, new InputArgument[]
+							{
+								"HUD_FRONTEND_CUSTOM_SOUNDSET",
+								1
+							});
+							Function.Call((Hash)7477453855356397301L, new InputArgument[]
+							{
+								-1,
+								"ROBBERY_MONEY_TOTAL",
+								"HUD_FRONTEND_CUSTOM_SOUNDSET",
+								1
+							});
+						}
+					}
+				}
+				num2++;
+				// If the scene phase is still exactly zero after more than 20 frames, the scene is
+				// treated as never started. The scene is then rebuilt with a null cart, so the
+				// retry plays no cart animation, spawns no pile and adds nothing to the take.
+				bool flag7 = num2 > 20 && Function.Call<float>(unchecked((Hash)(-1971713855839374388L)), new InputArgument[]
+				{
+					num
+				}) == 0f;
+				if (flag7)
+				{
+					bool flag8 = this._thermiteProp != null;
+					if (flag8)
+					{
+						this._thermiteProp.Delete();
+					}
+					flag2 = true;
+					break;
+				}
+			}
+			bool flag9 = flag2;
+			if (flag9)
+			{
+				// The retry runs before the cleanup below. The outer call still deletes the prop
+				// and disposes its own scene after the retry returns.
+				this.CreateCashCartBlockingGrabbingScene(ped, pos, type, null);
+			}
+			// The _thermiteProp field is deleted on both the normal and the retry path. The field
+			// is not cleared afterwards, so it keeps referring to the deleted prop.
+			bool flag10 = this._thermiteProp != null;
+			if (flag10)
+			{
+				this._thermiteProp.Delete();
+			}
+			Function.Call(unchecked((Hash)(-3630807426080101777L)), new InputArgument[]
+			{
+				num
+			});
+		}
+
+		/// <summary>
+		/// This works the same way as the cash scene but uses the gold dictionary, and the bag clip
+		/// is type + "_bag" rather than a prefix.
+		/// </summary>
+		private void CreateGoldBlockingGrabbingScene(Ped ped, PosInfo pos, string type, Prop cart = null)
+		{
+			int num = Function.Call<int>(unchecked((Hash)(-8351678148772176525L)), new InputArgument[]
+			{
+				pos.Position.X,
+				pos.Position.Y,
+				pos.Position.Z,
+				0f,
+				0f,
+				pos.Heading,
+				2
+			});
+			Function.Call(unchecked((Hash)(-1249422255215503276L)), new InputArgument[]
+			{
+				ped,
+				num,
+				this.LoadDict("anim@scripted@heist@ig1_table_grab@gold@male@"),
+				type,
+				8f,
+				-8f,
+				3341,
+				16,
+				1148846080,
+				0
+			});
+			Function.Call(unchecked((Hash)(-4073751461268206970L)), new InputArgument[]
+			{
+				this._bagProp,
+				num,
+				type + "_bag",
+				this.LoadDict("anim@scripted@heist@ig1_table_grab@gold@male@"),
+				8f,
+				-8f,
+				0,
+				1148846080
+			});
+			bool flag = cart != null;
+			if (flag)
+			{
+				Model model = new Model("h4_prop_h4_gold_stack_01a");
+				model.Request(10000);
+				this._thermiteProp = World.CreateProp(model, Game.Player.Character.Position, false, false);
+				this._thermiteProp.FreezePosition = true;
+				this._thermiteProp.HasCollision = false;
+				this._thermiteProp.IsInvincible = true;
+				this._thermiteProp.IsVisible = false;
+				model.MarkAsNoLongerNeeded();
+				Function.Call((Hash)7753999234533660383L, new InputArgument[]
+				{
+					this._thermiteProp,
+					Game.Player.Character,
+					Game.Player.Character.GetBoneIndex(Bone.PH_L_Hand),
+					0f,
+					0f,
+					0f,
+					0f,
+					0f,
+					0f,
+					0,
+					0,
+					0,
+					0,
+					2,
+					1
+				});
+				Function.Call(unchecked((Hash)(-4073751461268206970L)), new InputArgument[]
+				{
+					cart,
+					num,
+					"grab_gold",
+					this.LoadDict("anim@scripted@heist@ig1_table_grab@gold@male@"),
+					8f,
+					-8f,
+					0,
+					1148846080
+				});
+			}
+			Function.Call((Hash)4683160558567068594L, new InputArgument[]
+			{
+				this._bagProp
+			});
+			int num2 = 0;
+			bool flag2 = false;
+			while (Function.Call<float>(unchecked((Hash)(-1971713855839374388L)), new InputArgument[]
+			{
+				num
+			}) < 1f)
+			{
+				Script.Yield();
+				bool flag3 = cart != null;
+				if (flag3)
+				{
+					bool flag4 = Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
+					{
+						Game.Player.Character,
+						Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[]
+						{
+							"CASH_APPEAR"
+						})
+					});
+					if (flag4)
+					{
+						bool flag5 = !this._thermiteProp.IsVisible;
+						if (flag5)
+						{
+							this._thermiteProp.IsVisible = true;
+						}
+					}
+					bool flag6 = Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
+					{
+						Game.Player.Character,
+						Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[]
+						{
+							"RELEASE_CASH_DESTROY"
+						})
+					});
+					if (flag6)
+					{
+						bool isVisible = this._thermiteProp.IsVisible;
+						if (isVisible)
+						{
+							this._thermiteProp.IsVisible = false;
+							// Each counted gold grab adds 50200. For example, two grabs add 100400
+							// to the take.
+							this._take += 50200;
+							this.myPool.Remove(this.myTextBar);
+							this.myTextBar = new TextTimerBar("TAKE:", "~g~$" + this._take.ToString());
+							this.myPool.Add(this.myTextBar);
+							Function.Call((Hash)3423943577717663365L, new InputArgument[]
+							{
+								"HUD_FRONTEND_CUSTOM_SOUNDSET",
+								1
+							});
+							Function.Call((Hash)7477453855356397301L, new InputArgument[]
+							{
+								-1,
+								"ROBBERY_MONEY_TOTAL",
+								"HUD_FRONTEND_CUSTOM_SOUNDSET",
+								1
+							});
+						}
+					}
+				}
+				num2++;
+				// This is the same stall check as the cash scene: after 20 frames at phase zero,
+				// the scene is rebuilt once with no cart.
+				bool flag7 = num2 > 20 && Function.Call<float>(unchecked((Hash)(-1971713855839374388L)), new InputArgument[]
+				{
+					num
+				}) == 0f;
+				if (flag7)
+				{
+					bool flag8 = this._thermiteProp != null;
+					if (flag8)
+					{
+						this._thermiteProp.Delete();
+					}
+					flag2 = true;
+					break;
+				}
+			}
+			bool flag9 = flag2;
+			if (flag9)
+			{
+				this.CreateGoldBlockingGrabbingScene(ped, pos, type, null);
+			}
+			bool flag10 = this._thermiteProp != null;
+			if (flag10)
+			{
+				this._thermiteProp.Delete();
+			}
+			Function.Call(unchecked((Hash)(-3630807426080101777L)), new InputArgument[]
+			{
+				num
+			});
+		}
+
+		/// <summary>
+		/// This starts the thermal charge scene for the ped and bag, then returns the scene id
+		/// without waiting. The caller owns the rest of the scene and its disposal.
+		/// </summary>
+		private int CreateDoorMeltingScene(Ped ped, PosInfo pos)
+		{
+			int num = Function.Call<int>(unchecked((Hash)(-8351678148772176525L)), new InputArgument[]
+			{
+				pos.Position.X,
+				pos.Position.Y,
+				pos.Position.Z,
+				0f,
+				0f,
+				pos.Heading,
+				2
+			});
+			Function.Call(unchecked((Hash)(-1249422255215503276L)), new InputArgument[]
+			{
+				ped,
+				num,
+				this.LoadDict("anim@heists@ornate_bank@thermal_charge"),
+				"thermal_charge",
+				8f,
+				-8f,
+				3341,
+				16,
+				1148846080,
+				0
+			});
+			Function.Call(unchecked((Hash)(-4073751461268206970L)), new InputArgument[]
+			{
+				this._bagProp,
+				num,
+				"bag_thermal_charge",
+				this.LoadDict("anim@heists@ornate_bank@thermal_charge"),
+				8f,
+				-8f,
+				0,
+				1148846080
+			});
+			Function.Call((Hash)4683160558567068594L, new InputArgument[]
+			{
+				this._bagProp
+			});
+			return num;
+		}
+	}
+}
