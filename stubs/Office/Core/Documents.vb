@@ -1,0 +1,41 @@
+' Stand-in for the Office 2007 shared library (Microsoft.Office.Core): document properties and digital signatures.
+Namespace Global.Microsoft.Office.Core
+
+    Public Class DocumentProperty
+        Public Property Name As String
+        Public Property Value As Object
+    End Class
+
+    ''' <summary>Read by name or place (from 1); callers reach it by reflection too, so Item is a public method.</summary>
+    Public Class DocumentProperties
+        Inherits List(Of DocumentProperty)
+
+        Default Public Shadows ReadOnly Property Item(ByVal index As Object) As DocumentProperty
+            Get
+                If TypeOf index Is String Then Return Find(Function(p) p.Name = CStr(index))
+                Return MyBase.Item(CInt(index) - 1)
+            End Get
+        End Property
+    End Class
+
+    Public Class SignatureInfo
+        Public Property SignatureText As String
+    End Class
+
+    Public Class Signature
+        Public ReadOnly Property Details As New SignatureInfo
+    End Class
+
+    Public Class SignatureSet
+        Inherits List(Of Signature)
+
+        Public Property ShowSignaturesPane As Boolean
+
+        Default Public Shadows ReadOnly Property Item(ByVal index As Integer) As Signature
+            Get
+                Return MyBase.Item(index - 1)
+            End Get
+        End Property
+    End Class
+
+End Namespace
