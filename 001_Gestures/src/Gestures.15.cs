@@ -10,40 +10,6 @@ namespace Gestures
 {
 	public partial class Gestures : Script
 	{
-		private UIMenuItem Vehicle;
-
-		private UIMenuItem Stockade;
-
-		private Blip tblip;
-
-		private bool black;
-
-		private bool black2;
-
-		private bool black3;
-
-		private float y;
-
-		private int progress;
-
-		private Ped g1;
-
-		private Ped g2;
-
-		private Ped cutscene1;
-
-		private Ped cutscene2;
-
-		private Ped cutscene3;
-
-		private Pickup cashcase;
-
-		private int guard;
-
-		private Vehicle pbus;
-
-		private UIMenuListItem doors;
-
 		public void Stock()
 		{
 			this.progress = 0;

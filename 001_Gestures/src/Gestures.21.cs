@@ -619,7 +619,7 @@ namespace Gestures
                             black3 = false;
                             // The ped list is taken once. Peds are killed first and then deleted,
                             // so every ped in the radius ends dead before it is removed.
-                            Ped[] peds = World.GetNearbyPeds(new Vector3(3057, -4719, 15), 150);
+                            peds = World.GetNearbyPeds(new Vector3(3057, -4719, 15), 150);
                             foreach (Ped ped in peds)
                             {
                                 ped.Kill();
@@ -709,7 +709,7 @@ namespace Gestures
                                             black2 = false;
                                             black3 = false;
                                             black = false;
-                                            Ped[] peds = World.GetNearbyPeds(new Vector3(3057, -4719, 15), 150);
+                                            peds = World.GetNearbyPeds(new Vector3(3057, -4719, 15), 150);
                                             foreach (Ped ped in peds)
                                             {
                                                 ped.Kill();
@@ -761,7 +761,7 @@ namespace Gestures
                                                     black2 = false;
                                                     black3 = false;
                                                     black = false;
-                                                    Ped[] peds = World.GetNearbyPeds(new Vector3(3057, -4719, 15), 150);
+                                                    peds = World.GetNearbyPeds(new Vector3(3057, -4719, 15), 150);
                                                     foreach (Ped ped in peds)
                                                     {
                                                         ped.Kill();
@@ -820,7 +820,7 @@ namespace Gestures
                                                     }
                                                     // The carrier-side sweeps also run here, clearing
                                                     // guards and vehicles left at the start point.
-                                                    Ped[] peds = World.GetNearbyPeds(new Vector3(3057, -4719, 15), 150);
+                                                    peds = World.GetNearbyPeds(new Vector3(3057, -4719, 15), 150);
                                                     foreach (Ped ped in peds)
                                                     {
                                                         ped.Delete();

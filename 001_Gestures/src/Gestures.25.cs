@@ -5,7 +5,7 @@ using GTA.Math;
 
 namespace Gestures
 {
-    public class Gestures : Script
+    public partial class Gestures : Script
     {
         /// <summary>
         /// Negative literals are cast inside unchecked because Hash cannot hold them, so a checked
@@ -27,8 +27,6 @@ namespace Gestures
         private const Hash EngineHealthHash = unchecked((Hash)(-976977109682221294L));
 
         //Получение квотасумы
-        private int quote;
-
         /// <summary>
         /// Recomputes the price of the player's current vehicle from scratch on every call and
         /// leaves it in quote.

@@ -21,6 +21,7 @@ namespace Gestures
         /// Globals.progress are set first so that other code reading them sees the job as active
         /// during the slow setup steps that follow.
         /// </summary>
+        Ped Ped1, Ped2, Ped3, Ped4, Ped5;
         public void Lester()
         {
             black = true;

@@ -13,42 +13,8 @@ namespace Gestures
     /// Script that spawns a fixed enemy outpost: one vehicle and seventeen armed peds, each marked
     /// red on the minimap and put into one shared relationship group.
     /// </summary>
-    public class Gestures : Script
+    public partial class Gestures : Script
     {
-        /// <summary>
-        /// Only g1 to g17 are assigned in guards.
-        /// </summary>
-        Ped g1;
-        Ped g2;
-        Ped g3;
-        Ped g4;
-        Ped g5;
-        Ped g6;
-        Ped g7;
-        Ped g8;
-        Ped g9;
-        Ped g10;
-        Ped g11;
-        Ped g12;
-        Ped g13;
-        Ped g14;
-        Ped g15;
-        Ped g16;
-        Ped g17;
-        Ped g18;
-        Ped g19;
-        Ped g20;
-        Ped g21;
-        Ped g22;
-        Ped g23;
-        Ped g24;
-        Ped g25;
-        Ped g26;
-        Ped g27;
-        Ped g28;
-        Ped g29;
-        Ped g30;
-
         /// <summary>
         /// Spawns the outpost. It blocks the calling script thread until the soldier model is
         /// loaded. Calling it again spawns a second set of peds and a second vehicle.
