@@ -81,7 +81,7 @@ Friend Class AU3x4917
             ' If the application is not installed, that state is returned at once. The folder is
             ' then not emptied, no parameters are saved, and the base PreInit is not called.
             preInitState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If preInitState.ReadyState <> ReadyState.EnuReadyState.PreInitIsDone Then
+            If preInitState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return preInitState
             End If
@@ -256,7 +256,7 @@ Friend Class AU3x4917
             'pretest commun
             returnState = My.Component.PreTest.CommonTasks(Me.Resources)
             ' For these PreTest helpers, TestIsDone is the success value.
-            If returnState.ReadyState <> ReadyState.EnuReadyState.TestIsDone Then
+            If returnState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return returnState
             End If
@@ -268,21 +268,21 @@ Friend Class AU3x4917
             returnState = My.Component.PreTest.GetDocument(Me.Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' The path checked here must match the one Init opened: Paths(Resources) combined with
             ' File_DestinationName_1. If either side changes, the other must change with it.
-            If returnState.ReadyState <> ReadyState.EnuReadyState.TestIsDone Then
+            If returnState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return returnState
             End If
 
             'On vérifie si le document est ouvert
             returnState = My.Component.PreTest.IsDocumentActive(Me.Resources, oDocument)
-            If returnState.ReadyState <> ReadyState.EnuReadyState.TestIsDone Then
+            If returnState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return returnState
             End If
 
             ' vérifie si la case a cocher est activer (selon spec)
             returnState = My.Component.PreTest.IsCheckBoxOK(Me.Resources, oDocument, 2)
-            If returnState.ReadyState <> ReadyState.EnuReadyState.TestIsDone Then
+            If returnState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return returnState
             End If
@@ -294,7 +294,7 @@ Friend Class AU3x4917
             Dim aBookmarkNames(cbookmarkNumber - 1) As String
             aBookmarkNames(0) = "e01"
             returnState = My.Component.PreTest.IsBookmarkOK(Me.Resources, oDocument, aBookmarkNames)
-            If returnState.ReadyState <> ReadyState.EnuReadyState.TestIsDone Then
+            If returnState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return returnState
 
@@ -336,13 +336,13 @@ Friend Class AU3x4917
             Dim returnState As ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             'si on remonte une erreur, alors on ferme tous les fichiers 
             'dans les dossiers de travail et on retourne l'erreur
-            If returnState.ReadyState <> ReadyState.EnuReadyState.TestIsDone Then
+            If returnState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Working-folder files are closed only when the common tasks report TestIsNotDone.
                 ' Any other failing state is returned without closing. If closing fails, its state
                 ' is returned instead of the original one.
-                If returnState.ReadyState = ReadyState.EnuReadyState.TestIsNotDone Then
+                If returnState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim closeState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If closeState.ReadyState <> ReadyState.EnuReadyState.TestIsDone Then
+                    If closeState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return closeState
                     End If
@@ -363,7 +363,7 @@ Friend Class AU3x4917
             ' settings are restored only after the other files and the application are closed. If
             ' this close fails, the application settings are not restored and the final folder
             ' cleanup is skipped.
-            If returnState.ReadyState <> ReadyState.EnuReadyState.TestIsDone Then
+            If returnState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return returnState
             End If
@@ -373,7 +373,7 @@ Friend Class AU3x4917
 
             'on ferme les fichiers/dossiers flags
             returnState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If returnState.ReadyState <> ReadyState.EnuReadyState.TestIsDone Then
+            If returnState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return returnState
             End If

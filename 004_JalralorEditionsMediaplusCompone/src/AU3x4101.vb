@@ -11,7 +11,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 ''' or ends with the base class result.
 ''' </summary>
 Friend Class AU3x4101
-    Inherits Manager
+    Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
 
 #Region " DECLARATIONS "
 
@@ -69,7 +69,7 @@ Friend Class AU3x4101
             Dim ioReadyState As ReadyState
 
             ioReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreInit")
                 Return ioReadyState
             End If
@@ -110,7 +110,7 @@ Friend Class AU3x4101
             'Copie des fichiers dans les répertoires de traitement
             oFolderInfos = New FolderInfos
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.TemplatePath(Resources)
+            oFolderInfos.DestinationFolder = Paths(Resources)
 
             ' The destination name must stay the same as the one used to open the document
             ' below and to find it again in PreTest.
@@ -209,7 +209,7 @@ Friend Class AU3x4101
 
             'Common Tasks : TaskPane / Errors / Simulation
             ioReadyState = My.Component.PreTest.CommonTasks((Resources))
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -221,20 +221,20 @@ Friend Class AU3x4101
 
             ' The document is looked up at the same path that Init opened it from.
             ioReadyState = My.Component.PreTest.GetDocument(Resources, ioDocument, _
-                                                System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.TemplatePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                                                System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.IsDocumentActive(Resources, ioDocument)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.IsCheckBoxOK(Resources, ioDocument, 4)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -267,15 +267,15 @@ Friend Class AU3x4101
             Dim ioReadyState As ReadyState
 
             ioReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' On a Fatal state the exercise files in the report and FullTemplate folders
                 ' are still closed before returning, and if that closing fails its state
                 ' replaces the original one. Any other non-Ready state returns at once,
                 ' leaving the user's settings unrestored and the files open.
-                If ioReadyState.ReadyState = ReadyState.EnuReadyState.Fatal Then
+                If ioReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim ioReadyStateFileInfos As ReadyState
-                    ioReadyStateFileInfos = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.ReportPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If ioReadyStateFileInfos.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    ioReadyStateFileInfos = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If ioReadyStateFileInfos.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ioReadyStateFileInfos
                     End If
@@ -293,7 +293,7 @@ Friend Class AU3x4101
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             ioReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If
@@ -301,8 +301,8 @@ Friend Class AU3x4101
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
 
-            ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.ReportPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If

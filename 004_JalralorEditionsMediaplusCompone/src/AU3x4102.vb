@@ -265,7 +265,7 @@ Friend Class AU3x4102
                 ' Exercise files are closed only when the common tasks report Failed; any other
                 ' non-Ok state is returned with no cleanup. If the close itself fails, its state
                 ' is returned instead of oResult.
-                If oResult.ReadyState = ReadyState.EnuReadyState.Failed Then
+                If oResult.ReadyState = ReadyState.EnuReadyState.None Then
                     oCloseResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oCloseResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -62,7 +62,7 @@ Partial Class AU3x4104
             ' When the application is not ready, the method stops here and returns that state. The
             ' folder is not emptied and no parameters are saved.
             Dim ioReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ioReadyState
             End If
@@ -201,7 +201,7 @@ Partial Class AU3x4104
             ' Each check below returns the first state that is not Ready, and the later checks do
             ' not run. The document has to be found and active before its numbering and bookmarks
             ' are checked.
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -213,7 +213,7 @@ Partial Class AU3x4104
             ioReadyState = My.Component.PreTest.GetDocument(Resources, ioDoc, System.IO.Path.GetFullPath( _
                 System.IO.Path.Combine(Paths(Resources), _
                 Resources.GetStringValue("File_DestinationName_1"))))
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -222,14 +222,14 @@ Partial Class AU3x4104
 
             'Activer document
             ioReadyState = My.Component.PreTest.IsDocumentActive(Resources, ioDoc)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             'Test de la numérotation automatique des chapitres sans les niveaux
             ioReadyState = My.Component.PreTest.IsNumberparagraphOK(Resources, ioDoc, pioUserParameters)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -237,14 +237,14 @@ Partial Class AU3x4104
             'Test de la présence des 3 signets contenu dans ce tableau
             Dim s01() As String = {"e01", "s01", "s02"}
             ioReadyState = My.Component.PreTest.IsBookmarkOK(Resources, ioDoc, s01)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             'Seize avant la position du signet s01
             ioReadyState = Me.BookmarkStart(Resources, ioDoc, "s01")
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -275,12 +275,12 @@ Partial Class AU3x4104
         Try
             ' Execute common tasks
             Dim ioReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Dans le cas d'une annulation, fermer les fichiers
-                If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Canceled Then
+                If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim ioCloseState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' A failed close is returned instead of the Canceled state.
-                    If ioCloseState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If ioCloseState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ioCloseState
                     End If
@@ -298,7 +298,7 @@ Partial Class AU3x4104
             ' Fermeture des autres fichiers
             ioReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' Returning here skips the application settings restore and the final folder cleanup.
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If
@@ -308,7 +308,7 @@ Partial Class AU3x4104
 
             'Close All FilesPath and FullTemplatePath or TemplatePath
             ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If

@@ -16,7 +16,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.T
 ''' TestComplete, so those phases depend on PreInit having run first.
 ''' </summary>
 Friend Class AU3x4106
-    Inherits Manager
+    Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
 
 #Region "Declaration des variables"
 
@@ -86,7 +86,7 @@ Friend Class AU3x4106
             Dim HTMLPreInit As ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' If the application is missing, its ReadyState goes back as is. The folder is not
             ' emptied and no user parameters are saved, so pioUserParameters stays unset.
-            If HTMLPreInit.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If HTMLPreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return HTMLPreInit
             End If
@@ -142,7 +142,7 @@ Friend Class AU3x4106
             FolderInfosSrcVersDst.SourceFolder = Paths.SourceFilePath
 
             'Le dossier de destination, on initialise que la memeboite de travail
-            FolderInfosSrcVersDst.DestinationFolder = Paths.WorkingFilePath(Resources)
+            FolderInfosSrcVersDst.DestinationFolder = Paths(Resources)
             ' Source and destination file names come from resources. The same
             ' File_DestinationName_1 is used to open the copy below and to find it in PreTest.
             Dim fiFileInfo As New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
@@ -234,7 +234,7 @@ Friend Class AU3x4106
             ' The checks run in order, and the first state that is not Ready goes back
             ' unchanged, so the learner sees that check's message. Later checks assume the
             ' earlier ones passed.
-            If InfoHtmlReturn.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If InfoHtmlReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return InfoHtmlReturn
             End If
@@ -247,21 +247,21 @@ Friend Class AU3x4106
             InfoHtmlReturn = My.Component.PreTest.GetDocument(Resources, USERdocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' After this call USERdocument refers to the exercise file at the working path.
             ' The checks below read it.
-            If InfoHtmlReturn.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If InfoHtmlReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return InfoHtmlReturn
             End If
 
             'Vérifie que le document est bien le document actif
             InfoHtmlReturn = My.Component.PreTest.IsDocumentActive(Resources, USERdocument)
-            If InfoHtmlReturn.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If InfoHtmlReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return InfoHtmlReturn
             End If
 
             ' Vérifie si la tâche est apte à être testée. 
             InfoHtmlReturn = My.Component.PreTest.IsNumberparagraphOK(Resources, USERdocument, pioUserParameters)
-            If InfoHtmlReturn.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If InfoHtmlReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return InfoHtmlReturn
             End If
@@ -269,7 +269,7 @@ Friend Class AU3x4106
             ' Vérifie les signets présents dans le document
             Dim aBookmarkListMandatoryArray() As String = New String() {"e01"}
             InfoHtmlReturn = My.Component.PreTest.IsBookmarkOK(Resources, USERdocument, aBookmarkListMandatoryArray)
-            If InfoHtmlReturn.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If InfoHtmlReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return InfoHtmlReturn
             End If
@@ -335,7 +335,7 @@ Friend Class AU3x4106
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Teste qu'il n'y ai pas d'espace ou de blanc avant ou après le texte
@@ -343,7 +343,7 @@ Friend Class AU3x4106
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Teste que le texte ne soit pas wrappé sur deux lignes (paragraphe precedent doit être en fin de paragraph pas de \t)
@@ -351,7 +351,7 @@ Friend Class AU3x4106
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Teste que l'indentation de la première ligne est bien nulle
@@ -362,7 +362,7 @@ Friend Class AU3x4106
                 ' message for both faults.
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -371,7 +371,7 @@ Friend Class AU3x4106
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' la Task est juste. On termine le test du TU par un Affectation d'un score de 100 et Html de retour correspondant
@@ -398,7 +398,7 @@ Friend Class AU3x4106
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
         'Si les pré-condition sont juste l'unité informe que la tache est juste
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -413,13 +413,13 @@ Friend Class AU3x4106
             Dim TestCompleteHtmlInfo As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' When the common tasks fail, neither document nor application settings are
             ' restored in this call.
-            If TestCompleteHtmlInfo.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If TestCompleteHtmlInfo.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'S'il y a une erreur lors des CommonTasks le module n'a pas pu quitter le fichier.
-                If TestCompleteHtmlInfo.ReadyState = ReadyState.EnuReadyState.Unfeasible Then
+                If TestCompleteHtmlInfo.ReadyState = ReadyState.EnuReadyState.None Then
                     ' le  fichier n'a pas pu etre fermé du fais de la non sauvegarde de l'utilisateur et des quittances oubliés
                     'ON appel tout de même le manager pour qu'il ferme tous les documents et template
-                    Dim HTMLTC2 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If HTMLTC2.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    Dim HTMLTC2 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If HTMLTC2.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         'on renvoie l'html si l'etape du close all files s'est mal déroulé
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return HTMLTC2
@@ -435,7 +435,7 @@ Friend Class AU3x4106
 
             'On ferme tous les fichiers qui aurraient pu reste ouvert
             TestCompleteHtmlInfo = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If TestCompleteHtmlInfo.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If TestCompleteHtmlInfo.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return TestCompleteHtmlInfo
             End If
@@ -443,8 +443,8 @@ Friend Class AU3x4106
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'On appel tout de meme le manager pour fermer tous les documents + template de la boite
-            TestCompleteHtmlInfo = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If TestCompleteHtmlInfo.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            TestCompleteHtmlInfo = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If TestCompleteHtmlInfo.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return TestCompleteHtmlInfo
             End If

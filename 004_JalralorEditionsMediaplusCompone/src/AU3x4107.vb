@@ -130,7 +130,7 @@ Friend Class AU3x4107
             ofolderInfos.SourceFolder = Me.Paths.SourceFilePath
             ' The destination folder and File_DestinationName_1 are reused below to build the
             ' path that is opened. PreTest rebuilds the same path.
-            ofolderInfos.DestinationFolder = Me.Paths.TestFilePath(Me.Resources)
+            ofolderInfos.DestinationFolder = Me.Paths(Me.Resources)
 
             'On crée un objet fileinfos pour chaque fichier à copier
             ofileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
@@ -250,7 +250,7 @@ Friend Class AU3x4107
             My.Component.ApplicationManager.Activate()
 
             'On récupere le document à utiliser
-            Dim sDestination As String = System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.TestFilePath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1")))
+            Dim sDestination As String = System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1")))
             ' sDestination must be built the same way as the path opened in Init (TestFilePath
             ' plus File_DestinationName_1). Otherwise the check looks for a different document
             ' than the one the user edited.
@@ -323,9 +323,9 @@ Friend Class AU3x4107
                 ' fails, its own state is returned instead of the original one. Any other
                 ' non-Ok result is returned with the files left open and the user settings not
                 ' restored.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.No Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'On ferme tous les fichiers
-                    Dim oReadyStateClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.TestFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    Dim oReadyStateClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If oReadyStateClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyStateClose
@@ -352,7 +352,7 @@ Friend Class AU3x4107
             My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
             'On ferme tous les fichiers
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.TestFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState

@@ -64,13 +64,13 @@ Friend Class AU3x4108
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Each exit path calls FinTrace, so every DebutTrace is paired with one closing
             ' trace entry.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return oReadyState
             End If
 
             'Vider le répertoire FULLTEMPLATE avant le packaging
-            Component.FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Resources))
+            Client.Plugin.Base.Component.FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Resources))
 
             'Exécuter les tâches configurées dans le fichier config.xml
             My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
@@ -99,32 +99,32 @@ Friend Class AU3x4108
     Public Overrides Function Init() As AssignedUnit.ReadyState
         Dim oDocument As Microsoft.Office.Interop.Word.Document = Nothing
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString(), "Init")
-        Dim oFolderInfos As Component.FolderInfos
-        Dim oFileInfos As Component.FileInfos
-        Dim oFolderInfosPackaging As Component.FolderInfos
+        Dim oFolderInfos As Client.Plugin.Base.Component.FolderInfos
+        Dim oFileInfos As Client.Plugin.Base.Component.FileInfos
+        Dim oFolderInfosPackaging As Client.Plugin.Base.Component.FolderInfos
         Try
 
             'Gestion des fichiers et Dossiers lies à cet AU
-            oFolderInfos = New Component.FolderInfos()
+            oFolderInfos = New Client.Plugin.Base.Component.FolderInfos()
             ' Only the file named by File_SourceName_1 is listed, and it is copied under the
             ' name File_DestinationName_1. The path opened below must be built from the same
             ' folder and name.
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.TargetingFolder(Resources)
+            oFolderInfos.DestinationFolder = Paths(Resources)
 
-            oFileInfos = New Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
+            oFileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
 
             oFolderInfos.FileInfosList.Add(oFileInfos)
 
-            Component.FileSystem.FileCopy(oFolderInfos)
+            Client.Plugin.Base.Component.FileSystem.FileCopy(oFolderInfos)
 
             'Copie dans FULLTEMPLATE
-            oFolderInfosPackaging = New Component.FolderInfos()
+            oFolderInfosPackaging = New Client.Plugin.Base.Component.FolderInfos()
             ' No file is added to this FileInfosList, unlike the working copy above.
             oFolderInfosPackaging.SourceFolder = Paths.SourceFilePath
             oFolderInfosPackaging.DestinationFolder = Paths.FullTemplatePath(Resources)
 
-            Component.FileSystem.FileCopy(oFolderInfosPackaging)
+            Client.Plugin.Base.Component.FileSystem.FileCopy(oFolderInfosPackaging)
 
             ' Ouvrir le fichier
             Dim oDocuments As Microsoft.Office.Interop.Word.Documents = My.Component.ApplicationManager.Application.Documents
@@ -194,7 +194,7 @@ Friend Class AU3x4108
 
             'Exécuter les tâches relatives au fichier config.xml
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -203,22 +203,22 @@ Friend Class AU3x4108
             My.Component.ApplicationManager.Activate()
 
             'Récupérer le document
-            oReadyState = My.Component.PreTest.GetDocument(Resources, oDocument, IO.Path.GetFullPath(IO.Path.Combine(Paths.TargetingFolder(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            oReadyState = My.Component.PreTest.GetDocument(Resources, oDocument, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'verifier si le document est actif
             oReadyState = My.Component.PreTest.IsDocumentActive(Resources, oDocument)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Compares the numbering against the parameters saved in PreInit.
             oReadyState = My.Component.PreTest.IsNumberparagraphOK(Resources, oDocument, pioUserParameters)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -226,7 +226,7 @@ Friend Class AU3x4108
             'verifier si le document a les signets attendus par l'AU
             Dim oBookmarkList() As String = New String() {"e01"}
             oReadyState = My.Component.PreTest.IsBookmarkOK(Resources, oDocument, oBookmarkList)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -260,12 +260,12 @@ Friend Class AU3x4108
             ' On ErrorNoContinue, files in both working folders are closed before returning.
             ' If that close fails, its state is returned instead of the original one. Other
             ' error states return without closing anything.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'cas d'ErrorNoContinue
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ErrorNoContinue Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As AssignedUnit.ReadyState
-                    oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.TargetingFolder(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+                    oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return oCloseReadyState
                     End If
@@ -284,7 +284,7 @@ Friend Class AU3x4108
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
 
             ' Returning here skips RestoreParamApplication and the folder cleanup below.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -293,9 +293,9 @@ Friend Class AU3x4108
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'Fermeture de tout autre fichier ouvert dans le répertoire par défaut de l'JALRALOR et du packaging
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.TargetingFolder(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If

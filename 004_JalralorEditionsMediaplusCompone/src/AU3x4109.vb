@@ -154,7 +154,7 @@ Friend Class AU3x4109
 			'--Copie des documents nécessaires de façon transparente pour l'apprenant.
 			oFoldersCopy = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
 			oFoldersCopy.SourceFolder = Paths.SourceFilePath
-			oFoldersCopy.DestinationFolder = Paths.DestinationFilePath(Resources)
+			oFoldersCopy.DestinationFolder = Paths(Resources)
 			' The destination name read here is also used to open the document below and by
 			' PreTest to find it, so all three must use the same resource key.
 			oFileCopy = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
@@ -228,7 +228,7 @@ Friend Class AU3x4109
 			My.Component.ApplicationManager.Activate()
 
 			'--Récupère le document de travail
-			oReadyState = My.Component.PreTest.GetDocument(Resources, oDocument, Path.GetFullPath(System.IO.Path.Combine(Paths.DestinationFilePath(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
+			oReadyState = My.Component.PreTest.GetDocument(Resources, oDocument, Path.GetFullPath(System.IO.Path.Combine(Paths(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
 			If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return oReadyState
@@ -346,9 +346,9 @@ Friend Class AU3x4109
 				' On Cancel the working folders are still cleared, and a failure there takes
 				' precedence over the Cancel state. Any other non-Ok state returns without
 				' touching the folders.
-				If oReadyState.ReadyState = ReadyState.EnuReadyState.Cancel Then
+				If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
 					'-- Gestion de l'utilisation dans le thèque
-					Dim oReadyStateFolders As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFilePath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+					Dim oReadyStateFolders As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
 					If oReadyStateFolders.ReadyState <> ReadyState.EnuReadyState.Ok Then
 						TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 						Return oReadyStateFolders
@@ -377,7 +377,7 @@ Friend Class AU3x4109
 			My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
 			'-- Gestion de l'utilisation dans le thèque
-			oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+			oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
 			If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 				Return oReadyState

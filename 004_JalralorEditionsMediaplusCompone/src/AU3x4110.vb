@@ -422,7 +422,7 @@ Friend Class AU3x4110
             If loReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' On Retry the files in the training and template folders are closed before Retry
                 ' is returned; a failure while closing is returned in its place.
-                If loReadyState.ReadyState = ReadyState.EnuReadyState.Retry Then
+                If loReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     'Fermeture des fichiers exos
                     Dim loCloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If loCloseState.ReadyState <> ReadyState.EnuReadyState.Ok Then

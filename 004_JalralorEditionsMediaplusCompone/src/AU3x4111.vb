@@ -126,7 +126,7 @@ Friend Class AU3x4111
             piofolderInfos.SourceFolder = Paths.SourceFilePath
             ' This destination folder is reused below to build the path that Word opens, so
             ' the copied file and the opened file stay the same.
-            piofolderInfos.DestinationFolder = Paths.WorkingFilePath(Resources)
+            piofolderInfos.DestinationFolder = Paths(Resources)
 
             ' The copy is saved under File_DestinationName_1, and Documents.Open uses the same
             ' key. Both keys must name the same file or the open fails.
@@ -217,7 +217,7 @@ Friend Class AU3x4111
             ' Warning, files in the Jalralor folders are closed first, and the state from that
             ' call is returned instead of the Warning.
             If piApiReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If piApiReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                If piApiReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     piApiReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.SourceFilePath, Paths.FullTemplatePath(Resources), Resources)
                     If piApiReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, SZ_PRG_NAME)

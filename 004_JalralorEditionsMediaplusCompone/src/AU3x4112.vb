@@ -381,7 +381,7 @@ Friend Class AU3x4112
 
       Dim ReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
       If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-        If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.PartialOk Then
+        If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
           ' On PartialOk only, files in the destination and template folders are closed. A
           ' failure here takes precedence over the PartialOk state.
           Dim FoldersReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)

@@ -88,7 +88,7 @@ Friend Class AU3x4113
             ' A not-ready state returns before the template folder is emptied and the
             ' parameters are saved, and the base PreInit is skipped.
             oState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return oState
@@ -133,7 +133,7 @@ Friend Class AU3x4113
             'Creation des variables
             foSourceFolderInfos = New FolderInfos
             foSourceFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            foSourceFolderInfos.DestinationFolder = Me.Paths.FullIntermediatePath(Me.Resources)
+            foSourceFolderInfos.DestinationFolder = Me.Paths(Me.Resources)
             ' The destination name is read again in Init to open the copy and in PreTest to
             ' find it. All three lookups must use the same key.
             ofoSourceFileInfos = New FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
@@ -216,7 +216,7 @@ Friend Class AU3x4113
 
         Try
             oState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oState
@@ -227,8 +227,8 @@ Friend Class AU3x4113
 
             ' This path must equal the one opened in Init, built from the same folder and
             ' resource key.
-            oState = My.Component.PreTest.GetDocument(Me.Resources, oDocument, Path.GetFullPath(Path.Combine(Me.Paths.FullIntermediatePath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            oState = My.Component.PreTest.GetDocument(Me.Resources, oDocument, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oState
@@ -236,7 +236,7 @@ Friend Class AU3x4113
 
             ' Relies on the Activate call above having brought the application to the front.
             oState = My.Component.PreTest.IsDocumentActive(Me.Resources, oDocument)
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oState
@@ -244,7 +244,7 @@ Friend Class AU3x4113
 
             'check if numbering alpha num
             oState = My.Component.PreTest.IsNumberparagraphOK(Me.Resources, oDocument, Me.pioUserParameters)
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oState
@@ -254,7 +254,7 @@ Friend Class AU3x4113
             ' Renaming one requires changing both places.
             Dim lstBookmarks() As String = {"e01", "s01"}
             oState = My.Component.PreTest.IsBookmarkOK(Me.Resources, oDocument, lstBookmarks)
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oState
@@ -263,7 +263,7 @@ Friend Class AU3x4113
             ' The checks stop at the first state that is not Ready. Their order decides which
             ' failure the learner sees.
             oState = My.Component.PreTest.isOpulentTheme(Me.Resources, oDocument.DocumentTheme)
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oState
@@ -299,14 +299,14 @@ Friend Class AU3x4113
         Try
             'execute the common tasks
             oState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Only NotReady triggers closing the files in both working folders. Any other
                 ' state is returned unchanged. If the close itself fails, its state replaces
                 ' the original one.
-                If oState.ReadyState = ReadyState.EnuReadyState.NotReady Then
+                If oState.ReadyState = ReadyState.EnuReadyState.None Then
                     'Close all files in jalralor folders
-                    oState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullIntermediatePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    oState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         'Trace
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return oState
@@ -327,7 +327,7 @@ Friend Class AU3x4113
             oState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             ' On failure here, the application parameters are not restored and the working
             ' folders are not closed.
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return oState
@@ -337,8 +337,8 @@ Friend Class AU3x4113
             My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
             'Close all files in Jalralor folders
-            oState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullIntermediatePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            oState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return oState

@@ -57,7 +57,7 @@ Friend Class AU3x4114
         Try
             Dim oReadyState As AssignedUnit.ReadyState
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return oReadyState
             End If
@@ -99,7 +99,7 @@ Friend Class AU3x4114
         Try
             oFolderInfos = New FolderInfos
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.Path(Resources)
+            oFolderInfos.DestinationFolder = Paths(Resources)
             oFileInfos = New FileInfos(DirectCast(Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"), DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
             FileSystem.FileCopy(oFolderInfos)
@@ -185,7 +185,7 @@ Friend Class AU3x4114
             Dim oReadyState As AssignedUnit.ReadyState
             Dim tStyle() As String
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -196,20 +196,20 @@ Friend Class AU3x4114
             ' so later checks may assume earlier ones passed. The theme check reads
             ' oDocumentActive.DocumentTheme, which relies on GetDocument having found the
             ' document.
-            oReadyState = My.Component.PreTest.GetDocument(Resources, oDocumentActive, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.Path(Resources), DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oReadyState = My.Component.PreTest.GetDocument(Resources, oDocumentActive, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsDocumentActive(Resources, oDocumentActive)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsNumberparagraphOK(Resources, oDocumentActive, pioUserParameters)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -217,13 +217,13 @@ Friend Class AU3x4114
             ' This array is passed unchanged to IsBookmarkOK.
             tStyle = New String() {"e01", "s01"}
             oReadyState = My.Component.PreTest.IsBookmarkOK(Resources, oDocumentActive, tStyle)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.isOpulentTheme(Resources, oDocumentActive.DocumentTheme)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -253,14 +253,14 @@ Friend Class AU3x4114
         Try
             Dim oReadyState As AssignedUnit.ReadyState
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Files in the working folders are closed only when the state is NotReady. Any
                 ' other state that is not Ready is returned without closing anything. If that
                 ' closing fails, its own state is returned in place of the first one.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyState2 As AssignedUnit.ReadyState
-                    oReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If oReadyState2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    oReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If oReadyState2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return oReadyState2
                     End If
@@ -274,7 +274,7 @@ Friend Class AU3x4114
 
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -283,8 +283,8 @@ Friend Class AU3x4114
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             ' This is the last step before the base call; both the exercise folder and the
             ' template folder are handled.
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If

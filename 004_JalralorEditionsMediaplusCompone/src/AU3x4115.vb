@@ -78,7 +78,7 @@ Friend Class AU3x4115
 			Dim reState As AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
 			' If the application check fails, nothing else runs: the template folder is not
 			' emptied and no settings are saved.
-			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
 				Return reState
 			End If
@@ -215,7 +215,7 @@ Friend Class AU3x4115
 			' The checks run in a fixed order, and the first state that is not Ready is
 			' returned as is. Later checks read Doc, so they rely on the earlier ones having
 			' passed.
-			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
 				Return reState
 			End If
@@ -225,21 +225,21 @@ Friend Class AU3x4115
 
 			' Documents - Sélection du document manipulé
 			reState = My.Component.PreTest.GetDocument(Resources, Doc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), CStr(Resources.GetStringValue("File_DestinationName_1")))))
-			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
 				Return reState
 			End If
 
 			' Contrôle : Document actif
 			reState = My.Component.PreTest.IsDocumentActive(Resources, Doc)
-			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
 				Return reState
 			End If
 
 			' Contrôle : Présence du style (commande)
 			reState = My.Component.PreTest.IsNumberparagraphOK(Resources, Doc, pioUserParameters)
-			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
 				Return reState
 			End If
@@ -249,14 +249,14 @@ Friend Class AU3x4115
 			' Exactly one bookmark name is checked; the array's upper bound is 0.
 			aBookmark(0) = "e01"
 			reState = My.Component.PreTest.IsBookmarkOK(Resources, Doc, aBookmark)
-			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
 				Return reState
 			End If
 			' The theme is read straight from Doc, so this check must stay after the document
 			' checks that return early.
 			reState = My.Component.PreTest.isOpulentTheme(Resources, Doc.DocumentTheme)
-			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
 				Return reState
 			End If
@@ -291,11 +291,11 @@ Friend Class AU3x4115
 			' problem closing documents, also forces every file in both working folders
 			' closed. If that forced close fails, its state is returned in place of the
 			' original one.
-			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' problème sur la fermeture des documents 
-				If reState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+				If reState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 					Dim reStateClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-					If reStateClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+					If reStateClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 						Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
 						Return reStateClose
 					End If
@@ -314,7 +314,7 @@ Friend Class AU3x4115
 
 			' Closing ohter files
 			reState = My.Component.TestComplete.CloseOtherFiles(Resources)
-			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
 				Return reState
 			End If
@@ -324,7 +324,7 @@ Friend Class AU3x4115
 			' Closes files in both folders filled during Init: the exercise folder and the
 			' template folder.
 			reState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
 				Return reState
 			End If

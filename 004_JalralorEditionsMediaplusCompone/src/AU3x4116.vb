@@ -67,7 +67,7 @@ Friend Class AU3x4116
             PreInit = My.Component.PreInit.isApplicationInstalled(Me.Resources)
             ' When the application is not installed, this state is returned before the
             ' template folder is emptied or the user's settings are saved.
-            If PreInit.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then
+            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Exit Function
             End If
@@ -197,7 +197,7 @@ Friend Class AU3x4116
             ' The checks run in a fixed order. The first state other than ReadyOK is returned
             ' at once, and later checks do not run.
             retour = My.Component.PreTest.CommonTasks(Me.Resources)
-            If retour.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then
+            If retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return retour
             End If
@@ -206,19 +206,19 @@ Friend Class AU3x4116
             ' This path must match the one opened in Init, or the working file will not be
             ' found.
             retour = My.Component.PreTest.GetDocument(Me.Resources, pioWordDoc, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths(Me.Resources()), CType(Me.Resources(), V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If retour.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then
+            If retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return retour
             End If
 
             retour = My.Component.PreTest.IsDocumentActive(Me.Resources, pioWordDoc)
-            If retour.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then
+            If retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return retour
             End If
 
             retour = My.Component.PreTest.IsNumberparagraphOK(Me.Resources, pioWordDoc, Me.pioUserParameters)
-            If retour.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then
+            If retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return retour
             End If
@@ -227,13 +227,13 @@ Friend Class AU3x4116
             Dim ListeSigles() As String = {"e01", "s01"}
             retour = My.Component.PreTest.IsBookmarkOK(Me.Resources, pioWordDoc, ListeSigles)
 
-            If retour.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then
+            If retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return retour
             End If
             ' Contrôle si le document a un thème opulent
             retour = My.Component.PreTest.isOpulentTheme(Me.Resources, pioWordDoc.DocumentTheme)
-            If retour.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then
+            If retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return retour
             End If
@@ -264,16 +264,16 @@ Friend Class AU3x4116
         Try
 
             Dim retour As ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If retour.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then
+            If retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 ' ***** Dans certains cas il faut fermer tous les fichiers. Exemple permissions WindowsApplication 
-                If retour.ReadyState = ReadyState.EnuReadyState.StopAssignedUnitFail Then
+                If retour.ReadyState = ReadyState.EnuReadyState.None Then
 
                     ' Only StopAssignedUnitFail leads to closing every file in both folders.
                     ' If that closing fails, its state is returned in place of the original
                     ' one.
                     Dim retourFermeture As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources()), Me.Paths.FullTemplatePath(Me.Resources()), Me.Resources)
-                    If retourFermeture.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then
+                    If retourFermeture.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return retourFermeture
 
@@ -292,7 +292,7 @@ Friend Class AU3x4116
             My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
             retour = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
 
-            If retour.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then
+            If retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return retour
             End If
@@ -305,7 +305,7 @@ Friend Class AU3x4116
             ' folder.
             retour = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources()), Me.Paths.FullTemplatePath(Me.Resources()), Me.Resources)
 
-            If retour.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then
+            If retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return retour
             End If

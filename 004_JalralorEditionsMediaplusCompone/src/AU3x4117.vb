@@ -284,7 +284,7 @@ Friend Class AU3x4117
         '     Variables
         ' Objet :
         Dim p_oDocument As Microsoft.Office.Interop.Word.Document = Nothing
-        Dim p_oCommon As New Common
+        Dim p_oCommon As New Tools.Common
         Dim p_iSizeMargin As Single = 0
 
         '--- Trace ---
@@ -363,7 +363,7 @@ Friend Class AU3x4117
         Try
             p_oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If (p_oReadyState.ReadyState <> ReadyState.EnuReadyState.OK) Then
-                If (p_oReadyState.ReadyState = ReadyState.EnuReadyState.Failed) Then
+                If (p_oReadyState.ReadyState = ReadyState.EnuReadyState.None) Then
                     ' This close runs only for Failed; other non-OK states return with files
                     ' left open.
                     p_oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)

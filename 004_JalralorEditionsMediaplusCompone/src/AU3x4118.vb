@@ -379,7 +379,7 @@ Friend Class AU3x4118
 			' returning. Any other state that is not OK returns at once, with no settings
 			' restored and no files closed.
 			If oReadyState.ReadyState <> ReadyState.EnuReadyState.OK Then
-				If oReadyState.ReadyState = ReadyState.EnuReadyState.KO Then
+				If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
 					' Fermeture de tous les fichiers JalralorJournal_ et JalralorReport_ avant de quitter l'application 
 					Dim oCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 					' If closing fails, its state is returned in place of the original KO.

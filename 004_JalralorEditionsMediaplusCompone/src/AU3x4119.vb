@@ -88,7 +88,7 @@ Friend Class AU3x4119
             ' Nothing else runs unless the required application is reported installed. The
             ' temp folder is not emptied, Word processes are not stopped and user settings are
             ' not saved.
-            If Not oRet.ReadyState = ReadyState.EnuReadyState.[True] Then
+            If Not oRet.ReadyState = ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return oRet
             End If
@@ -252,7 +252,7 @@ Friend Class AU3x4119
             '   Lance la procédure de pré-test
 
             oRet = My.Component.PreTest.CommonTasks(Me.Resources)
-            If Not oRet.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oRet.ReadyState = ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return oRet
             End If
@@ -262,21 +262,21 @@ Friend Class AU3x4119
 
             ' Récupère le document actif
             oRet = My.Component.PreTest.GetDocument(Me.Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If Not oRet.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oRet.ReadyState = ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return oRet
             End If
 
             ' Vérifie si le document est actif dans l'application
             oRet = My.Component.PreTest.IsDocumentActive(Me.Resources, oDocument)
-            If Not oRet.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oRet.ReadyState = ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return oRet
             End If
 
             ' Vérifie si le document Word contient des numéros de paragraphes autre que calculé
             oRet = My.Component.PreTest.IsNumberparagraphOK(Me.Resources, oDocument, Me.pioUserParameters)
-            If Not oRet.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oRet.ReadyState = ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return oRet
             End If
@@ -284,7 +284,7 @@ Friend Class AU3x4119
             ' Vérifie la présence des signets obligatoires
             sBookmarkArray = New String(0) {"e01"}
             oRet = My.Component.PreTest.IsBookmarkOK(Me.Resources, oDocument, sBookmarkArray)
-            If Not oRet.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oRet.ReadyState = ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return oRet
             End If
@@ -327,7 +327,7 @@ Friend Class AU3x4119
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name, "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.True)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' L'application est en mode prévisualisation, ON RETOURNE UN SCORE de 100
@@ -347,7 +347,7 @@ Friend Class AU3x4119
             oDocument = Nothing
         End Try
         FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name, "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.True)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region
@@ -369,10 +369,10 @@ Friend Class AU3x4119
             ' folders before that None is returned. If the close fails, the close response is
             ' returned instead. Any other state that is not True returns at once with no
             ' cleanup, and settings are not restored.
-            If Not oResponse.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oResponse.ReadyState = ReadyState.EnuReadyState.Ok Then
                 If oResponse.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oCloseResponse As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If Not oCloseResponse.ReadyState = ReadyState.EnuReadyState.True Then
+                    If Not oCloseResponse.ReadyState = ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                         Return oCloseResponse
                     End If
@@ -389,7 +389,7 @@ Friend Class AU3x4119
 
             ' Ferme les fichiers autres que le fichier traité lors de test
             oResponse = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If Not oResponse.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oResponse.ReadyState = ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return oResponse
             End If
@@ -399,7 +399,7 @@ Friend Class AU3x4119
 
             ' Ferme les documents JALRALOR et les documents temporaires
             oResponse = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If Not oResponse.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oResponse.ReadyState = ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return oResponse
             End If

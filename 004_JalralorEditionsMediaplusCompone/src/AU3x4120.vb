@@ -76,7 +76,7 @@ Friend Class AU3x4120
 
             ' Check if application is install on the client machine
             Dim oRdy As ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If oRdy.ReadyState <> ReadyState.EnuReadyState.readyStateIsOk Then
+            If oRdy.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return oRdy
             End If
@@ -194,7 +194,7 @@ Friend Class AU3x4120
         Try
             ' Activate and select the window
             Dim oRdy As ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oRdy.ReadyState <> ReadyState.EnuReadyState.readyStateIsOk Then
+            If oRdy.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oRdy
             End If
@@ -238,7 +238,7 @@ Friend Class AU3x4120
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.readyStateIsOk)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Test B - checks if the new document it is a local filr document
@@ -246,7 +246,7 @@ Friend Class AU3x4120
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.readyStateIsOk)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Test C - Checks if it is a new templates document
@@ -254,7 +254,7 @@ Friend Class AU3x4120
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.readyStateIsOk)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' If we have come this far, then the solution is good
@@ -274,7 +274,7 @@ Friend Class AU3x4120
             oDocument = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.readyStateIsOk)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -286,14 +286,14 @@ Friend Class AU3x4120
         Try
             ' Activate the window to use ID
             Dim oRdy As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oRdy.ReadyState <> ReadyState.EnuReadyState.readyStateIsOk Then
+            If oRdy.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' On partial success the files in the working and template folders are still
                 ' closed, but the learner settings are not restored on this path; the partial
                 ' state is returned unless the closing itself fails.
-                If oRdy.ReadyState = ReadyState.EnuReadyState.readyPartialySuccess Then
+                If oRdy.ReadyState = ReadyState.EnuReadyState.None Then
                     ' Save and close all docs of jalralor folders
                     Dim oReady As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If oReady.ReadyState <> ReadyState.EnuReadyState.readyStateIsOk Then
+                    If oReady.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return oReady
                     End If
@@ -311,7 +311,7 @@ Friend Class AU3x4120
 
             ' Close all original documents without saving
             oRdy = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oRdy.ReadyState <> ReadyState.EnuReadyState.readyStateIsOk Then
+            If oRdy.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oRdy
             End If
@@ -322,7 +322,7 @@ Friend Class AU3x4120
 
             ' Save and close all docs of jalralor folders
             oRdy = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If oRdy.ReadyState <> ReadyState.EnuReadyState.readyStateIsOk Then
+            If oRdy.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oRdy
             End If

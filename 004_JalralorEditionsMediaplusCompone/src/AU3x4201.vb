@@ -324,7 +324,7 @@ Friend Class AU3x4201
             If vioReadyState.ReadyState <> [AssignedUnit].ReadyState.EnuReadyState.Ok Then
                 ' Only KoNotOutput leads to the folder files being checked. If that check itself
                 ' fails, its state is returned in place of the original one.
-                If vioReadyState.ReadyState = [AssignedUnit].ReadyState.EnuReadyState.KoNotOutput Then
+                If vioReadyState.ReadyState = [AssignedUnit].ReadyState.EnuReadyState.None Then
                     'Vérification de l'absence de fichiers
                     Dim vioCloseReadyState As [AssignedUnit].ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If vioCloseReadyState.ReadyState <> [AssignedUnit].ReadyState.EnuReadyState.Ok Then

@@ -22,7 +22,7 @@ imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.T
 imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
-Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component
 Imports System.IO
 #End Region
 
@@ -79,10 +79,10 @@ Friend Class AU3x4202 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             Dim pioReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState 'Utilisée pour le test REET_CODE
             
             ' On va donc rechercher la version de word utilisé
-            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.PreInit.isApplicationInstalled(Resources)
+            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.PreInit.isApplicationInstalled(Resources)
             ' Stops before any folder is emptied or any settings are saved when Word is not ready,
             ' so nothing is changed on this path.
-            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then 'retourne une valeur de Statutmanager.EnuStatut
+            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then 'retourne une valeur de Statutmanager.EnuStatut
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return pioReadyState
             End If
@@ -91,10 +91,10 @@ Friend Class AU3x4202 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Resources))
                         
             'Dans le PreInit, on ferme tous les fichiers dans le dossier EditionInformatique
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
 
             'Sauvegarde des parametres generaux
-            pioUserParameters = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.PreInit.SaveParamApplication(Resources)
+            pioUserParameters = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.PreInit.SaveParamApplication(Resources)
            
         Catch ex As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
             'Composant
@@ -170,9 +170,9 @@ Friend Class AU3x4202 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             End If
            
             'Modification des parametres Document Utilisateur
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.Init.SaveParamDocument(pioUserParameters)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.Init.SaveParamDocument(pioUserParameters)
             'Récupération de l'identifiant du ticket de la version du document
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.Init.FinalTasks(Resources, Paths)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.Init.FinalTasks(Resources, Paths)
 
             
         Catch ex As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
@@ -210,10 +210,10 @@ Friend Class AU3x4202 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
         Try
             'Enregistrement du document ouvert
-            If Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.ApplicationManager.Application.Documents.Count > 0 Then
+            If Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.ApplicationManager.Application.Documents.Count > 0 Then
                 ' Saves only when Word has at least one document open. It saves the active
                 ' document, which is expected to be the one Init opened and activated.
-                Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.ApplicationManager.Application.ActiveDocument.Save()
+                Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.ApplicationManager.Application.ActiveDocument.Save()
             End If
             
         Catch ex As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
@@ -249,32 +249,32 @@ Friend Class AU3x4202 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             Dim pioReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState 'Utilisée pour le test REET_CODE
             ' Each check returns its state on the first non-Ready result, so the later checks
             ' (active document, numbering, bookmarks) run only when all earlier ones pass.
-            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.PreTest.CommonTasks(Resources)
-            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then 'retourne une valeur de Statutmanager.EnuStatut
+            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.PreTest.CommonTasks(Resources)
+            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then 'retourne une valeur de Statutmanager.EnuStatut
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
             
             'Activation de Word
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.ApplicationManager.Activate()
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.ApplicationManager.Activate()
             
             'Recuperation du Document 
-            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.PreTest.GetDocument(Resources, pioWordDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then 'retourne une valeur de Statutmanager.EnuStatut
+            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.PreTest.GetDocument(Resources, pioWordDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then 'retourne une valeur de Statutmanager.EnuStatut
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
             
             'Test Document Actif
-            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.PreTest.IsDocumentActive(Resources, pioWordDocument)
-            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then 'retourne une valeur de Statutmanager.EnuStatut
+            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.PreTest.IsDocumentActive(Resources, pioWordDocument)
+            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then 'retourne une valeur de Statutmanager.EnuStatut
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
             
             'Test du numéroteur
-            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.PreTest.IsNumberparagraphOK(Resources, pioWordDocument, pioUserParameters)
-            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then 'retourne une valeur de Statutmanager.EnuStatut
+            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.PreTest.IsNumberparagraphOK(Resources, pioWordDocument, pioUserParameters)
+            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then 'retourne une valeur de Statutmanager.EnuStatut
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
@@ -283,8 +283,8 @@ Friend Class AU3x4202 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             vsuBookmarksName = New String() {"e01", "s01", "s02"}
             ' The document must hold the bookmarks e01, s01 and s02. Renaming a bookmark in the
             ' exercise file means changing this list too.
-            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.PreTest.IsBookmarkOK(Resources, pioWordDocument, vsuBookmarksName)
-            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then 'retourne une valeur de Statutmanager.EnuStatut
+            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.PreTest.IsBookmarkOK(Resources, pioWordDocument, vsuBookmarksName)
+            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then 'retourne une valeur de Statutmanager.EnuStatut
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
@@ -318,15 +318,15 @@ Friend Class AU3x4202 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             Dim pioReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.TestComplete.CommonTasks(Resources)
-            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then 'retourne une valeur de Statutmanager.EnuStatut
+            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.TestComplete.CommonTasks(Resources)
+            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then 'retourne une valeur de Statutmanager.EnuStatut
                 ' On ReadyCancel, the files in the working and template folders are closed first.
                 ' If that close fails, its state is returned in place of the original one.
-                If pioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyCancel Then
+                If pioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Fermeture de tous les documents ouverts
                     Dim pioReadyStateCloseAll As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-                    pioReadyStateCloseAll = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If pioReadyStateCloseAll.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then 'retourne une valeur de Statutmanager.EnuStatut
+                    pioReadyStateCloseAll = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If pioReadyStateCloseAll.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then 'retourne une valeur de Statutmanager.EnuStatut
                         'fin du composant
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return pioReadyStateCloseAll
@@ -340,30 +340,30 @@ Friend Class AU3x4202 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             End If
             
             'Restauration des parametres du document de Travail
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.TestComplete.RestoreParamDocument(pioUserParameters)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.TestComplete.RestoreParamDocument(pioUserParameters)
             
             'Fermeture du Fichier Word avec Numérotation
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.TestComplete.CloseWorkingFile(Resources, 1)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             
             'Fermeture des autres documents ouverts
-            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.TestComplete.CloseOtherFiles(Resources)
+            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.TestComplete.CloseOtherFiles(Resources)
             ' A non-Ready result here returns before RestoreParamApplication and before the final
             ' folder close, so the application parameters saved in PreInit are not restored on
             ' this path.
-            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then 'retourne une valeur de Statutmanager.EnuStatut
+            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then 'retourne une valeur de Statutmanager.EnuStatut
                 'fin du composant
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return pioReadyState
             End If
             
             'Restauration des parametres Application
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             
             'Fermeture de tous les documents ouverts
-            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
+            pioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' Runs after both parameter restores, so the settings are put back before the working
             ' and template folders are closed.
-            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then 'retourne une valeur de Statutmanager.EnuStatut
+            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then 'retourne une valeur de Statutmanager.EnuStatut
                 'fin du composant
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return pioReadyState

@@ -51,7 +51,7 @@ Partial Class AU3x4203
 
             'Vérifie si l'application est installée
             Dim Temp_ReadyState As AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' There is no Finally for the trace, so each exit path closes the trace opened
                 ' by DebutTrace itself. A new early return needs the same call.
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -240,7 +240,7 @@ Partial Class AU3x4203
             ' Each check returns the first non-Ready state, so later checks never run on a
             ' document that failed an earlier one. GetDocument must come before any check that
             ' uses doc.
-            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Temp_ReadyState
             End If
@@ -250,21 +250,21 @@ Partial Class AU3x4203
 
             'Récupère le document de travail
             Temp_ReadyState = My.Component.PreTest.GetDocument(Resources, doc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Temp_ReadyState
             End If
 
             'Vérifie si le document de travail est actif
             Temp_ReadyState = My.Component.PreTest.IsDocumentActive(Resources, doc)
-            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Temp_ReadyState
             End If
 
             'Vérifie si les numéros des paragraphes dans le document sont OK
             Temp_ReadyState = My.Component.PreTest.IsNumberparagraphOK(Resources, doc, pioUserParameters)
-            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Temp_ReadyState
             End If
@@ -274,7 +274,7 @@ Partial Class AU3x4203
             ' The array is declared with upper bound 1, so it holds exactly the two bookmark
             ' names e01 and s01.
             Temp_ReadyState = My.Component.PreTest.IsBookmarkOK(Resources, doc, oleNames)
-            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Temp_ReadyState
             End If
@@ -283,7 +283,7 @@ Partial Class AU3x4203
             Temp_ReadyState = IsNumberparagraphOKInS01(Resources, doc, pioUserParameters)
             ' The sub-document numbering check runs only after the bookmarks, s01 included,
             ' have passed.
-            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Temp_ReadyState
             End If
@@ -329,15 +329,15 @@ Partial Class AU3x4203
             'Exécute les actions communes
             Dim Temp_ReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' Only a NotReady result closes the files in the jalralor folders before
                 ' returning; if that close fails, its state is returned instead. Other
                 ' non-Ready states return with the files and user settings left as they are.
-                If Temp_ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+                If Temp_ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Ferme les instances des fichiers dans les répertoires jalralor
                     Dim Close_ReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If Close_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If Close_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return Close_ReadyState
                     End If
@@ -356,7 +356,7 @@ Partial Class AU3x4203
 
             'Ferme les autres documents
             Temp_ReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return Temp_ReadyState
             End If
@@ -366,7 +366,7 @@ Partial Class AU3x4203
 
             'Ferme toutes les instances des fichiers dans les répertoires jalralor
             Temp_ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Temp_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return Temp_ReadyState
             End If

@@ -80,7 +80,7 @@ Friend Class AU3x4204
       loReadyState = My.Component.PreInit.isApplicationInstalled(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
 
       ' Si cette vérification s'est mal passé, on renvoie le ReadyState généré
-      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
         ' Every exit must call FinTrace once to match DebutTrace. Any new early return needs the
         ' same call.
@@ -141,7 +141,7 @@ Friend Class AU3x4204
       'on spécifie le dossier source du fichier que l'on veut créer
       locFolderInfoInst.SourceFolder = Me.Paths.SourceFilePath
       'on spécifie le dossier cible , où l'on veut créer ou dupliquer le fichier
-      locFolderInfoInst.DestinationFolder = Me.Paths.FullInstallPath(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
+      locFolderInfoInst.DestinationFolder = Me.Paths(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
 
       'on créer une instance comportant les informations du fichier à copier
       locFileInfosInst = New FileInfos( _
@@ -256,7 +256,7 @@ Friend Class AU3x4204
       loReadyState = My.Component.PreTest.CommonTasks(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
 
       ' Si cette vérification c'est mal passé, on renvoie le ReadyState généré
-      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
         Return loReadyState
@@ -267,9 +267,9 @@ Friend Class AU3x4204
       My.Component.ApplicationManager.Activate()
 
       ' --> Recupère le document portant le clientCode
-      loReadyState = My.Component.PreTest.GetDocument(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager), loDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullInstallPath(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+      loReadyState = My.Component.PreTest.GetDocument(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager), loDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
 
-      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
         Return loReadyState
@@ -279,7 +279,7 @@ Friend Class AU3x4204
       ' --> Vérifie que le document ouvert est le bon
       loReadyState = My.Component.PreTest.IsDocumentActive(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager), loDoc)
 
-      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
         Return loReadyState
@@ -289,7 +289,7 @@ Friend Class AU3x4204
       ' -->Vérifies que les pragraphes sont numéroter
       loReadyState = My.Component.PreTest.IsNumberparagraphOK(CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager), loDoc, pioUserParameters)
 
-      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
         Return loReadyState
@@ -301,7 +301,7 @@ Friend Class AU3x4204
       ' The learner must place bookmarks with exactly these names.
       loReadyState = My.Component.PreTest.IsBookmarkOK(CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager), loDoc, symbookmark)
 
-      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
         Return loReadyState
       End If
@@ -343,16 +343,16 @@ Friend Class AU3x4204
       loReadyState = My.Component.TestComplete.CommonTasks(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
 
       ' Si cette vérification c'est mal passé, on renvoie le ReadyState généré
-      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
         ' Only ReadyStateFalse triggers the attempt to close the files. Other non-true states are
         ' returned without closing anything.
-        If loReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateFalse Then
+        If loReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
           'ici pas la peine de faire un throw 
           'on essaie de fermer tous les fichiers mediaplus ouvert avant de sortir en erreur de l'assigned
-          Dim loReadyStateFalse As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(CType(Me.Paths.FullInstallPath(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), String), CType(Me.Paths.FullTemplatePath(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), String), DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
+          Dim loReadyStateFalse As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(CType(Me.Paths(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), String), CType(Me.Paths.FullTemplatePath(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), String), DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
           ' If closing fails, its ReadyState replaces the original one.
-          If loReadyStateFalse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+          If loReadyStateFalse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Return loReadyStateFalse
           End If
@@ -374,7 +374,7 @@ Friend Class AU3x4204
       loReadyState = My.Component.TestComplete.CloseOtherFiles(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
 
       ' Si cette vérification c'est mal passé, on renvoie le ReadyState généré
-      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
         ' A failure here returns before the application parameters are restored and before the
         ' folders are closed.
@@ -387,10 +387,10 @@ Friend Class AU3x4204
       My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
       ' --> Ferme tous les fichiers mediaplus pour pouvoir les écraser 
-      loReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(CType(Me.Paths.FullInstallPath(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), String), CType(Me.Paths.FullTemplatePath(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), String), DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
+      loReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(CType(Me.Paths(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), String), CType(Me.Paths.FullTemplatePath(DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), String), DirectCast(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
 
       ' Si cette vérification c'est mal passé, on renvoie le ReadyState généré
-      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+      If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
         Return loReadyState

@@ -68,7 +68,7 @@ Class AU3x4205
         Try
             Dim isApplicationInstalledResult As Client.Plugin.Base.AssignedUnit.ReadyState
             isApplicationInstalledResult = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If isApplicationInstalledResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If isApplicationInstalledResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return isApplicationInstalledResult
             End If
@@ -179,7 +179,7 @@ Class AU3x4205
             ' Pré-Validations
             Dim commonTasksResult As Client.Plugin.Base.AssignedUnit.ReadyState
             commonTasksResult = My.Component.PreTest.CommonTasks(Me.Resources)
-            If commonTasksResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If commonTasksResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return commonTasksResult
             End If
@@ -190,7 +190,7 @@ Class AU3x4205
 
             Dim testGetDocument As Client.Plugin.Base.AssignedUnit.ReadyState
             testGetDocument = My.Component.PreTest.GetDocument(Me.Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If testGetDocument.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If testGetDocument.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return testGetDocument
             End If
@@ -199,7 +199,7 @@ Class AU3x4205
             ' Est-ce que le document est actif ?
             Dim testIsDocumentActive As Client.Plugin.Base.AssignedUnit.ReadyState
             testIsDocumentActive = My.Component.PreTest.IsDocumentActive(Me.Resources, oDocument)
-            If testIsDocumentActive.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If testIsDocumentActive.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return testIsDocumentActive
             End If
@@ -207,7 +207,7 @@ Class AU3x4205
             'Test si la numérotation du bookmark "e01"=="s01"=="t01" est à "1" 
             Dim testIsNumberparagraphOK As Client.Plugin.Base.AssignedUnit.ReadyState
             testIsNumberparagraphOK = My.Component.PreTest.IsNumberparagraphOK(Me.Resources, oDocument, Me.pioUserParameters)
-            If testIsNumberparagraphOK.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If testIsNumberparagraphOK.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return testIsNumberparagraphOK
             End If
@@ -221,7 +221,7 @@ Class AU3x4205
 
             Dim testIsBookmarkOK As Client.Plugin.Base.AssignedUnit.ReadyState
             testIsBookmarkOK = My.Component.PreTest.IsBookmarkOK(Me.Resources, oDocument, tabaBookmarks)
-            If testIsBookmarkOK.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If testIsBookmarkOK.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return testIsBookmarkOK
             End If
@@ -230,7 +230,7 @@ Class AU3x4205
             ' DocumentTheme is read straight from oDocument. A Nothing document here raises an
             ' exception that the handler below wraps as PreTest_Error.
             isOfficeThemeResult = My.Component.PreTest.isOfficeTheme(Me.Resources, oDocument.DocumentTheme)
-            If isOfficeThemeResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If isOfficeThemeResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return isOfficeThemeResult
             End If
@@ -270,15 +270,15 @@ Class AU3x4205
             ' Pré vérification
             Dim commonTasksResult As Client.Plugin.Base.AssignedUnit.ReadyState
             commonTasksResult = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If commonTasksResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If commonTasksResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' The correctible case first tries to close every file in both working
                 ' folders. If that closing fails, its own result is returned. Otherwise the
                 ' original not-ready result is still returned, so the restore and close steps
                 ' below never run in this call.
-                If commonTasksResult.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NotReadyButCorrectible Then
+                If commonTasksResult.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Fermeture sur retour de erreur en cliquant sur la case à cocher "Appliquer à tous les soucis de ce type"
                     Dim result As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return result
                     End If
@@ -295,7 +295,7 @@ Class AU3x4205
 
             ' Fermeture des autres fichiers (security.dll )
             commonTasksResult = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If commonTasksResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If commonTasksResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return commonTasksResult
             End If
@@ -307,7 +307,7 @@ Class AU3x4205
             commonTasksResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             ' This is the same folder cleanup used in the correctible branch above. Here it
             ' runs only after settings have been restored.
-            If commonTasksResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If commonTasksResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return commonTasksResult
             End If

@@ -57,7 +57,7 @@ Friend Class AU3x4206
             ioReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Returning here skips the settings save, so pioUserParameters is not assigned by this
             ' call.
-            If ioReadyState.ReadyState <> enuReadyState.IsReady Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ioReadyState
             End If
@@ -151,7 +151,7 @@ Friend Class AU3x4206
             'Standard tests
             Dim ioReadyState As ReadyState
             ioReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If ioReadyState.ReadyState <> enuReadyState.IsReady Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -161,12 +161,12 @@ Friend Class AU3x4206
             ' File_DestinationName_1. This way the check targets the document Init opened.
             ioReadyState = My.Component.PreTest.GetDocument(Resources, ioDoc, Path.GetFullPath(Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' Word.Document should be open.
-            If ioReadyState.ReadyState <> enuReadyState.IsReady Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
             ioReadyState = My.Component.PreTest.IsDocumentActive(Resources, ioDoc)
-            If ioReadyState.ReadyState <> enuReadyState.IsReady Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -175,7 +175,7 @@ Friend Class AU3x4206
             ' Each check returns its own not-ready state straight away, so later checks run only
             ' once the earlier ones pass.
             ioReadyState = My.Component.PreTest.IsBookmarkOK(Resources, ioDoc, BookmarksAExaminer)
-            If ioReadyState.ReadyState <> enuReadyState.IsReady Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -201,13 +201,13 @@ Friend Class AU3x4206
         Try
             Dim ioReadyState As ReadyState
             ioReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If ioReadyState.ReadyState <> enuReadyState.IsReady Then
-                If ioReadyState.ReadyState = enuReadyState.Canceled Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
+                If ioReadyState.ReadyState = enuReadyState.None Then
                     ' Only a Canceled result closes the files in the working and template folders
                     ' before returning. If that close fails, its state is returned instead of
                     ' Canceled. Other not-ready states return without closing anything.
                     Dim ioCloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If ioCloseState.ReadyState <> enuReadyState.IsReady Then
+                    If ioCloseState.ReadyState <> enuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ioCloseState
                     End If
@@ -223,7 +223,7 @@ Friend Class AU3x4206
             ioReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' A failure here returns before the application parameters are restored and before the
             ' working and template folders are closed.
-            If ioReadyState.ReadyState <> enuReadyState.IsReady Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If
@@ -232,7 +232,7 @@ Friend Class AU3x4206
             ' Last step, run only after the document and application parameters have been restored
             ' and the other files closed.
             ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If ioReadyState.ReadyState <> enuReadyState.IsReady Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If

@@ -57,7 +57,7 @@ Friend Class AU3x4207
             Dim lioRes As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
 
             ' Returning here leaves the template folder untouched and saves no settings.
-            If lioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return lioRes
             End If
@@ -182,7 +182,7 @@ Friend Class AU3x4207
             Dim lpiReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
             'ETAPE 1 Test commun des applications'
             lpiReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If lpiReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lpiReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lpiReadyState
             End If
@@ -190,14 +190,14 @@ Friend Class AU3x4207
             My.Component.ApplicationManager.Activate()
             'ETAPE 3 Ouvre le document de travail
             lpiReadyState = My.Component.PreTest.GetDocument(Resources, loDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If lpiReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lpiReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lpiReadyState
             End If
 
             'ETAPE 4 Test que le document est actif
             lpiReadyState = My.Component.PreTest.IsDocumentActive(Resources, loDoc)
-            If lpiReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lpiReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lpiReadyState
             End If
@@ -205,7 +205,7 @@ Friend Class AU3x4207
             'ETAPE 5 Test la présence des signets
             Dim lposBookMarks() As String = {"e01", "s01", "s02", "s03", "t01"}
             lpiReadyState = My.Component.PreTest.IsBookmarkOK(Resources, loDoc, lposBookMarks)
-            If lpiReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lpiReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lpiReadyState
             End If
@@ -233,12 +233,12 @@ Friend Class AU3x4207
             Dim loState As Client.Plugin.Base.AssignedUnit.ReadyState
             'Methode commune au test complete'
             loState = My.Component.TestComplete.CommonTasks(Resources)
-            If loState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only the NotReadyKO state closes the files in the exercise folders. If that
                 ' close is not Ready, its state is returned instead of loState.
-                If loState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NotReadyKO Then
+                If loState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim liback As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If liback.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If liback.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return liback
                     End If
@@ -252,7 +252,7 @@ Friend Class AU3x4207
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             'ferme les autres fichiers
             loState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If loState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return loState
             End If
@@ -260,7 +260,7 @@ Friend Class AU3x4207
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             'ferme tout les fichiers uniquement contenu dans les dossiers JALRALOR
             loState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If loState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return loState
             End If

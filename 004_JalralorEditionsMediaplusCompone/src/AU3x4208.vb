@@ -94,7 +94,7 @@ Friend Class AU3x4208
             monReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Returning here skips emptying the template folder and saving the settings when
             ' the application is not installed.
-            If monReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If monReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return monReadyState
             End If
@@ -154,7 +154,7 @@ Friend Class AU3x4208
             ' The document is copied under File_DestinationName_1 into Paths.Path(Resources).
             ' PreTest rebuilds this same path to get the document back, so the name and folder
             ' must stay the same in both places.
-            mesFoldersInfos.DestinationFolder = Paths.Path(Resources)
+            mesFoldersInfos.DestinationFolder = Paths(Resources)
             mioFileInfo = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             mesFoldersInfos.FileInfosList.Add(mioFileInfo)
             Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(mesFoldersInfos)
@@ -235,7 +235,7 @@ Friend Class AU3x4208
             OReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' The order matters: the document must be found before its activation, numbering
             ' and bookmarks are tested. The first state that is not Ready is returned.
-            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return OReadyState
             End If
@@ -246,8 +246,8 @@ Friend Class AU3x4208
             My.Component.ApplicationManager.Activate()
 
             ' Récupération du document pour les tests ultérieurs
-            OReadyState = My.Component.PreTest.GetDocument(Resources, monDoc, Path.GetFullPath(Path.Combine(Paths.Path(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            OReadyState = My.Component.PreTest.GetDocument(Resources, monDoc, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return OReadyState
             End If
@@ -255,14 +255,14 @@ Friend Class AU3x4208
             ' Test de l'activation du document
 
             OReadyState = My.Component.PreTest.IsDocumentActive(Resources, monDoc)
-            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return OReadyState
             End If
 
             'Test de la numérotation du paragraphe'
             OReadyState = My.Component.PreTest.IsNumberparagraphOK(Resources, monDoc, pioUserParameters)
-            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return OReadyState
             End If
@@ -273,7 +273,7 @@ Friend Class AU3x4208
             ' them are passed together to the bookmark test.
             OReadyState = My.Component.PreTest.IsBookmarkOK(Resources, monDoc, monTableauBoomarkNames)
 
-            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return OReadyState
             End If
 
@@ -317,13 +317,13 @@ Friend Class AU3x4208
             ''''''''''''''''''''''''''''' OPERATIONS COMMUNES ''''''''''''''''''''''''''''''
 
             OReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only NotReady triggers the cleanup of both working folders. If that cleanup
                 ' fails, its own state is returned in place of the original one. Other states
                 ' that are not Ready are returned without cleanup.
-                If OReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotReady Then
-                    OReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                If OReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
+                    OReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return OReadyState
                     End If
@@ -342,7 +342,7 @@ Friend Class AU3x4208
             OReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' If other files cannot be closed, this returns before the application settings
             ' are restored and before the folders are cleared.
-            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return OReadyState
             End If
@@ -351,8 +351,8 @@ Friend Class AU3x4208
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'Suppression de tous les fichiers contenu dans les répertoires Jalralor
-            OReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            OReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return OReadyState
             End If

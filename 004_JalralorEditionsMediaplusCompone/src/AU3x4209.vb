@@ -14,7 +14,7 @@ Imports Word = Microsoft.Office.Interop.Word
 #End Region
 
 Friend Class AU3x4209
-    Inherits Manager
+    Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
 
 #Region "Enums"
 
@@ -99,7 +99,7 @@ Friend Class AU3x4209
             ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' A state other than Done is returned unwrapped, and the base PreInit is not called in
             ' that case.
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Done Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ReadyState
             End If
@@ -154,7 +154,7 @@ Friend Class AU3x4209
             ''objects fileInfos, folders
             oFolders = New FolderInfos
             oFolders.SourceFolder = Paths.SourceFilePath
-            oFolders.DestinationFolder = Paths.WorkingFilePath(Resources)
+            oFolders.DestinationFolder = Paths(Resources)
 
             ''step 2
             'fileInfos sub routine
@@ -237,7 +237,7 @@ Friend Class AU3x4209
             ''test if an application is open or not
             Dim ReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
             ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Done Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -247,8 +247,8 @@ Friend Class AU3x4209
 
             ''step 2
             ''Get the doc object
-            ReadyState = My.Component.PreTest.GetDocument(Resources, doc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.WorkingFilePath(Resources), CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Done Then
+            ReadyState = My.Component.PreTest.GetDocument(Resources, doc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -258,7 +258,7 @@ Friend Class AU3x4209
             ReadyState = My.Component.PreTest.IsDocumentActive(Resources, doc)
             ' This checks the same doc that GetDocument located under the working path and
             ' destination name.
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Done Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -266,7 +266,7 @@ Friend Class AU3x4209
             ''step 4
             ''check  fi parameters are good
             ReadyState = My.Component.PreTest.IsNumberparagraphOK(Resources, doc, pioUserParameters)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Done Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -277,7 +277,7 @@ Friend Class AU3x4209
             ' Only the names in tBkm are checked. Checking another bookmark means adding its name
             ' to this array.
             ReadyState = My.Component.PreTest.IsBookmarkOK(Resources, doc, tBkm)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Done Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -316,11 +316,11 @@ Friend Class AU3x4209
             'test if the working file is opened or not
             Dim ReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
             ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Done Then
-                If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Failed Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim CloseReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-                    CloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If CloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Done Then
+                    CloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If CloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return CloseReadyState
                     End If
@@ -339,7 +339,7 @@ Friend Class AU3x4209
             ReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' When this returns early, the application parameters are not restored and the folders
             ' are not closed.
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Done Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyState
             End If
@@ -349,8 +349,8 @@ Friend Class AU3x4209
 
             ' This is reached only after CloseOtherFiles returned Done and the user's application
             ' parameters were restored.
-            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Done Then
+            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyState
             End If

@@ -93,7 +93,7 @@ Friend Class AU3x4210
             Dim ioState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Returning here skips emptying the folder and saving options, so
             ' pioUserParameters stays Nothing.
-            If ioState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ioState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ioState
             End If
@@ -147,7 +147,7 @@ Friend Class AU3x4210
             'Copy des chapitres
             ioFolders = New FolderInfos
             ioFolders.SourceFolder = Paths.SourceFilePath
-            ioFolders.DestinationFolder = Paths.WorkingFilePath(Resources)
+            ioFolders.DestinationFolder = Paths(Resources)
             ' The destination name is read from File_DestinationName_1. Init opens the file
             ' and PreTest finds it through that same key, so the key must stay the same in all
             ' three places.
@@ -216,7 +216,7 @@ Friend Class AU3x4210
         Try
 
             Dim iostate As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iostate
             End If
@@ -224,24 +224,24 @@ Friend Class AU3x4210
             My.Component.ApplicationManager.Activate()
 
             'Get document
-            iostate = My.Component.PreTest.GetDocument(Resources, ioDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.WorkingFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            iostate = My.Component.PreTest.GetDocument(Resources, ioDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' Each check returns its failing state as it stands, and the checks after it do
             ' not run.
-            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iostate
             End If
 
 
             iostate = My.Component.PreTest.IsDocumentActive(Resources, ioDoc)
-            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iostate
             End If
 
             'teste si la numerotation est OK
             iostate = My.Component.PreTest.IsNumberparagraphOK(Resources, ioDoc, pioUserParameters)
-            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iostate
             End If
@@ -256,7 +256,7 @@ Friend Class AU3x4210
             oBk(3) = "t01"
 
             iostate = My.Component.PreTest.IsBookmarkOK(Resources, ioDoc, oBk)
-            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iostate
             End If
@@ -288,13 +288,13 @@ Friend Class AU3x4210
 
         Try
             Dim iostate As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a Failed state closes the files in the working and template folders.
                 ' Other non-success states return with those files left open. If the close
                 ' itself fails, its state is returned in place of the original one.
-                If iostate.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Failed Then
-                    Dim ioState2 As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If ioState2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+                If iostate.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+                    Dim ioState2 As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If ioState2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ioState2
                     End If
@@ -316,7 +316,7 @@ Friend Class AU3x4210
             iostate = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' Returning here leaves the application options unrestored and the folder files
             ' open.
-            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return iostate
             End If
@@ -327,8 +327,8 @@ Friend Class AU3x4210
 
 
             'Close all files in my target folders
-            iostate = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            iostate = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If iostate.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return iostate
             End If

@@ -1,3 +1,4 @@
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.Tools.TraceHelp
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.Tools
 
 
@@ -71,7 +72,7 @@ Friend Class AU3x4211
 			enuReturn = My.Component.PreInit.isApplicationInstalled(Me.Resources)
 			' When Word isn't Ready, nothing has been emptied or saved yet, so returning here
 			' leaves the folders and user settings untouched.
-			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				FinTrace(Me.GetType.ToString(), "PreInit")
 				Return enuReturn
 			End If
@@ -119,7 +120,7 @@ Friend Class AU3x4211
 		Try
 			objFolderInfo = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
 			objFolderInfo.SourceFolder = Me.Paths.SourceFilePath
-			objFolderInfo.DestinationFolder = Me.Paths.Path(Me.Resources)
+			objFolderInfo.DestinationFolder = Me.Paths(Me.Resources)
 			' File_DestinationName_1 also names the file opened below and the file PreTest looks
 			' up, so all three must point to the same copy.
 			objFileInfo = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
@@ -209,7 +210,7 @@ Friend Class AU3x4211
 			Dim arrBookmarkName() As String
 
 			enuReturn = My.Component.PreTest.CommonTasks(Me.Resources)
-			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				FinTrace(Me.GetType.ToString(), "PreTest")
 				Return enuReturn
 			End If
@@ -218,22 +219,22 @@ Friend Class AU3x4211
 			' Word is brought to the front before the document is fetched and checked.
 			My.Component.ApplicationManager.Activate()
 
-			enuReturn = My.Component.PreTest.GetDocument(Me.Resources, objWordWorkDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.Path(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+			enuReturn = My.Component.PreTest.GetDocument(Me.Resources, objWordWorkDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
 
-			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				FinTrace(Me.GetType.ToString(), "PreTest")
 				Return enuReturn
 			End If
 
 			enuReturn = My.Component.PreTest.IsDocumentActive(Me.Resources, objWordWorkDoc)
-			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				FinTrace(Me.GetType.ToString(), "PreTest")
 				Return enuReturn
 			End If
 
 			' The paragraph check uses the user parameters saved in PreInit.
 			enuReturn = My.Component.PreTest.IsNumberparagraphOK(Me.Resources, objWordWorkDoc, pioUserParameters)
-			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				FinTrace(Me.GetType.ToString(), "PreTest")
 				Return enuReturn
 			End If
@@ -242,7 +243,7 @@ Friend Class AU3x4211
 			' this list must change too.
 			arrBookmarkName = New String() {"e01", "s01"}
 			enuReturn = My.Component.PreTest.IsBookmarkOK(Me.Resources, objWordWorkDoc, arrBookmarkName)
-			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				FinTrace(Me.GetType.ToString(), "PreTest")
 				Return enuReturn
 			End If
@@ -270,12 +271,12 @@ Friend Class AU3x4211
 			Dim enuReturn As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
 			enuReturn = My.Component.TestComplete.CommonTasks(Me.Resources)
-			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' Only NotReady triggers closing the files in the folders first. Any other
 				' non-Ready state is returned straight away.
-				If enuReturn.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NotReady Then
-					enuReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Path(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-					If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+				If enuReturn.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+					enuReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+					If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 						FinTrace(Me.GetType.ToString(), "TestComplete")
 						Return enuReturn
 					End If
@@ -293,7 +294,7 @@ Friend Class AU3x4211
 			' If this step isn't Ready, the application settings are not restored, Word is not
 			' quit and the gallery is not restored.
 			enuReturn = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				FinTrace(Me.GetType.ToString(), "TestComplete")
 				Return enuReturn
 			End If
@@ -303,9 +304,9 @@ Friend Class AU3x4211
 
 			'Others Test
 			'Traitement de fermeture des fichiers.
-			enuReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Path(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+			enuReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
 			' A failure here leaves Word running and the gallery unrestored.
-			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				FinTrace(Me.GetType.ToString(), "TestComplete")
 				Return enuReturn
 			End If

@@ -59,7 +59,7 @@ Friend Class AU3x4212 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
             Dim ReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Any state other than RUN goes back to the caller as is, and the base PreInit is
             ' not called.
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RUN Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ReadyState
             End If
@@ -192,7 +192,7 @@ Friend Class AU3x4212 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
             Dim ReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' Each check below returns the first state that is not RUN, so the later checks
             ' and the base PreTest are skipped.
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RUN Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -202,21 +202,21 @@ Friend Class AU3x4212 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
 
             'Récupère le document où est ancré la table des matières
             ReadyState = My.Component.PreTest.GetDocument(Resources, mDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RUN Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
 
             'Est ce que le document de travail est bien actif
             ReadyState = My.Component.PreTest.IsDocumentActive(Resources, mDoc)
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RUN Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
 
             'Vérifie que les styles "numéro", "encadré texte numéro", "encadré listing numéro" sont numérotés
             ReadyState = My.Component.PreTest.IsNumberparagraphOK(Resources, mDoc, pioUserParameters)
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RUN Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -224,7 +224,7 @@ Friend Class AU3x4212 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
             'le document doit contenir les signets 'e01','s01' pour le lien hypertexte 'erreur'
             Dim mBookmarkName As String() = {"e01", "s01"}
             ReadyState = My.Component.PreTest.IsBookmarkOK(Resources, mDoc, mBookmarkName)
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RUN Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -253,12 +253,12 @@ Friend Class AU3x4212 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
 
             'Tâches communes
             Dim ReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RUN Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 'Ferme les fichiers contenus dans les dossiers du composant
-                If ReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ERR Then
+                If ReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim rsCloseFiles As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(MyBase.Resources), Paths.FullTemplatePath(Resources), Me.Resources)
-                    If rsCloseFiles.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RUN Then
+                    If rsCloseFiles.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return rsCloseFiles
                     End If
@@ -278,7 +278,7 @@ Friend Class AU3x4212 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
             ReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' A failure here returns before RestoreParamApplication, the folder cleanup, the
             ' quit and the gallery restore.
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RUN Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyState
             End If
@@ -290,7 +290,7 @@ Friend Class AU3x4212 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
             ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(MyBase.Resources), Paths.FullTemplatePath(Resources), Me.Resources)
             ' Word is quit only after every file in the component folders has been closed, and
             ' the galleries are restored only after Word has quit.
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RUN Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyState
             End If

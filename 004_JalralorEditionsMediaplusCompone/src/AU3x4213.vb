@@ -2,7 +2,7 @@ Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.Tools
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.Component
-Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.My.Component
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component
 
 
 ''' <summary>
@@ -66,7 +66,7 @@ Friend Class AU3x4213
             ' The installation check comes first, so a missing application returns before any
             ' folder is emptied or any setting is saved.
             lc_readyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.State_READY_TO_START Then
+            If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return lc_readyState
             End If
@@ -115,7 +115,7 @@ Friend Class AU3x4213
                 ' copier le fichier source (e01c02.doc) du répertoire Rddirect dans le répertoire de l'UT (3x42.13) 
                 lc_objInfoFolderInfo = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
                 lc_objInfoFolderInfo.SourceFolder = Paths.SourceFilePath
-                lc_objInfoFolderInfo.DestinationFolder = Paths.FullPath(Resources)
+                lc_objInfoFolderInfo.DestinationFolder = Paths(Resources)
 
                 ' The destination name must match the file that PreTest opens under the same
                 ' File_DestinationName_1 key.
@@ -180,7 +180,7 @@ Friend Class AU3x4213
             Try
                 ' Tache exécutées par toutes les UT
                 lc_readyState = My.Component.PreTest.CommonTasks(Resources)
-                If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.State_READY_TO_START Then
+                If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return lc_readyState
                 End If
@@ -189,22 +189,22 @@ Friend Class AU3x4213
                 ApplicationManager.Activate()
 
                 ' recuperer le texte et sauvegarder ce document comme test3x42-13
-                lc_readyState = My.Component.PreTest.GetDocument(Resources, l_wrdDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-                If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.State_READY_TO_START Then
+                lc_readyState = My.Component.PreTest.GetDocument(Resources, l_wrdDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+                If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return lc_readyState
                 End If
 
                 ' Le document est il actif ?
                 lc_readyState = My.Component.PreTest.IsDocumentActive(Resources, l_wrdDocument)
-                If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.State_READY_TO_START Then
+                If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return lc_readyState
                 End If
 
                 ' is Numberparagraph en option local
                 lc_readyState = My.Component.PreTest.IsNumberparagraphOK(Resources, l_wrdDocument, pioUserParameters)
-                If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.State_READY_TO_START Then
+                If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return lc_readyState
                 End If
@@ -218,7 +218,7 @@ Friend Class AU3x4213
                 ' The document is checked against every name in listSignets, so changing the
                 ' array changes which bookmarks the pre-test requires.
                 lc_readyState = My.Component.PreTest.IsBookmarkOK(Resources, l_wrdDocument, listSignets)
-                If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.State_READY_TO_START Then
+                If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return lc_readyState
                 End If
@@ -255,10 +255,10 @@ Friend Class AU3x4213
             ' closed before returning. If that close also fails, its state wins over the
             ' original one. Other states that are not ready return at once, and no settings
             ' are restored.
-            If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.State_READY_TO_START Then
-                If lc_readyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.State_DOUBT Then
-                    Dim lcd_readyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If lcd_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.State_READY_TO_START Then
+            If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If lc_readyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+                    Dim lcd_readyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If lcd_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return lcd_readyState
                     End If
@@ -276,7 +276,7 @@ Friend Class AU3x4213
             ' A failure here returns before application parameters, open files or galleries
             ' are restored.
             lc_readyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.State_READY_TO_START Then
+            If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lc_readyState
             End If
@@ -286,10 +286,10 @@ Friend Class AU3x4213
 
             ' s'il y a encore un document ouvert dans Winword on l'enferme puisque nous ne sauvegardons pas les ''autres documents'', 
             ' nous ferons une restauration de la galerie des en-têtes
-            lc_readyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            lc_readyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' If any file in the exercise folders cannot be closed, the method returns before
             ' Word is quit and before the gallery is restored.
-            If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.State_READY_TO_START Then
+            If lc_readyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lc_readyState
             End If

@@ -46,7 +46,7 @@ Friend Class AU3x4214
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Returns before the template folder is emptied or any settings are saved, so
             ' later phases cannot count on pioUserParameters being set.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Installed Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -163,7 +163,7 @@ Friend Class AU3x4214
             ' Each check below returns its state at once when it is not Installed. The later
             ' checks work on the document got here, so they must stay in this order.
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Installed Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -173,21 +173,21 @@ Friend Class AU3x4214
 
             'Ouverture du fichier de travail  dans le dossier ExecutionPath/Jalralor
             oReadyState = My.Component.PreTest.GetDocument(Resources, oDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Installed Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Vérifie que le fichier est ouvert
             oReadyState = My.Component.PreTest.IsDocumentActive(Resources, oDoc)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Installed Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Controle du numéro de paragraphes
             oReadyState = My.Component.PreTest.IsNumberparagraphOK(Resources, oDoc, pioUserParameters)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Installed Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -197,7 +197,7 @@ Friend Class AU3x4214
 
             'Vérifie la presence des signets e01, s01 et t01 et qu'ils sont dans cet ordre
             oReadyState = My.Component.PreTest.IsBookmarkOK(Resources, oDoc, OBJ_arrBKM)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Installed Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -232,15 +232,15 @@ Friend Class AU3x4214
         Try
             Dim oReadyState As AssignedUnit.ReadyState
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Installed Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Files are closed only for the Error state. Any other non-Installed state is
                 ' returned without closing anything.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.[Error] Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Dans le cadre d'une erreur on ferme tous les fichiers
                     Dim oReadyStateClose As AssignedUnit.ReadyState
                     oReadyStateClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' If closing fails, its state is returned in place of the original error.
-                    If oReadyStateClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Installed Then
+                    If oReadyStateClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyStateClose
                     End If
@@ -257,7 +257,7 @@ Friend Class AU3x4214
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' When closing other files fails, the application settings are not restored and
             ' the final close below is skipped.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Installed Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -266,7 +266,7 @@ Friend Class AU3x4214
             'Fermeture de tous les fichiers ouverts dans les répertoires  Jalralor  et Template Jalralor
             'Pour nettoyage de sécurité
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Installed Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

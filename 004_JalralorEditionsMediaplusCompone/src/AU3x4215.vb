@@ -79,7 +79,7 @@ Friend Class AU3x4215
 
             ' Returning here leaves the template folder and the saved settings untouched when
             ' the application is missing.
-            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyState_OK Then
+            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Si une application est manquante 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 
@@ -151,7 +151,7 @@ Friend Class AU3x4215
 
                 theFolderInfos = New FolderInfos()
                 theFolderInfos.SourceFolder = Paths.SourceFilePath()
-                theFolderInfos.DestinationFolder = Paths.GetWorkingPath(Me.Resources)
+                theFolderInfos.DestinationFolder = Paths(Me.Resources)
                 ' The destination name read here is reused to open the document and to locate
                 ' it again in PreTest. All of these must resolve to the same file.
                 theFileInfos = New FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
@@ -291,7 +291,7 @@ Friend Class AU3x4215
 
             ' Each check returns at once with its own state, so each later check runs only
             ' after the earlier ones passed.
-            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyState_OK Then
+            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -303,9 +303,9 @@ Friend Class AU3x4215
 
             ' This path is built the same way as the one opened in Init, so the lookup finds
             ' the copied working file and not the source.
-            leRetour = My.Component.PreTest.GetDocument(Me.Resources, theDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.GetWorkingPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            leRetour = My.Component.PreTest.GetDocument(Me.Resources, theDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
 
-            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyState_OK Then
+            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
                 Return leRetour
@@ -314,7 +314,7 @@ Friend Class AU3x4215
             'Check if the document is active
             leRetour = My.Component.PreTest.IsDocumentActive(Me.Resources(), theDocument)
 
-            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyState_OK Then
+            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
                 Return leRetour
@@ -331,7 +331,7 @@ Friend Class AU3x4215
 
             leRetour = My.Component.PreTest.IsBookmarkOK(Me.Resources, theDocument, aTabBookMarkToCheck)
 
-            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyState_OK Then
+            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
                 Return leRetour
@@ -394,17 +394,17 @@ Friend Class AU3x4215
 
             ' Any non-OK state returns before the document and application settings are
             ' restored.
-            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyState_OK Then
+            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' If the application is reported missing, files left open in the working and
                 ' template folders are still closed. A failure while closing is returned
                 ' instead of the original state.
-                If leRetour.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyState_Error_App_not_installed Then
+                If leRetour.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     'Ferme les documents ouverts dans les répertoires de travail
-                    Dim leRetourFermeture As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.GetWorkingPath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    Dim leRetourFermeture As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
 
-                    If leRetourFermeture.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyState_OK Then
+                    If leRetourFermeture.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 
                         Return leRetourFermeture
@@ -427,7 +427,7 @@ Friend Class AU3x4215
             'Ferme les documents créés si le fichier oublié
             leRetour = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
 
-            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyState_OK Then
+            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 
                 Return leRetour
@@ -437,9 +437,9 @@ Friend Class AU3x4215
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'Ferme les documents ouverts dans les répertoires de travail
-            leRetour = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.GetWorkingPath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            leRetour = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
 
-            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyState_OK Then
+            If leRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 

@@ -47,7 +47,7 @@ Friend Class AU3x4216
             Dim pioReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(MyBase.Resources)
             ' Returning here comes before the working folder is emptied and before the user
             ' settings are saved, so nothing is deleted when Word is not ready.
-            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return pioReadyState
             End If
 
@@ -113,7 +113,7 @@ Friend Class AU3x4216
             '----------------------------------------------
             pioFolderInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
             pioFolderInfos.SourceFolder = Paths.SourceFilePath
-            pioFolderInfos.DestinationFolder = Paths.FullPath(MyBase.Resources)
+            pioFolderInfos.DestinationFolder = Paths(MyBase.Resources)
             ' The destination name comes from the same resource key used to open the file in
             ' Init and to locate it in PreTest. All three must stay on that key.
             pioFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(MyBase.Resources.GetStringValue("File_SourceName_1"), _
@@ -196,7 +196,7 @@ Friend Class AU3x4216
             pioReadyState = My.Component.PreTest.CommonTasks(MyBase.Resources)
             ' Each check returns on the first non-ready state, so the later checks assume the
             ' earlier ones passed.
-            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
@@ -207,12 +207,12 @@ Friend Class AU3x4216
 
             'Récupère le document
             '---------------------------------------
-            pioReadyState = My.Component.PreTest.GetDocument(MyBase.Resources, pioDocument, Path.GetFullPath(Path.Combine(Paths.FullPath(MyBase.Resources), _
+            pioReadyState = My.Component.PreTest.GetDocument(MyBase.Resources, pioDocument, Path.GetFullPath(Path.Combine(Paths(MyBase.Resources), _
                                                                          MyBase.Resources.GetStringValue("File_DestinationName_1"))))
 
             'Un fichier JALRALOR est ouvert ?
             '----------------------------------------------
-            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
@@ -220,7 +220,7 @@ Friend Class AU3x4216
             'Vérifie si le template est actif
             '----------------------------------------------
             pioReadyState = My.Component.PreTest.IsDocumentActive(MyBase.Resources, pioDocument)
-            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
@@ -231,7 +231,7 @@ Friend Class AU3x4216
             'Les bookmarks sont OK ?
             '---------------------------------------
             pioReadyState = My.Component.PreTest.IsBookmarkOK(MyBase.Resources, pioDocument, pioBookmarkList)
-            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
@@ -276,15 +276,15 @@ Friend Class AU3x4216
             Dim pioReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(MyBase.Resources)
             ' Only IsNotReady triggers closing the files in both Jalralor folders; any other
             ' non-ready state is returned as is, with the files left open.
-            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
-                If pioReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsNotReady Then
+            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If pioReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     'On ferme les fichiers ouverts (Si besoin, on force leur fermeture)
                     '---------------------------
-                    Dim pioCloseReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPath(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
+                    Dim pioCloseReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
                     ' If the forced close fails, its state is returned in place of the state
                     ' that caused the early exit.
-                    If pioCloseReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+                    If pioCloseReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return pioCloseReadyState
                     End If
@@ -307,7 +307,7 @@ Friend Class AU3x4216
             pioReadyState = My.Component.TestComplete.CloseOtherFiles(MyBase.Resources)
             ' Returning here skips RestoreParamApplication and the final folder cleanup, so
             ' the application settings stay as Init left them.
-            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return pioReadyState
             End If
@@ -319,8 +319,8 @@ Friend Class AU3x4216
 
             'On remet les fichiers JALRALOR dans l'état dans lequel ils étaient avant l'exécution de la AU
             '---------------------------
-            pioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPath(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
-            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            pioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
+            If pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return pioReadyState
             End If

@@ -301,7 +301,7 @@ Class AU3x4217
             If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                 ' Only a KO result closes the files in the work and template folders. Any other
                 ' state that is not OK returns without closing anything.
-                If enuResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.KO Then
+                If enuResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     enuCloseResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If enuCloseResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then

@@ -59,7 +59,7 @@ Friend Class AU3x4218
             initialization = My.Component.PreInit.isApplicationInstalled(Me.Resources)
             ' A not-ready result is returned as is. The folder is not emptied, the parameters are
             ' not saved and the base PreInit is skipped.
-            If initialization.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If initialization.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'The Application is not compliant
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return initialization
@@ -110,7 +110,7 @@ Friend Class AU3x4218
                 'Document
                 wafodsInitDocument = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
                 wafodsInitDocument.SourceFolder = Me.Paths.SourceFilePath
-                wafodsInitDocument.DestinationFolder = Me.Paths.WorkingFilePath(Me.Resources)
+                wafodsInitDocument.DestinationFolder = Me.Paths(Me.Resources)
                 ' The destination name must match the name PreTest uses to find the document.
                 wafisDocument = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
                 wafodsInitDocument.FileInfosList.Add(wafisDocument)
@@ -178,7 +178,7 @@ Friend Class AU3x4218
             Try
                 'Check Initial Application 
                 ready = My.Component.PreTest.CommonTasks(Me.Resources)
-                If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                     'The Application doesn't answer
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return ready
@@ -189,15 +189,15 @@ Friend Class AU3x4218
 
                     ' This builds the same full path that Init opened, from the working folder and
                     ' File_DestinationName_1.
-                    ready = My.Component.PreTest.GetDocument(Resources, wdDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.WorkingFilePath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-                    If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    ready = My.Component.PreTest.GetDocument(Resources, wdDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+                    If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                         Return ready
                     End If
 
                     'Assure that the document is the Activated Document
                     ready = My.Component.PreTest.IsDocumentActive(Me.Resources, wdDocument)
-                    If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         'The document is not Activate
                         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                         Return ready
@@ -209,7 +209,7 @@ Friend Class AU3x4218
                     bookmarkNames(1) = "s01"
                     bookmarkNames(2) = "t01"
                     ready = My.Component.PreTest.IsBookmarkOK(Me.Resources, wdDocument, bookmarkNames)
-                    If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                         Return ready
                     End If
@@ -250,15 +250,15 @@ Friend Class AU3x4218
             ready = My.Component.TestComplete.CommonTasks(Me.Resources)
 
             'Si on n'est pas pret
-            If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 'Si le Common TestComplete propose qu'on effectue un cleanup complet
-                If ready.ReadyState = ReadyState.EnuReadyState.CompleteCleanup Then
+                If ready.ReadyState = ReadyState.EnuReadyState.None Then
 
                     'Verification de la presence de fichiers dans les dossiers "Templates et WorkingFile"
                     Dim cleanup As ReadyState
-                    cleanup = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If cleanup.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    cleanup = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    If cleanup.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return cleanup
                     End If
@@ -276,7 +276,7 @@ Friend Class AU3x4218
 
             'Close all other files
             ready = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ready
             End If
@@ -285,8 +285,8 @@ Friend Class AU3x4218
             My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
             'Verification de la presence de fichiers dans les dossiers "Templates et WorkingFile"
-            ready = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            ready = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ready
             End If

@@ -97,7 +97,7 @@ Friend Class AU3x4219
             poReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Returning here, before the folder is emptied, leaves the disk and the saved settings
             ' untouched when Word is missing.
-            If poReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If poReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return poReadyState
             End If
@@ -153,7 +153,7 @@ Friend Class AU3x4219
             ' Both files go to Paths.Path. Open below and GetDocument in PreTest build the
             ' document path from this same folder.
             poFolderInfos.SourceFolder = Paths.SourceFilePath
-            poFolderInfos.DestinationFolder = Paths.Path(Resources)
+            poFolderInfos.DestinationFolder = Paths(Resources)
 
             'On copie le fichier dans le dossier MSO_landscape
 
@@ -262,7 +262,7 @@ Friend Class AU3x4219
             Dim poReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
             'Appel des taches en commun
             poReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If poReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If poReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return poReadyState
             End If
@@ -274,17 +274,17 @@ Friend Class AU3x4219
             ' This path must match the one Init opened: Paths.Path plus File_DestinationName_1,
             ' made absolute.
             poReadyState = My.Component.PreTest.GetDocument(Me.Resources, poDoc, _
-                                   System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.Path(Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+                                   System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
 
 
-            If poReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If poReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return poReadyState
             End If
 
             ' Runs only after GetDocument reported IsReady, and it gets the same poDoc variable.
             poReadyState = My.Component.PreTest.IsDocumentActive(Resources, poDoc)
-            If poReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If poReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return poReadyState
             End If
@@ -322,14 +322,14 @@ Friend Class AU3x4219
 
             poReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            If poReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If poReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' The folder files are closed only on IsError. Other states that are not IsReady
                 ' return with the files still open.
-                If poReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsError Then
-                    Dim poCloseReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
+                If poReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+                    Dim poCloseReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
                     ' If closing fails, its state is returned instead of the original error.
-                    If poCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+                    If poCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return poCloseReadyState
                     End If
@@ -351,7 +351,7 @@ Friend Class AU3x4219
 
             ' If the other files cannot be closed, the application settings are not restored and
             ' the folder files stay open.
-            If poReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If poReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return poReadyState
             End If
@@ -360,8 +360,8 @@ Friend Class AU3x4219
             My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
             'Fermer tous les document qui sont stockés dans le dossier MEDIAPLUS_Production, MEDIAPLUS_Export, et DossierTemplates
-            poReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If poReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            poReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If poReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return poReadyState
             End If

@@ -64,7 +64,7 @@ Friend Class AU3x4302
             Dim meRepEtat As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' If the application is missing, the method returns before the folder is emptied and
             ' the settings are saved, so pioUserParameters stays Nothing.
-            If meRepEtat.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RS_READY Then
+            If meRepEtat.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return meRepEtat
             End If
@@ -175,7 +175,7 @@ Friend Class AU3x4302
             Dim meStatus As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' The checks run in order and stop at the first status that is not ready, so later
             ' checks are skipped and that status is returned.
-            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RS_READY Then
+            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return meStatus
             End If
@@ -185,21 +185,21 @@ Friend Class AU3x4302
 
             ''récupération du document sujet
             meStatus = My.Component.PreTest.GetDocument(Resources, docSujet, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RS_READY Then
+            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return meStatus
             End If
 
             'vérification que c'est bien le document sujet qui est actif
             meStatus = My.Component.PreTest.IsDocumentActive(Resources, docSujet)
-            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RS_READY Then
+            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return meStatus
             End If
 
             'vérification de l'application de la numérotation des paragraphes
             meStatus = My.Component.PreTest.IsNumberparagraphOK(Resources, docSujet, pioUserParameters)
-            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RS_READY Then
+            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return meStatus
             End If
@@ -207,7 +207,7 @@ Friend Class AU3x4302
             'vérification de la présence des marque-pages
             Dim tabBookmarkList() As String = {"e01", "s01", "s02", "t01"}
             meStatus = My.Component.PreTest.IsBookmarkOK(Resources, docSujet, tabBookmarkList)
-            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RS_READY Then
+            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return meStatus
             End If
@@ -241,12 +241,12 @@ Friend Class AU3x4302
             Dim meStatus As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' Only RS_ERROR triggers closing the working folders; any other status that is not
             ' ready returns without closing files or restoring settings.
-            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RS_READY Then
-                If meStatus.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RS_ERROR Then
+            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If meStatus.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim meCloseStatus As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' If closing fails, its status is returned instead of the original error
                     ' status.
-                    If meCloseStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RS_READY Then
+                    If meCloseStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return meCloseStatus
                     End If
@@ -265,7 +265,7 @@ Friend Class AU3x4302
             meStatus = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' If other files cannot be closed, the method returns before the application settings
             ' are restored and before the folders are cleared.
-            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RS_READY Then
+            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return meStatus
             End If
@@ -275,7 +275,7 @@ Friend Class AU3x4302
 
             ''suppression des fichiers contenu dans le répertoire COMMON
             meStatus = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RS_READY Then
+            If meStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return meStatus
             End If

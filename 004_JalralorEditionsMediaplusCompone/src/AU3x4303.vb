@@ -65,7 +65,7 @@ Friend Class AU3x4303
             rs = CType(My.Component.PreInit.isApplicationInstalled(Resources), ReadyState)
             ' If Word is missing, this returns before emptying the folder or saving settings,
             ' and the base PreInit is not called.
-            If rs.ReadyState <> ReadyState.enuReadyState.Success Then
+            If rs.ReadyState <> ReadyState.enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return rs
             Else
@@ -119,7 +119,7 @@ Friend Class AU3x4303
 
             DestinationFolder = New FolderInfos
             DestinationFolder.SourceFolder = Paths.SourceFilePath
-            DestinationFolder.DestinationFolder = Paths.DestinationFolder(Resources)
+            DestinationFolder.DestinationFolder = Paths(Resources)
 
             ' The same key "File_DestinationName_1" builds the path opened below and the path
             ' looked up in PreTest. A different name would make PreTest miss the document.
@@ -218,7 +218,7 @@ Friend Class AU3x4303
             Dim RS As ReadyState
             'Vérification TaskPane
             RS = CType(My.Component.PreTest.CommonTasks(Resources), ReadyState)
-            If RS.ReadyState <> ReadyState.enuReadyState.Success Then
+            If RS.ReadyState <> ReadyState.enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RS
             End If
@@ -230,8 +230,8 @@ Friend Class AU3x4303
 
             ' Each check returns the first failure, so later checks run only once the earlier
             ' ones succeed.
-            RS = CType(My.Component.PreTest.GetDocument(Resources, DocTest, IO.Path.GetFullPath(IO.Path.Combine(Paths.DestinationFolder(Resources), CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1")))), ReadyState)
-            If RS.ReadyState <> ReadyState.enuReadyState.Success Then
+            RS = CType(My.Component.PreTest.GetDocument(Resources, DocTest, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1")))), ReadyState)
+            If RS.ReadyState <> ReadyState.enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RS
             End If
@@ -239,7 +239,7 @@ Friend Class AU3x4303
 
             'doc actif
             RS = CType(My.Component.PreTest.IsDocumentActive(Resources, DocTest), ReadyState)
-            If RS.ReadyState <> ReadyState.enuReadyState.Success Then
+            If RS.ReadyState <> ReadyState.enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RS
             End If
@@ -248,7 +248,7 @@ Friend Class AU3x4303
             'numerotation 
             RS = CType(My.Component.PreTest.IsNumberparagraphOK(Resources, DocTest, pioUserParameters), ReadyState)
 
-            If RS.ReadyState <> ReadyState.enuReadyState.Success Then
+            If RS.ReadyState <> ReadyState.enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RS
             End If
@@ -260,7 +260,7 @@ Friend Class AU3x4303
             arrSignets(0) = "e01"
 
             RS = CType(My.Component.PreTest.IsBookmarkOK(Resources, DocTest, arrSignets), ReadyState)
-            If RS.ReadyState <> ReadyState.enuReadyState.Success Then
+            If RS.ReadyState <> ReadyState.enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RS
             End If
@@ -294,11 +294,11 @@ Friend Class AU3x4303
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             rs = My.Component.TestComplete.CommonTasks(Resources)
-            If rs.ReadyState <> ReadyState.enuReadyState.Success Then
-                If rs.ReadyState = ReadyState.enuReadyState.Cancel Then
+            If rs.ReadyState <> ReadyState.enuReadyState.Ok Then
+                If rs.ReadyState = ReadyState.enuReadyState.None Then
                     Dim rs1 As ReadyState
-                    rs1 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFolder(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If rs1.ReadyState <> ReadyState.enuReadyState.Success Then
+                    rs1 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If rs1.ReadyState <> ReadyState.enuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return rs1
                     End If
@@ -311,7 +311,7 @@ Friend Class AU3x4303
             Call My.Component.TestComplete.RestoreParamDocument(pioUserParameters)
             Call My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             rs = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If rs.ReadyState <> ReadyState.enuReadyState.Success Then
+            If rs.ReadyState <> ReadyState.enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return rs
 
@@ -320,8 +320,8 @@ Friend Class AU3x4303
             ' fails, they stay as the exercise left them.
             Call My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            rs = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFolder(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If rs.ReadyState <> ReadyState.enuReadyState.Success Then
+            rs = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If rs.ReadyState <> ReadyState.enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return rs
             End If

@@ -85,7 +85,7 @@ Public Overrides Function PreInit() As ReadyState
         ' Every early return in these phases skips the base implementation and passes the
         ' helper's state back unchanged.
         myReturnState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ready Then
+        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
             Return myReturnState
         End If
@@ -132,7 +132,7 @@ Public Overrides Function Init() As ReadyState
         'Copier les vierges
         myFolderInfos = New FolderInfos
         myFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-        myFolderInfos.DestinationFolder = Me.Paths.WorkingFilePath(Me.Resources)
+        myFolderInfos.DestinationFolder = Me.Paths(Me.Resources)
         myFileInfos = New FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
         myFolderInfos.FileInfosList.Add(myFileInfos)
         FileSystem.FileCopy(myFolderInfos)
@@ -215,7 +215,7 @@ Public Overrides Function PreTest() As ReadyState
 #Region "Préconditions spécifiques"
 
         myReturnState = My.Component.PreTest.CommonTasks(Me.Resources)
-        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ready Then
+        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return myReturnState
         End If
@@ -223,22 +223,22 @@ Public Overrides Function PreTest() As ReadyState
         ' The application is brought forward before the checks that look up and activate the
         ' working document.
         My.Component.ApplicationManager.Activate()
-        myReturnState = My.Component.PreTest.GetDocument(Me.Resources, myDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.WorkingFilePath(Me.Resources), _
+        myReturnState = My.Component.PreTest.GetDocument(Me.Resources, myDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), _
                       Me.Resources.GetStringValue("File_DestinationName_1"))))
-        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ready Then
+        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return myReturnState
         End If
 
         myReturnState = My.Component.PreTest.IsDocumentActive(Me.Resources, myDocument)
-        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ready Then
+        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return myReturnState
         End If
 
         ' The paragraph check is given the saved user parameters as well as the document.
         myReturnState = My.Component.PreTest.IsNumberparagraphOK(Me.Resources, myDocument, pioUserParameters)
-        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ready Then
+        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return myReturnState
         End If
@@ -247,7 +247,7 @@ Public Overrides Function PreTest() As ReadyState
             ' state that is not Ready.
             myTextArray = New String() {"e01", "s01"}
         myReturnState = My.Component.PreTest.IsBookmarkOK(Me.Resources, myDocument, myTextArray)
-        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ready Then
+        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return myReturnState
         End If
@@ -285,10 +285,10 @@ Public Overrides Function TestComplete() As ReadyState
         ' Only the Failed state closes the files in the working and template folders before
         ' returning. A failure while closing replaces the original state. Any other state that
         ' is not Ready returns at once and leaves the files open.
-        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ready Then
-            If myReturnState.ReadyState = ReadyState.EnuReadyState.Failed Then
-                Dim result As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilePath(Me.Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
-                If Not result.ReadyState = ReadyState.EnuReadyState.Ready Then
+        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ok Then
+            If myReturnState.ReadyState = ReadyState.EnuReadyState.None Then
+                Dim result As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
+                If Not result.ReadyState = ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                     Return result
                 End If
@@ -304,7 +304,7 @@ Public Overrides Function TestComplete() As ReadyState
         ' Index 1 matches the file copied under File_DestinationName_1 in Init.
         My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
         myReturnState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ready Then
+        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Return myReturnState
         End If
@@ -313,8 +313,8 @@ Public Overrides Function TestComplete() As ReadyState
         ' file is closed. The last step then closes whatever is still open in the working and
         ' template folders.
         My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
-        myReturnState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ready Then
+        myReturnState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+        If Not myReturnState.ReadyState = ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Return myReturnState
         End If

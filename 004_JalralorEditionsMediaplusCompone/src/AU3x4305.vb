@@ -70,7 +70,7 @@ Friend Class AU3x4305 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
             Dim ioReadyState As ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' If Word is not installed, the step stops here, before the template folder is
             ' emptied and before the options are saved.
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ioReadyState
             End If
@@ -118,7 +118,7 @@ Friend Class AU3x4305 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
         Try
             ioFolderInfosCopyFile = New Client.Plugin.Base.Component.FolderInfos
             ioFolderInfosCopyFile.SourceFolder = Paths.SourceFilePath
-            ioFolderInfosCopyFile.DestinationFolder = Paths.Working(Resources)
+            ioFolderInfosCopyFile.DestinationFolder = Paths(Resources)
 
             ' The source file is copied into Working under File_DestinationName_1. PreTest and
             ' the Open below build the same path from that resource, so the name must stay the
@@ -190,7 +190,7 @@ Friend Class AU3x4305 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
             ' Vérification environnement
             ' --------------------------
             ioReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -202,8 +202,8 @@ Friend Class AU3x4305 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
             ' Recuperer le document actif
             ' Le rendre actif si ce n'est pas le cas
             ' --------------------------------------
-            ioReadyState = My.Component.PreTest.GetDocument(Resources, ioDocument, IO.Path.GetFullPath(IO.Path.Combine(Paths.Working(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            ioReadyState = My.Component.PreTest.GetDocument(Resources, ioDocument, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -211,7 +211,7 @@ Friend Class AU3x4305 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
             ' Verifier que le document est actif
             ' ----------------------------------
             ioReadyState = My.Component.PreTest.IsDocumentActive(Resources, ioDocument)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -221,7 +221,7 @@ Friend Class AU3x4305 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
             strBookmark = New String() {"e01", "s01", "t01"}
 
             ioReadyState = My.Component.PreTest.IsBookmarkOK(Resources, ioDocument, strBookmark)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -251,14 +251,14 @@ Friend Class AU3x4305 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
         Try
             Dim ioReadyState As ReadyState
             ioReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Only NotReady closes the files left in the Working and template folders. Any
                 ' other state that is not Ready is returned with the files left open.
-                If ioReadyState.ReadyState = ReadyState.EnuReadyState.NotReady Then
-                    Dim ioCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Working(Resources), Paths.FullTemplatePath(Resources), Resources)
+                If ioReadyState.ReadyState = ReadyState.EnuReadyState.None Then
+                    Dim ioCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' If closing fails, its state is returned in place of the state from
                     ' CommonTasks.
-                    If ioCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If ioCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ioCloseReadyState
                     End If
@@ -280,7 +280,7 @@ Friend Class AU3x4305 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
             ioReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' On this early return the application options and the folder cleanup are skipped,
             ' so the user's options stay as the exercise left them.
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If
@@ -291,8 +291,8 @@ Friend Class AU3x4305 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
 
             ' Nettoyer - fermer les fichiers qui pourrait être ouvert
             ' ------------------------------------------------------
-            ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Working(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If

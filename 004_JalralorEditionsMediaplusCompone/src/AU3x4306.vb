@@ -103,7 +103,7 @@ Friend Class AU3x4306
             'Vérifie si l'application est installée
             prsReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
 
-            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Logger la trace
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreInit")
                 Return prsReadyState
@@ -315,7 +315,7 @@ Friend Class AU3x4306
             End If
 
             prsReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Logger la trace
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreTest")
                 Return prsReadyState
@@ -332,13 +332,13 @@ Friend Class AU3x4306
             ' This path must be the same one Init built from Paths.Item and
             ' File_DestinationName_1. GetDocument fills poModelDocument for the checks below.
             prsReadyState = My.Component.PreTest.GetDocument(Resources, poModelDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreTest")
                 Return prsReadyState
             End If
 
             prsReadyState = My.Component.PreTest.IsDocumentActive(Resources, poModelDocument)
-            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Logger la trace
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreTest")
                 Return prsReadyState
@@ -346,7 +346,7 @@ Friend Class AU3x4306
 
             ' Uses the parameters saved in PreInit.
             prsReadyState = My.Component.PreTest.IsNumberparagraphOK(Resources, poModelDocument, pioUserParameters)
-            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Logger la trace
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreTest")
                 Return prsReadyState
@@ -355,7 +355,7 @@ Friend Class AU3x4306
             ' The names of the bookmarks IsBookmarkOK checks in the document.
             poBookmarksList = New String() {"e01", "s01"}
             prsReadyState = My.Component.PreTest.IsBookmarkOK(Resources, poModelDocument, poBookmarksList)
-            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Logger la trace
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreTest")
                 Return prsReadyState
@@ -410,16 +410,16 @@ Friend Class AU3x4306
             prsReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' Only the No state forces every file in both working folders closed. Any other state
             ' except Yes returns without closing them.
-            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'fermeture forcée de tous les fichiers jalralor en cours
-                If prsReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.No Then
+                If prsReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'fermeture de tous les fichiers des dossiers jalralor
                     prsRestoreReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(
                         Paths.Item(Resources),
                         Paths.FullTemplatePath(Resources),
                         Resources
                         )
-                    If prsRestoreReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+                    If prsRestoreReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'Logger la trace
                         TraceHelp.FinTrace(Me.[GetType]().ToString(), "TestComplete")
                         ' If the forced close itself fails, its state is returned in place of the
@@ -440,7 +440,7 @@ Friend Class AU3x4306
 
             'Fermeture des documents jalralor se trouvant dans les dossiers jalralor
             prsReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Logger la trace
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "TestComplete")
                 Return prsReadyState
@@ -451,7 +451,7 @@ Friend Class AU3x4306
 
             'fermeture de tous les fichiers jalralor en cours
             prsReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If prsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Logger la trace
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "TestComplete")
                 Return prsReadyState

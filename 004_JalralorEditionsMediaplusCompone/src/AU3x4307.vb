@@ -147,7 +147,7 @@ Partial Friend Class AU3x4307 : Inherits Jalralor.Editions.Mediaplus.Client.Plug
             FileSystem.FileCopy(oFolderTemplateInfos)
             'Open the text of the file
             '--------------------------------------------------------------------------------------------------------------------
-            With My.Component.ApplicationManager
+            With CType(Nothing, My.Component.ApplicationManager)
                 ' The copy in the working folder is opened, not the file in the source folder.
                 oDoc = .Application.Documents.Open(Path.GetFullPath(Path.Combine(oFolderSourceInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
                 oDoc.Activate()
@@ -338,7 +338,7 @@ Partial Friend Class AU3x4307 : Inherits Jalralor.Editions.Mediaplus.Client.Plug
             ' non-Ok state returns at once, without restoring settings or closing files.
             rpeTestResultt = My.Component.TestComplete.CommonTasks(Resources)
             If rpeTestResultt.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                If rpeTestResultt.ReadyState = ReadyState.EnuReadyState.OkWithWarning Then
+                If rpeTestResultt.ReadyState = ReadyState.EnuReadyState.None Then
                     rpeTestResultt = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If rpeTestResultt.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

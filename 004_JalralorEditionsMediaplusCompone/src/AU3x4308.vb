@@ -1,4 +1,5 @@
 #Region " Imports "
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.Tools.TraceHelp
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.V1
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.Tools
@@ -67,7 +68,7 @@ Partial Class AU3x4308
         Try
             'isApplicationInstalled
             Dim io_ReadyState As ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' ------------------------------------------------------------------ 
                 ' Trace
                 ' ------------------------------------------------------------------ 
@@ -127,7 +128,7 @@ Partial Class AU3x4308
             ' ------------------------------------------------------------------
             io_FolderInfos = New FolderInfos()
             io_FolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            io_FolderInfos.DestinationFolder = Me.Paths.WorkingFolderPath(Me.Resources)
+            io_FolderInfos.DestinationFolder = Me.Paths(Me.Resources)
 
             ' The key File_DestinationName_1 also names the file opened below and the file PreTest
             ' looks up in the working folder. All three uses must stay in step.
@@ -213,7 +214,7 @@ Partial Class AU3x4308
             io_ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             ' A non-success state from the common tasks stops the pre-test before Word is
             ' activated.
-            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' ------------------------------------------------------------------
                 ' Trace
                 ' ------------------------------------------------------------------
@@ -230,10 +231,10 @@ Partial Class AU3x4308
             ' ------------------------------------------------------------------
             ' Document Activation
             ' ------------------------------------------------------------------
-            io_ReadyState = My.Component.PreTest.GetDocument(Me.Resources, doc, Path.GetFullPath(Path.Combine(Me.Paths.WorkingFolderPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            io_ReadyState = My.Component.PreTest.GetDocument(Me.Resources, doc, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             ' doc is passed by reference and filled by GetDocument. The path must match the one
             ' Init opened.
-            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' ------------------------------------------------------------------ 
                 ' Trace
                 ' ------------------------------------------------------------------ 
@@ -246,7 +247,7 @@ Partial Class AU3x4308
             ' The document is active
             ' ------------------------------------------------------------------
             io_ReadyState = My.Component.PreTest.IsDocumentActive(Me.Resources, doc)
-            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' ------------------------------------------------------------------
                 ' Trace
                 ' ------------------------------------------------------------------
@@ -260,7 +261,7 @@ Partial Class AU3x4308
             ' ------------------------------------------------------------------
             io_ReadyState = My.Component.PreTest.IsNumberparagraphOK(Me.Resources, doc, Me.pioUserParameters)
             ' The expected paragraph count is judged with the settings saved in PreInit.
-            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' ------------------------------------------------------------------ 
                 ' Trace
                 ' ------------------------------------------------------------------ 
@@ -275,7 +276,7 @@ Partial Class AU3x4308
             Dim StyleList() As String = {"e01", "s01", "s02", "t01"}
             ' The list passed holds four names, e01, s01, s02 and t01, in lower case.
             io_ReadyState = My.Component.PreTest.IsBookmarkOK(Me.Resources, doc, StyleList)
-            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' ------------------------------------------------------------------ 
                 ' Trace
                 ' ------------------------------------------------------------------ 
@@ -290,7 +291,7 @@ Partial Class AU3x4308
             io_ReadyState = Me.IsBookmarS01S02OK(Resources, doc)
             ' This check is a member of this partial class. Its own error number is
             ' AU3x4308_IsBookmarS01S02OK_Error.
-            If (io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Success) Then
+            If (io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 ' ------------------------------------------------------------------ 
                 ' Trace
                 ' ------------------------------------------------------------------ 
@@ -305,7 +306,7 @@ Partial Class AU3x4308
             io_ReadyState = My.Component.PreTest.isOfficeTheme(Me.Resources, doc.DocumentTheme)
             ' doc.DocumentTheme is read here, which relies on GetDocument having succeeded earlier
             ' so that doc is set.
-            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' ------------------------------------------------------------------ 
                 ' Trace
                 ' ------------------------------------------------------------------ 
@@ -349,14 +350,14 @@ Partial Class AU3x4308
         Dim io_ReadyState As ReadyState
         Try
             io_ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Success Then
-                If io_ReadyState.ReadyState = ReadyState.EnuReadyState.Failed Then
+            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                If io_ReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     ' Only a Failed state triggers the close of every file in the working and
                     ' template folders. If that close also fails, its state is returned instead of
                     ' the test result. Any other non-success state is returned without closing
                     ' anything.
-                    Dim io_CloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFolderPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If io_CloseReadyState.ReadyState <> ReadyState.EnuReadyState.Success Then
+                    Dim io_CloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If io_CloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType().ToString, "TestComplete")
 
                         Return io_CloseReadyState
@@ -383,7 +384,7 @@ Partial Class AU3x4308
             ' If closing the other files fails, the application settings are not restored and the
             ' final close of the working and template folders is skipped.
             io_ReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' ------------------------------------------------------------------ 
                 ' Trace
                 ' ------------------------------------------------------------------ 
@@ -400,9 +401,9 @@ Partial Class AU3x4308
             ' ------------------------------------------------------------------
             ' Close All Word and Jalralor files
             ' ------------------------------------------------------------------
-            io_ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFolderPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            io_ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' Sweeps the same two folders that Init copied into.
-            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If io_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' ------------------------------------------------------------------ 
                 ' Trace
                 ' ------------------------------------------------------------------ 

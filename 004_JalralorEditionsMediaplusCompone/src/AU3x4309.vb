@@ -142,7 +142,7 @@ Friend Class AU3x4309
             Dim ioMyPreInit As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
             ' ErrorWendNext is the only state that lets the phase go on. Any other state from
             ' the check is returned unchanged, and the rest of PreInit is skipped.
-            If ioMyPreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ErrorWendNext Then
+            If ioMyPreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ioMyPreInit
             End If
@@ -325,7 +325,7 @@ Friend Class AU3x4309
             Dim ioMyPreTest As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             ' Each check below follows the same rule: only ErrorWendNext lets PreTest
             ' continue. Any other state ends the phase and is returned to the caller.
-            If ioMyPreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ErrorWendNext Then
+            If ioMyPreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioMyPreTest
             End If
@@ -335,21 +335,21 @@ Friend Class AU3x4309
 
             ' Get working document
             ioMyPreTest = My.Component.PreTest.GetDocument(Me.Resources, ioApplicationDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If ioMyPreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ErrorWendNext Then
+            If ioMyPreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioMyPreTest
             End If
 
             ' Check if working file is active
             ioMyPreTest = My.Component.PreTest.IsDocumentActive(Me.Resources, ioApplicationDoc)
-            If ioMyPreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ErrorWendNext Then
+            If ioMyPreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioMyPreTest
             End If
 
             ' Check if numberingtype is correctly defined
             ioMyPreTest = My.Component.PreTest.IsNumberparagraphOK(Me.Resources, ioApplicationDoc, Me.pioUserParameters)
-            If ioMyPreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ErrorWendNext Then
+            If ioMyPreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioMyPreTest
             End If
@@ -360,7 +360,7 @@ Friend Class AU3x4309
             ' Check if bookmarks are correctly defined
             ioMyPreTest = My.Component.PreTest.IsBookmarkOK(Me.Resources, ioApplicationDoc, istbookmark)
             ' The bookmark names "e01", "s01" and "s02" are passed as given to IsBookmarkOK.
-            If ioMyPreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ErrorWendNext Then
+            If ioMyPreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioMyPreTest
             End If
@@ -400,13 +400,13 @@ Friend Class AU3x4309
         Try
             '--> Common tasks
             ioTemp = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If ioTemp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ErrorWendNext Then
-                If ioTemp.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ErrorFatal Then
+            If ioTemp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If ioTemp.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' On ErrorFatal, the files in both working folders are closed before
                     ' leaving. If closing fails too, its state is returned instead of the
                     ' fatal one.
                     ioTempClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If ioTempClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ErrorWendNext Then
+                    If ioTempClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ioTempClose
                     End If
@@ -423,7 +423,7 @@ Friend Class AU3x4309
 
             '--> Close all other files
             ioTemp = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If ioTemp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ErrorWendNext Then
+            If ioTemp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '--> Ending trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioTemp
@@ -434,7 +434,7 @@ Friend Class AU3x4309
 
             '--> Close all files in working folders
             ioTemp = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If ioTemp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ErrorWendNext Then
+            If ioTemp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '--> Ending trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioTemp

@@ -180,7 +180,7 @@ Friend Class AU3x4310
             'The source path of the file is the file specific to the learner and the destination is the path of the working folder
             objFolderInfos = New Client.Plugin.Base.Component.FolderInfos()
             objFolderInfos.SourceFolder = Paths.SourceFilePath
-            objFolderInfos.DestinationFolder = Paths.FullSourcePath(Resources)
+            objFolderInfos.DestinationFolder = Paths(Resources)
             objFileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             objFolderInfos.FileInfosList.Add(objFileInfos)
             FileSystem.FileCopy(objFolderInfos)
@@ -351,7 +351,7 @@ Friend Class AU3x4310
             My.Component.ApplicationManager.Activate()
 
             'Change the actif document.
-            oState = My.Component.PreTest.GetDocument(Resources, objDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullSourcePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oState = My.Component.PreTest.GetDocument(Resources, objDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'End trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
@@ -518,9 +518,9 @@ Friend Class AU3x4310
             If State.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a NotOk state closes the files in the working and template folders
                 ' before returning. Any other state that is not Ok returns at once.
-                If State.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NotOk Then
+                If State.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Close all Word files present in ExProfessor folder
-                    CloseState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullSourcePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    CloseState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If CloseState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'End trace
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
@@ -552,7 +552,7 @@ Friend Class AU3x4310
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'Close all Word files present in ExProfessor folder and in template part
-            State = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullSourcePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            State = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             If State.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'End trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")

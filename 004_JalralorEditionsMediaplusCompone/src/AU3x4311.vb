@@ -1,3 +1,4 @@
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.Tools.TraceHelp
 Imports System
 Imports System.Diagnostics
 Imports System.Windows.Forms

@@ -123,7 +123,7 @@ Friend Class AU3x4312
             ' The learner works on a copy in the working folder, so the file in the source
             ' folder is never opened by this method.
             sourceFolderUserFile.SourceFolder = Paths.SourceFilePath
-            sourceFolderUserFile.DestinationFolder = Paths.WorkingFolderPath(Resources)
+            sourceFolderUserFile.DestinationFolder = Paths(Resources)
 
             ' The destination name must match the one PreTest uses to locate the document.
             ' Both build the path from WorkingFolderPath and File_DestinationName_1.
@@ -241,7 +241,7 @@ Friend Class AU3x4312
 
             ' This must build the same path Init used to open the copy, or GetDocument looks
             ' for a different file.
-            readyState = My.Component.PreTest.GetDocument(Resources, DocResult, Path.GetFullPath(Path.Combine(Paths.WorkingFolderPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            readyState = My.Component.PreTest.GetDocument(Resources, DocResult, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readyState
@@ -303,7 +303,7 @@ Friend Class AU3x4312
             ' nor application parameters are restored.
             If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-                If readyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Failed Then
+                If readyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'If Test succed, don't do Test comlete, otherwise failed in preTest
                     readyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.SourceFilePath, Paths.FullTemplatePath(Resources), Resources)
                     If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -319,7 +319,7 @@ Friend Class AU3x4312
             ' Document parameters are restored while the working file is still open, and only
             ' then is the working file closed.
             My.Component.TestComplete.RestoreParamDocument(pioUserParameters)
-            My.Component.TestComplete.CloseWorkingFile(Resources)
+            My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             'Close all jalralor opened files
             readyState = My.Component.TestComplete.CloseOtherFiles(Resources)

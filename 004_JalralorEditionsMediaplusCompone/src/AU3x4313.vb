@@ -59,7 +59,7 @@ Friend Class AU3x4313
             ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' A non-success state is returned before the template folder is emptied and before any
             ' setting is saved. TestComplete then has nothing to restore.
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ReadyState
             End If
@@ -112,7 +112,7 @@ Friend Class AU3x4313
             'Copy du document dans le répertoire de travail
             With myFolderInfos
                 .SourceFolder = Paths.SourceFilePath
-                .DestinationFolder = Paths.FullWorkingPath(Resources)
+                .DestinationFolder = Paths(Resources)
 
                 ' The destination name under File_DestinationName_1 is also used to open the copy
                 ' below and to find it again in PreTest. The copied name and the looked-up name
@@ -219,7 +219,7 @@ Friend Class AU3x4313
 
             'Tâches communes pour chaque classe
             ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -228,17 +228,17 @@ Friend Class AU3x4313
             My.Component.ApplicationManager.Activate()
 
             'Récupération du document
-            ReadyState = My.Component.PreTest.GetDocument(Resources, myDocument, Path.GetFullPath(Path.Combine(Paths.FullWorkingPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            ReadyState = My.Component.PreTest.GetDocument(Resources, myDocument, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' Each check stops at its first non-success state. The later checks assume the working
             ' copy was found and is active.
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
 
             'S'assure que le document soit le document actif
             ReadyState = My.Component.PreTest.IsDocumentActive(Resources, myDocument)
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -247,7 +247,7 @@ Friend Class AU3x4313
             ReadyState = My.Component.PreTest.IsNumberparagraphOK(Resources, myDocument, pioUserParameters)
             ' The paragraph count is compared against the values kept in pioUserParameters, which
             ' are saved during PreInit and Init. Those steps must have run first.
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -257,7 +257,7 @@ Friend Class AU3x4313
             ' PreTest fails if the learner removed bookmark e01. More bookmark names can be added
             ' to the array.
             ReadyState = My.Component.PreTest.IsBookmarkOK(Resources, myDocument, myBookmark)
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -306,7 +306,7 @@ Friend Class AU3x4313
                 ' "Html_Response_A" is used here and "Ok" on the passing path.
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
 
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Définit le score
@@ -331,7 +331,7 @@ Friend Class AU3x4313
         ' Reached only when the Research pane is visible, with a score of 100.
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -347,17 +347,17 @@ Friend Class AU3x4313
 
             'Tâches communes à exécuter pour chaque AU
             ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' The working and template folders are swept only when the common tasks ended in
                 ' Exception. Any other non-success state is returned with the files left as they
                 ' are. If the sweep itself fails, its state is returned instead of the original
                 ' one.
-                If ReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Exception Then
+                If ReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim ReadyState_bis As Client.Plugin.Base.AssignedUnit.ReadyState
                     ' Both the working folder and the template folder are passed, because Init
                     ' copies files into both.
-                    ReadyState_bis = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullWorkingPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If ReadyState_bis.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+                    ReadyState_bis = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If ReadyState_bis.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ReadyState_bis
                     End If
@@ -376,7 +376,7 @@ Friend Class AU3x4313
             ReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' A failure while closing other files is returned before the application settings are
             ' restored.
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyState
             End If
@@ -387,8 +387,8 @@ Friend Class AU3x4313
             ' This runs last, after the document settings are restored, the working file is closed
             ' and the application settings are restored. Any file still open in the working or
             ' template folder is closed here before the step reports success.
-            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullWorkingPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyState
             End If

@@ -70,7 +70,7 @@ Friend Class AU3x4314
 			oReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
 			' Any non-True state stops PreInit here. The template folder is not emptied, Word
 			' is not closed and pioUserParameters stays unset.
-			If oReadyState.ReadyState <> ReadyState.EnuReadyState._True Then
+			If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 				Return oReadyState
 			End If
@@ -125,7 +125,7 @@ Friend Class AU3x4314
 			'copie des fichiers sources du temp directory vers un directory sur le disque dur
 			loFolderInfosToTempDirectory = New Base.Component.FolderInfos()
 			loFolderInfosToTempDirectory.SourceFolder = Paths.SourceFilePath
-			loFolderInfosToTempDirectory.DestinationFolder = Paths.Template(Me.Resources)
+			loFolderInfosToTempDirectory.DestinationFolder = Paths(Me.Resources)
 
 			' Only the one listed file is copied to the Template folder, under its destination
 			' name. Open below and PreTest rebuild the same path from File_DestinationName_1.
@@ -236,7 +236,7 @@ Friend Class AU3x4314
 			' Each check returns its non-True state at once, so later checks never run. The
 			' order is: Word active, document found at the path, document active, paragraph
 			' count, bookmark.
-			If (lioReadyState.ReadyState <> ReadyState.EnuReadyState._True) Then
+			If (lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return lioReadyState
 			End If
@@ -247,8 +247,8 @@ Friend Class AU3x4314
 			'***********************************************************************************************************
 			'*** Check that the target document is accessible and store it in an object
 			'***********************************************************************************************************
-			lioReadyState = My.Component.PreTest.GetDocument(Me.Resources, lodoc, (System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.Template(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1")))))
-			If (lioReadyState.ReadyState <> ReadyState.EnuReadyState._True) Then
+			lioReadyState = My.Component.PreTest.GetDocument(Me.Resources, lodoc, (System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1")))))
+			If (lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return lioReadyState
 			End If
@@ -257,7 +257,7 @@ Friend Class AU3x4314
 			'*** Make sure that the target document is active
 			'***********************************************************************************************************
 			lioReadyState = My.Component.PreTest.IsDocumentActive(Me.Resources, lodoc)
-			If (lioReadyState.ReadyState <> ReadyState.EnuReadyState._True) Then
+			If (lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return lioReadyState
 			End If
@@ -266,7 +266,7 @@ Friend Class AU3x4314
 			'*** Check that the target document is ok
 			'***********************************************************************************************************
 			lioReadyState = My.Component.PreTest.IsNumberparagraphOK(Me.Resources, lodoc, pioUserParameters)
-			If (lioReadyState.ReadyState <> ReadyState.EnuReadyState._True) Then
+			If (lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return lioReadyState
 			End If
@@ -274,7 +274,7 @@ Friend Class AU3x4314
 			' The bookmark list handed to IsBookmarkOK for the exercise document.
 			Dim larrloBookmarks As String() = {"e01"}
 			lioReadyState = My.Component.PreTest.IsBookmarkOK(Me.Resources, lodoc, larrloBookmarks)
-			If (lioReadyState.ReadyState <> ReadyState.EnuReadyState._True) Then
+			If (lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return lioReadyState
 			End If
@@ -323,12 +323,12 @@ Friend Class AU3x4314
 				result.Score = 0
 				result.Message = Me.Resources.GetStringValue("Html_Response_A")
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-				Return New ReadyState(ReadyState.EnuReadyState._True)
+				Return New ReadyState(ReadyState.EnuReadyState.Ok)
 			ElseIf lstr.ToLower <> Me.Resources.GetStringValue("Var_Title").ToLower Then
 				result.Score = 0
 				result.Message = Me.Resources.GetStringValue("Html_Response_B")
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-				Return New ReadyState(ReadyState.EnuReadyState._True)
+				Return New ReadyState(ReadyState.EnuReadyState.Ok)
 			End If
 
 			'***********************************************************************************************************
@@ -353,7 +353,7 @@ Friend Class AU3x4314
 			lobjMethod = Nothing
 		End Try
 		Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-		Return New ReadyState(ReadyState.EnuReadyState._True)
+		Return New ReadyState(ReadyState.EnuReadyState.Ok)
 	End Function
 
 	''' <summary>
@@ -370,10 +370,10 @@ Friend Class AU3x4314
 			' Only _UserNo triggers closing the files in both working folders. Either way,
 			' this path returns without restoring the saved Word settings. If closing fails,
 			' its state replaces the original one.
-			If (lioReadyState.ReadyState <> ReadyState.EnuReadyState._True) Then
-				If (lioReadyState.ReadyState = ReadyState.EnuReadyState._UserNo) Then
-					Dim lioCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Template(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
-					If (lioCloseReadyState.ReadyState <> ReadyState.EnuReadyState._True) Then
+			If (lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
+				If (lioReadyState.ReadyState = ReadyState.EnuReadyState.None) Then
+					Dim lioCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+					If (lioCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
 						Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 						Return lioCloseReadyState
 					End If
@@ -391,7 +391,7 @@ Friend Class AU3x4314
 			lioReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
 			' An early return here skips RestoreParamApplication and the folder cleanup below.
 			' The application settings then stay as Init forced them.
-			If lioReadyState.ReadyState <> ReadyState.EnuReadyState._True Then
+			If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 				Return lioReadyState
 			End If
@@ -400,8 +400,8 @@ Friend Class AU3x4314
 
 			' This runs after both settings restores, and it closes files in the Template and
 			' FullTemplatePath folders.
-			lioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Template(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
-			If lioReadyState.ReadyState <> ReadyState.EnuReadyState._True Then
+			lioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+			If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 				Return lioReadyState
 			End If

@@ -68,7 +68,7 @@ Class AU3x4401
             ' When the application check fails, the folder is not emptied and the user
             ' parameters are not saved, so pioUserParameters stays Nothing.
             r = My.Component.PreInit.isApplicationInstalled(Resources)
-            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ResourceReady Then
+            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return r
@@ -127,7 +127,7 @@ Class AU3x4401
             ' Copy User file into 1-Userfile folder
             oMyFolderInfos = New Client.Plugin.Base.Component.FolderInfos
             oMyFolderInfos.SourceFolder = Paths.SourceFilePath
-            oMyFolderInfos.DestinationFolder = Paths.FullUserFilePath(Resources)
+            oMyFolderInfos.DestinationFolder = Paths(Resources)
 
             oMyFileInfos = New Client.Plugin.Base.Component.FileInfos(CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
             oMyFolderInfos.FileInfosList.Add(oMyFileInfos)
@@ -262,7 +262,7 @@ Class AU3x4401
             ' Each check returns its own non-ready state at once, and the later checks are
             ' skipped.
             r = My.Component.PreTest.CommonTasks(Resources)
-            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ResourceReady Then
+            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return r
@@ -273,15 +273,15 @@ Class AU3x4401
 
             ' The document is looked up in the working folder by the same destination name
             ' used in Init.
-            r = My.Component.PreTest.GetDocument(Resources, objCurDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullWorkingFilePath(Resources), CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ResourceReady Then
+            r = My.Component.PreTest.GetDocument(Resources, objCurDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return r
             End If
 
             r = My.Component.PreTest.IsDocumentActive(Resources, objCurDocument)
-            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ResourceReady Then
+            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return r
@@ -294,7 +294,7 @@ Class AU3x4401
 
             'Assure que le point d'insertion du curseur dans le document est un bookmark
             r = My.Component.PreTest.IsBookmarkOK(Resources, objCurDocument, arrstrBookMarks)
-            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ResourceReady Then
+            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return r
@@ -348,7 +348,7 @@ Class AU3x4401
                 result.Score = 0
                 result.Message = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodInfo.GetCurrentMethod.Name, "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ResourceReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -366,7 +366,7 @@ Class AU3x4401
                 result.Score = 0
                 result.Message = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodInfo.GetCurrentMethod.Name, "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ResourceReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End Try
 
@@ -384,7 +384,7 @@ Class AU3x4401
                 result.Score = 0
                 result.Message = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodInfo.GetCurrentMethod.Name, "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ResourceReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -392,7 +392,7 @@ Class AU3x4401
                 result.Score = 0
                 result.Message = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_D")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodInfo.GetCurrentMethod.Name, "Html_Response_D")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ResourceReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -424,7 +424,7 @@ Class AU3x4401
         ' | END AU No.3x4401 |
         ' +------------------+ 
 
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ResourceReady)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -440,16 +440,16 @@ Class AU3x4401
             Dim r As AssignedUnit.ReadyState
 
             r = My.Component.TestComplete.CommonTasks(Resources)
-            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ResourceReady Then
+            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' When finalization cannot continue, the files in the user and template
                 ' folders are still closed. If that close fails, its state is returned instead
                 ' of r.
-                If r.ReadyState = AssignedUnit.ReadyState.EnuReadyState.FinalizationCannotContinue Then
+                If r.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim rClose As AssignedUnit.ReadyState
 
-                    rClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullUserFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If rClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ResourceReady Then
+                    rClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If rClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodInfo.GetCurrentMethod.Name)
                         Return rClose
@@ -469,7 +469,7 @@ Class AU3x4401
             My.Component.TestComplete.RestoreParamDocument(pioUserParameters)
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             r = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ResourceReady Then
+            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return r
@@ -478,8 +478,8 @@ Class AU3x4401
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             ' This is the last sweep of the user-file and template folders, done after the
             ' settings are back.
-            r = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullUserFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ResourceReady Then
+            r = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return r

@@ -61,7 +61,7 @@ Friend Class AU3x4402
 
             ' An early return here skips emptying the template folder and saving the settings,
             ' and it also skips MyBase.PreInit.
-            If loReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return loReadyState
             End If
@@ -114,7 +114,7 @@ Friend Class AU3x4402
                 ' COM - Copie du fichier source vers le dossier de travail
                 loFolderInfos = New Base.Component.FolderInfos
                 loFolderInfos.SourceFolder = Paths.SourceFilePath
-                loFolderInfos.DestinationFolder = Paths.WorkingFolder(Me.Resources)
+                loFolderInfos.DestinationFolder = Paths(Me.Resources)
                 loFileInfos = New Base.Component.FileInfos( _
                     Me.Resources.GetStringValue("File_SourceName_1"), _
                     Me.Resources.GetStringValue("File_DestinationName_1"))
@@ -235,7 +235,7 @@ Friend Class AU3x4402
         Try
             ' PreTest - Classique
             lReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
@@ -247,8 +247,8 @@ Friend Class AU3x4402
             lReadyState = My.Component.PreTest.GetDocument( _
                 Me.Resources, _
                 loWordDocument, _
-                System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.WorkingFolder(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
@@ -256,14 +256,14 @@ Friend Class AU3x4402
             ' PreTest - vérification que bien le bon document est actif
             lReadyState = My.Component.PreTest.IsDocumentActive(Me.Resources, loWordDocument)
 
-            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
 
             ' NUM - Vérifie la numérotation de tous les paragraphes à chiffres.
             lReadyState = My.Component.PreTest.IsNumberparagraphOK(Me.Resources, loWordDocument, Me.pioUserParameters)
-            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
@@ -271,7 +271,7 @@ Friend Class AU3x4402
             ' GUI - Vérifie la présence des signets dans le corps WORD
             loBookmarks = New String() {"e01", "s01"}
             lReadyState = My.Component.PreTest.IsBookmarkOK(Me.Resources, loWordDocument, loBookmarks)
-            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
@@ -306,14 +306,14 @@ Friend Class AU3x4402
         Try
             ' Fermeture de tous les documents
             Dim loReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If loReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a NotReady result triggers closing the files left in the working and
                 ' template folders. Any other non-Ready state is returned without that
                 ' cleanup. If the cleanup itself fails, its state is returned in place of the
                 ' original one.
-                If loReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotReady Then
-                    Dim loReadyStateClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFolder(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If loReadyStateClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                If loReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
+                    Dim loReadyStateClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    If loReadyStateClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return loReadyStateClose
                     End If
@@ -330,7 +330,7 @@ Friend Class AU3x4402
 
             ' Fermeture des documents ouverts
             loReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If loReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return loReadyState
             End If
@@ -339,8 +339,8 @@ Friend Class AU3x4402
             My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
             ' Ferme tous les fichiers contenu dans les dossiers
-            loReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFolder(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If loReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            loReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            If loReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return loReadyState
             End If

@@ -47,7 +47,7 @@ Friend Class AU3x4403
       oResponse = My.Component.PreInit.isApplicationInstalled(Resources)
       ' Any state other than Truc ends PreInit here. The template folder is then not emptied,
       ' and no settings are saved.
-      If oResponse.ReadyState <> ReadyState.EnuReadyState.Truc Then : TraceHelp.FinTrace(Me.GetType.ToString, "PreInit") : Return oResponse : End If
+      If oResponse.ReadyState <> ReadyState.EnuReadyState.Ok Then : TraceHelp.FinTrace(Me.GetType.ToString, "PreInit") : Return oResponse : End If
 
       ' The template folder is emptied before Init copies into it, so files from an earlier run
       ' cannot be picked up there.
@@ -84,7 +84,7 @@ Friend Class AU3x4403
 
       oSourceFolderInfo = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos()
       oSourceFolderInfo.SourceFolder = Me.Paths.SourceFilePath
-      oSourceFolderInfo.DestinationFolder = Me.Paths.WorkingPath(Resources)
+      oSourceFolderInfo.DestinationFolder = Me.Paths(Resources)
       ' The file is copied from File_SourceName_1 to File_DestinationName_1 in the working
       ' folder. PreTest and Init both rebuild the document path from File_DestinationName_1, so
       ' the two must name the same file.
@@ -159,19 +159,19 @@ Friend Class AU3x4403
     Try
 
       _enuReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-      If _enuReadyState.ReadyState <> ReadyState.EnuReadyState.Truc Then
+      If _enuReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return _enuReadyState
       End If
 
       My.Component.ApplicationManager.Activate()
 
-      _enuReadyState = My.Component.PreTest.GetDocument(Resources, oWordDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.WorkingPath(Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-      If _enuReadyState.ReadyState <> ReadyState.EnuReadyState.Truc Then
+      _enuReadyState = My.Component.PreTest.GetDocument(Resources, oWordDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+      If _enuReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return _enuReadyState
       End If
 
       _enuReadyState = My.Component.PreTest.IsDocumentActive(Resources, oWordDocument)
-      If _enuReadyState.ReadyState <> ReadyState.EnuReadyState.Truc Then
+      If _enuReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return _enuReadyState
       End If
 
@@ -179,7 +179,7 @@ Friend Class AU3x4403
       ' practice file must keep it.
       Dim arrBookmarks() As String = {"e01"}
       _enuReadyState = My.Component.PreTest.IsBookmarkOK(Me.Resources, oWordDocument, arrBookmarks)
-      If _enuReadyState.ReadyState <> ReadyState.EnuReadyState.Truc Then
+      If _enuReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return _enuReadyState
       End If
 
@@ -211,7 +211,7 @@ Friend Class AU3x4403
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
         ' The failing branch returns here with Truc, so the "Ok" trace at the end is written
         ' only for a pass. A wrong answer is still a completed test, not an error state.
-        Return New ReadyState(ReadyState.EnuReadyState.Truc)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
       Else
         result.Score = 100
         result.Message = Me.Resources.HtmlWellDone
@@ -225,7 +225,7 @@ Friend Class AU3x4403
       Throw oResultEx
     End Try
     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-    Return New ReadyState(ReadyState.EnuReadyState.Truc)
+    Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
   End Function
   '----------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------
@@ -234,15 +234,15 @@ Friend Class AU3x4403
     Try
       Dim oResponse As ReadyState
       oResponse = My.Component.TestComplete.CommonTasks(Me.Resources)
-      If oResponse.ReadyState <> ReadyState.EnuReadyState.Truc Then
+      If oResponse.ReadyState <> ReadyState.EnuReadyState.Ok Then
         ' A Rien state still closes every file in the working and template folders before
         ' returning. If that close fails, its state is returned instead of Rien. Any other
         ' non-Truc state returns at once and closes nothing. In both cases, no settings are
         ' restored.
-        If oResponse.ReadyState = ReadyState.EnuReadyState.Rien Then
+        If oResponse.ReadyState = ReadyState.EnuReadyState.None Then
           Dim _enuReadyState As ReadyState
-          _enuReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingPath(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
-          If _enuReadyState.ReadyState <> ReadyState.EnuReadyState.Truc Then
+          _enuReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
+          If _enuReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return _enuReadyState
           End If
         End If
@@ -256,7 +256,7 @@ Friend Class AU3x4403
       My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
       oResponse = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-      If oResponse.ReadyState <> ReadyState.EnuReadyState.Truc Then
+      If oResponse.ReadyState <> ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oResponse
       End If
 
@@ -267,8 +267,8 @@ Friend Class AU3x4403
 
       ' This last pass closes anything still open from the working and template folders after
       ' the settings have been restored.
-      oResponse = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingPath(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
-      If oResponse.ReadyState <> ReadyState.EnuReadyState.Truc Then
+      oResponse = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
+      If oResponse.ReadyState <> ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oResponse
       End If
 

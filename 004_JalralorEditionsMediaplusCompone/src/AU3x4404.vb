@@ -305,7 +305,7 @@ Friend Class AU3x4404
                 ' Only a Ko result first closes the files in the exercise and template folders. If
                 ' that close fails, its state is returned in place of the Ko. Other non-Ok states
                 ' return without closing anything.
-                If ioBaseReadyState.ReadyState = em.Base.AssignedUnit.ReadyState.EnuReadyState.Ko Then
+                If ioBaseReadyState.ReadyState = em.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim ioBaseReadyState2 As em.Base.AssignedUnit.ReadyState
 
                     ioBaseReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)

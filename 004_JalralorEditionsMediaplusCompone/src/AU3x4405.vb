@@ -56,7 +56,7 @@ Class AU3x4405
          ' If the application is not ready, its state is returned before the folder is emptied or
          ' the settings are saved.
          Dim oReadyState As ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
             Return oReadyState
          End If
@@ -155,33 +155,33 @@ Class AU3x4405
       Dim oReadyState As ReadyState
       Try
          oReadyState = My.Component.PreTest.CommonTasks(Resources)
-         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
             Return oReadyState
          End If
          ' Word is brought forward before the document is looked up and checked.
          My.Component.ApplicationManager.Activate()
          oReadyState = My.Component.PreTest.GetDocument(Resources, oDocument, Path.GetFullPath(Path.Combine(Paths(Resources), CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))))
-         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
             Return oReadyState
          End If
          oReadyState = My.Component.PreTest.IsDocumentActive(Resources, oDocument)
-         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
             Return oReadyState
          End If
          ' The checks run in a fixed order: document found, document active, numbering, bookmarks.
          ' The first state that is not ready is returned, and the later checks are skipped.
          oReadyState = My.Component.PreTest.IsNumberparagraphOK(Resources, oDocument, pioUserParameters)
-         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
             Return oReadyState
          End If
          ' These bookmark names must all pass IsBookmarkOK for the pre-test to succeed.
          Dim tabBookmarks As String() = {"e01", "s01", "s02"}
          oReadyState = My.Component.PreTest.IsBookmarkOK(Resources, oDocument, tabBookmarks)
-         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
             Return oReadyState
          End If
@@ -204,13 +204,13 @@ Class AU3x4405
       TraceHelp.DebutTrace(Me.GetType().ToString(), "TestComplete")
       Try
          Dim oReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             ' Only NotReady triggers closing the files in the working and template folders. Other
             ' states are returned without closing anything. If that closing itself fails, its
             ' state is returned instead of the original one.
-            If oReadyState.ReadyState = ReadyState.EnuReadyState.NotReady Then
+            If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                Dim oCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-               If oCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+               If oCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                   TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                   Return oCloseReadyState
                End If
@@ -223,7 +223,7 @@ Class AU3x4405
          My.Component.TestComplete.RestoreParamDocument(pioUserParameters)
          My.Component.TestComplete.CloseWorkingFile(Resources, 1)
          oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
             Return oReadyState
          End If
@@ -231,7 +231,7 @@ Class AU3x4405
          ' An earlier not-ready return skips this step and the final folder cleanup.
          My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
          oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
             Return oReadyState
          End If

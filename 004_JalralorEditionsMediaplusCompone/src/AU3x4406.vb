@@ -71,7 +71,7 @@ Friend Class AU3x4406
 			lisReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
 			' Returns before the template folder is emptied and the settings are saved. The
 			' user's settings are then never captured in this run.
-			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ILS_READY Then
+			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
 				TraceHelp.FinTrace(Me.GetType().ToString(), System.Reflection.MethodInfo.GetCurrentMethod.Name)
 				Return lisReadyState
@@ -131,7 +131,7 @@ Friend Class AU3x4406
 
 			' Copie du document dans le répertoire jalralor-source
 			ioFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-			ioFolderInfos.DestinationFolder = Me.Paths.Path(Me.Resources)
+			ioFolderInfos.DestinationFolder = Me.Paths(Me.Resources)
 
 			ioFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
 			ioFolderInfos.FileInfosList.Add(ioFileInfos)
@@ -246,7 +246,7 @@ Friend Class AU3x4406
 			lisReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
 			' The checks run in a fixed order. The first state that is not ready is returned,
 			' and every later check is skipped.
-			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ILS_READY Then
+			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType().ToString(), System.Reflection.MethodInfo.GetCurrentMethod.Name)
 
 				Return lisReadyState
@@ -257,8 +257,8 @@ Friend Class AU3x4406
 			My.Component.ApplicationManager.Activate()
 
 			'-Récupère l'objet document de travail
-			lisReadyState = My.Component.PreTest.GetDocument(Me.Resources, ioDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.Path(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ILS_READY Then
+			lisReadyState = My.Component.PreTest.GetDocument(Me.Resources, ioDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType().ToString(), System.Reflection.MethodInfo.GetCurrentMethod.Name)
 				Return lisReadyState
 
@@ -266,7 +266,7 @@ Friend Class AU3x4406
 
 			'-Teste que le document est actif
 			lisReadyState = My.Component.PreTest.IsDocumentActive(Me.Resources, ioDoc)
-			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ILS_READY Then
+			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType().ToString(), System.Reflection.MethodInfo.GetCurrentMethod.Name)
 				Return lisReadyState
 
@@ -274,7 +274,7 @@ Friend Class AU3x4406
 
 			'-Teste que l'utilisateur a activé la numérotation automatique des paragraphes
 			lisReadyState = My.Component.PreTest.IsNumberparagraphOK(Me.Resources, ioDoc, Me.pioUserParameters)
-			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ILS_READY Then
+			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType().ToString(), System.Reflection.MethodInfo.GetCurrentMethod.Name)
 				Return lisReadyState
 
@@ -286,7 +286,7 @@ Friend Class AU3x4406
 			' array has room for one name.
 			sBook(0) = "e01"
 			lisReadyState = My.Component.PreTest.IsBookmarkOK(Me.Resources, ioDoc, sBook)
-			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ILS_READY Then
+			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType().ToString(), System.Reflection.MethodInfo.GetCurrentMethod.Name)
 				Return lisReadyState
 
@@ -328,17 +328,17 @@ Friend Class AU3x4406
 			lisReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
 			' Si le retour est négatif...
-			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ILS_READY Then
+			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
 				' On quit, files in both working folders are closed before the quit state is
 				' returned. If that closing fails, its state is returned instead. Any other
 				' state that is not ready returns at once, without closing files or restoring
 				' settings.
-				If lisReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ILS_QUIT Then
+				If lisReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
 					'-Fermeture de tous les fichiers se trouvant dans les dossiers jalralor-*
-					Dim lisrobj As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Path(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-					If lisrobj.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ILS_READY Then
+					Dim lisrobj As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+					If lisrobj.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 						TraceHelp.FinTrace(Me.GetType().ToString(), System.Reflection.MethodInfo.GetCurrentMethod.Name)
 
 						Return lisrobj
@@ -357,7 +357,7 @@ Friend Class AU3x4406
 			'-Fermeture de tous les fichiers dans tous les sous-répertoires JalralorFolder
 			lisReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
 			' Returning here skips RestoreParamApplication and the final folder close.
-			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ILS_READY Then
+			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType().ToString(), System.Reflection.MethodInfo.GetCurrentMethod.Name)
 
 				Return lisReadyState
@@ -369,8 +369,8 @@ Friend Class AU3x4406
 			My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
 			'-Fermeture de tous les fichiers se trouvant dans les dossiers jalralor-*
-			lisReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Path(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ILS_READY Then
+			lisReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+			If lisReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType().ToString(), System.Reflection.MethodInfo.GetCurrentMethod.Name)
 
 				Return lisReadyState

@@ -91,7 +91,7 @@ Friend Class AU3x4407
             enuRetour = My.Component.PreInit.isApplicationInstalled(Me.Resources)
             ' Returning here skips emptying the folder and saving the settings. Nothing is
             ' saved, so there is nothing to restore later.
-            If Not enuRetour.ReadyState = Base.AssignedUnit.ReadyState.enuReadyState.True Then
+            If Not enuRetour.ReadyState = Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return enuRetour
             End If
@@ -267,7 +267,7 @@ Friend Class AU3x4407
 
             ' Tâches communes
             enuRetour = My.Component.PreTest.CommonTasks(Me.Resources)
-            If Not enuRetour.ReadyState = Base.AssignedUnit.ReadyState.enuReadyState.True Then
+            If Not enuRetour.ReadyState = Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return enuRetour
             End If
@@ -278,7 +278,7 @@ Friend Class AU3x4407
             ' Ouverture du document à traiter
             enuRetour = My.Component.PreTest.GetDocument(Me.Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
             ' The later checks receive oDocument as this call leaves it. It starts as Nothing.
-            If enuRetour.ReadyState <> Base.AssignedUnit.ReadyState.enuReadyState.True Then
+            If enuRetour.ReadyState <> Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return enuRetour
             End If
@@ -286,7 +286,7 @@ Friend Class AU3x4407
             ' Modèle de document
             ' Vérification que le document actif est ok
             enuRetour = My.Component.PreTest.IsDocumentActive(Me.Resources, oDocument)
-            If enuRetour.ReadyState <> Base.AssignedUnit.ReadyState.enuReadyState.True Then
+            If enuRetour.ReadyState <> Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return enuRetour
             End If
@@ -297,7 +297,7 @@ Friend Class AU3x4407
 
             ' Vérification que document contient le bookmark
             enuRetour = My.Component.PreTest.IsBookmarkOK(Me.Resources, oDocument, def_bookmark)
-            If enuRetour.ReadyState <> Base.AssignedUnit.ReadyState.enuReadyState.True Then
+            If enuRetour.ReadyState <> Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return enuRetour
             End If
@@ -341,16 +341,16 @@ Friend Class AU3x4407
 
             ' Tâches communes
             enuRetour = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If Not enuRetour.ReadyState = Base.AssignedUnit.ReadyState.enuReadyState.True Then
+            If Not enuRetour.ReadyState = Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
                 ' Only a False result closes the exercise files here. Any other non-True state
                 ' returns straight away. In both cases the document and application settings
                 ' are not restored on this path.
-                If enuRetour.ReadyState = Base.AssignedUnit.ReadyState.enuReadyState.False Then
+                If enuRetour.ReadyState = Base.AssignedUnit.ReadyState.enuReadyState.None Then
                     ' Fermeture des fichiers du projet Jalralor
                     Dim enuRetourFermeture As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     ' If closing fails, its result is returned instead of the one from
                     ' CommonTasks.
-                    If Not enuRetourFermeture.ReadyState = Base.AssignedUnit.ReadyState.enuReadyState.True Then
+                    If Not enuRetourFermeture.ReadyState = Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return enuRetourFermeture
                     End If
@@ -369,7 +369,7 @@ Friend Class AU3x4407
             enuRetour = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             ' An early return here leaves the application settings unrestored and the exercise
             ' files open.
-            If Not enuRetour.ReadyState = Base.AssignedUnit.ReadyState.enuReadyState.True Then
+            If Not enuRetour.ReadyState = Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return enuRetour
             End If
@@ -379,7 +379,7 @@ Friend Class AU3x4407
 
             ' Fermeture des fichiers du projet Jalralor
             enuRetour = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If Not enuRetour.ReadyState = Base.AssignedUnit.ReadyState.enuReadyState.True Then
+            If Not enuRetour.ReadyState = Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return enuRetour
             End If

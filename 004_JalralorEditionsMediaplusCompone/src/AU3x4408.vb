@@ -63,7 +63,7 @@ Class AU3x4408
             ' Check if the component is installed
             Dim rs As ReadyState
             rs = My.Component.PreInit.isApplicationInstalled(Resources)
-            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 ' Returning early skips CommonTasks, SaveParamApplication and MyBase.PreInit.
                 Return (rs)
@@ -239,7 +239,7 @@ Class AU3x4408
 
             ' Appel des taches communes
             readyStatus = My.Component.PreTest.CommonTasks(Resources)
-            If readyStatus.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If readyStatus.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (readyStatus)
             End If
@@ -250,14 +250,14 @@ Class AU3x4408
 
             ' Recupération du document sur lequel tourne le test (dans lequel on va tester le résultat)
             readyStatus = My.Component.PreTest.GetDocument(Resources, objDocument, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), resources.GetStringValue("File_DestinationName_1"))))
-            If readyStatus.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If readyStatus.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (readyStatus)
             End If
 
             ' Appel des taches sur le document 
             readyStatus = My.Component.PreTest.IsDocumentActive(Resources, objDocument)
-            If readyStatus.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If readyStatus.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (readyStatus)
             End If
@@ -268,7 +268,7 @@ Class AU3x4408
             Dim arrBookMark() As String = {"e01"}
             ' check existing bookmarks "e01" in initial document.
             readyStatus = My.Component.PreTest.IsBookmarkOK(Resources, objDocument, arrBookMark)
-            If readyStatus.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If readyStatus.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (readyStatus)
             End If
@@ -322,7 +322,7 @@ Class AU3x4408
 
                 ' Return the result
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Prepare the result object
@@ -340,7 +340,7 @@ Class AU3x4408
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' ----------------------------------------------------------------------
@@ -359,16 +359,16 @@ Class AU3x4408
             Dim reply As ReadyState
 
             reply = My.Component.TestComplete.CommonTasks(Resources)
-            If reply.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If reply.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Only NotReady triggers closing the files in both folders. Any other
                 ' non-Ready state returns at once with nothing closed. On both paths the saved
                 ' parameters are not restored.
-                If reply.ReadyState = ReadyState.EnuReadyState.NotReady Then
+                If reply.ReadyState = ReadyState.EnuReadyState.None Then
                     ' Close all files open in Resources Folder
                     Dim replyClose As ReadyState
                     replyClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
 
-                    If replyClose.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If replyClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         ' If closing fails, its state is returned in place of the CommonTasks
                         ' reply.
@@ -388,7 +388,7 @@ Class AU3x4408
 
             ' ne ferme pas la fenetre , car tous les docs ne sont pas fermés.
             reply = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If reply.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If reply.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return reply
             End If
@@ -399,7 +399,7 @@ Class AU3x4408
 
             ' but close just the file opened , not the word application.
             reply = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
-            If reply.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If reply.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return (reply)
             End If

@@ -108,11 +108,11 @@ Friend Class AU3x4409
 
         Try
             ' Verification que l'application Word est installée
-            PreInit = Word.My.Component.PreInit.isApplicationInstalled(Me.Resources)
+            PreInit = Word.AssignedUnits.My.Component.PreInit.isApplicationInstalled(Me.Resources)
             ' Any state other than ContinueExecutionState is returned unchanged. The template
             ' folder is then not emptied, the user settings are not saved, and the base PreInit is
             ' not called.
-            If PreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ContinueExecutionState Then
+            If PreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreInit")
                 Exit Function
             End If
@@ -121,10 +121,10 @@ Friend Class AU3x4409
             Client.Plugin.Base.Component.FileSystem.EmptyTheFolder(Me.Paths.FullTemplatePath(Me.Resources))
 
             ' Taches communes
-            Word.My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
+            Word.AssignedUnits.My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
 
             ' enregistrement des paramètres utilisateur
-            Me.pioUserParameters = Word.My.Component.PreInit.SaveParamApplication(Me.Resources)
+            Me.pioUserParameters = Word.AssignedUnits.My.Component.PreInit.SaveParamApplication(Me.Resources)
 
         Catch ExceptionWindows As WindowsApplicationException
             ' Exceptions already of this type are rethrown untouched so that the error number set
@@ -173,7 +173,7 @@ Friend Class AU3x4409
                 'Copie de la source dans la destination
                 FolderInformations = New Client.Plugin.Base.Component.FolderInfos
                 FolderInformations.SourceFolder = Paths.SourceFilePath
-                FolderInformations.DestinationFolder = Paths.Path(Resources)
+                FolderInformations.DestinationFolder = Paths(Resources)
                 ' The file is copied under its destination name, and the same resource key is used
                 ' to open it below. Both places must keep reading File_DestinationName_1.
                 FileInformations = New Client.Plugin.Base.Component.FileInfos( _
@@ -193,7 +193,7 @@ Friend Class AU3x4409
                 '*******************************************************************
 
                 ' ouverture du fichier du catalogue (doc)
-                Document = Word.My.Component.ApplicationManager.Application.Documents.Open( _
+                Document = Word.AssignedUnits.My.Component.ApplicationManager.Application.Documents.Open( _
                     FileName:=System.IO.Path.GetFullPath(System.IO.Path.Combine(FolderInformations.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
                 ' Activating the document makes its window the ActiveWindow that is maximised
                 ' next. It also makes it the ActiveDocument that InitComplete saves.
@@ -202,14 +202,14 @@ Friend Class AU3x4409
 
                 If Not Document Is Nothing Then
                     ' maximiser la vue d'affichage
-                    Word.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Word.WdWindowState.wdWindowStateMaximize
+                    Word.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Word.WdWindowState.wdWindowStateMaximize
                 End If
 
                 ' récupération de la liste des paramètres de Creation d'un fichier 
-                Word.My.Component.Init.SaveParamDocument(Me.pioUserParameters)
+                Word.AssignedUnits.My.Component.Init.SaveParamDocument(Me.pioUserParameters)
 
                 ' taches courantes finales
-                Word.My.Component.Init.FinalTasks(Resources, Me.Paths)
+                Word.AssignedUnits.My.Component.Init.FinalTasks(Resources, Me.Paths)
             Catch ExceptionWindows
                 FinTrace(Me.GetType.ToString, "Init")
                 Throw
@@ -252,10 +252,10 @@ Friend Class AU3x4409
         DebutTrace(Me.GetType.ToString, "InitComplete")
         Try
             ' Sauvegarde du document s'il y en a un d'ouvert
-            If Word.My.Component.ApplicationManager.Application.Documents.Count > 0 Then
+            If Word.AssignedUnits.My.Component.ApplicationManager.Application.Documents.Count > 0 Then
                 ' ActiveDocument is read only when at least one document is open. Whichever
                 ' document is active at that moment is the one saved.
-                Word.My.Component.ApplicationManager.Application.ActiveDocument.Save()
+                Word.AssignedUnits.My.Component.ApplicationManager.Application.ActiveDocument.Save()
             End If
 
             '*******************************************************************
@@ -298,16 +298,16 @@ Friend Class AU3x4409
 
         Try
             ' Couches communes
-            PreTest = Word.My.Component.PreTest.CommonTasks(Me.Resources)
+            PreTest = Word.AssignedUnits.My.Component.PreTest.CommonTasks(Me.Resources)
             ' A non-continue state from the common tasks is returned as is. Word is then not
             ' brought to the front.
-            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ContinueExecutionState Then
+            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
 
             ' Activer l'affichage de l'application
-            Word.My.Component.ApplicationManager.Activate()
+            Word.AssignedUnits.My.Component.ApplicationManager.Activate()
 
             '*******************************************************************
             '  FIN DES ACTIONS D'INITIALISATION SPECIFIQUES A CETTE UNITE 
@@ -348,16 +348,16 @@ Friend Class AU3x4409
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
         DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
-            TestComplete = Word.My.Component.TestComplete.CommonTasks(Me.Resources)
+            TestComplete = Word.AssignedUnits.My.Component.TestComplete.CommonTasks(Me.Resources)
             ' Only ReadyStateOK gets the folder cleanup before returning. Every other non-continue
             ' state returns immediately, without restoring settings or closing anything.
-            If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ContinueExecutionState Then
-                If TestComplete.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOK Then
-                    Dim CloseState As Client.Plugin.Base.AssignedUnit.ReadyState = Word.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Path(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If TestComplete.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+                    Dim CloseState As Client.Plugin.Base.AssignedUnit.ReadyState = Word.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
 
                     ' If the cleanup itself stops execution, its state replaces the ReadyStateOK
                     ' from the common tasks. Otherwise ReadyStateOK is returned.
-                    If CloseState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ContinueExecutionState Then
+                    If CloseState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, "TestComplete")
                         Return CloseState
                     End If
@@ -367,36 +367,36 @@ Friend Class AU3x4409
             End If
 
             ' restauration des paramètres de l'application Word en cours
-            Word.My.Component.TestComplete.RestoreParamDocument(Me.pioUserParameters)
+            Word.AssignedUnits.My.Component.TestComplete.RestoreParamDocument(Me.pioUserParameters)
 
             ' fermeture du fichier en cours si le fichier existe
-            Word.My.Component.TestComplete.CloseWorkingFile(Me.Resources, 2)
+            Word.AssignedUnits.My.Component.TestComplete.CloseWorkingFile(Me.Resources, 2)
 
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
             ' Fermeture de tous les documents WORD
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-            TestComplete = Word.My.Component.TestComplete.CloseOtherFiles(Me.Resources)
+            TestComplete = Word.AssignedUnits.My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             ' Stopping here leaves the application settings unrestored and Word running. The
             ' document settings have already been restored and the working file closed.
-            If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ContinueExecutionState Then
+            If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Exit Function
             End If
 
             ' restauration des paramètres de l'application Word
-            Word.My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
+            Word.AssignedUnits.My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
             ' cloture de tous les fichiers des dossiers MEDIA
-            TestComplete = Word.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Path(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            TestComplete = Word.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             ' Stopping here skips QuitApplication and the recent-file cleanup. The application
             ' settings have already been restored.
-            If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ContinueExecutionState Then
+            If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Exit Function
             End If
 
             ' cloture du logiciel
-            Word.My.Component.ApplicationManager.QuitApplication()
+            Word.AssignedUnits.My.Component.ApplicationManager.QuitApplication()
 
             ' Vider la liste des documents recents utilises
             DeleteRecentDocument("Software\Microsoft\Office\12.0\Word\File MRU", Me.Paths.FullTemplatePath(Me.Resources) & "\" & Resources.GetStringValue("File_DestinationName_2"))

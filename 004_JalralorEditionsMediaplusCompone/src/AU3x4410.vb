@@ -405,7 +405,7 @@ Friend Class AU3x4410
                 ' Only a Nook state triggers closing the files in the exercise folders. The
                 ' original state is still returned unless that closing fails, in which case the
                 ' closing state is returned.
-                If vioReadyState.ReadyState = ReadyState.EnuReadyState.Nook Then
+                If vioReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim vioCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If Not vioCloseReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -275,7 +275,7 @@ Friend Class AU3x4411
                 ' Only KO still closes the files in the plugin and working folders. Any other
                 ' non-Ok state returns at once without closing anything. If that closing
                 ' fails, its state is returned instead of the original one.
-                If oState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.KO Then
+                If oState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' cas ou erreur mais nécessité d'exécuter les tâches suivantes
                     ' Fermeture de tous les fichiers du dossier Plugin et du dossier working
                     Dim oCloseState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

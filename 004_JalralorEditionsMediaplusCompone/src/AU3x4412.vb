@@ -81,7 +81,7 @@ Friend Class AU3x4412
         Try
 
             lioReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If lioReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.enuReadyOK Then
+            If lioReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 ' If the application is not installed, the template folder is not emptied, no
                 ' settings are saved, and MyBase.PreInit is skipped. pioUserParameters stays
                 ' Nothing for the later phases.
@@ -243,7 +243,7 @@ Friend Class AU3x4412
             ' ApplicationManager.Activate runs only when the common pre-test checks return
             ' enuReadyOK.
             lioReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If lioReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.enuReadyOK Then
+            If lioReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return lioReadyState
             End If
@@ -285,15 +285,15 @@ Friend Class AU3x4412
 
             'Cette tache est a executer dans toutes les sous VU du CAS
             lioReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If lioReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.enuReadyOK Then
+            If lioReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 ' When CommonTasks reports enuReadyMDP, files are closed in both working
                 ' folders before returning. Any other non-OK state returns at once, with no
                 ' settings restored and the application left running.
-                If lioReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.enuReadyMDP Then
+                If lioReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.None Then
                     Dim lioCloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
                     ' A failed close takes priority, so the caller gets lioCloseState instead
                     ' of the MDP state.
-                    If lioCloseState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.enuReadyOK Then
+                    If lioCloseState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return lioCloseState
                     End If
@@ -314,7 +314,7 @@ Friend Class AU3x4412
             ' A non-OK result here returns before RestoreParamApplication and QuitApplication
             ' run. The document settings have already been restored and the working file
             ' closed by then. CloseNewFiles above returns nothing that is checked.
-            If lioReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.enuReadyOK Then
+            If lioReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return lioReadyState
             End If
@@ -328,7 +328,7 @@ Friend Class AU3x4412
             ' This runs only after QuitApplication. It targets the same two folders that Init
             ' copied into: the Paths(Resources) working folder and the template folder.
             lioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
-            If lioReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.enuReadyOK Then
+            If lioReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return lioReadyState
             End If

@@ -66,7 +66,7 @@ Friend Class AU3x4413
             lReadyState = AppCom.PreInit.isApplicationInstalled(Resources)
             ' Returning here skips emptying the template folder and saving the settings, so
             ' TestComplete has nothing saved to restore.
-            If lReadyState.ReadyState <> enuReadyState.Succeeded Then
+            If lReadyState.ReadyState <> enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return lReadyState
             End If
@@ -204,7 +204,7 @@ Friend Class AU3x4413
             lReadyState = AppCom.PreTest.CommonTasks(Resources)
             ' Each check returns its own ReadyState on failure, and the checks after it do not
             ' run. The base PreTest is reached only if all of them succeed.
-            If lReadyState.ReadyState <> enuReadyState.Succeeded Then
+            If lReadyState.ReadyState <> enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
@@ -217,21 +217,21 @@ Friend Class AU3x4413
             ' The path used to find the document is built from the same folder and
             ' File_DestinationName_3 key that Init used to open it. Changing either place
             ' alone breaks the lookup.
-            If lReadyState.ReadyState <> enuReadyState.Succeeded Then
+            If lReadyState.ReadyState <> enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
 
             'Vérifie que le document demandé soit l'actif
             lReadyState = AppCom.PreTest.IsDocumentActive(Resources, lWordDocument)
-            If lReadyState.ReadyState <> enuReadyState.Succeeded Then
+            If lReadyState.ReadyState <> enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
 
             ' The numbering check receives the settings saved in PreInit.
             lReadyState = AppCom.PreTest.IsNumberparagraphOK(Resources, lWordDocument, pioUserParameters)
-            If lReadyState.ReadyState <> enuReadyState.Succeeded Then
+            If lReadyState.ReadyState <> enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
@@ -239,7 +239,7 @@ Friend Class AU3x4413
             ' The bookmark names are passed as an array, so the single required name "e01" can
             ' be extended.
             lReadyState = AppCom.PreTest.IsBookmarkOK(Resources, lWordDocument, New String() {"e01"})
-            If lReadyState.ReadyState <> enuReadyState.Succeeded Then
+            If lReadyState.ReadyState <> enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
@@ -274,13 +274,13 @@ Friend Class AU3x4413
 
         Try
             Dim lReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = AppCom.TestComplete.CommonTasks(Resources)
-            If lReadyState.ReadyState <> enuReadyState.Succeeded Then
+            If lReadyState.ReadyState <> enuReadyState.Ok Then
                 'Si Other Error , find sinon poursuivre
-                If lReadyState.ReadyState = enuReadyState.OtherError Then
+                If lReadyState.ReadyState = enuReadyState.None Then
                     Dim lReadyStateClose As Client.Plugin.Base.AssignedUnit.ReadyState = AppCom.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' If closing fails, the close result is returned and the original
                     ' OtherError state is lost.
-                    If lReadyStateClose.ReadyState <> enuReadyState.Succeeded Then
+                    If lReadyStateClose.ReadyState <> enuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return lReadyStateClose
                     End If
@@ -299,7 +299,7 @@ Friend Class AU3x4413
             lReadyState = AppCom.TestComplete.CloseOtherFiles(Resources)
             ' Returning here skips restoring the application settings and closing the files in
             ' the data and template folders.
-            If lReadyState.ReadyState <> enuReadyState.Succeeded Then
+            If lReadyState.ReadyState <> enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lReadyState
             End If
@@ -311,7 +311,7 @@ Friend Class AU3x4413
             ' This runs last, after the settings are restored, and covers both the data folder
             ' and the template folder.
             lReadyState = AppCom.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If lReadyState.ReadyState <> enuReadyState.Succeeded Then
+            If lReadyState.ReadyState <> enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lReadyState
             End If

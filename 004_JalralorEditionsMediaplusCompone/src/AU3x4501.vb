@@ -72,7 +72,7 @@ Class AU3x4501
             ' the temp folder is emptied or any setting is saved.
             Dim objReadyState As AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
 
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyForRun Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return objReadyState
             End If
@@ -124,7 +124,7 @@ Class AU3x4501
             'Copie des fichiers sources  dans le dossier de travail
             objFolderInfos = New FolderInfos
             objFolderInfos.SourceFolder = Paths.SourceFilePath
-            objFolderInfos.DestinationFolder = Paths.WorkingFilePath(Resources)
+            objFolderInfos.DestinationFolder = Paths(Resources)
 
             ' File_DestinationName_1 is also the key used to open the copy below and to locate it
             ' in PreTest. All three must name the same file.
@@ -234,7 +234,7 @@ Class AU3x4501
 
             'Vérification du document source enregistré en .rtf
             objReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If (objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyForRun) Then
+            If (objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
@@ -244,8 +244,8 @@ Class AU3x4501
             ' objDocument starts as Nothing and is passed on to the checks below. Those checks run
             ' only when this call reports ReadyForRun. The path is rebuilt from the same folder
             ' and key used in Init.
-            objReadyState = My.Component.PreTest.GetDocument(Resources, objDocument, Path.GetFullPath(Path.Combine(Paths.WorkingFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If (objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyForRun) Then
+            objReadyState = My.Component.PreTest.GetDocument(Resources, objDocument, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            If (objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
@@ -253,7 +253,7 @@ Class AU3x4501
 
             '2)  Vérification que le document d'écriture est actif.
             objReadyState = My.Component.PreTest.IsDocumentActive(Resources, objDocument)
-            If (objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyForRun) Then
+            If (objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
@@ -264,7 +264,7 @@ Class AU3x4501
             ' names here, and grow the ReDim, if the template gains bookmarks.
             lstrBookmark(0) = "e01"
             objReadyState = My.Component.PreTest.IsBookmarkOK(Resources, objDocument, lstrBookmark)
-            If (objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyForRun) Then
+            If (objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
@@ -303,13 +303,13 @@ Class AU3x4501
 
             ' When the common checks fail, the folders are closed only for NotReadyYet. Any other
             ' state is returned as is, and neither document nor application settings are restored.
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyForRun Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fermer les documents restants dans les dossiers et le dossier template
-                If (objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotReadyYet) Then
+                If (objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None) Then
                     ' A failure while closing takes precedence over the original NotReadyYet
                     ' state.
-                    Dim result As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If (result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyForRun) Then
+                    Dim result As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If (result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return result
                     End If
@@ -327,7 +327,7 @@ Class AU3x4501
             objReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' If closing the other files fails, the Word settings are not restored and the folders
             ' are not closed in this call.
-            If (objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyForRun) Then
+            If (objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objReadyState
             End If
@@ -336,8 +336,8 @@ Class AU3x4501
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'Fermer les documents restants dans les dossiers et le dossier template
-            objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If (objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyForRun) Then
+            objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If (objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objReadyState
             End If

@@ -18,11 +18,11 @@ Friend Class AU3x4502
     ''' Shadows hides the base member, so code using a base-typed reference does not go through
     ''' this property.
     ''' </summary>
-    Protected Shadows Property Paths As My.Component.Paths
+    Protected Shadows Property Paths As Component.Paths
         Get
             Return pioPaths
         End Get
-        Set(ByVal Value As My.Component.Paths)
+        Set(ByVal Value As Component.Paths)
             pioPaths = Value
         End Set
     End Property
@@ -78,7 +78,7 @@ Friend Class AU3x4502
             Try
                 ioFolderInfos = New Client.Plugin.Base.Component.FolderInfos
                 ioFolderInfos.SourceFolder = Paths.SourceFilePath
-                ioFolderInfos.DestinationFolder = Paths.FullPath(Resources)
+                ioFolderInfos.DestinationFolder = Paths(Resources)
 
                 ioFileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
                 ioFolderInfos.FileInfosList.Add(ioFileInfos)
@@ -168,7 +168,7 @@ Friend Class AU3x4502
                 My.Component.ApplicationManager.Activate()
                 ' The path must match the one Init opened, which is the same folder and the
                 ' same File_DestinationName_1 key.
-                ioReadyState = My.Component.PreTest.GetDocument(Resources, ioWordDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+                ioReadyState = My.Component.PreTest.GetDocument(Resources, ioWordDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
                 If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     FinTrace(Me.GetType.ToString, "PreTest")
                     Return ioReadyState
@@ -331,10 +331,10 @@ Friend Class AU3x4502
 
             ioReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Canceled Then
+                If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Only a Canceled state closes the files in the exercise folders. If that
                     ' closing fails, its state is returned instead of Canceled.
-                    Dim ioReadyStateAbort As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim ioReadyStateAbort As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If ioReadyStateAbort.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ioReadyStateAbort
@@ -356,7 +356,7 @@ Friend Class AU3x4502
                     ' If CloseOtherFiles fails, this restore and the folder cleanup are
                     ' skipped.
                     My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
-                    ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ioReadyState

@@ -121,7 +121,7 @@ Friend Partial Class AU3x4503
 
             ' Traitements communs.
             ' ---------------------------------------------------------------------------
-            objReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
+            My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
 
             ' Sauvegarder tous les paramètres utilisateur.
             ' ---------------------------------------------------------------------------
@@ -699,7 +699,7 @@ Friend Partial Class AU3x4503
                 ' For ProblemOccuredWithoutReplay the working folders are cleaned before
                 ' returning. If that cleanup fails, its state is returned in place of the
                 ' original one.
-                If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ProblemOccuredWithoutReplay Then
+                If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim objCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If objCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

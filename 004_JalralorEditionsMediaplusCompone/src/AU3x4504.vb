@@ -132,7 +132,7 @@ Partial Friend Class AU3x4504
             oFolderInfos = New Client.Plugin.Base.Component.FolderInfos
             'Copie des fichiers de la solution
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.FullWorkingPath(Resources)
+            oFolderInfos.DestinationFolder = Paths(Resources)
 
             oFileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
@@ -240,7 +240,7 @@ Partial Friend Class AU3x4504
             My.Component.ApplicationManager.Activate()
 
             'Vérifier que le document est ouvert et en avant-plan
-            oReadyState = My.Component.PreTest.GetDocument(Resources, oDocument, IO.Path.GetFullPath(IO.Path.Combine(Paths.FullWorkingPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetDocument(Resources, oDocument, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -371,8 +371,8 @@ Partial Friend Class AU3x4504
 
             If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fermer tous les fichiers des repertoires de travail
-                If result.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndStop Then
-                    Dim oSaveResultState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullWorkingPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                If result.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+                    Dim oSaveResultState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oSaveResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oSaveResultState
@@ -402,7 +402,7 @@ Partial Friend Class AU3x4504
             'ceux-ci soient tous au préalable fermés afin que l'environnement soit propre avant le point suivant sont ouverts et peut-être non enregistrés
             'donc ils peuvent gêner le test suivant.
             '(Cas du point 1017, brevet à TRANSFERTS et sauvegarde ensuite dans le dossier TEMPLATES. La source et la cible sont ouvertes simultanément.)
-            result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullWorkingPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return result
@@ -432,7 +432,7 @@ Partial Friend Class AU3x4504
     ''' the test again, rather than scoring it. It does so when the document does not hold
     ''' exactly one table with a regular grid of at least three columns.
     ''' </summary>
-    Private Function isTableOk504(ByVal resources As ResourceManager, _
+    Private Function isTableOk504(ByVal resources As Client.Plugin.Base.V1.ResourceManager, _
                                   ByVal oDocument As Microsoft.Office.Interop.Word.Document) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim oColumn As Microsoft.Office.Interop.Word.Column = Nothing
@@ -525,7 +525,7 @@ Partial Friend Class AU3x4504
     ''' This returns ShowDialogAndStartAgain with the General_Message_D message when the
     ''' bookmarks fail, and Ok otherwise.
     ''' </summary>
-    Private Function IsBookmarkOK504(ByVal resources As ResourceManager, _
+    Private Function IsBookmarkOK504(ByVal resources As Client.Plugin.Base.V1.ResourceManager, _
                                    ByVal oDocument As Microsoft.Office.Interop.Word.Document) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim ioUserMessage As Client.Plugin.Base.V1.Forms.MessageBoxContent = New Client.Plugin.Base.V1.Forms.MessageBoxContent

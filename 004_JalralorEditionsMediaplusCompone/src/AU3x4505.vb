@@ -444,7 +444,7 @@ Friend Class AU3x4505
             If look.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Only a Failed state closes the files in both working folders first. Any
                 ' other non-Ok state is returned with the files left open.
-                If look.ReadyState = ReadyState.EnuReadyState.Failed Then
+                If look.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim lookReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
                     If lookReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -188,7 +188,7 @@ Friend Class AU3x4506
             oFolderInfos.SourceFolder = Paths.SourceFilePath
             ' The working copy goes to the trainee's working folder. PreTest and TestComplete
             ' use this same FullPath.
-            oFolderInfos.DestinationFolder = Paths.FullPath(Me.Resources)
+            oFolderInfos.DestinationFolder = Paths(Me.Resources)
 
             ' File_DestinationName_1 also builds the path opened below and the path checked in
             ' PreTest. All three must name the same file.
@@ -316,7 +316,7 @@ Friend Class AU3x4506
             ' -----------------------------------------------------------------------
             ' Vérification du titre puis du corps du document = une seule commande
             ' Récuperation du document cible
-            oReadyState = My.Component.PreTest.GetDocument(Me.Resources, oDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPath(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetDocument(Me.Resources, oDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' GetDocument fills oDoc by reference. Every check after this one uses that
             ' document, so this check must stay ahead of them.
             If Not oReadyState.ReadyState = BaseReadyState.Ok Then
@@ -488,8 +488,8 @@ Friend Class AU3x4506
                 ' Only NoNeed still closes the files left in the working and template folders.
                 ' The state returned is NoNeed, or the failing close result if that close
                 ' fails.
-                If oReadyState.ReadyState = BaseReadyState.NoNeed Then
-                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                If oReadyState.ReadyState = BaseReadyState.None Then
+                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If Not oReadyState.ReadyState = BaseReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyState
@@ -527,7 +527,7 @@ Friend Class AU3x4506
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' Fermeture de tous les fichiers restants
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             ' Closing the files in both folders comes after the application parameters are
             ' restored. It is the last step before the base class result.
             If Not oReadyState.ReadyState = BaseReadyState.Ok Then

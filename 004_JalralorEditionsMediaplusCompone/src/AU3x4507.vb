@@ -330,7 +330,7 @@ Class AU3x4507
             'Fermeture du document courant
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' On a warning the working folders are still closed before the warning is
                     ' returned. Any other non-Ok state is returned as is.

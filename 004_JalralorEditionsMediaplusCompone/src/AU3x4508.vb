@@ -322,7 +322,7 @@ Friend Class AU3x4508
             intState = My.Component.TestComplete.CommonTasks(Resources)
             ' When the common tasks report KO, the working folders are still closed before
             ' leaving. If that cleanup fails, its state is returned instead of the KO.
-            If intState.ReadyState = ReadyState.EnuReadyState.KO Then
+            If intState.ReadyState = ReadyState.EnuReadyState.None Then
                 Dim intState2 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
                 If intState2.ReadyState <> ReadyState.EnuReadyState.OK Then
                     TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")

@@ -98,7 +98,7 @@ Friend Class AU3x4509
             'Copie des fichiers
             VarFolderInfosOne = New Client.Plugin.Base.Component.FolderInfos()
             VarFolderInfosOne.SourceFolder = Me.Paths.SourceFilePath
-            VarFolderInfosOne.DestinationFolder = Me.Paths.WorkingFilePath(Me.Resources)
+            VarFolderInfosOne.DestinationFolder = Me.Paths(Me.Resources)
 
             ' The source file is copied under a different destination name. PreTest and Init both
             ' rebuild the working path from File_DestinationName_1.
@@ -132,7 +132,7 @@ Friend Class AU3x4509
                 My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Word.WdWindowState.wdWindowStateMaximize
             End If
 
-            With My.Component.Init
+            With CType(Nothing, My.Component.Init)
 
                 ' Document parameters are saved after the working file is open, and TestComplete
                 ' restores them.
@@ -227,7 +227,7 @@ Friend Class AU3x4509
 
             'Recupere le nom de fichier.
             poReadyState = My.Component.PreTest.GetDocument(Me.Resources, VarDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine( _
-                        Me.Paths.WorkingFilePath(Me.Resources), _
+                        Me.Paths(Me.Resources), _
                         Me.Resources.GetStringValue("File_DestinationName_1"))))
 
 
@@ -380,9 +380,9 @@ Friend Class AU3x4509
                 ' Only a BadArgumentException still triggers closing the files in the working and
                 ' template folders. The original state is returned unless that closing itself
                 ' fails.
-                If poReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.BadArgumentException Then
+                If poReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim closed As Client.Plugin.Base.AssignedUnit.ReadyState
-                    closed = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    closed = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If closed.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return closed
@@ -396,7 +396,7 @@ Friend Class AU3x4509
             ' Document parameters are restored while the working file is still open. Application
             ' parameters are restored only after the working and other files are closed. If
             ' CloseOtherFiles fails, RestoreParamApplication is skipped.
-            With My.Component.TestComplete
+            With CType(Nothing, My.Component.TestComplete)
 
                 'on restaure les config du user
                 .RestoreParamDocument(pioUserParameters)
@@ -412,7 +412,7 @@ Friend Class AU3x4509
 
             End With
 
-            poReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            poReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             If poReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return poReadyState

@@ -58,7 +58,7 @@ Class AU3x4511
         Try
 
             Dim oEnuReadyStateTestApplication As ReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If oEnuReadyStateTestApplication.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If oEnuReadyStateTestApplication.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oEnuReadyStateTestApplication
             End If
@@ -204,7 +204,7 @@ Class AU3x4511
             '#############################################################################################
             oEnuReadyStateT1 = My.Component.PreTest.CommonTasks(Me.Resources)
 
-            If oEnuReadyStateT1.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If oEnuReadyStateT1.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oEnuReadyStateT1
             End If
@@ -213,21 +213,21 @@ Class AU3x4511
             '#############################################################################################
             oEnuReadyStateB1 = My.Component.PreTest.GetDocument(Me.Resources, oOpenedDocument, Path.GetFullPath(Path.Combine(Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
 
-            If oEnuReadyStateB1.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If oEnuReadyStateB1.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oEnuReadyStateB1
             End If
 
             '#############################################################################################
             oEnuReadyStateDocumentDejaOuvert = My.Component.PreTest.IsDocumentActive(Me.Resources, oOpenedDocument)
-            If oEnuReadyStateDocumentDejaOuvert.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If oEnuReadyStateDocumentDejaOuvert.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oEnuReadyStateDocumentDejaOuvert
             End If
 
             '#############################################################################################
             oEnuReadyStateDocumentDejaOuvert = My.Component.PreTest.isTableOk(Me.Resources, oOpenedDocument, 2, 1, 2, 6, 12)
-            If oEnuReadyStateDocumentDejaOuvert.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If oEnuReadyStateDocumentDejaOuvert.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oEnuReadyStateDocumentDejaOuvert
             End If
@@ -235,7 +235,7 @@ Class AU3x4511
             '#############################################################################################
             oEnuReadyStateB1 = My.Component.PreTest.IsNumberparagraphOK(Me.Resources, oOpenedDocument, Me.pioUserParameters)
 
-            If oEnuReadyStateB1.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If oEnuReadyStateB1.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oEnuReadyStateB1
             End If
@@ -248,7 +248,7 @@ Class AU3x4511
 
             oEnuReadyStateB1 = My.Component.PreTest.IsBookmarkOK(Me.Resources, oOpenedDocument, aBookmarks)
 
-            If oEnuReadyStateB1.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If oEnuReadyStateB1.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oEnuReadyStateB1
             End If
@@ -332,7 +332,7 @@ Class AU3x4511
                     result.Score = 0
                     result.Message = Me.Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                    Return New ReadyState(ReadyState.EnuReadyState.Continue)
+                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
                 End If
             Next
@@ -359,7 +359,7 @@ Class AU3x4511
 
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Continue)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -372,14 +372,14 @@ Class AU3x4511
         Try
 
             oEnuReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oEnuReadyState.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If oEnuReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' On Cancel, files in the exercise and template folders are closed before Cancel
                 ' is returned. Any other state that is not Continue is returned without closing
                 ' them.
-                If oEnuReadyState.ReadyState = ReadyState.EnuReadyState.Cancel Then
+                If oEnuReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oEnuReadyStateTestProgramFilesJalralor As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
 
-                    If oEnuReadyStateTestProgramFilesJalralor.ReadyState <> ReadyState.EnuReadyState.Continue Then
+                    If oEnuReadyStateTestProgramFilesJalralor.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oEnuReadyStateTestProgramFilesJalralor
                     End If
@@ -395,7 +395,7 @@ Class AU3x4511
             My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 
             oEnuReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oEnuReadyState.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If oEnuReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oEnuReadyState
             End If
@@ -404,7 +404,7 @@ Class AU3x4511
 
             oEnuReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
 
-            If oEnuReadyState.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If oEnuReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oEnuReadyState
             End If

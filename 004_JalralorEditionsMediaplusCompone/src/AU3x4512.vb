@@ -550,7 +550,7 @@ Friend Class AU3x4512
                 ' RetryButContinue triggers a cleanup of both folders. If that cleanup fails, its
                 ' state is returned. Otherwise the original state is returned, and the document
                 ' settings and the application settings are not restored.
-                If eRS.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RetryButContinue Then
+                If eRS.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim eRSRet As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
 
                     If eRSRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

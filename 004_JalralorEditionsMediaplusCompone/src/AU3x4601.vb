@@ -348,7 +348,7 @@ Partial Friend Class AU3x4601
                 ' returning. The original state is returned unless that save fails, in which
                 ' case its state is returned instead. Other non-Ok states return without
                 ' closing anything or restoring settings.
-                If ReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ErrorWithTracing Then
+                If ReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     'Enregistrement sous
                     Dim SaveAsReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
@@ -369,7 +369,7 @@ Partial Friend Class AU3x4601
             My.Component.TestComplete.RestoreParamDocument(pioUserParameters)
 
             'fermer le fichier de travail                
-            My.Component.TestComplete.CloseWorkingFile(Me.Resources)
+            My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 
             'fermer les autres Fichiers si il y en a
             ReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)

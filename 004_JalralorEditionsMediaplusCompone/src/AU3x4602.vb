@@ -124,7 +124,7 @@ Partial Friend Class AU3x4602
             'Copie du fichier docx dans le dossier FullTempTemplate
             yikeCoco = New FolderInfos
             yikeCoco.SourceFolder = Paths.SourceFilePath
-            yikeCoco.DestinationFolder = Paths.Path(Resources)
+            yikeCoco.DestinationFolder = Paths(Resources)
             ' This copy lists one file and gives it a new name. The destination folder and name
             ' must match the path that PreTest passes to GetDocument.
             lesfichiers = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
@@ -223,7 +223,7 @@ Partial Friend Class AU3x4602
             ' Activation de l'application Word
             My.Component.ApplicationManager.Activate()
 
-            oEtat = My.Component.PreTest.GetDocument(Resources, moDocument, IO.Path.GetFullPath(IO.Path.Combine(Paths.Path(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oEtat = My.Component.PreTest.GetDocument(Resources, moDocument, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If oEtat.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                 tracehelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oEtat
@@ -292,10 +292,10 @@ Partial Friend Class AU3x4602
                 ' In the degraded case, files under both folders are still closed, but the
                 ' document and application settings are not restored. The degraded state is
                 ' returned unless the closing itself fails.
-                If oEtat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.OKDegrade Then
+                If oEtat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Fermeture des fichiers ouverts sous ***PathsTemp***
                     Dim oEtatFermeture As AssignedUnit.ReadyState
-                    oEtatFermeture = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    oEtatFermeture = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oEtatFermeture.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                         tracehelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oEtatFermeture
@@ -322,7 +322,7 @@ Partial Friend Class AU3x4602
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' Fermeture des fichiers ouverts sous **PathsTemp**  
-            oEtat = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oEtat = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             If oEtat.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                 tracehelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oEtat

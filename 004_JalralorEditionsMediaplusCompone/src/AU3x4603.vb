@@ -1,7 +1,7 @@
 Imports System.IO
 
 Imports Jalralor.Editions.Common.Exceptions
-Imports JALRALOR = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
+Imports JALRALOR_ = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports JALRALORBase = Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.Component
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.Tools
@@ -300,7 +300,7 @@ Partial Friend Class AU3x4603
 
                 ' Only a Nok state deletes the copied files before returning. Any other state that
                 ' is not Ok returns with the files left in place.
-                If poRdState.ReadyState = JALRALORBase.AssignedUnit.ReadyState.EnuReadyState.Nok Then
+                If poRdState.ReadyState = JALRALORBase.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' Effacer les fichiers créés par le plug-in dans les dossiers Jalralor
                     Dim poRdStateFiles As JALRALORBase.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

@@ -1,6 +1,7 @@
 Option Strict On
 Option Explicit On 
 
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.Tools.TraceHelp
 Imports Jalralor.Editions.Common.Exceptions
 
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
@@ -215,7 +216,7 @@ Partial Friend Class AU3x4605
             If My.Component.ApplicationManager.Application.Documents.Count > 0 Then
 
                 'Passer le doc en page entière
-                My.Component.ApplicationManager.Application.ActiveWindow.View.Type = Microsoft.Office.Interop.Word.WdViewType.wdPageView
+                My.Component.ApplicationManager.Application.ActiveWindow.View.Type = Microsoft.Office.Interop.Word.WdViewType.wdPrintView
 
                 'Sauvegarder l'ouverture du document
                 My.Component.ApplicationManager.Application.ActiveDocument.Save()
@@ -350,7 +351,7 @@ Partial Friend Class AU3x4605
             Select Case localReadyState.ReadyState
                 Case Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok
                     'Rien à faire
-                Case Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Error
+                Case Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None
                     'Fermeture  
                     Dim localCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = _
                         My.Component.TestComplete.CloseAllFilesInJalralorFolders( _

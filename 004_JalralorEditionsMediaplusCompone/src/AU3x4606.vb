@@ -366,7 +366,7 @@ Partial Class AU3x4606
             If (pioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK) Then
                 ' Only a KO state triggers closing the files in both folders. Any other non-OK
                 ' state is returned without that cleanup.
-                If (pioReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.KO) Then
+                If (pioReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None) Then
                     Dim pioReadyState2 As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
                     pioReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' If the cleanup itself fails, its state is returned instead of the KO

@@ -54,7 +54,7 @@ Partial Friend Class AU3x4608
             oReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
             ' If Word is not installed, return before clearing the template folder or touching
             ' user settings.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.IsOk Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -105,7 +105,7 @@ Partial Friend Class AU3x4608
         Try
             oFolderInfos = New FolderInfos
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Me.Paths.Path(Me.Resources)
+            oFolderInfos.DestinationFolder = Me.Paths(Me.Resources)
 
             ' Only the file named by File_SourceName_1 is copied, and it is renamed to
             ' File_DestinationName_1 in the working folder.
@@ -213,7 +213,7 @@ Partial Friend Class AU3x4608
             oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             ' Each check returns its own ReadyState at the first failure, so the later checks do
             ' not run and the learner sees only that first problem.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.IsOk Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -224,8 +224,8 @@ Partial Friend Class AU3x4608
             ' -- Get a reference onto the active Word document (we should have only one).
             ' -- If no document is active or if multiple documents are active, we have
             ' -- an error condition.
-            oReadyState = My.Component.PreTest.GetDocument(Me.Resources, oDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.Path(Me.Resources), CType(Me.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.IsOk Then
+            oReadyState = My.Component.PreTest.GetDocument(Me.Resources, oDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), CType(Me.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -233,7 +233,7 @@ Partial Friend Class AU3x4608
             ' -- Ensure the document just retrieved has the foreground focus
             ' -- on the screen.
             oReadyState = My.Component.PreTest.IsDocumentActive(Me.Resources, oDoc)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.IsOk Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -241,14 +241,14 @@ Partial Friend Class AU3x4608
             ' -- Ensure bookmarks
             Dim aarBookmarksToFind As String() = New String() {"e01", "s01", "s02"}
             oReadyState = My.Component.PreTest.IsBookmarkOK(Me.Resources, oDoc, aarBookmarksToFind)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.IsOk Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             ' -- Ensure there is at least one picture and only one in document
             oReadyState = My.Component.PreTest.isShapesOk(Me.Resources, oDoc)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.IsOk Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -256,7 +256,7 @@ Partial Friend Class AU3x4608
             'Effectue la recherche des différents objets et son vérifie si les éléments existent/ ou sont dupliqués et si  leurs mises en page
             'sont bien ceux fournis par le graphiste.
             oReadyState = isPreTest608Ok(oDoc)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.IsOk Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -292,12 +292,12 @@ Partial Friend Class AU3x4608
         Try
             ' Standard tasks of TestComplete
             Dim oReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.IsOk Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' With comments, the exercise files are closed but user parameters are not
                 ' restored. The WithComments state is returned unless closing fails.
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.WithComments Then
-                    Dim oReadyStateClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Path(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If oReadyStateClose.ReadyState <> ReadyState.EnuReadyState.IsOk Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
+                    Dim oReadyStateClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    If oReadyStateClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyStateClose
                     End If
@@ -318,7 +318,7 @@ Partial Friend Class AU3x4608
                 oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
                 ' A failure here returns before RestoreParamApplication, so application and OS
                 ' settings stay as the exercise left them.
-                If oReadyState.ReadyState <> ReadyState.EnuReadyState.IsOk Then
+                If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                     Return oReadyState
                 End If
@@ -327,8 +327,8 @@ Partial Friend Class AU3x4608
                 My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
                 ' -- Close all files (if any left open)
-                oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Path(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                If oReadyState.ReadyState <> ReadyState.EnuReadyState.IsOk Then
+                oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                     Return oReadyState
                 End If

@@ -317,7 +317,7 @@ Partial Class AU3x4609
                 ' On Cancel, only the files in the custom folders are closed. Settings saved in
                 ' PreInit are not restored on this path. Any other status is returned without
                 ' cleanup.
-                If TestComplete.ReadyState = AssignedUnit.ReadyState.enuReadyState.Cancel Then
+                If TestComplete.ReadyState = AssignedUnit.ReadyState.enuReadyState.None Then
                     'Close all the files in the custom folders
                     Dim LocReadyStatus As AssignedUnit.ReadyState
                     LocReadyStatus = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)

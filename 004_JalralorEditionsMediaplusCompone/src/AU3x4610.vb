@@ -310,7 +310,7 @@ Friend Class AU3x4610
             Dim ReadyState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If ReadyState.ReadyState <> ReadyState.EnuReadyState.OK Then
                 'Ferme tous les documents de travail en NoSave
-                If ReadyState.ReadyState = ReadyState.EnuReadyState.KO Then
+                If ReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim CloseState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If CloseState.ReadyState <> ReadyState.EnuReadyState.OK Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")

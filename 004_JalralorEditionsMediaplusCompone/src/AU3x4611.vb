@@ -78,7 +78,7 @@ Class AU3x4611
             objReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' When the application is not ready, PreInit returns before the template folder is
             ' emptied, Word is closed or settings are saved.
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return objReadyState
             End If
@@ -125,7 +125,7 @@ Class AU3x4611
             'Copier le fichier test dans l'application Common
             objFolderInfos = New FolderInfos
             objFolderInfos.SourceFolder = Paths.SourceFilePath
-            objFolderInfos.DestinationFolder = Paths.ApplicationFoler(Resources)
+            objFolderInfos.DestinationFolder = Paths(Resources)
 
             ' Source and destination names come from separate resources, so the copied file
             ' can be renamed.
@@ -188,34 +188,34 @@ Class AU3x4611
         Try
             'Verifie si l'application Ms Word V14 est ouverte
             objReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
             'Activer l'application Ms Word  v14 
             ApplicationManager.Activate()
             'Activer l'application MS Word V14 si nécessaire
-            objReadyState = My.Component.PreTest.GetDocument(Resources, objDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.ApplicationFoler(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            objReadyState = My.Component.PreTest.GetDocument(Resources, objDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
             'Teste qu'il n'y ait pas d'autre document qui soit actif 
             objReadyState = My.Component.PreTest.IsDocumentActive(Resources, objDocument)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
             'Verifie les signets ancres
             sBookmarkOf = New String() {"e01", "s01"}
             objReadyState = My.Component.PreTest.IsBookmarkOK(Resources, objDocument, sBookmarkOf)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
             'Test les shapes
             objReadyState = My.Component.PreTest.isShapesOk(Resources, objDocument)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
@@ -259,14 +259,14 @@ Class AU3x4611
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             objReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' A No state still empties the unit's folders before it is returned. Any other
                 ' non-Yes state is returned without cleanup. If the cleanup itself fails, its
                 ' state is returned in place of the CommonTasks state.
-                If objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.No Then
+                If objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Ferme tous les documents ouverts + Empty le repertoire template si demandé
-                    objFolderReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.ApplicationFoler(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If objFolderReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+                    objFolderReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If objFolderReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return objFolderReadyState
                     End If
@@ -280,7 +280,7 @@ Class AU3x4611
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             'Fermer tout autre document ouvert, sans sauvegarde
             objReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'N'a pas pu fermer tous les documents ouverts
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objReadyState
@@ -288,8 +288,8 @@ Class AU3x4611
             'Réinstalle les paramètres sauvegardés pour l 'application ouvert par le document actif
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             'Vide le dossier temporaire
-            objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.ApplicationFoler(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Ferme tous les documents ouverts + empty le repertoire template si demandé
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objReadyState

@@ -241,7 +241,7 @@ Friend Class AU3x4612
             If lioTestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                 ' Only a Fail state closes the open files in the working and template folders
                 ' first. Any other non-OK state is returned as is.
-                If lioTestComplete.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Fail Then
+                If lioTestComplete.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim lioReadyState As AssignedUnit.ReadyState
 
                     lioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

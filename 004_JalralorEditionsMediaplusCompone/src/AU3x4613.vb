@@ -87,7 +87,7 @@ Partial Friend Class AU3x4613
             'Copie du document Bases de l'unité
             ioFolderInfos = New Client.Plugin.Base.Component.FolderInfos
             ioFolderInfos.SourceFolder = Paths.SourceFilePath
-            ioFolderInfos.DestinationFolder = Paths.WorkingFilePath(Resources)
+            ioFolderInfos.DestinationFolder = Paths(Resources)
             ioFileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             ioFolderInfos.FileInfosList.Add(ioFileInfos)
             Client.Plugin.Base.Component.FileSystem.FileCopy(ioFolderInfos)
@@ -162,7 +162,7 @@ Partial Friend Class AU3x4613
             My.Component.ApplicationManager.Activate()
 
             'Récupère l'objet Document sur le fichier de l'unité
-            ioReadyState = My.Component.PreTest.GetDocument(Resources, ioDoc, IO.Path.GetFullPath(IO.Path.Combine(Paths.WorkingFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            ioReadyState = My.Component.PreTest.GetDocument(Resources, ioDoc, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioReadyState
@@ -225,13 +225,13 @@ Partial Friend Class AU3x4613
                 ' Only a Ko state closes the unit's files before returning. Any other non-Ok state
                 ' is returned as it is. If the close itself fails, its state is returned instead
                 ' of Ko.
-                If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ko Then
+                If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'On ferme tous les fichiers
                     'pour éviter que Word nous demande le nom des fichiers à sauvegarder 
                     Dim ioReadyState2 As Client.Plugin.Base.AssignedUnit.ReadyState
                     ' This is the same folder pair that the normal path closes at the end of
                     ' TestComplete.
-                    ioReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    ioReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If ioReadyState2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return ioReadyState2
@@ -259,7 +259,7 @@ Partial Friend Class AU3x4613
 
 
             'On ferme tous les fichiers
-            ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return ioReadyState

@@ -73,7 +73,7 @@ Class AU3x4701
             Dim oReadyState As ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' When the application check fails, PreInit returns before the template folder is
             ' emptied and before settings are saved.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.SUCCESS Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -138,7 +138,7 @@ Class AU3x4701
             Dim oReadyState As ReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' Any state other than SUCCESS is returned as it is, and MyBase.PreTest is
             ' skipped.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.SUCCESS Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -149,7 +149,7 @@ Class AU3x4701
             ' Word under this full path. An open copy is accepted as it is.
             If Not isDocumentOpened(IO.Path.GetFullPath(IO.Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))), True) Then
                 oReadyState = My.Component.PreTest.hasDocument(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"), Resources)
-                If oReadyState.ReadyState <> ReadyState.EnuReadyState.SUCCESS Then
+                If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                     FinTrace(Me.GetType.ToString, "PreTest")
                     Return oReadyState
                 End If
@@ -157,7 +157,7 @@ Class AU3x4701
 
             ' The template check always runs, whether or not the document was already open.
             oReadyState = My.Component.PreTest.hasTemplate(Paths.FullTemplatePath(Resources), Resources.GetStringValue("File_DestinationName_2"), Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.SUCCESS Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -200,7 +200,7 @@ Class AU3x4701
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
 
-                Return New ReadyState(ReadyState.EnuReadyState.SUCCESS)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Définition du document
@@ -224,7 +224,7 @@ Class AU3x4701
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
 
-                Return New ReadyState(ReadyState.EnuReadyState.SUCCESS)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Error 2 : Si l'autotext ne se nomme pas "entrée" ou "entrée" 
@@ -241,7 +241,7 @@ Class AU3x4701
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
 
-                Return New ReadyState(ReadyState.EnuReadyState.SUCCESS)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Error 3 : Si catégorie pas jalralor
@@ -255,7 +255,7 @@ Class AU3x4701
                 result.Message = Resources.GetStringValue("Html_Response_E")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
 
-                Return New ReadyState(ReadyState.EnuReadyState.SUCCESS)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Error 4 : Si mode insertion pas autotext ou le texte
@@ -271,7 +271,7 @@ Class AU3x4701
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
 
-                Return New ReadyState(ReadyState.EnuReadyState.SUCCESS)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Pas d'erreur car soit pas d'erreur soit 5
@@ -300,7 +300,7 @@ Class AU3x4701
         End Try
         FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New ReadyState(ReadyState.EnuReadyState.SUCCESS)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As ReadyState
@@ -312,11 +312,11 @@ Class AU3x4701
             ' When CommonTasks reports ERROR, all files in the exercise and template folders
             ' are closed first. A failure of that cleanup is returned in place of the ERROR.
             ' Any other state other than SUCCESS is returned with no cleanup.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.SUCCESS Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.ERROR Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oReadyState2 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If oReadyState2.ReadyState <> ReadyState.EnuReadyState.SUCCESS Then
+                    If oReadyState2.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyState2
                     End If
@@ -338,7 +338,7 @@ Class AU3x4701
 
             ' A failure here returns before application settings are restored.
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.SUCCESS Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -346,7 +346,7 @@ Class AU3x4701
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.SUCCESS Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

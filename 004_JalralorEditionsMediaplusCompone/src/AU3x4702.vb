@@ -88,7 +88,7 @@ Friend Class AU3x4702
             objReturn = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Returning here skips clearing the folder and saving parameters, so
             ' pioUserParameters stays Nothing for this run.
-            If objReturn.ReadyState <> ReadyState.EnuReadyState.Positionner Then
+            If objReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return objReturn
             End If
@@ -159,7 +159,7 @@ Friend Class AU3x4702
             ' Execution tâches communes
             Dim objReturn As ReadyState
             objReturn = My.Component.PreTest.CommonTasks(Resources)
-            If objReturn.ReadyState <> ReadyState.EnuReadyState.Positionner Then
+            If objReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReturn
             End If
@@ -169,7 +169,7 @@ Friend Class AU3x4702
             ' The template check looks for File_DestinationName_2, while Test looks for names
             ' 1 and 3.
             objReturn = My.Component.PreTest.hasTemplate(Paths.FullTemplatePath(Resources), Resources.GetStringValue("File_DestinationName_2"), Resources)
-            If objReturn.ReadyState <> ReadyState.EnuReadyState.Positionner Then
+            If objReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReturn
             End If
@@ -206,7 +206,7 @@ Friend Class AU3x4702
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Positionner)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             For Each dclDocument In My.Component.ApplicationManager.Application.Documents
@@ -224,7 +224,7 @@ Friend Class AU3x4702
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Positionner)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' This check runs only after the count passes, so a wrong set of documents always
@@ -233,7 +233,7 @@ Friend Class AU3x4702
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Positionner)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' A score of 100 is set only when every earlier check has passed.
@@ -255,7 +255,7 @@ Friend Class AU3x4702
         ' The ready state is Positionner whatever the score, so the outcome is carried by
         ' result alone.
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Positionner)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -270,13 +270,13 @@ Friend Class AU3x4702
             ' The parameters saved in PreInit are restored only when the common tasks return
             ' Positionner.
             objReturn = My.Component.TestComplete.CommonTasks(Resources)
-            If objReturn.ReadyState <> ReadyState.EnuReadyState.Positionner Then
+            If objReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' In the Supprimer state, files in the Jalralor folders are also closed. A
                 ' failed close is returned in place of objReturn.
-                If objReturn.ReadyState = ReadyState.EnuReadyState.Supprimer Then
+                If objReturn.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim objReturnClose As ReadyState
-                    objReturnClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.ItemInfos(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If objReturnClose.ReadyState <> ReadyState.EnuReadyState.Positionner Then
+                    objReturnClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If objReturnClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return objReturnClose
                     End If
@@ -295,7 +295,7 @@ Friend Class AU3x4702
             objReturn = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' If other files cannot be closed, the application parameters are not restored and
             ' files in the Jalralor folders stay open.
-            If objReturn.ReadyState <> ReadyState.EnuReadyState.Positionner Then
+            If objReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objReturn
             End If
@@ -304,9 +304,9 @@ Friend Class AU3x4702
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' Fermeture de tous les documents ouverts dans le dossier jalralor
-            objReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.ItemInfos(Resources), Paths.FullTemplatePath(Resources), Resources)
+            objReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' This close runs last, after the application parameters have been restored.
-            If objReturn.ReadyState <> ReadyState.EnuReadyState.Positionner Then
+            If objReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objReturn
             End If

@@ -80,7 +80,7 @@ Friend Class AU3x4703
             Dim loReadyStateResult As ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' If Word is not installed, this state is returned before any folder is emptied or
             ' any setting is saved.
-            If Not loReadyStateResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not loReadyStateResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return loReadyStateResult
             End If
@@ -152,7 +152,7 @@ Friend Class AU3x4703
                 '2 si le template est présent dans le bon dossier
                 'Ce sont les top départ, il n'y a plus à aller plus loin si ces éléments ne sont pas présents
                 loReadyStateResult = My.Component.PreTest.CommonTasks(Resources)
-                If Not loReadyStateResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+                If Not loReadyStateResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return loReadyStateResult
                 End If
@@ -161,20 +161,20 @@ Friend Class AU3x4703
                 ' follow all receive the same loWordDocument variable.
                 My.Component.ApplicationManager.Activate()
                 loReadyStateResult = My.Component.PreTest.GetDocument(Resources, loWordDocument, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-                If Not loReadyStateResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+                If Not loReadyStateResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return loReadyStateResult
                 End If
 
                 'il faut maintenant vérifier que les dotm sont présents
                 loReadyStateResult = My.Component.PreTest.hasTemplate(Me.Paths.FullTemplatePath(Resources), Resources.GetStringValue("File_DestinationName_2"), Resources)
-                If Not loReadyStateResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+                If Not loReadyStateResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return loReadyStateResult
                 End If
 
                 loReadyStateResult = My.Component.PreTest.IsDocumentActive(Resources, loWordDocument)
-                If Not loReadyStateResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+                If Not loReadyStateResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return loReadyStateResult
                 End If
@@ -187,7 +187,7 @@ Friend Class AU3x4703
                 loBMList(2) = "t01"
 
                 loReadyStateResult = My.Component.PreTest.IsBookmarkOK(Resources, loWordDocument, loBMList)
-                If Not loReadyStateResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+                If Not loReadyStateResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return loReadyStateResult
                 End If
@@ -220,14 +220,14 @@ Friend Class AU3x4703
 
         Try
             Dim loReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If Not loReadyState.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not loReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 ' Only NotReady closes the files in the exercise folders first. If that
                 ' closing fails, its state is returned instead. Any other state that is not
                 ' Ready returns without closing anything or restoring settings.
-                If loReadyState.ReadyState = ReadyState.EnuReadyState.NotReady Then
+                If loReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim loTmpReadyState As ReadyState
                     loTmpReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If Not loTmpReadyState.ReadyState = ReadyState.EnuReadyState.Ready Then
+                    If Not loTmpReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return loTmpReadyState
                     End If
@@ -240,11 +240,11 @@ Friend Class AU3x4703
             'restore the user parameters
             My.Component.TestComplete.RestoreParamDocument(pioUserParameters)
 
-            My.Component.TestComplete.CloseWorkingFile(Resources, FileSystem.FileAttribute.Normal)
+            My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             ' fermer tous les fichiers qui seraient encore ouvert (autres que le template)
             loReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If Not loReadyState.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not loReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return loReadyState
             End If
@@ -255,7 +255,7 @@ Friend Class AU3x4703
 
             ' fermer tous les fichiers qui seraient encore ouvert (Y compris le template)
             loReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If Not loReadyState.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not loReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return loReadyState
             End If

@@ -90,7 +90,7 @@ Friend Class AU3x4704
             ' Stop before emptying the template folder or touching Word settings if the
             ' application is not installed.
             Dim result As AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return result
             End If
@@ -180,7 +180,7 @@ Friend Class AU3x4704
             Dim oResult As AssignedUnit.ReadyState
 
             oResult = My.Component.PreTest.CommonTasks(Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -190,13 +190,13 @@ Friend Class AU3x4704
             My.Component.ApplicationManager.Activate()
 
             oResult = My.Component.PreTest.hasDocument(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"), Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
 
             oResult = My.Component.PreTest.hasTemplate(Paths.FullTemplatePath(Resources), Resources.GetStringValue("File_DestinationName_2"), Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -255,12 +255,12 @@ Friend Class AU3x4704
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 Else
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_D")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -270,7 +270,7 @@ Friend Class AU3x4704
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The same rule applies to the template. It is only checked after the document
@@ -279,7 +279,7 @@ Friend Class AU3x4704
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' si le document est fermé
@@ -290,7 +290,7 @@ Friend Class AU3x4704
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Ici l'insertion automatique n'est pas dans le templete (normal.dotm)
@@ -323,7 +323,7 @@ Friend Class AU3x4704
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -338,13 +338,13 @@ Friend Class AU3x4704
         Try
             Dim oResult As AssignedUnit.ReadyState
             oResult = My.Component.TestComplete.CommonTasks(Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
-                If oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Skip Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' On Skip, the files in the exercise folders are still closed before Skip
                     ' is returned. Any other state that is not Ready returns at once, with no
                     ' restore or close.
                     Dim oCloseResult As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If oCloseResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If oCloseResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseResult
                     End If
@@ -360,14 +360,14 @@ Friend Class AU3x4704
             My.Component.TestComplete.CloseWorkingFile(Resources, 3)
 
             oResult = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oResult
             End If
 
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oResult
             End If

@@ -53,7 +53,7 @@ Friend Class AU3x4705
             ' If the application is not installed, its state is returned before anything is
             ' emptied or saved, and pioUserParameters stays Nothing.
             Dim ioReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Completed Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return ioReadyState
             End If
@@ -188,7 +188,7 @@ Friend Class AU3x4705
         Try
             'Appel des tâches communes
             Dim iReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Completed Then
+            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return iReadyState
             End If
@@ -196,20 +196,20 @@ Friend Class AU3x4705
             My.Component.ApplicationManager.Activate()
             'Récupération du document de test
             iReadyState = My.Component.PreTest.GetDocument(Resources, ioDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Completed Then
+            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return iReadyState
             End If
             'Test si Document est actif
             iReadyState = My.Component.PreTest.IsDocumentActive(Resources, ioDocument)
-            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Completed Then
+            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return iReadyState
             End If
 
             'Test si la numérotation des paragraphes est ok
             iReadyState = My.Component.PreTest.IsNumberparagraphOK(Resources, ioDocument, pioUserParameters)
-            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Completed Then
+            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return iReadyState
             End If
@@ -219,7 +219,7 @@ Friend Class AU3x4705
             ' Both bookmarks "e01" and "s01" are passed to one check; the exercise document
             ' must contain them under exactly these names.
             iReadyState = My.Component.PreTest.IsBookmarkOK(Resources, ioDocument, izTableauBookmark)
-            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Completed Then
+            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return iReadyState
             End If
@@ -250,10 +250,10 @@ Friend Class AU3x4705
             ' An Error state closes the files in both working folders before returning. If
             ' that cleanup is not Completed, its state is returned instead of the original
             ' one. Other non-Completed states return with no cleanup.
-            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Completed Then
-                If iReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Error Then
+            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If iReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim iReadyStateFolders As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If iReadyStateFolders.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Completed Then
+                    If iReadyStateFolders.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return iReadyStateFolders
                     End If
@@ -273,7 +273,7 @@ Friend Class AU3x4705
 
             ' By this point the document settings are restored and the working file is closed.
             ' Returning here skips RestoreParamApplication and the final folder cleanup.
-            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Completed Then
+            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return iReadyState
             End If
@@ -284,7 +284,7 @@ Friend Class AU3x4705
             'Fermeture de tous les fichiers des repertoires JALRALOR si ouverts
             iReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' Final cleanup of both folders, run after the application settings are restored.
-            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Completed Then
+            If iReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return iReadyState
             End If

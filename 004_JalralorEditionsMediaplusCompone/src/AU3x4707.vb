@@ -346,7 +346,7 @@ Class AU3x4707
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On Ko alone, files left open in the working and template folders are closed.
                 ' Other non-Ok states return without that cleanup.
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ko Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' on essaye de fermer tout ce qui ne l'est pas
                     Dim oReadyStateCloseCompletAFile As Client.Plugin.Base.AssignedUnit.ReadyState
                     oReadyStateCloseCompletAFile = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)

@@ -97,7 +97,7 @@ End Property
             objReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' On this early return, the template folder is left untouched and
             ' pioUserParameters stays unset.
-            If objReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If objReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return objReadyState
             End If
@@ -267,7 +267,7 @@ End Property
             objReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' On failure the method returns before Word is activated or the document is looked
             ' up.
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return objReadyState
             End If
@@ -277,14 +277,14 @@ End Property
 
             ' --- Récupère le Document de la tâche PreTest
             objReadyState = My.Component.PreTest.GetDocument(Resources, objDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), CType(Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return objReadyState
             End If
 
             ' --- Vérifie que le document est actif
             objReadyState = My.Component.PreTest.IsDocumentActive(Resources, objDocument)
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return objReadyState
             End If
@@ -294,7 +294,7 @@ End Property
             ' are passed to IsBookmarkOK as written here.
             Dim strBookmarks() As String = {"e01", "s01"}
             objReadyState = My.Component.PreTest.IsBookmarkOK(Resources, objDocument, strBookmarks)
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return objReadyState
             End If
@@ -302,7 +302,7 @@ End Property
             ' Runs only after the bookmark check passes. The first check that is not ReadyOk
             ' is returned and the remaining checks are skipped.
             objReadyState = My.Component.PreTest.isMergedDocument(Resources, objDocument)
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return objReadyState
             End If
@@ -334,16 +334,16 @@ End Property
             objReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
             ' --- Pas d'erreur fatale?
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' --- Non, erreur retournée, l'application a-t-elle été lancée?
-                If objReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.NoReady Then
+                If objReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' --- Oui, ferme tous les fichiers des dossiers des produits
                     Dim objCloseReadyState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' If this close fails, its state is returned in place of the one from the
                     ' common tasks.
-                    If objCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+                    If objCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return objCloseReadyState
                     End If
@@ -368,7 +368,7 @@ End Property
             objReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' If closing the other files fails, the method returns before
             ' RestoreParamApplication and before the final folder sweep.
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return objReadyState
             End If
@@ -380,7 +380,7 @@ End Property
             ' Final sweep of both the working folder and the template folder, after the
             ' application settings are restored.
             objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return objReadyState
             End If

@@ -128,7 +128,7 @@ Friend Class AU3x4709
             ' Copie du document
             FoInfosWorkFile = New FolderInfos
             FoInfosWorkFile.SourceFolder = Paths.SourceFilePath
-            FoInfosWorkFile.DestinationFolder = Paths.FullTaskPath(Resources)
+            FoInfosWorkFile.DestinationFolder = Paths(Resources)
 
             ' File 1 is the letter opened below and looked up again in PreTest. File 2 is the data
             ' file attached in InitComplete. Both are found later by their destination names.
@@ -231,7 +231,7 @@ Friend Class AU3x4709
 
                 With My.Component.ApplicationManager.Application.ActiveDocument.MailMerge
                     ' Same folder and destination name as the data file copied in Init.
-                    .OpenDataSource(Name:=System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullTaskPath(Resources), Resources.GetStringValue("File_DestinationName_2"))), _
+                    .OpenDataSource(Name:=System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_2"))), _
                                     ConfirmConversions:=Missing.Value, _
                                     ReadOnly:=Missing.Value, _
                                     LinkToSource:=Missing.Value, _
@@ -305,7 +305,7 @@ Friend Class AU3x4709
 
             'try to retrieve working document
             'If not retrieved, return
-            oReadyState = My.Component.PreTest.GetDocument(Resources, oDoc, Path.GetFullPath(System.IO.Path.Combine(Paths.FullTaskPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetDocument(Resources, oDoc, Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Suivi de la classe
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
@@ -472,7 +472,7 @@ Friend Class AU3x4709
                 My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
                 ' Suppression des fichiers de travaux
-                oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullTaskPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                 If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                     ' Suivi de la classe
                     Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
@@ -480,9 +480,9 @@ Friend Class AU3x4709
                 End If
 
                 ' Gestion des erreurs
-            ElseIf oReadyState.ReadyState = ReadyState.EnuReadyState.DocumentNotReady Then
+            ElseIf oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                 ' Suppression des fichiers de travaux
-                Dim oCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullTaskPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                Dim oCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                 If oCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                     ' Suivi de la classe
                     Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")

@@ -280,7 +280,7 @@ Friend Class AU3x4710
 
                 ' Files are closed only when the common cleanup reports PreTestState. Any other
                 ' state that is not Ok is returned with the files left open.
-                If cleanupState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.PreTestState Then
+                If cleanupState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' Fermeture des fichiers.
                     Dim closeState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

@@ -73,7 +73,7 @@ Friend Class AU3x4711
             ' If the application is not installed, nothing is emptied or saved, and
             ' pioUserParameters stays Nothing.
             Dim ReadyStateApplication As ReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If ReadyStateApplication.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If ReadyStateApplication.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'pioApplication n'est pas installée, on sort en erreur
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ReadyStateApplication
@@ -235,7 +235,7 @@ Friend Class AU3x4711
             x = My.Component.PreTest.CommonTasks(Me.Resources)
             ' Checks run in a fixed order, and the first result that is not READY is returned.
             ' Later checks are then skipped.
-            If x.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If x.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return x
             End If
@@ -245,14 +245,14 @@ Friend Class AU3x4711
 
             'Ouverture du document
             x = My.Component.PreTest.GetDocument(Me.Resources, docOrigin, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If x.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If x.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return x
             End If
 
             'Test d'activation
             x = My.Component.PreTest.IsDocumentActive(Me.Resources, docOrigin)
-            If x.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If x.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return x
             End If
@@ -261,7 +261,7 @@ Friend Class AU3x4711
             vBookMark = New String() {"e01"}
             ' The document must contain the bookmark e01 before the test can run.
             x = My.Component.PreTest.IsBookmarkOK(Me.Resources, docOrigin, vBookMark)
-            If x.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If x.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return x
             End If
@@ -269,7 +269,7 @@ Friend Class AU3x4711
             ' The merge state is checked last, only once the document is open, active and has its
             ' bookmark.
             x = My.Component.PreTest.isMergedDocument(Me.Resources, docOrigin)
-            If x.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If x.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return x
             End If
@@ -304,14 +304,14 @@ Friend Class AU3x4711
 
             'Actions communes
             Dim Ready As ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If Ready.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If Ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Files are closed only on NOT_READY. Any other non-ready state is returned with
                 ' the files left as they are.
-                If Ready.ReadyState = ReadyState.EnuReadyState.NOT_READY Then
+                If Ready.ReadyState = ReadyState.EnuReadyState.None Then
                     'On ferme le fichier s'il est encore ouvert
                     Dim ReadyClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     ' A failure to close replaces the original result.
-                    If ReadyClose.ReadyState <> ReadyState.EnuReadyState.READY Then
+                    If ReadyClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ReadyClose
                     End If
@@ -328,7 +328,7 @@ Friend Class AU3x4711
 
             'Fermer les fichiers supplementaires
             Ready = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If Ready.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If Ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return Ready
             End If
@@ -336,7 +336,7 @@ Friend Class AU3x4711
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             'On ferme le fichier s'il est encore ouvert
             Ready = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If Ready.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If Ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return Ready
             End If

@@ -67,7 +67,7 @@ Friend Class AU3x4712
             ' If the application is not installed, the step returns at once. Nothing is emptied or
             ' saved, and pioUserParameters stays Nothing.
             ioReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Yes Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ioReadyState
             End If
@@ -117,7 +117,7 @@ Friend Class AU3x4712
                 'Récupérer les fichiers nécessaires au bon fonctionnement du test(en précisant le chemin d'accés complet)
                 ioFolderInfos = New FolderInfos
                 ioFolderInfos.SourceFolder = Paths.SourceFilePath
-                ioFolderInfos.DestinationFolder = Paths.WorkingFilePath(Resources)
+                ioFolderInfos.DestinationFolder = Paths(Resources)
 
                 ' File 1 is the main document opened below. File 2 is the data source linked in
                 ' InitComplete. Each resource key pairs a source name with its working-copy name.
@@ -192,7 +192,7 @@ Friend Class AU3x4712
                 ' The document is made a form letter before the data source is attached. File 2 is
                 ' then linked by its full path in the working folder.
                 My.Component.ApplicationManager.Application.ActiveDocument.MailMerge.MainDocumentType = Microsoft.Office.Interop.Word.WdMailMergeMainDocType.wdFormLetters
-                My.Component.ApplicationManager.Application.ActiveDocument.MailMerge.OpenDataSource(System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.WorkingFilePath(Resources), Resources.GetStringValue("File_DestinationName_2"))))
+                My.Component.ApplicationManager.Application.ActiveDocument.MailMerge.OpenDataSource(System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_2"))))
 
                 ' Saving keeps the main document type and the data source link in the working
                 ' file.
@@ -229,7 +229,7 @@ Friend Class AU3x4712
             ' The checks run in a fixed order, and the first state that is not Yes is returned.
             ' Later checks then do not run.
             ioReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Yes Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -239,14 +239,14 @@ Friend Class AU3x4712
 
             ' oDoc is filled by GetDocument and used by every later check. The path must match the
             ' working copy opened in Init.
-            ioReadyState = My.Component.PreTest.GetDocument(Resources, oDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.WorkingFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Yes Then
+            ioReadyState = My.Component.PreTest.GetDocument(Resources, oDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.IsDocumentActive(Resources, oDoc)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Yes Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -254,7 +254,7 @@ Friend Class AU3x4712
             ' Only the bookmark named e01 is expected.
             Dim listeSignetsAttendus As String() = {"e01"}
             ioReadyState = My.Component.PreTest.IsBookmarkOK(Resources, oDoc, listeSignetsAttendus)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Yes Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -262,7 +262,7 @@ Friend Class AU3x4712
             ' The merge check comes after the bookmark check, so a missing bookmark is reported
             ' first.
             ioReadyState = My.Component.PreTest.isMergedDocument(Resources, oDoc)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Yes Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -300,14 +300,14 @@ Friend Class AU3x4712
             Dim ioReadyState As ReadyState
 
             ioReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Yes Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' When the common checks answer No, the files in the working and template folders
                 ' are closed before No is returned. Any other non-Yes state is returned without
                 ' closing anything. If the closing fails, its result replaces the No.
-                If ioReadyState.ReadyState = ReadyState.EnuReadyState.No Then
+                If ioReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim ioResult As ReadyState
-                    ioResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If ioResult.ReadyState <> ReadyState.EnuReadyState.Yes Then
+                    ioResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If ioResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ioResult
                     End If
@@ -323,7 +323,7 @@ Friend Class AU3x4712
             My.Component.TestComplete.RestoreParamDocument(pioUserParameters)
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             ioReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Yes Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If
@@ -332,8 +332,8 @@ Friend Class AU3x4712
 
             ' Anything still open in the working and template folders is closed last. A failure
             ' here is returned instead of the base result.
-            ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Yes Then
+            ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If

@@ -96,7 +96,7 @@ Class AU3x4714
                Dim oResult As AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
                ' The Office version check comes first, so nothing is emptied or saved when Office
                ' is not ready.
-               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                    Return oResult
                End If
@@ -229,7 +229,7 @@ Class AU3x4714
                ' Each check returns the first result that is not Ready, in this order. The later
                ' checks use oDoc, so they run only after the document has been found.
                Dim oResult As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-               If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                    Return oResult
                End If
@@ -240,7 +240,7 @@ Class AU3x4714
                'Vérification de l'existence du document source
                oResult = My.Component.PreTest.GetDocument(Resources, oDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
-               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                    Return oResult
                End If
@@ -248,7 +248,7 @@ Class AU3x4714
                'Vérification que le document est actif
                oResult = My.Component.PreTest.IsDocumentActive(Resources, oDoc)
 
-               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                    Return oResult
                End If
@@ -259,14 +259,14 @@ Class AU3x4714
                ' bound as well.
                oResult = My.Component.PreTest.IsBookmarkOK(Resources, oDoc, sNameBookmarks)
 
-               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                    Return oResult
                End If
 
                'Vérification de la fusion du document
                oResult = My.Component.PreTest.isMergedDocument(Resources, oDoc)
-               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                    Return oResult
                End If
@@ -299,12 +299,12 @@ Class AU3x4714
                ' Steps run in order: document parameters are restored before the working file is
                ' closed, and application parameters only after the other files have closed.
                Dim oResult As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    ' On Retry, files in the working and template folders are closed before Retry
                    ' is returned; if that closing fails, its own result is returned instead.
-                   If oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Retry Then
+                   If oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                        Dim oResult2 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
-                       If Not oResult2.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                       If Not oResult2.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                            TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                            Return oResult2
                        End If
@@ -324,7 +324,7 @@ Class AU3x4714
                'Fermeture des documents non enregistrés
                oResult = My.Component.TestComplete.CloseOtherFiles(Resources)
                'traitement du retour de la fonction de fermeture
-               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    ' Returning here leaves the application parameters unrestored and the folder
                    ' files open.
                    TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
@@ -338,7 +338,7 @@ Class AU3x4714
                'Fermeture des fichiers dans le répertoire de travail et Images
                oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
                ' This closing comes last, after both sets of parameters have been restored.
-               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                    Return oResult
                End If

@@ -71,7 +71,7 @@ Friend Class AU3x4715
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
             ' If the target application check does not return CONTINUE, its ready state is
             ' returned as is and nothing else is prepared.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.CONTINUE Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -215,7 +215,7 @@ Friend Class AU3x4715
             ' therefore run in order, and testTables is reached only for an open, active, merged
             ' document that has the bookmark.
             eReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If eReadyState.ReadyState <> ReadyState.EnuReadyState.CONTINUE Then
+            If eReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return eReadyState
             End If
@@ -223,13 +223,13 @@ Friend Class AU3x4715
             My.Component.ApplicationManager.Activate()
 
             eReadyState = My.Component.PreTest.GetDocument(Me.Resources, oDocument, Path.GetFullPath(Path.Combine(Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If eReadyState.ReadyState <> ReadyState.EnuReadyState.CONTINUE Then
+            If eReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return eReadyState
             End If
 
             eReadyState = My.Component.PreTest.IsDocumentActive(Me.Resources, oDocument)
-            If eReadyState.ReadyState <> ReadyState.EnuReadyState.CONTINUE Then
+            If eReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return eReadyState
             End If
@@ -237,21 +237,21 @@ Friend Class AU3x4715
             'test si le bookmark existe
             Dim sBookMarksName() As String = {"e01"}
             eReadyState = My.Component.PreTest.IsBookmarkOK(Me.Resources, oDocument, sBookMarksName)
-            If eReadyState.ReadyState <> ReadyState.EnuReadyState.CONTINUE Then
+            If eReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return eReadyState
             End If
 
             'test si la fusion est faites
             eReadyState = My.Component.PreTest.isMergedDocument(Me.Resources, oDocument)
-            If eReadyState.ReadyState <> ReadyState.EnuReadyState.CONTINUE Then
+            If eReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return eReadyState
             End If
 
             'test si les tables existent
             eReadyState = testTables(oDocument)
-            If eReadyState.ReadyState <> ReadyState.EnuReadyState.CONTINUE Then
+            If eReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return eReadyState
             End If
@@ -297,13 +297,13 @@ Friend Class AU3x4715
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.CONTINUE)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             ElseIf oDocument.Tables(1).Range.Cells(1).Range.Paragraphs.Count > 5 Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.CONTINUE)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             Else
 
@@ -321,14 +321,14 @@ Friend Class AU3x4715
                     result.Score = 0
                     result.Message = Me.Resources.GetStringValue("Html_Response_C")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.CONTINUE)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
                 ElseIf oDocument.Paragraphs(4).Range.Fields.Count = 0 Then
 
                     result.Score = 0
                     result.Message = Me.Resources.GetStringValue("Html_Response_C")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.CONTINUE)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 Else
 
                     For Each fld In oDocument.Paragraphs(4).Range.Fields
@@ -346,7 +346,7 @@ Friend Class AU3x4715
                         result.Score = 0
                         result.Message = Me.Resources.GetStringValue("Html_Response_C")
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.CONTINUE)
+                        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
 
 
@@ -359,7 +359,7 @@ Friend Class AU3x4715
                             result.Score = 0
                             result.Message = Me.Resources.GetStringValue("Html_Response_D")
                             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.CONTINUE)
+                            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                         End If
                     Next
 
@@ -388,7 +388,7 @@ Friend Class AU3x4715
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.CONTINUE)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -401,14 +401,14 @@ Friend Class AU3x4715
 
             'effectue le traitement général de fin de test
             eReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If eReadyState.ReadyState <> ReadyState.EnuReadyState.CONTINUE Then
+            If eReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'fermer les documents ouverts dans le répertoire de template et dans le répertoire de travail
-                If eReadyState.ReadyState = ReadyState.EnuReadyState.KO Then
+                If eReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     ' On KO, files in both the working folder and the template folder are closed
                     ' before returning. If that closing itself does not return CONTINUE, its ready
                     ' state is returned instead.
                     Dim eCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If eCloseReadyState.ReadyState <> ReadyState.EnuReadyState.CONTINUE Then
+                    If eCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return eCloseReadyState
                     End If
@@ -430,7 +430,7 @@ Friend Class AU3x4715
             eReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             ' If the other files cannot be closed, the method stops here. In that case the Word
             ' settings are not restored and the folders are not cleaned.
-            If eReadyState.ReadyState <> ReadyState.EnuReadyState.CONTINUE Then
+            If eReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return eReadyState
             End If
@@ -440,7 +440,7 @@ Friend Class AU3x4715
 
             'fermer les documents ouverts dans le répertoire de template et dans le répertoire de travail
             eReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If eReadyState.ReadyState <> ReadyState.EnuReadyState.CONTINUE Then
+            If eReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return eReadyState
             End If
@@ -495,7 +495,7 @@ Friend Class AU3x4715
 
             Else
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "testTables", "Ok")
-                Return New ReadyState(ReadyState.EnuReadyState.CONTINUE)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
         Catch appExcep As WindowsApplicationException

@@ -9,7 +9,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.Tools
 
-Imports WORD = Microsoft.Office.Interop.Word
+Imports MsWORD = Microsoft.Office.Interop.Word
 
 #End Region
 
@@ -78,7 +78,7 @@ Friend Class AU3x4716
             ' unset.
             objReadyClass = My.Component.PreInit.isApplicationInstalled(Resources)
 
-            If objReadyClass.ReadyState <> EnuReadyState.Ready Then
+            If objReadyClass.ReadyState <> EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return objReadyClass
             End If
@@ -114,7 +114,7 @@ Friend Class AU3x4716
         Dim inoFileToCopy As Client.Plugin.Base.Component.FileInfos
         Dim inoFolderToCopy As Client.Plugin.Base.Component.FolderInfos
         Dim inoFolderToCopyInTemplate As Client.Plugin.Base.Component.FolderInfos
-        Dim WordObject As WORD.Document = Nothing
+        Dim WordObject As MsWORD.Document = Nothing
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
         Try
@@ -123,7 +123,7 @@ Friend Class AU3x4716
             ' destination name File_DestinationName_1 must match the one PreTest combines with
             ' the working folder.
             inoFolderToCopy.SourceFolder = Paths.SourceFilePath
-            inoFolderToCopy.DestinationFolder = Paths.WorkingFolderPath(Resources)
+            inoFolderToCopy.DestinationFolder = Paths(Resources)
             inoFileToCopy = New Client.Plugin.Base.Component.FileInfos( _
                             Resources.GetStringValue("File_SourceName_1"), _
                             Resources.GetStringValue("File_DestinationName_1")) 'soit individuellement
@@ -145,7 +145,7 @@ Friend Class AU3x4716
             WordObject.Activate()
 
             If Not WordObject Is Nothing Then
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = WORD.WdWindowState.wdWindowStateMaximize
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = MsWORD.WdWindowState.wdWindowStateMaximize
             End If
 
             'enregistrement de l'état du doc ===============================
@@ -210,14 +210,14 @@ Friend Class AU3x4716
     ''' </summary>
     Public Overrides Function PreTest() As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim objReadyClass As Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim oWordObject As WORD.Document = Nothing
+        Dim oWordObject As MsWORD.Document = Nothing
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Try
 
             ' Tester si les éléments du profil utilisateurs sont disponibles 
             objReadyClass = My.Component.PreTest.CommonTasks(Resources)
-            If objReadyClass.ReadyState <> EnuReadyState.Ready Then
+            If objReadyClass.ReadyState <> EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyClass
             End If
@@ -225,15 +225,15 @@ Friend Class AU3x4716
             My.Component.ApplicationManager.Activate()
 
             'récupération du document
-            objReadyClass = My.Component.PreTest.GetDocument(Resources, oWordObject, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.WorkingFolderPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If objReadyClass.ReadyState <> EnuReadyState.Ready Then
+            objReadyClass = My.Component.PreTest.GetDocument(Resources, oWordObject, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            If objReadyClass.ReadyState <> EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyClass
             End If
 
             'On vérifie que le document est bien actif ...
             objReadyClass = My.Component.PreTest.IsDocumentActive(Resources, oWordObject)
-            If objReadyClass.ReadyState <> EnuReadyState.Ready Then
+            If objReadyClass.ReadyState <> EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyClass
             End If
@@ -241,7 +241,7 @@ Friend Class AU3x4716
             ' Les tests
 
             objReadyClass = My.Component.PreTest.IsNumberparagraphOK(Resources, oWordObject, pioUserParameters)
-            If objReadyClass.ReadyState <> EnuReadyState.Ready Then
+            If objReadyClass.ReadyState <> EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyClass
             End If
@@ -251,7 +251,7 @@ Friend Class AU3x4716
             vntArrayName = New String() {"e01"}
 
             objReadyClass = My.Component.PreTest.IsBookmarkOK(Resources, oWordObject, vntArrayName)
-            If objReadyClass.ReadyState <> EnuReadyState.Ready Then
+            If objReadyClass.ReadyState <> EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyClass
             End If
@@ -283,7 +283,7 @@ Friend Class AU3x4716
     ''' result.Score and result.Message.
     ''' </summary>
     Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim oDocument As WORD.Document = Nothing
+        Dim oDocument As MsWORD.Document = Nothing
         Dim vntShowAll As Boolean
         Dim vntShowFieldCodes As Boolean
 
@@ -309,7 +309,7 @@ Friend Class AU3x4716
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(EnuReadyState.Ok)
             End If
 
             ' After these two checks the document holds exactly one field.
@@ -317,7 +317,7 @@ Friend Class AU3x4716
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(EnuReadyState.Ok)
             End If
 
             ' Word collections start at 1, so Fields(1) is the only field. The match ignores
@@ -326,7 +326,7 @@ Friend Class AU3x4716
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -352,7 +352,7 @@ Friend Class AU3x4716
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -362,15 +362,15 @@ Friend Class AU3x4716
 
             'on effectue les taches communes 
             objReadyClass = My.Component.TestComplete.CommonTasks(Resources)
-            If objReadyClass.ReadyState <> EnuReadyState.Ready Then
+            If objReadyClass.ReadyState <> EnuReadyState.Ok Then
                 ' Only NotReady triggers removal of the added files before returning; any
                 ' other non-ready state returns without cleanup.
-                If objReadyClass.ReadyState = EnuReadyState.NotReady Then
+                If objReadyClass.ReadyState = EnuReadyState.None Then
 
                     'Suppression des fichier de type msword que l'on a ajouter 
                     Dim objCloseReadyClass As Client.Plugin.Base.AssignedUnit.ReadyState
-                    objCloseReadyClass = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFolderPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If objCloseReadyClass.ReadyState <> EnuReadyState.Ready Then
+                    objCloseReadyClass = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If objCloseReadyClass.ReadyState <> EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return objCloseReadyClass
                     End If
@@ -386,7 +386,7 @@ Friend Class AU3x4716
             ' If this is not ready, the application settings are not restored and the added
             ' files are not removed.
             objReadyClass = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If objReadyClass.ReadyState <> EnuReadyState.Ready Then
+            If objReadyClass.ReadyState <> EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objReadyClass
             End If
@@ -395,8 +395,8 @@ Friend Class AU3x4716
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'Suppression des fichier de type msword que les on avait ajouter 
-            objReadyClass = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFolderPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If objReadyClass.ReadyState <> EnuReadyState.Ready Then
+            objReadyClass = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If objReadyClass.ReadyState <> EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objReadyClass
             End If

@@ -328,7 +328,7 @@ Class AU3x4801
             If lReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On Ko the working folders are still closed and cleaned before returning. If
                 ' that cleanup itself fails, its own state is returned instead of Ko.
-                If lReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ko Then
+                If lReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Fermeture des fichiers créés par l'utilisateur pendant le test (dans le dossier Jalralor ou Template)
                     'Récup numero erreur
                     Dim lReadyStateInter As Client.Plugin.Base.AssignedUnit.ReadyState

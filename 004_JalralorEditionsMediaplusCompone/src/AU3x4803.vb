@@ -189,7 +189,7 @@ Partial Class AU3x4803
             ' The exercise file is copied into the destination folder. Init opens it there,
             ' and PreTest and TestComplete look for it under the same path.
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Me.Paths.FullDestinationPath(Me.Resources)
+            oFolderInfos.DestinationFolder = Me.Paths(Me.Resources)
 
             'Création de l'objet d'un fichier
             oFileInfos = New WC.FileInfos(CType(Me.Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Me.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
@@ -303,7 +303,7 @@ Partial Class AU3x4803
             WMC.ApplicationManager.Activate()
 
             '-> Vérification de l'ouverture du fichier doc.
-            oReadyState = WMC.PreTest.GetDocument(Me.Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullDestinationPath(Me.Resources), CType(Me.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            oReadyState = WMC.PreTest.GetDocument(Me.Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), CType(Me.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
 
             '-> Teste l'état.
             If oReadyState.ReadyState <> WA.ReadyState.enuReadyState.Ok Then
@@ -407,13 +407,13 @@ Partial Class AU3x4803
             If oReadyState.ReadyState <> WA.ReadyState.enuReadyState.Ok Then
 
                 '-> Teste l'état.
-                If oReadyState.ReadyState = WA.ReadyState.enuReadyState.Ko Then
+                If oReadyState.ReadyState = WA.ReadyState.enuReadyState.None Then
 
                     ' Only a Ko state closes the files in the destination and template folders
                     ' before returning. Any other non-Ok state is returned without closing
                     ' anything. If the close itself fails, its state is returned instead of
                     ' the Ko.
-                    Dim oCloseReadyState As WA.ReadyState = WMC.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullDestinationPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    Dim oCloseReadyState As WA.ReadyState = WMC.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
 
                     '-> Teste l'état.
                     If oCloseReadyState.ReadyState <> WA.ReadyState.enuReadyState.Ok Then
@@ -460,7 +460,7 @@ Partial Class AU3x4803
             WMC.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
             '-> Fermeture des tous les fichiers s'ils sont encore ouverts.
-            oReadyState = WMC.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullDestinationPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            oReadyState = WMC.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
 
             '-> Teste l'état de fermeture des autres fichiers.
             If oReadyState.ReadyState <> WA.ReadyState.enuReadyState.Ok Then

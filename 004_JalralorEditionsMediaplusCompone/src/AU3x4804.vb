@@ -64,7 +64,7 @@ Partial Friend Class AU3x4804
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Returns before any folder is emptied or any setting is saved when the
             ' application is not ready.
-            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 'on sort de la fonction si oReadyState <> 1 si non on continue le traitement
                 Return oReadyState
@@ -202,7 +202,7 @@ Partial Friend Class AU3x4804
 
             'common Tasks
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 'on sort de la fonction si oReadyState <> 1 si non on continue le traitement
                 Return oReadyState
@@ -211,7 +211,7 @@ Partial Friend Class AU3x4804
             My.Component.ApplicationManager.Activate()
 
             oReadyState = My.Component.PreTest.GetDocument(Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 'on sort de la fonction si oReadyState <> 1 si non on continue le traitement
                 Return oReadyState
@@ -219,7 +219,7 @@ Partial Friend Class AU3x4804
 
             ' vérification de l'activation  du document de travail
             oReadyState = My.Component.PreTest.IsDocumentActive(Resources, oDocument)
-            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 'on sort de la fonction si oReadyState <> 1 si non on continue le traitement
                 Return oReadyState
@@ -228,7 +228,7 @@ Partial Friend Class AU3x4804
             'vérifications spécifiques à l'exercice
             'Vérification du titre contenu dans le document de réponse
             oReadyState = TitleDocumentOK(Resources, oDocument)
-            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 'on sort de la fonction si oReadyState <> 1 si non on continue le traitement
                 Return oReadyState
@@ -241,7 +241,7 @@ Partial Friend Class AU3x4804
 
             'vérification de la présence des signets 
             oReadyState = My.Component.PreTest.IsBookmarkOK(Resources, oDocument, sBookmarks)
-            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 'on sort de la fonction si oReadyState <> 1 si non on continue le traitement
                 Return oReadyState
@@ -249,7 +249,7 @@ Partial Friend Class AU3x4804
 
             ' verification du nombre de section
             oReadyState = My.Component.PreTest.CountSectionOk(Resources, oDocument, 2)
-            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 'on sort de la fonction si oReadyState <> 1 si non on continue le traitement
                 Return oReadyState
@@ -301,7 +301,7 @@ Partial Friend Class AU3x4804
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New ReadyState(ReadyState.EnuReadyState.True)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Word returns True as -1, which equals msoTrue.
@@ -309,7 +309,7 @@ Partial Friend Class AU3x4804
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_F")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New ReadyState(ReadyState.EnuReadyState.True)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -321,7 +321,7 @@ Partial Friend Class AU3x4804
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New ReadyState(ReadyState.EnuReadyState.True)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'recuperation du texte de l'entete
@@ -348,7 +348,7 @@ Partial Friend Class AU3x4804
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.True)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' When oRangeObjet is Nothing, the object check is skipped and the checks below
@@ -357,7 +357,7 @@ Partial Friend Class AU3x4804
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New ReadyState(ReadyState.EnuReadyState.True)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -367,7 +367,7 @@ Partial Friend Class AU3x4804
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New ReadyState(ReadyState.EnuReadyState.True)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérification de l'alignement à droite
@@ -381,7 +381,7 @@ Partial Friend Class AU3x4804
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.True)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'vérification qu'il n'appraisse pas sur les autres pages
@@ -389,7 +389,7 @@ Partial Friend Class AU3x4804
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.True)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -413,7 +413,7 @@ Partial Friend Class AU3x4804
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.True)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As ReadyState
@@ -423,13 +423,13 @@ Partial Friend Class AU3x4804
             'Common Tasks
             Dim oReadyState As ReadyState
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 ' On a False state the working folders are still cleaned. If that cleanup
                 ' fails, its state replaces the original one.
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.False Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oState As ReadyState
                     oState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If Not oState.ReadyState = ReadyState.EnuReadyState.True Then
+                    If Not oState.ReadyState = ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oState
                     End If
@@ -447,7 +447,7 @@ Partial Friend Class AU3x4804
 
             'fermeture des fichiers 
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 'on sort de la fonction si oReadyState <> 1 si non on continue le traitement
                 Return oReadyState
@@ -458,7 +458,7 @@ Partial Friend Class AU3x4804
 
             'supression du répertoire de travail
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.True Then
+            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

@@ -136,7 +136,7 @@ Friend Class AU3x4805
             End If
 
             ' stocker les paramètres utilisateurs pour le document
-            pioUserParameters = My.Component.Init.SaveParamDocument(pioUserParameters)
+            My.Component.Init.SaveParamDocument(pioUserParameters)
 
             ' tâches executées à la fin de la phase Init
             My.Component.Init.FinalTasks(Resources, Paths)
@@ -314,7 +314,7 @@ Friend Class AU3x4805
             ' files in the working and template folders. If that cleanup succeeds, the
             ' original non-Ok state is still returned, not Ok.
             If lioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If lioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ko Then
+                If lioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     lioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If lioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

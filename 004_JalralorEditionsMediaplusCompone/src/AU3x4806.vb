@@ -1,3 +1,4 @@
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.Tools.TraceHelp
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.Tools
 Imports Jalralor.Editions.Common.Exceptions
@@ -303,7 +304,7 @@ Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
 				' On ContinueTest the files in the application folders are closed. Unless that
 				' close fails, the CommonTasks state is still returned, and the user settings are
 				' not restored on this path.
-				If TestComplete.ReadyState = ReadyState.EnuReadyState.ContinueTest Then
+				If TestComplete.ReadyState = ReadyState.EnuReadyState.None Then
 					Dim oReadyState As ReadyState
 					oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 					If oReadyState.ReadyState <> ReadyState.EnuReadyState.OK Then

@@ -57,7 +57,7 @@ Friend Class AU3x4807
             lpeReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
 
             'Uniquement si le composant est installable
-            If lpeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Installable Then
+            If lpeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Every exit path ends the trace opened by DebutTrace, so each early return calls
                 ' FinTrace first.
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
@@ -227,7 +227,7 @@ Friend Class AU3x4807
             'Continue que si le retour est = 1 
             If lopRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                 'Si retour = 0 Continue en fermant tous les fichiers dans les dossier Jalralor
-                If lopRetour.ReadyState = AssignedUnit.ReadyState.EnuReadyState.WarningAbort Then
+                If lopRetour.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' Only a WarningAbort closes the files in the exercise folders. Any other
                     ' state that is not OK is returned with the files left as they are. If the

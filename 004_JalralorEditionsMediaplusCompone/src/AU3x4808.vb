@@ -76,7 +76,7 @@ Class AU3x4808
         Try
             ' Est ce que l'application est installée et correctement configurée ?
             colResult = My.Component.PreInit.isApplicationInstalled(Resources)
-            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return colResult
             End If
@@ -122,7 +122,7 @@ Class AU3x4808
             ' Copie du document de travail dans le répertoire de travail
             ofoSources = New Client.Plugin.Base.Component.FolderInfos
             ofoSources.SourceFolder = Me.Paths.SourceFilePath
-            ofoSources.DestinationFolder = Me.Paths.WorkFilePath(Me.Resources)
+            ofoSources.DestinationFolder = Me.Paths(Me.Resources)
 
             ' This is the only file pair listed for the work-folder copy: File_SourceName_1 is
             ' copied under the name File_DestinationName_1.
@@ -189,7 +189,7 @@ Class AU3x4808
             ' The checks run in order, and the first result that is not Ready is returned. The
             ' base PreTest runs only when the document is found, active and has its bookmarks.
             colResult = My.Component.PreTest.CommonTasks(Me.Resources)
-            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return colResult
             End If
@@ -198,15 +198,15 @@ Class AU3x4808
             My.Component.ApplicationManager.Activate()
 
             ' => Récupérer le document d'entrainement
-            colResult = My.Component.PreTest.GetDocument(Me.Resources, oDocument, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.WorkFilePath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            colResult = My.Component.PreTest.GetDocument(Me.Resources, oDocument, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return colResult
             End If
 
             ' Vérifier que le document est actif
             colResult = My.Component.PreTest.IsDocumentActive(Me.Resources, oDocument)
-            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return colResult
             End If
@@ -214,7 +214,7 @@ Class AU3x4808
             ' => Vérifier que le signet est correctement posé
             arBookmarks = New String() {"e01", "s01", "t01"}
             colResult = My.Component.PreTest.IsBookmarkOK(Me.Resources, oDocument, arBookmarks)
-            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return colResult
             End If
@@ -247,13 +247,13 @@ Class AU3x4808
 
         Try
             colResult = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a Failed result closes the files in the work and template folders. Any
                 ' other state that is not Ready returns at once without closing. If that
                 ' closing is not Ready, its result is returned instead of the original one.
-                If colResult.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Failed Then
-                    colCloseResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkFilePath(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
-                    If colCloseResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                If colResult.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+                    colCloseResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
+                    If colCloseResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                         Return colCloseResult
                     End If
@@ -270,7 +270,7 @@ Class AU3x4808
 
             ' On ferme tous les documents
             colResult = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return colResult
             End If
@@ -280,8 +280,8 @@ Class AU3x4808
 
             ' This runs last, after both restores, and closes whatever is still open from the
             ' work and template folders.
-            colResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkFilePath(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
-            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            colResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
+            If colResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return colResult
             End If

@@ -49,7 +49,7 @@ Friend Class AU3x4809
             ' If the application is missing, this returns before the template folder is
             ' emptied and before settings are saved, so pioUserParameters stays Nothing.
             Dim oReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succeeded Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return oReadyState
             End If
@@ -188,7 +188,7 @@ Friend Class AU3x4809
 
             Dim oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
 
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succeeded Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -198,14 +198,14 @@ Friend Class AU3x4809
 
             oReadyState = My.Component.PreTest.GetDocument(Me.Resources, Doc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
 
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succeeded Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsDocumentActive(Me.Resources, Doc)
 
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succeeded Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -217,7 +217,7 @@ Friend Class AU3x4809
 
             oReadyState = My.Component.PreTest.IsBookmarkOK(Me.Resources, Doc, Bookmarks)
 
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succeeded Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -263,7 +263,7 @@ Friend Class AU3x4809
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Succeeded)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             ' Only two or more footnotes fail here. Zero or one footnote with lowercase-letter
             ' numbering scores 100.
@@ -271,7 +271,7 @@ Friend Class AU3x4809
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Succeeded)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             result.Score = 100
             result.Message = Resources.HtmlWellDone
@@ -293,7 +293,7 @@ Friend Class AU3x4809
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Succeeded)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -307,11 +307,11 @@ Friend Class AU3x4809
             ' returning. If that closing also fails, its state is returned instead. Any other
             ' non-succeeded state returns at once without closing.
             Dim oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succeeded Then
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.Failed Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Me.Resources)
 
-                    If oReadyState2.ReadyState <> ReadyState.EnuReadyState.Succeeded Then
+                    If oReadyState2.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return oReadyState2
                     End If
@@ -335,7 +335,7 @@ Friend Class AU3x4809
             ' restored and before the working folders are cleared of open files.
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
 
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succeeded Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -353,7 +353,7 @@ Friend Class AU3x4809
             ' copies made in Init.
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Me.Resources)
 
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succeeded Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If

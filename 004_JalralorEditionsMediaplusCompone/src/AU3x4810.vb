@@ -138,7 +138,7 @@ Partial Class AU3x4810
 
             ' When Word is not ready, this returns before the template folder is emptied and
             ' before the settings are saved, so pioUserParameters is never set.
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 '^ Fin Trace
 
@@ -235,7 +235,7 @@ Partial Class AU3x4810
 
                 ' The destination is the temporary folder. PreTest rebuilds this same path
                 ' with File_DestinationName_1 to find the document, so both must stay in step.
-                objFolderInfos.DestinationFolder = Paths.TemporaryFilePath(Resources)
+                objFolderInfos.DestinationFolder = Paths(Resources)
 
                 ' Only the first source and destination name pair is copied to the temporary
                 ' folder and opened.
@@ -407,7 +407,7 @@ Partial Class AU3x4810
 
             objReadyState = My.Component.PreTest.CommonTasks(Resources)
 
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 '  ---- Fin trace
 
@@ -423,10 +423,10 @@ Partial Class AU3x4810
 
             '  ---- Recupération du document source 
 
-            objReadyState = My.Component.PreTest.GetDocument(Resources, objDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.TemporaryFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            objReadyState = My.Component.PreTest.GetDocument(Resources, objDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
             ' The path must match the one Init used to open the working copy.
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 '  ---- Fin trace
 
@@ -440,7 +440,7 @@ Partial Class AU3x4810
 
             objReadyState = My.Component.PreTest.IsDocumentActive(Resources, objDocument)
 
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 '  ---- Fin trace
 
@@ -454,7 +454,7 @@ Partial Class AU3x4810
             objReadyState = My.Component.PreTest.IsNumberparagraphOK(Resources, objDocument, pioUserParameters)
 
             ' This check uses the parameters saved in PreInit.
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 '  ---- Fin trace
 
@@ -546,7 +546,7 @@ Partial Class AU3x4810
 
                 ' A failed answer still returns Ready: the outcome goes back through
                 ' result.Score and result.Message, not through the ReadyState.
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             '---- On vérifie que le bookmark attendu existe
@@ -560,7 +560,7 @@ Partial Class AU3x4810
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
 
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             Else
 
@@ -575,7 +575,7 @@ Partial Class AU3x4810
 
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
 
-                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
 
                 ' Scoring is all or nothing: 100 only after the bookmark count, the bookmark's
@@ -619,7 +619,7 @@ Partial Class AU3x4810
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -647,18 +647,18 @@ Partial Class AU3x4810
             ' Nothing is restored or closed until the common checks pass.
             objReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' Only MeasureFail closes the files in the temporary and template folders
                 ' before returning. Any other state that is not Ready returns with those files
                 ' left open.
-                If objReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.MeasureFail Then
+                If objReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     Dim objCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
 
-                    objCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.TemporaryFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    objCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
-                    If objCloseReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If objCloseReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                         '---- Fin trace
 
@@ -692,7 +692,7 @@ Partial Class AU3x4810
             ' it is closed.
             objReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
 
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 '---- Fin trace
 
@@ -710,11 +710,11 @@ Partial Class AU3x4810
 
             ' ---- Traitement commun _testcomplete : fermer les fichiers de travail
 
-            objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.TemporaryFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
             ' This is the last close over both working folders, run after the application
             ' options have been restored.
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 '---- Fin trace
 

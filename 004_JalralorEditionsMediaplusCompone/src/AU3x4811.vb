@@ -390,7 +390,7 @@ Friend Class AU3x4811
                 ' On Warning, files in the working and template folders are still closed. If
                 ' that closing fails, its state is returned. Otherwise the original Warning is
                 ' returned.
-                If (oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Warning) Then
+                If (oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None) Then
                     Dim oReadyStateFermeture As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If (oReadyStateFermeture.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         Tools.TraceHelp.FinTrace([GetType].ToString(), "TestComplete")

@@ -253,7 +253,7 @@ Partial Friend Class AU3x4812
             If Not (objReadyState.ReadyState = ReadyState.EnuReadyState.Ok) Then
                 ' Only a Nok state closes the files in both folders before returning; other non-Ok
                 ' states return with the files still open.
-                If objReadyState.ReadyState = ReadyState.EnuReadyState.Nok Then
+                If objReadyState.ReadyState = ReadyState.EnuReadyState.None Then
 
                     ' If closing fails, its state is returned in place of the Nok.
                     objCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

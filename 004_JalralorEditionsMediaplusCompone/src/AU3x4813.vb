@@ -382,7 +382,7 @@ Friend Class AU3x4813
             TestCompleteState = My.Component.TestComplete.CommonTasks(Resources)
             If TestCompleteState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-                If TestCompleteState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Stop Then
+                If TestCompleteState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' On Stop, the files in the working and template folders are closed before
                     ' returning. If that closing fails, its state is returned instead of Stop.
                     ' Other non-Ok states return without closing anything.

@@ -71,7 +71,7 @@ Friend Class AU3x4816
             State = My.Component.PreInit.isApplicationInstalled(Resources)
             ' A non-ready state is returned rather than thrown, so the caller decides whether
             ' to retry.
-            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return State
             End If
@@ -228,7 +228,7 @@ Friend Class AU3x4816
         Try
             'Phase commune
             State = My.Component.PreTest.CommonTasks(Resources)
-            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return State
             End If
@@ -238,14 +238,14 @@ Friend Class AU3x4816
 
             'Recuperation du document actuellement ouvert
             State = My.Component.PreTest.GetDocument(Resources, MyDocument, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return State
             End If
 
             'Verification que le document est actif
             State = My.Component.PreTest.IsDocumentActive(Resources, MyDocument)
-            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return State
             End If
@@ -253,7 +253,7 @@ Friend Class AU3x4816
             'Verification des signets
             BookmarkNames = New String() {"e01", "s01"}
             State = My.Component.PreTest.IsBookmarkOK(Resources, MyDocument, BookmarkNames)
-            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return State
             End If
@@ -291,12 +291,12 @@ Friend Class AU3x4816
 
         Try
             State = My.Component.TestComplete.CommonTasks(Resources)
-            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' A failing close takes precedence over the TestEnded state. Any other
                 ' non-ready state returns without closing anything.
-                If (State.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.TestEnded) Then
+                If (State.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None) Then
                     CloseState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If (CloseState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+                    If (CloseState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return CloseState
                     End If
@@ -313,7 +313,7 @@ Friend Class AU3x4816
 
             'on ferme les autres fichiers document En Open
             State = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return State
             End If
@@ -323,7 +323,7 @@ Friend Class AU3x4816
 
             'on ferme les fichiers encore ouvert dans le repertoire en cours
             State = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return State
             End If

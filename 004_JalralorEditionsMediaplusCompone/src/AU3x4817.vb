@@ -74,7 +74,7 @@ Friend Class AU3x4817
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' An early return here skips emptying the template folder and saving user parameters.
             ' pioUserParameters then stays Nothing for the later phases.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 
@@ -302,7 +302,7 @@ Friend Class AU3x4817
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' Each check returns the first non-Complete state as is. The later checks depend on
             ' oActif, which GetDocument fills in.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -314,7 +314,7 @@ Friend Class AU3x4817
             'Active le document exercice1doc dans l'application 
             oReadyState = My.Component.PreTest.GetDocument(Resources, oActif, Path.GetFullPath(Path.Combine(Me.Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -326,7 +326,7 @@ Friend Class AU3x4817
 
             ' Test grades ActiveDocument rather than a path. This check is what ties the grade to
             ' the exercise file.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -340,7 +340,7 @@ Friend Class AU3x4817
             ' Adding a name means raising the bound.
             oReadyState = My.Component.PreTest.IsBookmarkOK(Resources, oActif, strTabNameBookmark)
 
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -415,13 +415,13 @@ Friend Class AU3x4817
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' A failed grade still reports Complete. Score 0 is a grading outcome, not a phase
                 ' failure.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Complete)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf oDocument.TablesOfContents.Count <> 1 Then
                 'Plusieurs tables des matières trouvées.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Complete)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Résultat obtenu : Une table des matières trouvée.
 
@@ -448,7 +448,7 @@ Friend Class AU3x4817
         'fin de la méthode
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Complete)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -462,15 +462,15 @@ Friend Class AU3x4817
 
             ' Appel des tâches communes de la méthode TestComplete
             oMyReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oMyReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If oMyReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only Incomplete triggers closing the exercise folders. Any other non-Complete
                 ' state is returned without closing anything.
-                If oMyReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Incomplete Then
+                If oMyReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Appel de la méthode permettant de fermer tous les fichiers des dossiers "Source"  et "Template" de la machine
                     Dim oCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
                     ' A failed close takes precedence over the Incomplete state and is the one
                     ' returned.
-                    If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete Then
+                    If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 
@@ -502,7 +502,7 @@ Friend Class AU3x4817
             oMyReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' A non-Complete state here returns before RestoreParamApplication runs. Word then
             ' keeps the open directory set in InitComplete.
-            If oMyReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If oMyReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 
@@ -527,7 +527,7 @@ Friend Class AU3x4817
             oMyReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
             ' This final close runs only after both document and application parameters have been
             ' restored.
-            If oMyReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If oMyReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 

@@ -47,7 +47,7 @@ Friend Class AU3x4818
             ' Avant de faire les vérifications de l'unité affectée on vérifie 
             ' que les vérifications standards doivent avoir été passées
             Dim oReturn As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If oReturn.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If oReturn.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReturn
             End If
@@ -201,7 +201,7 @@ Friend Class AU3x4818
             ' the earlier ones pass. The order is common tasks, the master document, the active
             ' document, bookmarks, then the table of contents count.
             oClsReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If oClsReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If oClsReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oClsReadyState
             End If
@@ -211,14 +211,14 @@ Friend Class AU3x4818
 
             ' On test la présence du document 1
             oClsReadyState = My.Component.PreTest.GetDocument(Me.Resources, oWordDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If oClsReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If oClsReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oClsReadyState
             End If
 
             ' On test la présence du document actif
             oClsReadyState = My.Component.PreTest.IsDocumentActive(Me.Resources, oWordDoc)
-            If oClsReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If oClsReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oClsReadyState
             End If
@@ -236,7 +236,7 @@ Friend Class AU3x4818
 
             oClsReadyState = My.Component.PreTest.IsBookmarkOK(Me.Resources, oWordDoc, lstrBookmark)
 
-            If oClsReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If oClsReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oClsReadyState
             End If
@@ -244,7 +244,7 @@ Friend Class AU3x4818
             ' On vérifie le nombre de Table des matières
             oClsReadyState = My.Component.PreTest.CountTableOfContents(Me.Resources, oWordDoc)
 
-            If oClsReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If oClsReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oClsReadyState
             End If
@@ -270,13 +270,13 @@ Friend Class AU3x4818
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             oClsReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oClsReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
-                If oClsReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuError Then
+            If oClsReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If oClsReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Files are force-closed only on enuError. If this close also fails, its state
                     ' is returned in place of the original error. Other non-ready states return
                     ' with the files left open.
                     Dim oCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If oCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+                    If oCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseReadyState
                     End If
@@ -290,7 +290,7 @@ Friend Class AU3x4818
             My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
             ' On ferme les fichiers ouverts restant
             oClsReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oClsReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If oClsReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oClsReadyState
             End If
@@ -299,7 +299,7 @@ Friend Class AU3x4818
             ' closed, then the working and template folders are cleared of open files.
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             oClsReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If oClsReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If oClsReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oClsReadyState
             End If

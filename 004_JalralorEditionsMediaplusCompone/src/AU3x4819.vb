@@ -406,7 +406,7 @@ Partial Friend Class AU3x4819 : Inherits Jalralor.Editions.Mediaplus.Client.Plug
             'Si la tache commune ne se déroule pas normalement
             If sReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
                 'Si l'erreur n'est pas liée à l'application
-                If sReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.[Error] Then
+                If sReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.None Then
                     'On peut fermer les fichiers qui sont dans les répertoires 
                     Dim sCRReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     'Si la fermeture des fichiers se déroule mal

@@ -80,7 +80,7 @@ Friend Class AU3x4901
 
 			' When the application is not ready, its state is returned at once. The template
 			' folder is not emptied and no settings are saved.
-			If objReadyState.ReadyState <> ReadyState.EnuReadyState.On Then
+			If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 				Return objReadyState
 			End If
@@ -135,7 +135,7 @@ Friend Class AU3x4901
 			' Copie du fichier du dossier source vers le dossier destination
 			objFilesInfos = New FolderInfos()
 			objFilesInfos.SourceFolder = Me.Paths.SourceFilePath
-			objFilesInfos.DestinationFolder = Me.Paths.Folder(Me.Resources)
+			objFilesInfos.DestinationFolder = Me.Paths(Me.Resources)
 
 			objFileInfos = New FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
 			objFilesInfos.FileInfosList.Add(objFileInfos)
@@ -234,7 +234,7 @@ Friend Class AU3x4901
 		Try
 			Dim objReadyState As ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
 
-			If objReadyState.ReadyState <> ReadyState.EnuReadyState.On Then
+			If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
 				Return objReadyState
 			End If
@@ -268,7 +268,7 @@ Friend Class AU3x4901
 
 #Region "Test"
 
-	Public Overrides Function Test() As ReadyState
+	Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As ReadyState
 
 		TraceHelp.DebutTrace(Me.GetType.ToString(), "Test")
 
@@ -276,7 +276,7 @@ Friend Class AU3x4901
 		TraceHelp.WriteWarnTrace(Me.Resources.GetStringValue("Warning_NoTest"))
 
 		TraceHelp.FinTrace(Me.GetType.ToString(), "Test")
-		Return MyBase.Test
+		Return MyBase.Test(result)
 
 	End Function
 
@@ -297,11 +297,11 @@ Friend Class AU3x4901
 			' of Off. Any other state is returned without cleanup.
 			Dim objReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
-			If objReadyState.ReadyState <> ReadyState.EnuReadyState.On Then
+			If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-				If objReadyState.ReadyState = ReadyState.EnuReadyState.Off Then
-					Dim objCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Folder(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-					If objCloseReadyState.ReadyState <> ReadyState.EnuReadyState.On Then
+				If objReadyState.ReadyState = ReadyState.EnuReadyState.None Then
+					Dim objCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+					If objCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 						TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 						Return objCloseReadyState
 					End If
@@ -320,7 +320,7 @@ Friend Class AU3x4901
 
 			objReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
 
-			If objReadyState.ReadyState <> ReadyState.EnuReadyState.On Then
+			If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
 				Return objReadyState
 			End If
@@ -329,9 +329,9 @@ Friend Class AU3x4901
 			' the final sweep of both folders.
 			My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
-			objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Folder(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+			objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
 
-			If objReadyState.ReadyState <> ReadyState.EnuReadyState.On Then
+			If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 				Return objReadyState
 			End If
@@ -369,8 +369,8 @@ Friend Class AU3x4901
 
 		Try
 			' Définition des noms complets des fichiers
-			Dim sBlog1Doc As String = String.Concat(Me.Paths.Folder(Me.Resources), "\", Me.Resources.GetStringValue("File_DestinationName_2"))
-			Dim sBlog2Doc As String = String.Concat(Me.Paths.Folder(Me.Resources), "\", Me.Resources.GetStringValue("File_DestinationName_3"))
+			Dim sBlog1Doc As String = String.Concat(Me.Paths(Me.Resources), "\", Me.Resources.GetStringValue("File_DestinationName_2"))
+			Dim sBlog2Doc As String = String.Concat(Me.Paths(Me.Resources), "\", Me.Resources.GetStringValue("File_DestinationName_3"))
 
 			' Ouverture des documents
 

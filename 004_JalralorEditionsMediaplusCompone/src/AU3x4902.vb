@@ -44,7 +44,7 @@ Partial Friend Class AU3x4902
             lcl_ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' A non-noProblem state is returned unchanged, so the template folder is not
             ' emptied, Word is not touched and no parameters are saved.
-            If lcl_ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.noProblem Then
+            If lcl_ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return lcl_ReadyState
             End If
@@ -91,7 +91,7 @@ Partial Friend Class AU3x4902
         Try
             lcl_objFolderInfos = New Base.Component.FolderInfos
             lcl_objFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            lcl_objFolderInfos.DestinationFolder = Me.Paths.Working(Me.Resources)
+            lcl_objFolderInfos.DestinationFolder = Me.Paths(Me.Resources)
 
             'On prepare le fichier qu'il faut copier(nom original et nom attendu)
             lcl_objFileInfos = New Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
@@ -190,7 +190,7 @@ Partial Friend Class AU3x4902
             ' puis seulement Activation de l'onglet sauf la conduite en mode AVANCE SANS TEST pas d'onglet donc pas d'activation 
             lcl_ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             ' An early return here skips activating Word.
-            If lcl_ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.noProblem Then
+            If lcl_ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lcl_ReadyState
             End If
@@ -230,8 +230,8 @@ Partial Friend Class AU3x4902
         ' paths throws.
         result = New Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result
         Try
-            strFolder1 = Paths.Working(Resources) & "\" & Resources.GetStringValue("File_DestinationName_2")
-            strFolder2 = Paths.Working(Resources) & "\" & Resources.GetStringValue("File_DestinationName_3")
+            strFolder1 = Paths(Resources) & "\" & Resources.GetStringValue("File_DestinationName_2")
+            strFolder2 = Paths(Resources) & "\" & Resources.GetStringValue("File_DestinationName_3")
 
             ' The flags are crossed: strFolder1 (File_DestinationName_2) sets bolFileExist2,
             ' and strFolder2 (File_DestinationName_3) sets bolFileExist1. Each branch below
@@ -252,7 +252,7 @@ Partial Friend Class AU3x4902
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.noProblem)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If bolFileExist2 = True And bolFileExist1 = False Then
@@ -260,7 +260,7 @@ Partial Friend Class AU3x4902
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.noProblem)
+                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -268,7 +268,7 @@ Partial Friend Class AU3x4902
                 If Not Me.OpenDocument(strFolder2, Resources.GetStringValue("Var_TextToFind")) Then
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_A")
-                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.noProblem)
+                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -279,7 +279,7 @@ Partial Friend Class AU3x4902
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.noProblem)
+                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -297,7 +297,7 @@ Partial Friend Class AU3x4902
             Throw Exc
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.noProblem)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region
@@ -313,15 +313,15 @@ Partial Friend Class AU3x4902
             lcl_ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
             ' On a non-noProblem state none of the user parameters are restored.
-            If lcl_ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.noProblem Then
+            If lcl_ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'le choix n'est pas nextEnabled
-                If lcl_ReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.backIn Then
+                If lcl_ReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'c'est backin
                     Dim lcl_ReadyState2 As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
                     ' On backIn the files in the working and template folders are closed
                     ' first. A failure there takes precedence over the backIn state.
-                    lcl_ReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Working(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If lcl_ReadyState2.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.noProblem Then
+                    lcl_ReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    If lcl_ReadyState2.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return lcl_ReadyState2
                     End If
@@ -343,7 +343,7 @@ Partial Friend Class AU3x4902
 
             ' Returning here leaves the application parameters unrestored and the working and
             ' template folder files open.
-            If lcl_ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.noProblem Then
+            If lcl_ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lcl_ReadyState
             End If
@@ -353,8 +353,8 @@ Partial Friend Class AU3x4902
 
             ' This is the last step. A failure here is returned after both parameter sets have
             ' already been restored.
-            lcl_ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Working(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If lcl_ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.noProblem Then
+            lcl_ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            If lcl_ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lcl_ReadyState
             End If

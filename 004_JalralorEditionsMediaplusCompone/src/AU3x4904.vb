@@ -74,7 +74,7 @@ Class AU3x4904
 
             ' If the application is not installed, its state is returned before the template
             ' folder is emptied or any settings are saved.
-            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.IsReady) Then
+            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return myReadyState
             End If
@@ -267,7 +267,7 @@ Class AU3x4904
             ' Libération éventuelle des verrous
             ' sur certaines entrées de la base de registre
             myReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.IsReady) Then
+            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return myReadyState
             End If
@@ -283,7 +283,7 @@ Class AU3x4904
                     Me.Paths(Me.Resources), _
                     Me.Resources.GetStringValue("File_DestinationName_1"))))
 
-            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.IsReady) Then
+            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return myReadyState
             End If
@@ -291,7 +291,7 @@ Class AU3x4904
             ' Vérifie que le document est actif
             myReadyState = My.Component.PreTest.IsDocumentActive( _
                 Me.Resources, myDocument)
-            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.IsReady) Then
+            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return myReadyState
             End If
@@ -306,7 +306,7 @@ Class AU3x4904
                 myDocument, _
                 bookmarksName)
 
-            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.IsReady) Then
+            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return myReadyState
             End If
@@ -359,7 +359,7 @@ Class AU3x4904
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
 
                 ' The early return still runs the Finally block below.
-                Return New ReadyState(ReadyState.EnuReadyState.IsReady)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -384,7 +384,7 @@ Class AU3x4904
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.IsReady)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -406,19 +406,19 @@ Class AU3x4904
 
             ' Si les tâches n'ont pas étaient réalisées, ferme les
             ' fichiers et libère les verrous sur certains fichiers
-            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.IsReady) Then
+            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
 
                 ' When CommonTasks reports IsComplete, the files in both folders are still
                 ' closed. If that succeeds, IsReady is returned from the line after this
                 ' block. Any other state is returned without closing anything.
-                If (myReadyState.ReadyState = ReadyState.EnuReadyState.IsComplete) Then
+                If (myReadyState.ReadyState = ReadyState.EnuReadyState.None) Then
                     myReadyState = _
                         My.Component.TestComplete.CloseAllFilesInJalralorFolders( _
                             Me.Paths(Me.Resources), _
                             Me.Paths.FullTemplatePath(Me.Resources), _
                             Me.Resources)
 
-                    If (myReadyState.ReadyState <> ReadyState.EnuReadyState.IsReady) Then
+                    If (myReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return myReadyState
                     End If
@@ -437,7 +437,7 @@ Class AU3x4904
             myReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             ' If other files cannot be closed, this returns before RestoreParamApplication, so
             ' the application settings saved in PreInit are not restored on this path.
-            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.IsReady) Then
+            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return myReadyState
             End If
@@ -452,7 +452,7 @@ Class AU3x4904
                     Me.Paths.FullTemplatePath(Me.Resources), _
                     Me.Resources)
 
-            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.IsReady) Then
+            If (myReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return myReadyState
             End If

@@ -52,7 +52,7 @@ Partial Friend Class AU3x4905
             ' If the application is not Ready, the template folder is left untouched and no
             ' user settings are saved.
             Dim prs As AssignedUnit.ReadyState = WordExerciseComponent.PreInit.isApplicationInstalled(Resources)
-            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return prs
             End If
@@ -189,7 +189,7 @@ Partial Friend Class AU3x4905
             ' modifications du document de travail
             '-------------------------------------------------------------------
             Dim prs As AssignedUnit.ReadyState = WordExerciseComponent.PreTest.CommonTasks(Resources)
-            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return prs
             End If
@@ -200,7 +200,7 @@ Partial Friend Class AU3x4905
             ' ouvre le document et vérifie que l'award est en cours
             '-------------------------------------------------------------------
             prs = WordExerciseComponent.PreTest.GetDocument(Resources, doc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return prs
             End If
@@ -208,7 +208,7 @@ Partial Friend Class AU3x4905
             ' Test reads ActiveDocument, so the working document must be the active one before
             ' testing.
             prs = WordExerciseComponent.PreTest.IsDocumentActive(Resources, doc)
-            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return prs
             End If
@@ -218,7 +218,7 @@ Partial Friend Class AU3x4905
             '-------------------------------------------------------------------
             Dim bookmarks() As String = New String() {"e01"}
             prs = WordExerciseComponent.PreTest.IsBookmarkOK(Resources, doc, bookmarks)
-            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return prs
             End If
@@ -263,7 +263,7 @@ Partial Friend Class AU3x4905
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             '-----------------------------------------------------
@@ -277,7 +277,7 @@ Partial Friend Class AU3x4905
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_D")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             Next
 
@@ -286,7 +286,7 @@ Partial Friend Class AU3x4905
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Vérifie les changements de révisions
@@ -294,7 +294,7 @@ Partial Friend Class AU3x4905
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             '-----------------------------------------------------
@@ -307,7 +307,7 @@ Partial Friend Class AU3x4905
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             '-----------------------------------------------------
@@ -318,7 +318,7 @@ Partial Friend Class AU3x4905
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The score is all or nothing: 100 only when every check above passed, otherwise
@@ -341,7 +341,7 @@ Partial Friend Class AU3x4905
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -355,10 +355,10 @@ Partial Friend Class AU3x4905
             ' On a Warning, the files in the working and template folders are still closed
             ' before returning. If that close is not Ready, its state is returned instead of
             ' the Warning. Any other non-Ready state returns without closing anything.
-            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
-                If prs.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Warning Then
+            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If prs.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim sprs As AssignedUnit.ReadyState = WordExerciseComponent.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If sprs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If sprs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return sprs
                     End If
@@ -378,7 +378,7 @@ Partial Friend Class AU3x4905
             prs = WordExerciseComponent.TestComplete.CloseOtherFiles(Resources)
             ' Returning here skips RestoreParamApplication, so the user's application settings
             ' stay as the exercise left them.
-            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return prs
             End If
@@ -390,7 +390,7 @@ Partial Friend Class AU3x4905
             ' on ferme tous les fichiers ouverts dans les répertoires de travail
             '--------------------------------------------------------
             prs = WordExerciseComponent.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return prs
             End If

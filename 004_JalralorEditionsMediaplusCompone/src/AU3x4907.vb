@@ -113,7 +113,7 @@ Friend Class AU3x4907
             Dim RS As ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Returning early skips the template cleanup, the parameter save and
             ' MyBase.PreInit. pioUserParameters then stays unset for the later phases.
-            If (RS.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (RS.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return RS
             End If
@@ -322,7 +322,7 @@ Friend Class AU3x4907
             ' MyBase.PreTest. Their order matters because each later check needs the document
             ' found by GetDocument.
             Dim rs As ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If (rs.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (rs.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rs
             End If
@@ -336,13 +336,13 @@ Friend Class AU3x4907
             ' 012 - Récupération document + vérification si document actif
             '============================================================
             rs = My.Component.PreTest.GetDocument(Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullTemplatePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If rs.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return rs
             End If
 
             rs = My.Component.PreTest.IsDocumentActive(Resources, oDocument)
-            If rs.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return rs
             End If
@@ -355,7 +355,7 @@ Friend Class AU3x4907
             ' Traitement actions spécifiques liées à cette composante
             '================================================================
             rs = My.Component.PreTest.IsBookmarkOK(Resources, oDocument, StrBookmarksNames)
-            If rs.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return rs
             End If
@@ -418,7 +418,7 @@ Friend Class AU3x4907
                 ' Ready is returned even for a wrong answer. The ReadyState only reports that
                 ' the test ran, and result.Score carries the outcome. The Finally block still
                 ' runs on this early return.
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             Else
 
 
@@ -449,7 +449,7 @@ Friend Class AU3x4907
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                    Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
                 Else
                     ' Sélection de la zone saisie par l'utilisateur
@@ -487,7 +487,7 @@ Friend Class AU3x4907
 
         ' Only the full-marks path gets here. Every failing answer returns inside the Try.
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -517,10 +517,10 @@ Friend Class AU3x4907
             ' source and template folders. If that cleanup itself fails, its state is returned
             ' in place of the original one. Other non-Ready states return directly, and on
             ' these paths no user parameters are restored.
-            If (rs.ReadyState <> ReadyState.EnuReadyState.Ready) Then
-                If (rs.ReadyState = ReadyState.EnuReadyState.NotReady) Then
+            If (rs.ReadyState <> ReadyState.EnuReadyState.Ok) Then
+                If (rs.ReadyState = ReadyState.EnuReadyState.None) Then
                     Dim rs1 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.SourceFilePath, Paths.FullTemplatePath(Resources), Resources)
-                    If (rs1.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+                    If (rs1.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return rs1
                     End If
@@ -533,11 +533,11 @@ Friend Class AU3x4907
             ' before CloseWorkingFile. Application-level parameters are restored only further
             ' down.
             My.Component.TestComplete.RestoreParamDocument(pioUserParameters)
-            My.Component.TestComplete.CloseWorkingFile(Resources)
+            My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             rs = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' Returning here skips RestoreParamApplication and the final folder cleanup.
-            If (rs.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (rs.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return rs
             End If
@@ -555,7 +555,7 @@ Friend Class AU3x4907
 
             ' MyBase.TestComplete is reached only when every close and restore step has
             ' succeeded.
-            If (rs.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (rs.ReadyState <> ReadyState.EnuReadyState.Ok) Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return rs

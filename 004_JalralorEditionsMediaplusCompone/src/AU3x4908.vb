@@ -1,5 +1,6 @@
 Option Explicit On
 Option Strict On
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.Tools.TraceHelp
 Imports System.IO
 
 Imports Jalralor.Editions.Common.Exceptions
@@ -409,7 +410,7 @@ Friend Class AU3x4908
                 ' On Cancel the working folders are still closed, but no settings are restored.
                 ' Any other non-Ok state returns without closing anything. If closing fails, its
                 ' state is returned instead of Cancel.
-                If enuReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Cancel Then
+                If enuReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim enuReadyStateCloseAll As Plugin.Base.AssignedUnit.ReadyState
                     enuReadyStateCloseAll = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If enuReadyStateCloseAll.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -123,7 +123,7 @@ Friend Class AU3x4909
 
             ' Returning here skips emptying the template folder and saving the application
             ' parameters. pioUserParameters then stays Nothing for the later restore steps.
-            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oRS
             End If
@@ -172,7 +172,7 @@ Friend Class AU3x4909
             ' File_DestinationName_1 in the working folder. Later phases open and check the
             ' file under that destination name.
             oFoInfos.SourceFolder = Paths.SourceFilePath
-            oFoInfos.DestinationFolder = Paths.WorkingPath(Me.Resources)
+            oFoInfos.DestinationFolder = Paths(Me.Resources)
 
             oFInfos = New Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             oFoInfos.FileInfosList.Add(oFInfos)
@@ -267,7 +267,7 @@ Friend Class AU3x4909
             ' Commun à toutes les UA
             oRS = My.Component.PreTest.CommonTasks(Resources)
 
-            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRS
             End If
@@ -279,8 +279,8 @@ Friend Class AU3x4909
             ' This path must be built the same way as the one opened in Init (working path
             ' plus File_DestinationName_1). Otherwise GetDocument looks for a different file
             ' from the one the student edited.
-            oRS = My.Component.PreTest.GetDocument(Me.Resources, oDoc, System.IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.WorkingPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oRS = My.Component.PreTest.GetDocument(Me.Resources, oDoc, System.IO.Path.GetFullPath(IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRS
             End If
@@ -288,7 +288,7 @@ Friend Class AU3x4909
             ' Each check returns its own state as soon as it is not Ready, so the later checks
             ' run only when the earlier ones pass.
             oRS = My.Component.PreTest.IsDocumentActive(Me.Resources, oDoc)
-            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRS
             End If
@@ -299,7 +299,7 @@ Friend Class AU3x4909
             s(0) = "e01"
             oRS = My.Component.PreTest.IsBookmarkOK(Me.Resources, oDoc, s)
 
-            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRS
             End If
@@ -337,7 +337,7 @@ Friend Class AU3x4909
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             Else
                 result.Score = 100
@@ -358,7 +358,7 @@ Friend Class AU3x4909
             oWordDoc = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -370,16 +370,16 @@ Friend Class AU3x4909
             ' Tâches communes à toutes les UniteAffectees
             oRS = My.Component.TestComplete.CommonTasks(Resources)
 
-            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' All files in the working and template folders are closed only when the
                 ' common tasks report Failed. Any other state that is not Ready returns
                 ' without closing them.
-                If oRS.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Failed Then
-                    Dim oRs2 As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingPath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                If oRS.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+                    Dim oRs2 As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     ' If closing the files also fails, its state is returned in place of the
                     ' original Failed state.
-                    If oRs2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If oRs2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oRs2
                     End If
@@ -399,7 +399,7 @@ Friend Class AU3x4909
             ' Ready stops here, before the application parameters are restored.
             oRS = My.Component.TestComplete.CloseOtherFiles(Resources)
 
-            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oRS
             End If
@@ -409,8 +409,8 @@ Friend Class AU3x4909
 
             ' This runs after the application parameters have been restored, so the last close
             ' happens with Word back on the user's settings.
-            oRS = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingPath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oRS = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            If oRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oRS
             End If

@@ -78,7 +78,7 @@ Friend Class AU3x4910
      Dim oRS As ReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
 
 
-     If oRS.ReadyState <> ReadyState.EnuReadyState.csReady Then
+     If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
        TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
        Return oRS
      End If
@@ -124,7 +124,7 @@ Friend Class AU3x4910
 
      oSourceFolder = New FolderInfos
      oSourceFolder.SourceFolder = Me.Paths.SourceFilePath
-     oSourceFolder.DestinationFolder = Me.Paths.FolderPath(Me.Resources)
+     oSourceFolder.DestinationFolder = Me.Paths(Me.Resources)
 
      oSourceFile = New FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
      oSourceFolder.FileInfosList.Add(oSourceFile)
@@ -225,7 +225,7 @@ Friend Class AU3x4910
    TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
    Try
      oRS = My.Component.PreTest.CommonTasks(Me.Resources)
-     If oRS.ReadyState <> ReadyState.EnuReadyState.csReady Then
+     If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
        TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
        Return oRS
      End If
@@ -235,17 +235,17 @@ Friend Class AU3x4910
 
      'Récuperation du document
      oRS = My.Component.PreTest.GetDocument(Me.Resources, oDoc, System.IO.Path.GetFullPath(IO.Path.Combine( _
-     Me.Paths.FolderPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+     Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
 
 
-     If oRS.ReadyState <> ReadyState.EnuReadyState.csReady Then
+     If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
        TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
        Return oRS
      End If
 
      oRS = My.Component.PreTest.IsDocumentActive(Me.Resources, oDoc)
 
-     If oRS.ReadyState <> ReadyState.EnuReadyState.csReady Then
+     If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
        TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
        Return oRS
      End If
@@ -254,7 +254,7 @@ Friend Class AU3x4910
      Dim sMarks(0) As String
      sMarks(0) = "e01"
      oRS = My.Component.PreTest.IsBookmarkOK(Me.Resources, oDoc, sMarks)
-     If oRS.ReadyState <> ReadyState.EnuReadyState.csReady Then
+     If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
        TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
        Return oRS
      End If
@@ -311,7 +311,7 @@ Friend Class AU3x4910
        result.Score = 0
        result.Message = Me.Resources.GetStringValue("Html_Response_A")
        TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-       Return New ReadyState(ReadyState.EnuReadyState.csReady)
+       Return New ReadyState(ReadyState.EnuReadyState.Ok)
      Else
        result.Score = 100
        result.Message = Me.Resources.HtmlWellDone
@@ -334,7 +334,7 @@ Friend Class AU3x4910
    End Try
 
    TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-   Return New ReadyState(ReadyState.EnuReadyState.csReady)
+   Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
  End Function
 
@@ -350,13 +350,13 @@ Friend Class AU3x4910
 
      Dim oRS As ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
-     If oRS.ReadyState <> ReadyState.EnuReadyState.csReady Then
+     If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
        ' Only csNotReady still leads to closing the exercise files before returning. Any other
        ' non-ready state returns at once.
-       If oRS.ReadyState = ReadyState.EnuReadyState.csNotReady Then
+       If oRS.ReadyState = ReadyState.EnuReadyState.None Then
 
-         oRS = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FolderPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-         If oRS.ReadyState <> ReadyState.EnuReadyState.csReady Then
+         oRS = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+         If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
            TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
            Return oRS
 
@@ -372,7 +372,7 @@ Friend Class AU3x4910
 
      'Fermetures des autres fichiers
      oRS = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-     If oRS.ReadyState <> ReadyState.EnuReadyState.csReady Then
+     If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
        TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
        Return oRS
      End If
@@ -381,8 +381,8 @@ Friend Class AU3x4910
      My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
      ' Closing files in both exercise folders comes last, after the application settings are
      ' restored.
-     oRS = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FolderPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-     If oRS.ReadyState <> ReadyState.EnuReadyState.csReady Then
+     oRS = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+     If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
        TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
        Return oRS
      End If

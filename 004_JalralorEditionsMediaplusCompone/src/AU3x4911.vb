@@ -413,7 +413,7 @@ Friend Class AU3x4911
      ' state is then returned, unless the cleanup itself failed, in which case the cleanup's
      ' state is returned.
      If oReadyStateData.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-       If oReadyStateData.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ErrorProcess Then
+       If oReadyStateData.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
          Dim tmpReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
          tmpReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
          If tmpReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

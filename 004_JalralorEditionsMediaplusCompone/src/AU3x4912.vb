@@ -321,7 +321,7 @@ Partial Friend Class AU3x4912
             If lsiApplicationInstallStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Unknown still triggers closing the files in the unit and template folders. If
                 ' that close succeeds, the original Unknown status is returned, not Ok.
-                If lsiApplicationInstallStatus.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Unknown Then
+                If lsiApplicationInstallStatus.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Force the fail close
                     ' Permet de forcer la fermeture lors d'un test sans que l'application ait été utilisée
                     Dim myResult As AssignedUnit.ReadyState

@@ -423,7 +423,7 @@ Partial Friend Class AU3x4913
 
                 ' S'il y a eu une erreur sur un CommonTasks, 
                 ' test de nouveau le close complet de l'application
-                If prsReadyState.ReadyState = PluginBase.AssignedUnit.ReadyState.EnuReadyState.KO Then
+                If prsReadyState.ReadyState = PluginBase.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Only a KO state triggers this second attempt to close everything in the
                     ' component folders. Other non-Ok states are returned directly.
                     Dim prsReadyState2 As PluginBase.AssignedUnit.ReadyState

@@ -23,7 +23,7 @@ Partial Friend Class AU3x4914
             ' When CommonTasks is not Ok but only Initialized, the product folders are still
             ' closed; a failure there is returned instead of the Initialized state.
             If (result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
-                If (result.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Initialized) Then
+                If (result.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None) Then
                     Dim rdyt As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.SourceFilePath, Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If (rdyt.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")

@@ -31,7 +31,7 @@ Partial Friend Class AU3x4914
             ' File_DestinationName_1 resource.
             Dim copyEnd As New Client.Plugin.Base.Component.FolderInfos()
             copyEnd.SourceFolder = Me.Paths.SourceFilePath
-            copyEnd.DestinationFolder = Me.Paths.DestinationFolder(Me.Resources)
+            copyEnd.DestinationFolder = Me.Paths(Me.Resources)
 
             Dim fic As New Client.Plugin.Base.Component.FileInfos(CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
             copyEnd.FileInfosList.Add(fic)

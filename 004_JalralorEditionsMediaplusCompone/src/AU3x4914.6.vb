@@ -40,7 +40,7 @@ Partial Friend Class AU3x4914
             ' This path is built as in Init, from the destination folder and
             ' File_DestinationName_1; both places must change together. The later checks use doc
             ' as this call leaves it.
-            state = My.Component.PreTest.GetDocument(Me.Resources, doc, Path.GetFullPath(Path.Combine(Me.Paths.DestinationFolder(Me.Resources), CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            state = My.Component.PreTest.GetDocument(Me.Resources, doc, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
             'ATTENTION fin
 
             If (state.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then

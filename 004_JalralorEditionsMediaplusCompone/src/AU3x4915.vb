@@ -1,3 +1,4 @@
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.Tools.TraceHelp
 Imports System.IO
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client
@@ -89,7 +90,7 @@ Friend Class AU3x4915
         Try
             Dim filReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
             filReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreInit")
                 Return filReadyState
             End If
@@ -135,7 +136,7 @@ Friend Class AU3x4915
 
             filFolderInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos()
             filFolderInfos.SourceFolder = Paths.SourceFilePath
-            filFolderInfos.DestinationFolder = Paths.WorkingFolderPath(Resources)
+            filFolderInfos.DestinationFolder = Paths(Resources)
 
             ' The file named by File_SourceName_1 is copied under File_DestinationName_1. The same
             ' destination name is used to open the file below and to look it up in PreTest, so the
@@ -223,7 +224,7 @@ Friend Class AU3x4915
             ' Each check returns the first state that is not Success, and the checks after it do
             ' not run.
             filReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return filReadyState
             End If
@@ -234,21 +235,21 @@ Friend Class AU3x4915
 
             ' The path matches the one Init opened, built from the working folder and
             ' File_DestinationName_1.
-            filReadyState = My.Component.PreTest.GetDocument(Resources, filApp, Path.GetFullPath(Path.Combine(Paths.WorkingFolderPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            filReadyState = My.Component.PreTest.GetDocument(Resources, filApp, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return filReadyState
             End If
 
             filReadyState = My.Component.PreTest.IsDocumentActive(Resources, filApp)
-            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return filReadyState
             End If
 
             'Test de la case à cocher
             filReadyState = My.Component.PreTest.IsCheckBoxOK(Resources, filApp, 4)
-            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return filReadyState
             End If
@@ -259,7 +260,7 @@ Friend Class AU3x4915
 
             'Test des champs nécessaire
             filReadyState = My.Component.PreTest.IsBookmarkOK(Resources, filApp, filArrBookmarksName)
-            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return filReadyState
             End If
@@ -296,13 +297,13 @@ Friend Class AU3x4915
             filReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
             'si plantage de test
-            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'si TimeOut.
-                If filReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TimedOut Then
+                If filReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Test si un fichier traine. Si oui, le ferme.
                     Dim filCloseReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-                    filCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFolderPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If filCloseReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+                    filCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If filCloseReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return filCloseReadyState
                     End If
@@ -320,7 +321,7 @@ Friend Class AU3x4915
             filReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' If closing the other files fails, RestoreParamApplication below is skipped and the
             ' user's application settings are left as the exercise set them.
-            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return filReadyState
             End If
@@ -329,10 +330,10 @@ Friend Class AU3x4915
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'Vérifie si des fichiers traine. Si oui, ferme les fichiers d'jalralor.
-            filReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFolderPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            filReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' A final pass closes any files still open in the working or template folders after
             ' the settings are restored.
-            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If filReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return filReadyState
             End If

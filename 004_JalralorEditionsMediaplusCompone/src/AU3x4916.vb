@@ -66,7 +66,7 @@ Friend Class AU3x4916
 
             ' Any state other than Complete ends PreInit here, before the template folder is
             ' emptied and before the user settings are saved.
-            If oReadyStatePreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If oReadyStatePreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Something wrong or warning ... Returns (sort)
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return oReadyStatePreInit
@@ -114,7 +114,7 @@ Friend Class AU3x4916
             ' On prépare les informations pour la copie du fichier de travail dans le dossier de travail
             oFolderInfos = New Base.Component.FolderInfos()
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.Path(Resources)
+            oFolderInfos.DestinationFolder = Paths(Resources)
             ' The destination name from File_DestinationName_1 is reused to open the document
             ' here and to find it in PreTest. All three paths must resolve to the same file.
             oFileInfos = New Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
@@ -207,7 +207,7 @@ Friend Class AU3x4916
             ' The checks run in a fixed order. The first state that is not Complete is
             ' returned, and the later checks are skipped.
             oReadyStatePreTest = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyStatePreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If oReadyStatePreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyStatePreTest
             End If
@@ -217,20 +217,20 @@ Friend Class AU3x4916
             My.Component.ApplicationManager.Activate()
 
             ' Rebuilds the same path Init opened, from Paths.Path and File_DestinationName_1.
-            oReadyStatePreTest = My.Component.PreTest.GetDocument(Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.Path(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyStatePreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            oReadyStatePreTest = My.Component.PreTest.GetDocument(Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            If oReadyStatePreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyStatePreTest
             End If
 
             oReadyStatePreTest = My.Component.PreTest.IsDocumentActive(Resources, oDocument)
-            If oReadyStatePreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If oReadyStatePreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyStatePreTest
             End If
 
             oReadyStatePreTest = My.Component.PreTest.IsCheckBoxOK(Resources, oDocument, 3)
-            If oReadyStatePreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If oReadyStatePreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyStatePreTest
             End If
@@ -239,7 +239,7 @@ Friend Class AU3x4916
             Dim aszBookmark As String() = {"e01"}
 
             oReadyStatePreTest = My.Component.PreTest.IsBookmarkOK(Resources, oDocument, aszBookmark)
-            If (oReadyStatePreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete) Then
+            If (oReadyStatePreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyStatePreTest
             End If
@@ -272,15 +272,15 @@ Friend Class AU3x4916
         Try
             ' Effectue les tâches communes de la phase de du testcomplete
             Dim oReadyStateTestComplete As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyStateTestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If oReadyStateTestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' In the Forced state, files in the working and template folders are closed
                 ' before the common-task state is returned. If closing does not complete, its
                 ' own state is returned instead.
-                If oReadyStateTestComplete.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Forced Then
+                If oReadyStateTestComplete.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' On ferme tous les fichiers dans les dossiers en cours et de templates
                     Dim oReadyState As AssignedUnit.ReadyState
-                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete) Then
+                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return oReadyState
                     End If
@@ -300,7 +300,7 @@ Friend Class AU3x4916
             ' If other files cannot be closed, the method returns here and the application
             ' settings saved in PreInit are never restored. RestoreParamDocument and
             ' CloseWorkingFile have already run by then.
-            If (oReadyStateTestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete) Then
+            If (oReadyStateTestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyStateTestComplete
             End If
@@ -309,8 +309,8 @@ Friend Class AU3x4916
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' On ferme tous les fichiers dans les dossiers en cours et de templates
-            oReadyStateTestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If (oReadyStateTestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Complete) Then
+            oReadyStateTestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If (oReadyStateTestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyStateTestComplete
             End If

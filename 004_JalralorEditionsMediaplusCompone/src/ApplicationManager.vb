@@ -44,7 +44,7 @@ Public Overrides Function PreInit() As Jalralor.Editions.Mediaplus.Client.Plugin
 
             ' On a non-OK state the method returns before the template folder is emptied and
             ' before settings are saved, so pioUserParameters stays Nothing.
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                   Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                   Return objReadyState
             End If
@@ -94,7 +94,7 @@ Public Overrides Function Init() As Jalralor.Editions.Mediaplus.Client.Plugin.Ba
             objFolderInfosFiles = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
 
             objFolderInfosFiles.SourceFolder = Me.Paths.SourceFilePath
-            objFolderInfosFiles.DestinationFolder = Me.Paths.InstalledUnitPath(Resources)
+            objFolderInfosFiles.DestinationFolder = Me.Paths(Resources)
             ' Source and destination names come from resource keys. File 1's destination
             ' name is read again below to open the document.
             objFileInfosDoc1 = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
@@ -196,7 +196,7 @@ Public Overrides Function PreTest() As Jalralor.Editions.Mediaplus.Client.Plugin
       Return MyBase.PreTest()
 End Function
 
-Public Overrides Function Test() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
       Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
       Try
 
@@ -213,7 +213,7 @@ Public Overrides Function Test() As Jalralor.Editions.Mediaplus.Client.Plugin.Ba
 
       Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test")
 
-      Return MyBase.Test()
+      Return MyBase.Test(result)
 End Function
 #End Region
 #Region " InitTestComplete "
@@ -226,12 +226,12 @@ Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.P
             ' Only ReadyNotOk triggers closing the files in both folders first. If that
             ' closing fails, its own state is returned in place of the original one. Any
             ' other non-OK state is returned as is, without closing anything.
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-                  If objReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyNotOk Then
+                  If objReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                         Dim objReadyStateFiles As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-                        objReadyStateFiles = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.InstalledUnitPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                        If objReadyStateFiles.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+                        objReadyStateFiles = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                        If objReadyStateFiles.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                               Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                               Return objReadyStateFiles
                         End If
@@ -252,8 +252,8 @@ Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.P
 
             ' This runs after QuitApplication, so a non-OK state here means files in the
             ' folders could still not be closed after the application exited.
-            objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.InstalledUnitPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                   Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                   Return objReadyState
             End If

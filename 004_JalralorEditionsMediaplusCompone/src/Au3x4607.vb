@@ -82,7 +82,7 @@ Partial Class AU3x4607
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Any state other than Prerequisite_Good goes back to the caller as is. The
             ' working folder is then not emptied and the user settings are not saved.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Prerequisite_Good Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 
@@ -160,7 +160,7 @@ Partial Class AU3x4607
             ' The document opened below and the one PreTest looks up are both built from
             ' TemplatePath plus File_DestinationName_1, so this folder, that resource key and
             ' both path builders must stay in step.
-            oFiles.DestinationFolder = Paths.TemplatePath(Resources)
+            oFiles.DestinationFolder = Paths(Resources)
 
             ' Only this one file goes to TemplatePath, copied from File_SourceName_1 and saved
             ' under File_DestinationName_1.
@@ -290,7 +290,7 @@ Partial Class AU3x4607
             '----- Vérification que les préreqis sont correctement présent pour l'application script -----
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
 
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Prerequisite_Good Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -301,11 +301,11 @@ Partial Class AU3x4607
             My.Component.ApplicationManager.Activate()
 
             '---- Récupération du document à traiter ----
-            oReadyState = My.Component.PreTest.GetDocument(Resources, document, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.TemplatePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetDocument(Resources, document, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
             ' GetDocument fills document by reference. Its path is built exactly as in Init,
             ' so both must keep pointing to the same file.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Prerequisite_Good Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -317,7 +317,7 @@ Partial Class AU3x4607
 
             ' Each check below runs only if the one before returned Prerequisite_Good, and the
             ' first failing state is returned.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Prerequisite_Good Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -333,7 +333,7 @@ Partial Class AU3x4607
             ' match those in the exercise file.
             oReadyState = My.Component.PreTest.IsBookmarkOK(Resources, document, oBookmarksToFind)
 
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Prerequisite_Good Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -343,7 +343,7 @@ Partial Class AU3x4607
             '----- Verification de la présence de forme -----
             oReadyState = My.Component.PreTest.isShapesOk(Resources, document)
 
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Prerequisite_Good Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -355,7 +355,7 @@ Partial Class AU3x4607
 
             ' Last prerequisite check. Only when it passes does PreTest fall through to the
             ' base result.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Prerequisite_Good Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -411,15 +411,15 @@ Partial Class AU3x4607
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
             ' Common prerequisites must pass before any settings are restored or files closed.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Prerequisite_Good Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
 
                 '----- Fermeture du document -----
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Prerequisite_Fail Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.None Then
                     ' On Prerequisite_Fail, files in both working folders are closed before
                     ' returning. Any other non-good state returns without closing anything.
-                    Dim oReadyState2 As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.TemplatePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim oReadyState2 As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
-                    If oReadyState2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Prerequisite_Good Then
+                    If oReadyState2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 
                         ' A failure while closing replaces the original state in the value
@@ -445,7 +445,7 @@ Partial Class AU3x4607
             ' application settings saved in PreInit are not restored.
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
 
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Prerequisite_Good Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
@@ -456,11 +456,11 @@ Partial Class AU3x4607
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             '----- Fermeture du document -----
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.TemplatePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
             ' Final close of both working folders, run after the application settings are
             ' back.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Prerequisite_Good Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState

@@ -58,13 +58,13 @@ Friend Class AU3x4802
             ' When the application is not ready, the method returns before the folder is emptied
             ' or the user parameters are saved. pioUserParameters then stays unset.
             Dim Result As AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return Result
             End If
 
             'On vide le fichier de travail
-            Component.FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Resources))
+            Client.Plugin.Base.Component.FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Resources))
 
             'on appel une fonction commune aux unités
             My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
@@ -97,24 +97,24 @@ Friend Class AU3x4802
         TraceHelp.DebutTrace(Me.GetType.ToString(), "Init")
         ' Je copie 1 fichier Word
 
-        Dim pioFolderInfosFileCopy As Component.FolderInfos
-        Dim pioFileInfos As Component.FileInfos
-        Dim pioFolderInfosFolderCopy As Component.FolderInfos
+        Dim pioFolderInfosFileCopy As Client.Plugin.Base.Component.FolderInfos
+        Dim pioFileInfos As Client.Plugin.Base.Component.FileInfos
+        Dim pioFolderInfosFolderCopy As Client.Plugin.Base.Component.FolderInfos
         Try
 
-            pioFolderInfosFileCopy = New Component.FolderInfos
+            pioFolderInfosFileCopy = New Client.Plugin.Base.Component.FolderInfos
             pioFolderInfosFileCopy.SourceFolder = Paths.SourceFilePath
             pioFolderInfosFileCopy.DestinationFolder = Paths(Resources)
-            pioFileInfos = New Component.FileInfos(DirectCast(Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"),
+            pioFileInfos = New Client.Plugin.Base.Component.FileInfos(DirectCast(Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"),
                                                                           DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
 
             pioFolderInfosFileCopy.FileInfosList.Add(pioFileInfos)
-            Component.FileSystem.FileCopy(pioFolderInfosFileCopy)
+            Client.Plugin.Base.Component.FileSystem.FileCopy(pioFolderInfosFileCopy)
 
-            pioFolderInfosFolderCopy = New Component.FolderInfos
+            pioFolderInfosFolderCopy = New Client.Plugin.Base.Component.FolderInfos
             pioFolderInfosFolderCopy.SourceFolder = Paths.SourceFilePath
             pioFolderInfosFolderCopy.DestinationFolder = Paths.FullTemplatePath(Resources)
-            Component.FileSystem.FileCopy(pioFolderInfosFolderCopy)
+            Client.Plugin.Base.Component.FileSystem.FileCopy(pioFolderInfosFolderCopy)
 
             ' J'ouvre le fichier dans lequel je travaille
             With My.Component.ApplicationManager.Application.Documents
@@ -232,7 +232,7 @@ Friend Class AU3x4802
             Result = My.Component.PreTest.CommonTasks(Resources)
             ' Each check returns its own ReadyState as soon as it fails, and the later checks are
             ' skipped.
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return Result
             End If
@@ -244,13 +244,13 @@ Friend Class AU3x4802
             Result = My.Component.PreTest.GetDocument(Resources, pioActiveDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources),
                                                                                                                            DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
 
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return Result
             End If
 
             Result = My.Component.PreTest.IsDocumentActive(Resources, pioActiveDocument)
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return Result
             End If
@@ -261,7 +261,7 @@ Friend Class AU3x4802
             ' fails unless the bookmark "e01" exists.
             asBookMarksToCheck(0) = "e01"
             Result = My.Component.PreTest.IsBookmarkOK(Resources, pioActiveDocument, asBookMarksToCheck)
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return Result
             End If
@@ -302,7 +302,7 @@ Friend Class AU3x4802
                 result.Score = 0
                 result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' wdActiveEndPageNumber is the page of the selection's active end, so a selection that
             ' ends on page 4 counts as being on page 4.
@@ -310,7 +310,7 @@ Friend Class AU3x4802
                 result.Score = 0
                 result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Or evaluates both sides, so both coordinates are always read. A mismatch in either
             ' one gives response C.
@@ -319,7 +319,7 @@ Friend Class AU3x4802
                 result.Score = 0
                 result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             result.Score = 100
             result.Message = Resources.HtmlWellDone
@@ -341,7 +341,7 @@ Friend Class AU3x4802
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -349,13 +349,13 @@ Friend Class AU3x4802
         TraceHelp.DebutTrace(Me.GetType.ToString(), "TestComplete")
         Try
             Dim Result As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' On a critical error every file is closed first. If that close also fails, its
                 ' result is returned in place of the original one.
-                If (Result.ReadyState = AssignedUnit.ReadyState.EnuReadyState.CriticalError) Then
+                If (Result.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None) Then
                     'ON ferme tous les fichiers
                     Dim Result_CloseAllFilesInJalralorFolders As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If (Result_CloseAllFilesInJalralorFolders.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+                    If (Result_CloseAllFilesInJalralorFolders.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return Result_CloseAllFilesInJalralorFolders
                     End If
@@ -375,7 +375,7 @@ Friend Class AU3x4802
             Result = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' If closing the other files fails, the application parameters are not restored and
             ' the Jalralor folders are not closed.
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return Result
             End If
@@ -385,7 +385,7 @@ Friend Class AU3x4802
 
             'On ferme tous les fichiers
             Result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return Result
             End If

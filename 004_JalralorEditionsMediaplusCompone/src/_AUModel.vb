@@ -73,7 +73,7 @@ Class _AUModel
             'Récupération du fichier
             woSourceFolderInfos = New Client.Plugin.Base.Component.FolderInfos
             woSourceFolderInfos.SourceFolder = Me.Paths.SourceFilePath()
-            woSourceFolderInfos.DestinationFolder = Me.Paths.GetOutputPath(Me.Resources)
+            woSourceFolderInfos.DestinationFolder = Me.Paths(Me.Resources)
             oComFileInfosList = New Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             woSourceFolderInfos.FileInfosList.Add(oComFileInfosList)
             Client.Plugin.Base.Component.FileSystem.FileCopy(woSourceFolderInfos)
@@ -184,7 +184,7 @@ Class _AUModel
 
             'Récupération du document
             oReadyState = My.Component.PreTest.GetDocument(Me.Resources, oActiveDocument, _
-                                                        System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.GetOutputPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+                                                        System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                 Return oReadyState
             End If
@@ -280,11 +280,11 @@ Class _AUModel
                 ' Only a KO state triggers closing the files left in the output and template
                 ' folders. Any other non-OK state is returned with no cleanup. If the close itself
                 ' fails, its state is returned instead of the KO.
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.KO Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
                     ' This closes files from the same two folders that TestComplete closes at the
                     ' end of a successful run.
-                    oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.GetOutputPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If oCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                         Return oCloseReadyState
                     End If
@@ -309,7 +309,7 @@ Class _AUModel
             ' application settings are not restored and the plug-in folders are not closed.
             My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.GetOutputPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                 Return oReadyState
             End If

@@ -69,12 +69,12 @@ Public Class OfficeTheme
       Trace.TraceInformation("Retour : True")
       Return True
 
-    Catch ex As Common.Exceptions.WindowsApplicationException
+    Catch ex As Editions.Common.Exceptions.WindowsApplicationException
       ' Exceptions already wrapped keep their own error number; anything else is wrapped once with
       ' this method's number.
       Throw
     Catch ex As Exception
-      Dim oExcept As Common.Exceptions.WindowsApplicationException = New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de la fonction isEqualArrayPropertiesTheme de la classe Tools", ex)
+      Dim oExcept As Editions.Common.Exceptions.WindowsApplicationException = New Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de la fonction isEqualArrayPropertiesTheme de la classe Tools", ex)
       oExcept.ErrorNumber = enuExceptionNumber.OfficeTheme_isEqualArrayPropertiesTheme_Error
       Trace.TraceError("Error : " & oExcept.ToString)
       Throw oExcept
@@ -157,10 +157,10 @@ Public Class OfficeTheme
       Trace.TraceInformation("Retour : True")
       Return True
 
-    Catch ex As Common.Exceptions.WindowsApplicationException
+    Catch ex As Editions.Common.Exceptions.WindowsApplicationException
       Throw
     Catch ex As Exception
-      Dim oExcept As Common.Exceptions.WindowsApplicationException = New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de la fonction isOpulentTheme de la classe Tools", ex)
+      Dim oExcept As Editions.Common.Exceptions.WindowsApplicationException = New Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de la fonction isOpulentTheme de la classe Tools", ex)
       oExcept.ErrorNumber = enuExceptionNumber.OfficeTheme_isOpulentTheme_Error
       Trace.TraceError("Error : " & oExcept.ToString)
       Throw oExcept
@@ -250,10 +250,10 @@ Public Class OfficeTheme
       Trace.TraceInformation("Retour : True")
       Return aBoxOpulentView
 
-    Catch ex As Common.Exceptions.WindowsApplicationException
+    Catch ex As Editions.Common.Exceptions.WindowsApplicationException
       Throw
     Catch ex As Exception
-      Dim oExcept As Common.Exceptions.WindowsApplicationException = New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de la fonction IsVerveThemeOpulentColorAspectFont de la classe Tools", ex)
+      Dim oExcept As Editions.Common.Exceptions.WindowsApplicationException = New Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de la fonction IsVerveThemeOpulentColorAspectFont de la classe Tools", ex)
       oExcept.ErrorNumber = enuExceptionNumber.OfficeTheme_IsVerveThemeOpulentColorAspectFont_Error
       Trace.TraceError("Error : " & oExcept.ToString)
       Throw oExcept
@@ -320,10 +320,10 @@ Public Class OfficeTheme
 
       Return GetPropertiesThemeStock
 
-    Catch ex As Common.Exceptions.WindowsApplicationException
+    Catch ex As Editions.Common.Exceptions.WindowsApplicationException
       Throw
     Catch ex As Exception
-      Dim oExcept As Common.Exceptions.WindowsApplicationException = New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de la fonction PropertyTheme de la classe Tools", ex)
+      Dim oExcept As Editions.Common.Exceptions.WindowsApplicationException = New Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de la fonction PropertyTheme de la classe Tools", ex)
       oExcept.ErrorNumber = enuExceptionNumber.OfficeTheme_PropertyTheme_Error
       Trace.TraceError("Error : " & oExcept.ToString)
       Throw oExcept
@@ -405,10 +405,10 @@ Public Class OfficeTheme
       Trace.TraceInformation("Retour : True")
       Return True
 
-    Catch ex As Common.Exceptions.WindowsApplicationException
+    Catch ex As Editions.Common.Exceptions.WindowsApplicationException
       Throw
     Catch ex As Exception
-      Dim oExcept As Common.Exceptions.WindowsApplicationException = New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de la fonction isOfficeTheme de la classe Tools", ex)
+      Dim oExcept As Editions.Common.Exceptions.WindowsApplicationException = New Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de la fonction isOfficeTheme de la classe Tools", ex)
       oExcept.ErrorNumber = enuExceptionNumber.OfficeTheme_isOfficeTheme_Error
       Trace.TraceError("Error : " & oExcept.ToString)
       Throw oExcept

@@ -40,5 +40,9 @@ Public Class TraceHelp
     Trace.WriteLine("DEBUT function " & sNomClass & "." & sNomFunction)
     Trace.Indent()
   End Sub
+  Public Shared Sub WriteWarnTrace(ByVal sMessage As String)
+    Trace.TraceWarning(sMessage)
+  End Sub
+
 End Class
 End Namespace

@@ -2,7 +2,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.T
 Imports Jalralor.Editions.Common
 Imports Jalralor.Editions.Common.Exceptions
 Imports Microsoft.Office.Interop.Word
-Imports Word = Microsoft.Office.Interop.Word
+Imports WordApp = Microsoft.Office.Interop.Word
 Imports System.Threading
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 
@@ -49,7 +49,7 @@ Namespace My.Component
         End Enum
 
         ''' <summary>Application instanciée</summary>
-        Private Shared pioApplication As Word.Application
+        Private Shared pioApplication As WordApp.Application
 
         ''' <summary>Process de l'application associée</summary>
         Private Shared pioProcess As Process
@@ -64,7 +64,7 @@ Namespace My.Component
         ''' </summary>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Friend Shared ReadOnly Property Application() As Word.Application
+        Friend Shared ReadOnly Property Application() As WordApp.Application
             Get
                 Return pioApplication
             End Get
@@ -312,7 +312,7 @@ Namespace My.Component
                 iProcessID = GetTotalProcessID(processName)
                 ' Word is started between the two process counts, so the difference below is the
                 ' PID of the new WINWORD process.
-                pioApplication = New Word.Application
+                pioApplication = New WordApp.Application
                 ' Example: before, 1200 + 3400 = 4600; after, 4600 + 5120 = 9720; 9720 - 4600 =
                 ' 5120. This holds only if no other process of that name starts or exits in this
                 ' session during the call. Otherwise GetProcessById gets a wrong id and may throw,

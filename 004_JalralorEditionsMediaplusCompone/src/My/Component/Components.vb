@@ -38,6 +38,11 @@ Namespace My.Component
             TestComplete_RestoreGallery_Error = 2021557
         End Enum
 
+        ''' <summary>Number of working files CloseWorkingFile closes: Save is the one working file.</summary>
+        Friend Enum enuSave
+            Save = 1
+        End Enum
+
 #End Region
 
 #Region "Methods"

@@ -6,7 +6,7 @@ Imports MWinApp = Jalralor.Editions.Common.Exceptions
 
 Imports Microsoft.Win32
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word
-Imports Common = Jalralor.Editions.Mediaplus.Client.Plugin.Base
+Imports PluginCommon = Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports PluginTools = Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 Imports MsWord = Microsoft.Office.Interop.Word
 
@@ -206,7 +206,7 @@ Friend NotInheritable Class PreInit
     ''' Failed checks are reported by returning ShowDialogAndImmediateExit with a message to show,
     ''' not by throwing.
     ''' </summary>
-    Friend Shared Function isApplicationInstalled(ByVal resources As PluginTools.ResourceManager) As Common.AssignedUnit.ReadyState
+    Friend Shared Function isApplicationInstalled(ByVal resources As PluginTools.ResourceManager) As PluginCommon.AssignedUnit.ReadyState
 
         Trace.WriteLine("DEBUT function PreInit.isApplicationInstalled")
         Trace.Indent()
@@ -229,7 +229,7 @@ Friend NotInheritable Class PreInit
 
                 Trace.TraceInformation("Retour : ShowDialogAndImmediateExit")
                 ' No registry key is open yet, so there is nothing to close on this path.
-                Return New Common.AssignedUnit.ReadyState(Common.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndImmediateExit, msgboxConstent)
+                Return New PluginCommon.AssignedUnit.ReadyState(PluginCommon.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndImmediateExit, msgboxConstent)
             End If
 
             ' Vérifie qu'une session Word a déjà été inialisée
@@ -252,7 +252,7 @@ Friend NotInheritable Class PreInit
                 If regKey_Data IsNot Nothing Then regKey_Data.Close()
 
                 Trace.TraceInformation("Retour : ShowDialogAndImmediateExit")
-                Return New Common.AssignedUnit.ReadyState(Common.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndImmediateExit, msgboxConstent)
+                Return New PluginCommon.AssignedUnit.ReadyState(PluginCommon.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndImmediateExit, msgboxConstent)
 
             End If
 
@@ -262,7 +262,7 @@ Friend NotInheritable Class PreInit
             If regKey_Data IsNot Nothing Then regKey_Data.Close()
 
             Trace.TraceInformation("Retour : Ok")
-            Return New Common.AssignedUnit.ReadyState(Common.AssignedUnit.ReadyState.EnuReadyState.Ok)
+            Return New PluginCommon.AssignedUnit.ReadyState(PluginCommon.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
         Catch ex As MDIRS.Exceptions.WindowsApplicationException
             Throw
