@@ -516,6 +516,40 @@ Friend NotInheritable Class PreTest
         End Try
     End Function
 
+    ''' <summary>
+    ''' Tells whether the document still holds the drawings of a shapes exercise (floating or inline).
+    ''' </summary>
+    Friend Shared Function isShapesOk(ByVal resources As Client.Plugin.Base.V1.ResourceManager, ByVal oDocument As App.Document) As ReadyState
+        Dim oMessageBoxContent As Client.Plugin.Base.V1.Forms.MessageBoxContent = Nothing
+        Trace.WriteLine("DEBUT function isShapesOk")
+        Trace.Indent()
+        Try
+            If oDocument.Shapes.Count + oDocument.InlineShapes.Count = 0 Then
+                oMessageBoxContent = New Client.Plugin.Base.V1.Forms.MessageBoxContent
+                With oMessageBoxContent
+                    .Message = resources.GetStringValue("General_Message_D")
+                    .Title = resources.GetStringValue("MessageBox_Title_Warning")
+                    .Buttons = MessageBoxButtons.OK
+                    .Icon = MessageBoxIcon.Exclamation
+                End With
+                Trace.TraceInformation("Retour : ShowDialogAndStartAgain")
+                Return New ReadyState(ReadyState.EnuReadyState.ShowDialogAndStartAgain, oMessageBoxContent)
+            End If
+            Trace.TraceInformation("Retour : Ok")
+            Return New ReadyState(ReadyState.EnuReadyState.Ok)
+        Catch oWindowsApplicationException As Common.Exceptions.WindowsApplicationException
+            Throw
+        Catch ex As Exception
+            Dim oNewWindowsApplicationException = New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la vérification des formes du document", ex)
+            oNewWindowsApplicationException.ErrorNumber = CInt(enuExceptionNumber.PreTest_isShapesOk_Error)
+            Trace.TraceError("Error : " & oNewWindowsApplicationException.ToString)
+            Throw oNewWindowsApplicationException
+        Finally
+            Trace.Unindent()
+            Trace.WriteLine("FIN function isShapesOk")
+        End Try
+    End Function
+
     '-----------------------------------------------------------------------------------
     'BUT : permet de vérifier l'existence du modèle
     'OPTIMISATION : -
