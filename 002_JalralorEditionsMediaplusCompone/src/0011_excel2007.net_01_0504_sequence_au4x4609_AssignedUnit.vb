@@ -415,7 +415,7 @@ Partial Friend Class AU4x4609
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On WarningEndManager, files in both folders are closed before the warning is
                 ' returned. If closing fails, that state is returned in place of the warning.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.WarningEndManager Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyStateClose As Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.TemplateFolder(Resources), Me.Resources)
                     If oReadyStateClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'Trace

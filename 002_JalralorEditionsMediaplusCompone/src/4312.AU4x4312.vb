@@ -102,7 +102,7 @@ Friend Class AU4x4312
             Dim ioResultVersion As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
 
             'Si ce n'est pas oui, on sort 
-            If ioResultVersion.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If ioResultVersion.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de la trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ioResultVersion
@@ -250,7 +250,7 @@ Friend Class AU4x4312
             ioResultState = My.Component.PreTest.CommonTasks(Resources)
 
             'Si ce n'est pas oui, on sort 
-            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de la trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioResultState
@@ -267,7 +267,7 @@ Friend Class AU4x4312
             ioResultState = My.Component.PreTest.IsInEditMode(Resources)
 
             'Si ce n'est pas oui, on sort 
-            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de la trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioResultState
@@ -281,7 +281,7 @@ Friend Class AU4x4312
             ioResultState = My.Component.PreTest.GetWorkBook(Resources, ioBook, IO.Path.GetFullPath(IO.Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
             'Si ce n'est pas oui, on sort 
-            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de la trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 ' ioBook is only guaranteed to be set once GetWorkBook has returned Yes.
@@ -296,7 +296,7 @@ Friend Class AU4x4312
             ioResultState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
 
             'Si ce n'est pas oui, on sort 
-            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de la trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioResultState
@@ -310,7 +310,7 @@ Friend Class AU4x4312
             ioResultState = My.Component.PreTest.IsWorkBookActive(Resources, ioBook)
 
             'Si ce n'est pas oui, on sort 
-            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de la trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioResultState
@@ -324,7 +324,7 @@ Friend Class AU4x4312
             ioResultState = My.Component.PreTest.IsSheetNumberOK(Resources, ioBook)
 
             'Si ce n'est pas oui, on sort 
-            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de la trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioResultState
@@ -338,7 +338,7 @@ Friend Class AU4x4312
             ioResultState = My.Component.PreTest.IsSheetsNameOK(Resources, ioBook, 0)
 
             'Si ce n'est pas oui, on sort 
-            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de la trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioResultState
@@ -352,7 +352,7 @@ Friend Class AU4x4312
             ioResultState = My.Component.PreTest.IsCommentOK(Resources, ioBook, 1, "N22")
 
             'Si ce n'est pas oui, on sort 
-            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If ioResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de la trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioResultState
@@ -411,7 +411,7 @@ Friend Class AU4x4312
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' Returning from inside the Try still runs the Finally block, but it skips the
                 ' final "Ok" trace.
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' The comparison is an exact string match against the absolute address
             ' "$A$1:$G$18". Any other text scores 0 with response B, including the same range
@@ -420,7 +420,7 @@ Friend Class AU4x4312
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Scoring is all or nothing: 100 only when both checks above pass, otherwise 0. No
@@ -449,7 +449,7 @@ Friend Class AU4x4312
         'Fin de la trace
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -472,16 +472,16 @@ Friend Class AU4x4312
             ioReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
             'Si ce n'est pas oui, on sort 
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a No from CommonTasks triggers closing all files in the exercise
                 ' folders. Any other non-Yes state is returned without closing anything.
-                If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.No Then
+                If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim ioReadyStateCloseAllFiles As Client.Plugin.Base.AssignedUnit.ReadyState
 
                     ioReadyStateCloseAllFiles = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
 
                     'Si ce n'est pas oui, on sort 
-                    If ioReadyStateCloseAllFiles.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+                    If ioReadyStateCloseAllFiles.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'Fin de la trace
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         ' If the closing fails, its own state is returned instead of the No
@@ -504,7 +504,7 @@ Friend Class AU4x4312
             ioReadyState = My.Component.PreTest.IsInEditMode(Resources)
 
             'Si ce n'est pas oui, on sort 
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 'Fin de la trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -522,7 +522,7 @@ Friend Class AU4x4312
             ioReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
 
             'Si ce n'est pas oui, on sort 
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 'Fin de la trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -538,7 +538,7 @@ Friend Class AU4x4312
             ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
 
             'Si ce n'est pas oui, on sort 
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de la trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState

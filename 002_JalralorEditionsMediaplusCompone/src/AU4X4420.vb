@@ -54,18 +54,18 @@ Friend Class AU4x4420
             ' The application is validated first. If it is not Ready, CommonTasks and
             ' SaveParamUser are skipped and the state is returned as is, which per the remarks
             ' above keeps Init from being called.
-            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreInit.IsValidApplication(MyBase.Resources)
-            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreInit.IsValidApplication(MyBase.Resources)
+            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return oReadyState
             End If
 
-            Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreInit.CommonTasks(MyBase.Resources.ApplicationProcessName)
+            Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreInit.CommonTasks(MyBase.Resources.ApplicationProcessName)
 
             ' Parameters are saved here, before Init changes application settings such as
             ' DisplayCommentIndicator. TestComplete hands this same object back to
             ' RestoreParamUser. If PreInit returned early or threw, the field stays Nothing.
-            pioUserParameters = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreInit.SaveParamUser(MyBase.Resources, Me.Paths.SourceFilePath)
+            pioUserParameters = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreInit.SaveParamUser(MyBase.Resources, Me.Paths.SourceFilePath)
 
         Catch oWAEx As Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException
             Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
@@ -117,20 +117,20 @@ Friend Class AU4x4420
 
             Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(oFoldersInfos)
 
-            oWorkBook = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.Workbooks.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFoldersInfos.DestinationFolder, MyBase.Resources.GetStringValue("File_DestinationName_1"))))
+            oWorkBook = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.Workbooks.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFoldersInfos.DestinationFolder, MyBase.Resources.GetStringValue("File_DestinationName_1"))))
             oWorkBook.Activate()
             ' DisplayCommentIndicator is an Excel Application setting, so this change applies
             ' to every open workbook, not only the exercise file.
-            Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.DisplayCommentIndicator = XlCommentDisplayMode.xlNoIndicator
+            Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.DisplayCommentIndicator = XlCommentDisplayMode.xlNoIndicator
 
             If (Not oWorkBook Is Nothing) Then
                 ' ActiveWindow is the window of the workbook activated just above.
-                Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
+                Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
             End If
 
             ' The third argument is the exercise folder, built from PersonalFolder plus
             ' JalralorExerciseFolder.
-            Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.Init.FinalTasks(MyBase.Resources, Me.Paths.SourceFilePath, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.PersonalFolder, MyBase.Resources.JalralorExerciseFolder)))
+            Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.Init.FinalTasks(MyBase.Resources, Me.Paths.SourceFilePath, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.PersonalFolder, MyBase.Resources.JalralorExerciseFolder)))
 
         Catch oWAEx As Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException
             Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Init")
@@ -170,8 +170,8 @@ Friend Class AU4x4420
         Try
             ' With no workbook open, ActiveWorkbook is Nothing, so Save is called only when
             ' Count > 0. It saves whichever workbook is active at that moment.
-            If Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.Workbooks.Count > 0 Then
-                Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.ActiveWorkbook.Save()
+            If Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.Workbooks.Count > 0 Then
+                Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWorkbook.Save()
             End If
         Catch oWAEx As Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException
             Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "InitComplete")
@@ -210,18 +210,18 @@ Friend Class AU4x4420
             ' Each check returns its state as soon as that state is not Ready, so the learner
             ' sees only the first problem found. No later check runs until that problem is
             ' resolved and PreTest is called again.
-            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.CommonTasks(MyBase.Resources)
-            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.CommonTasks(MyBase.Resources)
+            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Brings Excel forward before the edit-mode check and the other checks that
             ' follow.
-            Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Activate()
+            Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Activate()
 
-            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsInEditMode(MyBase.Resources)
-            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(MyBase.Resources)
+            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -229,48 +229,48 @@ Friend Class AU4x4420
             ' The checks after this one are handed oWorkBook, which starts as Nothing, so this
             ' call must stay ahead of them. The path must match the one Init opens:
             ' destination folder plus File_DestinationName_1, made absolute with GetFullPath.
-            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.GetWorkBook(MyBase.Resources, oWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(MyBase.Resources), MyBase.Resources.GetStringValue("File_DestinationName_1"))))
-            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.GetWorkBook(MyBase.Resources, oWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(MyBase.Resources), MyBase.Resources.GetStringValue("File_DestinationName_1"))))
+            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
-            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsWorkBookHide(MyBase.Resources, MyBase.Resources.GetStringValue("File_DestinationName_1"))
-            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookHide(MyBase.Resources, MyBase.Resources.GetStringValue("File_DestinationName_1"))
+            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
-            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsWorkBookActive(MyBase.Resources, oWorkBook)
-            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookActive(MyBase.Resources, oWorkBook)
+            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
-            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsSheetNumberOK(MyBase.Resources, oWorkBook)
-            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetNumberOK(MyBase.Resources, oWorkBook)
+            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' The sheet argument here is 0, while the comment and text box checks below pass
             ' 1. The values are passed through as they stand.
-            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsSheetsNameOK(MyBase.Resources, oWorkBook, 0)
-            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetsNameOK(MyBase.Resources, oWorkBook, 0)
+            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Checks the comment on sheet 1 at cell I9. Moving that comment in the exercise
             ' file means changing this address.
-            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsCommentOK(MyBase.Resources, oWorkBook, 1, "I9")
-            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsCommentOK(MyBase.Resources, oWorkBook, 1, "I9")
+            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
-            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsTextBoxOK(MyBase.Resources, oWorkBook, 1)
-            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsTextBoxOK(MyBase.Resources, oWorkBook, 1)
+            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -313,7 +313,7 @@ Friend Class AU4x4420
         ' This runs before DebutTrace and outside the Try, so an exception here is neither
         ' traced nor wrapped. If no workbook is active, oWorkBook is Nothing and the Sheets(1)
         ' call below throws inside the Try, where it is wrapped as AU4x4420_Test_Error.
-        oWorkBook = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.ActiveWorkbook
+        oWorkBook = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWorkbook
 
         Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.DebutTrace(Me.GetType().ToString(), "Test")
         Try
@@ -333,12 +333,12 @@ Friend Class AU4x4420
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_A")
                 Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf iCount > 1 Then
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_B")
                 Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                Return New Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 result.Score = 100
                 result.Message = MyBase.Resources.HtmlWellDone
@@ -360,7 +360,7 @@ Friend Class AU4x4420
         Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
         ' Unlike the other phases, the passing path returns Ready directly and never calls
         ' MyBase.Test().
-        Return New Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -383,13 +383,13 @@ Friend Class AU4x4420
             ' folders is closed before Stop is returned. If that closing is not Ready, its
             ' state is returned in place of Stop. Other non-Ready states are returned without
             ' closing anything.
-            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CommonTasks(MyBase.Resources)
-            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
-                If oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Stop Then
+            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CommonTasks(MyBase.Resources)
+            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' If the result is Stop we close all open files in Template or Exercices folder (ask for saving if is neccessary)
                     Dim oReadyState2 As Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = _
-                            Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(MyBase.Resources), Me.Paths.TemplateFolder(MyBase.Resources), MyBase.Resources)
-                    If Not oReadyState2.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                            Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(MyBase.Resources), Me.Paths.TemplateFolder(MyBase.Resources), MyBase.Resources)
+                    If Not oReadyState2.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return oReadyState2
                     End If
@@ -399,17 +399,17 @@ Friend Class AU4x4420
             End If
 
             ' On vérifie si le mode d'édition est actif
-            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsInEditMode(MyBase.Resources)
-            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(MyBase.Resources)
+            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If
             ' The return value of this call is not examined, so processing continues to
             ' CloseOtherFiles whatever it reports.
-            Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseWorkingFile(MyBase.Resources, 1)
+            Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseWorkingFile(MyBase.Resources, 1)
 
-            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseOtherFiles(MyBase.Resources)
-            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseOtherFiles(MyBase.Resources)
+            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -417,12 +417,12 @@ Friend Class AU4x4420
             ' RestoreParamUser runs only after the edit-mode check and CloseOtherFiles have
             ' both returned Ready. An early return leaves the user's settings unrestored until
             ' TestComplete is called again.
-            Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.RestoreParamUser(MyBase.Resources, Me.Paths.SourceFilePath, pioUserParameters)
+            Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.RestoreParamUser(MyBase.Resources, Me.Paths.SourceFilePath, pioUserParameters)
 
             ' This runs last, after settings are restored, and a non-Ready result is returned
             ' to the caller.
-            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(MyBase.Resources), Me.Paths.TemplateFolder(MyBase.Resources), MyBase.Resources)
-            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            oReadyState = Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(MyBase.Resources), Me.Paths.TemplateFolder(MyBase.Resources), MyBase.Resources)
+            If Not oReadyState.ReadyState = Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If

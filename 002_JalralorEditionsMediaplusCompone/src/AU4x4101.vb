@@ -50,7 +50,7 @@ Friend Class AU4x4101
             objReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' If the application is not valid, return before any common task runs or any user
             ' setting is saved.
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' FinTrace pairs with DebutTrace and is called on every exit path, including early
                 ' returns and exceptions.
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -160,7 +160,7 @@ Friend Class AU4x4101
             ' use objWorkBook, which is passed into GetWorkBook, so GetWorkBook must stay ahead of
             ' them.
             objReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
@@ -168,7 +168,7 @@ Friend Class AU4x4101
             My.Component.ApplicationManager.Activate()
 
             objReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
@@ -176,37 +176,37 @@ Friend Class AU4x4101
             ' This path must match the one Init opened: the same folder from Paths(Resources) and
             ' the same File_DestinationName_1. If it differs, the learner's workbook is not found.
             objReadyState = My.Component.PreTest.GetWorkBook(Resources, objWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
 
             objReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
 
             objReadyState = My.Component.PreTest.IsWorkBookActive(Resources, objWorkBook)
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
 
             objReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, objWorkBook)
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
 
             objReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, objWorkBook, 0)
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
 
             objReadyState = My.Component.PreTest.IsCheckBoxOK(Resources, objWorkBook, 1, 4)
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
@@ -277,7 +277,7 @@ Friend Class AU4x4101
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 ' Only one combination scores 100: boxes 1 and 4 checked, 2 and 3 unchecked.
                 ' Checking extra boxes or too few gives 0, the same score as an empty answer, but
@@ -286,7 +286,7 @@ Friend Class AU4x4101
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_B")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 Else
                     result.Score = 100
                     result.Message = Resources.HtmlWellDone
@@ -313,7 +313,7 @@ Friend Class AU4x4101
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -321,14 +321,14 @@ Friend Class AU4x4101
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             objReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only ReadyKO closes the exercise files before returning. If that close fails,
                 ' its own state replaces the KO. Other non-OK states return at once and leave the
                 ' files open.
-                If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyKO Then
+                If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim objReadyStateClose As Client.Plugin.Base.AssignedUnit.ReadyState
                     objReadyStateClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If objReadyStateClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+                    If objReadyStateClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return objReadyStateClose
                     End If
@@ -340,7 +340,7 @@ Friend Class AU4x4101
             ' This is the same edit-mode check as in PreTest, repeated right before any file is
             ' closed.
             objReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Impossible de fermer le fichier car il est en mode édition
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objReadyState
@@ -351,7 +351,7 @@ Friend Class AU4x4101
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             objReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objReadyState
             End If
@@ -361,7 +361,7 @@ Friend Class AU4x4101
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
 
             objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objReadyState
             End If

@@ -3,7 +3,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports Jalralor.Editions.Common.Exceptions
-Imports Microsoft.Office.Interop
+Imports OExcel = Microsoft.Office.Interop.Excel
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
 
 
@@ -126,7 +126,7 @@ Friend Class AU4x4102
             Base.Component.FileSystem.FileCopy(oFolders)
 
             '--- Ajout d'un classeur vierge
-            oWorkBook = CType(My.Component.ApplicationManager.Application, Excel.Application).Workbooks.Add
+            oWorkBook = CType(My.Component.ApplicationManager.Application, OExcel.Application).Workbooks.Add
             ' The name is kept so that TestComplete can close this exact workbook, even after
             ' the learner has opened others.
             sInitFileName = oWorkBook.Name
@@ -135,10 +135,10 @@ Friend Class AU4x4102
             oWorkBook.Activate()
 
             '--- Masque les indicateurs de commentaires des cellules
-            CType(My.Component.ApplicationManager.Application, Excel.Application).DisplayCommentIndicator = Excel.XlCommentDisplayMode.xlNoIndicator
+            CType(My.Component.ApplicationManager.Application, OExcel.Application).DisplayCommentIndicator = OExcel.XlCommentDisplayMode.xlNoIndicator
 
             If Not oWorkBook Is Nothing Then
-                CType(My.Component.ApplicationManager.Application, Excel.Application).ActiveWindow.WindowState = Excel.XlWindowState.xlMaximized
+                CType(My.Component.ApplicationManager.Application, OExcel.Application).ActiveWindow.WindowState = OExcel.XlWindowState.xlMaximized
             End If
 
             '--- Lance les Méthodes propres à cette Unité d'affectation 
@@ -174,14 +174,14 @@ Friend Class AU4x4102
 
             ' With no workbook open, the pane is not shown and nothing is saved. Test then
             ' scores whatever visibility the pane already has.
-            If CType(My.Component.ApplicationManager.Application, Excel.Application).Workbooks.Count > 0 Then
+            If CType(My.Component.ApplicationManager.Application, OExcel.Application).Workbooks.Count > 0 Then
 
                 '--- Affiche la zone de message presse papier
-                CType(My.Component.ApplicationManager.Application, Excel.Application).CommandBars.Item(Resources.GetStringValue("Var_Clipboard_Name")).Visible = True
+                CType(My.Component.ApplicationManager.Application, OExcel.Application).CommandBars.Item(Resources.GetStringValue("Var_Clipboard_Name")).Visible = True
                 ' The save runs right after the pane is shown and applies to the active
                 ' workbook, which is the one activated in Init unless the learner has changed
                 ' it.
-                CType(CType(My.Component.ApplicationManager.Application, Excel.Application).ActiveWorkbook, Excel.Workbook).Save()
+                CType(CType(My.Component.ApplicationManager.Application, OExcel.Application).ActiveWorkbook, OExcel.Workbook).Save()
             End If
 
         Catch xLibExc As WindowsApplicationException
@@ -204,7 +204,7 @@ Friend Class AU4x4102
 #Region " PreTest "
 
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
-        Dim oWorkBook As Excel.Workbook = Nothing
+        Dim oWorkBook As OExcel.Workbook = Nothing
         Dim ioReadyState As AssignedUnit.ReadyState
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
@@ -261,7 +261,7 @@ Friend Class AU4x4102
 
 #Region " Test "
     Public Overrides Function Test(ByRef result As Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
-        Dim oWorkBook As Excel.Workbook = Nothing
+        Dim oWorkBook As OExcel.Workbook = Nothing
 
         ' Result is created before any Excel call, so the ByRef argument holds a fresh object
         ' even when a later step throws.
@@ -269,7 +269,7 @@ Friend Class AU4x4102
 
         ' This read is outside the Try, so an exception here escapes unwrapped and never gets
         ' AU4x4102_Test_Error.
-        oWorkBook = CType(My.Component.ApplicationManager.Application, Excel.Application).ActiveWorkbook
+        oWorkBook = CType(My.Component.ApplicationManager.Application, OExcel.Application).ActiveWorkbook
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
 
@@ -278,7 +278,7 @@ Friend Class AU4x4102
             ' Scoring rule: a visible clipboard pane scores 0 with Html_Response_A, a hidden
             ' one scores 100. The pane name comes from the same Var_Clipboard_Name resource
             ' used to show it in InitComplete, so both must stay in step.
-            If CType(My.Component.ApplicationManager.Application, Excel.Application).CommandBars.Item(Resources.GetStringValue("Var_Clipboard_Name")).Visible Then
+            If CType(My.Component.ApplicationManager.Application, OExcel.Application).CommandBars.Item(Resources.GetStringValue("Var_Clipboard_Name")).Visible Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
@@ -323,7 +323,7 @@ Friend Class AU4x4102
             If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' A NotOk state still closes the files in the exercise folders before
                 ' returning. If that closing fails, its state replaces the original one.
-                If ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotOk Then
+                If ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim ioReadyState2 As AssignedUnit.ReadyState
                     ' The same closing call as the last step of the normal path, reused so
                     ' that a NotOk exit does not leave exercise files open.

@@ -417,7 +417,7 @@ Friend Class AU4x4103
             If objReadyState.ReadyState <> EnuReadyState.Ok Then
                 ' Only NextStep closes the files in the training folders before returning. Any
                 ' other state that is not Ok is returned with nothing closed.
-                If objReadyState.ReadyState = EnuReadyState.NextStep Then
+                If objReadyState.ReadyState = EnuReadyState.None Then
                     Dim objCloseReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If objCloseReadyState.ReadyState <> EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, cMsgProcedureName)

@@ -5,6 +5,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Friend Class AU4x4104
     Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.AssignedUnit.Manager
@@ -305,7 +306,7 @@ Friend Class AU4x4104
             If lState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' When the working file no longer exists, the files in the exercise folders
                 ' are still closed before the original state is returned.
-                If lState.ReadyState = ReadyState.EnuReadyState.ErrorFileNotExisting Then
+                If lState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim lReadystate As AssignedUnit.ReadyState
                     lReadystate = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     ' A failure of that close is returned in place of the original state.

@@ -79,7 +79,7 @@ Friend Class AU4x4105
             'test en vu de la pré - init, l'application Excel existe t-elle bien
             '===================================================================
             VioReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 ' An early return here leaves pioUserParameters unset, and TestComplete later
                 ' passes that field to RestoreParamUser.
@@ -231,7 +231,7 @@ Friend Class AU4x4105
             VioReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' The order of the checks sets which message the user sees when several conditions
             ' fail at once.
-            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return VioReadyState
             End If
@@ -241,42 +241,42 @@ Friend Class AU4x4105
 
             'test si on est en Mode édition
             VioReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return VioReadyState
             End If
 
             'On récupère l'objet Workbook dans l'application qui répond à certains critéres.
             VioReadyState = My.Component.PreTest.GetWorkBook(Resources, VobjWorkBook, Path.GetFullPath(Path.Combine(Paths(Resources), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return VioReadyState
             End If
 
             'test si caché ou visible
             VioReadyState = My.Component.PreTest.IsWorkBookHide(Resources, CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
-            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return VioReadyState
             End If
 
             'test si actif ou pas
             VioReadyState = My.Component.PreTest.IsWorkBookActive(Resources, VobjWorkBook)
-            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return VioReadyState
             End If
 
             'test nombre de sheet corret
             VioReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, VobjWorkBook)
-            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return VioReadyState
             End If
 
             'test si sheet pas renommés
             VioReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, VobjWorkBook, 0)
-            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return VioReadyState
             End If
@@ -294,21 +294,21 @@ Friend Class AU4x4105
             ' These are the same four cells that Test grades, so a cell added to Test should
             ' also be added here.
             VioReadyState = My.Component.PreTest.IsValidCell(Resources, VobjWorkBook, VobjArrayListeCells)
-            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return VioReadyState
             End If
 
             'Vérification que les commentaires soient présent et corrects
             VioReadyState = My.Component.PreTest.IsCommentOK(Resources, VobjWorkBook, 1, "D11")
-            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return VioReadyState
             End If
 
             ' Same cell as the call above; the two calls differ only in the number argument.
             VioReadyState = My.Component.PreTest.IsCommentOK(Resources, VobjWorkBook, 2, "D11")
-            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return VioReadyState
             End If
@@ -360,24 +360,24 @@ Friend Class AU4x4105
                 'Verifie que la cellule C3 de la première feuille contient le bon résultat
                 If Not Me.CheckC3Content(result, VobjWorkSheet) Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
 
                 'Verifie que la cellule A11 de la première feuille contient le bon résultat
                 If Not Me.CheckCellContent(result, VobjWorkSheet, "A11", .GetStringValue("Var_ValueA11"), CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")) Then
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
 
                 'Verifie que la cellule E4 de la première feuille contient le bon résultat
                 If Not Me.CheckCellContent(result, VobjWorkSheet, "E4", .GetStringValue("Var_ValueE4"), CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_E")) Then
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
 
                 'Verifie que la cellule B10 de la première feuille contient le bon résultat
                 If Not Me.CheckCellContent(result, VobjWorkSheet, "B10", .GetStringValue("Var_ValueB10"), CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_C")) Then
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
             End With
@@ -403,7 +403,7 @@ Friend Class AU4x4105
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -666,17 +666,17 @@ Friend Class AU4x4105
             VioReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' Any state other than ServerOk ends TestComplete here. Only ServerError also
             ' closes the files in the Jalralor folders first.
-            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'le testcomplete a pu avoir été appelé par Activation ou par Deactivation
 
-                If VioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerError Then
+                If VioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'c'est une deactivation
 
                     'on ferme tous les fichiers des dossiers Jalralor
                     Dim VioCloseState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     ' A failure while closing is returned in place of the original
                     ' ServerError.
-                    If VioCloseState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+                    If VioCloseState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return VioCloseState
                     End If
@@ -691,7 +691,7 @@ Friend Class AU4x4105
             'test si on est en Mode édition
             VioReadyState = My.Component.PreTest.IsInEditMode(Resources)
             ' Returning here leaves every file open and the user settings not yet restored.
-            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'pas en mode édition => erreur personnalisée dans la page html
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return VioReadyState
@@ -704,7 +704,7 @@ Friend Class AU4x4105
             VioReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' A failure here returns before RestoreParamUser, so the user's settings stay as
             ' the exercise left them.
-            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return VioReadyState
             End If
@@ -714,7 +714,7 @@ Friend Class AU4x4105
 
             'on ferme tous les fichiers des dossiers Jalralor
             VioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ServerOk Then
+            If VioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return VioReadyState
             End If

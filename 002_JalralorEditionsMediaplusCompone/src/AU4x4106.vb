@@ -1,4 +1,5 @@
 Imports Microsoft.Office.Interop.Excel
+Imports System.Windows.Forms
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
 Imports Jalralor.Editions.Mediaplus.Client.Plugin
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.AssignedUnit
@@ -75,7 +76,7 @@ Friend Class AU4x4106
             oReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Returning here skips SaveParamUser, so pioUserParameters stays Nothing for the
             ' RestoreParamUser call in TestComplete.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -210,7 +211,7 @@ Friend Class AU4x4106
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' Each check returns the first non-True state it meets, so the later checks do not run
             ' in that case.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -220,7 +221,7 @@ Friend Class AU4x4106
             My.Component.ApplicationManager.Activate()
 
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -228,30 +229,30 @@ Friend Class AU4x4106
             ' oWorkbook is Nothing before this call, and every later check takes it, so this call
             ' must stay ahead of them.
             oReadyState = My.Component.PreTest.GetWorkBook(Resources, oWorkbook, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             oReadyState = My.Component.PreTest.IsWorkBookActive(Resources, oWorkbook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkbook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkbook, 0)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -262,7 +263,7 @@ Friend Class AU4x4106
             oCellsList(0, 0) = 1
             oCellsList(0, 1) = "A13"
             oReadyState = My.Component.PreTest.IsValidCell(Resources, oWorkbook, oCellsList)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -270,20 +271,20 @@ Friend Class AU4x4106
             ' D11 is checked twice, with 1 and then 2. Both must return True before A13's formula
             ' is examined.
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkbook, 1, "D11")
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkbook, 2, "D11")
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             ' Runs last, so A13 has already passed IsValidCell before its formula result is
             ' inspected.
             oReadyState = IsCellsOK(Resources, oWorkbook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -383,7 +384,7 @@ Friend Class AU4x4106
             ' A wrong answer still returns ReadyState True. The failure travels only in
             ' result.Score = 0 and result.Message, which CheckA13Content has already filled.
             If Not CheckA13Content(result, oWorksheet) Then
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.True)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -406,7 +407,7 @@ Friend Class AU4x4106
         ' Reached only after a correct answer has set the score to 100.
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.True)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -421,15 +422,15 @@ Friend Class AU4x4106
 
             '<RND> Reprendre ici les vérifications du test complet propres à Word / Powerpoint / Access / Outlook / FrontPage
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only the False state means the application was closed, so the exercise files are
                 ' closed from disk only in that case. Any other non-True state is passed straight
                 ' back.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.False Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'L'application a été fermée, les fichiers propres à l'exercice ne sont donc plus en cours d'utilisation
                     Dim oreadystatePrecommon As AssignedUnit.ReadyState
                     oreadystatePrecommon = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If oreadystatePrecommon.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+                    If oreadystatePrecommon.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oreadystatePrecommon
                     End If
@@ -439,7 +440,7 @@ Friend Class AU4x4106
             End If
 
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -449,7 +450,7 @@ Friend Class AU4x4106
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -458,7 +459,7 @@ Friend Class AU4x4106
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
 
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -520,7 +521,7 @@ Friend Class AU4x4106
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "IsCellsOK", "Ok")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.True)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region

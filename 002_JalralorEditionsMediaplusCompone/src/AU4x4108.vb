@@ -68,7 +68,7 @@ Friend Class AU4x4108
             Dim pioReturn As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' On a non-Ready answer the phase returns at once and skips CommonTasks, the
             ' user-settings save and MyBase.PreInit.
-            If pioReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return pioReturn
             End If
@@ -243,7 +243,7 @@ Friend Class AU4x4108
             ' Each check returns the first non-Ready answer as it stands, and MyBase.PreTest runs
             ' only when all of them pass. The edit-mode check comes before any workbook access
             ' because Excel rejects automation calls while a cell is being edited.
-            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return piobjResponse
             End If
@@ -251,49 +251,49 @@ Friend Class AU4x4108
             My.Component.ApplicationManager.Activate()
             'Vérifie que l'application Excel n'est pas en mode édition
             piobjResponse = My.Component.PreTest.IsInEditMode(Resources)
-            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return piobjResponse
             End If
             'Activation du Classeur
             piobjResponse = My.Component.PreTest.GetWorkBook(Resources, pioWorkBook, Path.GetFullPath(Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return piobjResponse
             End If
 
             piobjResponse = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return piobjResponse
             End If
 
             piobjResponse = My.Component.PreTest.IsWorkBookActive(Resources, pioWorkBook)
-            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return piobjResponse
             End If
 
             piobjResponse = My.Component.PreTest.IsSheetNumberOK(Resources, pioWorkBook)
-            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return piobjResponse
             End If
 
             piobjResponse = My.Component.PreTest.IsSheetsNameOK(Resources, pioWorkBook, 0)
-            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return piobjResponse
             End If
 
             piobjResponse = My.Component.PreTest.IsCommentOK(Resources, pioWorkBook, 1, "D11")
-            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return piobjResponse
             End If
 
             piobjResponse = My.Component.PreTest.IsCommentOK(Resources, pioWorkBook, 2, "D11")
-            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If piobjResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return piobjResponse
             End If
@@ -353,7 +353,7 @@ Friend Class AU4x4108
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
 
                 If Not CheckA2State(result, pioWorkSheet1) Then
-                    piobjReadyState = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    piobjReadyState = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     ' The GoTo leaves the Try, so the Finally still runs. It skips the score-100
                     ' lines and returns Ready, so a wrong answer is reported as a completed test
                     ' with score 0, not as an error.
@@ -379,7 +379,7 @@ Friend Class AU4x4108
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
 eval:
         Return piobjReadyState
@@ -398,14 +398,14 @@ eval:
         Try
             Dim pioResponse As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
             pioResponse = My.Component.TestComplete.CommonTasks(Resources)
-            If pioResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only NotReady closes the files in the exercise and template folders before
                 ' returning. Any other non-Ready state returns with those files left as they are.
-                If pioResponse.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+                If pioResponse.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim pioResponseCloseFiles As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
                     pioResponseCloseFiles = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
 
-                    If pioResponseCloseFiles.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If pioResponseCloseFiles.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return pioResponseCloseFiles
                     End If
@@ -416,7 +416,7 @@ eval:
             End If
 
             pioResponse = My.Component.PreTest.IsInEditMode(Resources)
-            If pioResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return pioResponse
             End If
@@ -427,7 +427,7 @@ eval:
 
             'Fermer les autres fichiers EXCEL
             pioResponse = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If pioResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return pioResponse
             End If
@@ -437,7 +437,7 @@ eval:
 
             'On atteint la fin donc on ferme les fichiers EXCEL
             pioResponse = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-            If pioResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioResponse.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return pioResponse
             End If

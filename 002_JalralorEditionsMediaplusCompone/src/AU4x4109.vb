@@ -328,7 +328,7 @@ Friend Class AU4x4109
             If Not (TestCompleteReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Only a Failed state closes the files in the Jalralor folders before returning.
                 ' Any other non-Ok state returns with the files left open.
-                If TestCompleteReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Failed Then
+                If TestCompleteReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim closeAllFilesInJalralorFoldersReadyState As ReadyState
                     closeAllFilesInJalralorFoldersReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If Not (closeAllFilesInJalralorFoldersReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
@@ -412,7 +412,7 @@ Lwbcv:
                     TraceHelp.FinTrace(Me.GetType().ToString(), "GetWorkBook109", "ShowDialogAndStartAgain")
                     ' A missing workbook is reported to the learner as a warning, and the test
                     ' restarts instead of failing.
-                    Return New ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndRestartTest, oCurrentMessageBoxContent)
+                    Return New ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndStartAgain, oCurrentMessageBoxContent)
                 End If
             End With
         Catch ex As WindowsApplicationException

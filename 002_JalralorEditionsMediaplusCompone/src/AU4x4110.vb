@@ -127,7 +127,7 @@ Friend Class AU4x4110
         Try
             oDossierInfos = New FolderInfos
             oDossierInfos.SourceFolder = Me.Paths.SourceFilePath
-            oDossierInfos.DestinationFolder = Me.Paths.PersonalFolder(Me.Resources)
+            oDossierInfos.DestinationFolder = Me.Paths(Me.Resources)
 
             oFichier = New FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             oDossierInfos.FileInfosList.Add(oFichier)
@@ -254,7 +254,7 @@ Friend Class AU4x4110
             End If
 
             'recup de la référence d'objet du workbook de travail
-            quiReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, wb, Path.GetFullPath(Path.Combine(Me.Paths.PersonalFolder(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            quiReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, wb, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
 
             If Not quiReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
@@ -497,8 +497,8 @@ Friend Class AU4x4110
                 ' On Ko, every file in the personal and template folders is closed before
                 ' returning. If that close fails, its state is returned instead. Any other non-Ok
                 ' state is returned unchanged without closing anything.
-                If quiReadyState.ReadyState = ReadyState.EnuReadyState.Ko Then
-                    quiReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.PersonalFolder(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+                If quiReadyState.ReadyState = ReadyState.EnuReadyState.None Then
+                    quiReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If Not quiReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
@@ -540,7 +540,7 @@ Friend Class AU4x4110
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, pioUserParameters)
 
             'fermeture de tous les classeurs office ouverts dans Mes Documents
-            quiReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.PersonalFolder(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+            quiReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
             If Not quiReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")

@@ -82,7 +82,7 @@ Friend Class AU4x4111
 
             Dim osrTemp As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
 
-            If osrTemp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+            If osrTemp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return osrTemp
@@ -220,7 +220,7 @@ Friend Class AU4x4111
             oRreadyState = My.Component.PreTest.CommonTasks(Me.Resources)
 
 
-            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRreadyState
             End If
@@ -230,7 +230,7 @@ Friend Class AU4x4111
 
             oRreadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
 
-            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRreadyState
             End If
@@ -239,7 +239,7 @@ Friend Class AU4x4111
             oRreadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oWbkFileWork, Path.GetFullPath( _
                            Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
 
-            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRreadyState
             End If
@@ -247,21 +247,21 @@ Friend Class AU4x4111
 
             oRreadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
 
-            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRreadyState
             End If
 
             oRreadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, oWbkFileWork)
 
-            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRreadyState
             End If
 
             oRreadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, oWbkFileWork)
 
-            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRreadyState
             End If
@@ -269,7 +269,7 @@ Friend Class AU4x4111
 
             oRreadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, oWbkFileWork)
 
-            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRreadyState
             End If
@@ -284,7 +284,7 @@ Friend Class AU4x4111
 
             oRreadyState = My.Component.PreTest.IsValidCell(Me.Resources, oWbkFileWork, ovalidCells)
 
-            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRreadyState
             End If
@@ -294,7 +294,7 @@ Friend Class AU4x4111
             oRreadyState = My.Component.PreTest.IsCommentOK(Me.Resources, oWbkFileWork, 1, "D11")
 
 
-            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRreadyState
             End If
@@ -303,7 +303,7 @@ Friend Class AU4x4111
             oRreadyState = My.Component.PreTest.IsCommentOK(Me.Resources, oWbkFileWork, 2, "D11")
 
 
-            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+            If oRreadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRreadyState
             End If
@@ -362,7 +362,7 @@ Friend Class AU4x4111
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", Resources.GetStringValue("Html_Response_A"))
                 ' Pret means grading has finished, not that the answer is right. The score carries
                 ' the verdict.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Pret)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             ElseIf oRangeResult.HasFormula.Equals(False) Then
 
@@ -370,21 +370,21 @@ Friend Class AU4x4111
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", Resources.GetStringValue("Html_Response_B"))
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Pret)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             ElseIf oCommun.isErrorFormula(oRangeResult, Me.Resources) Then
 
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", Resources.GetStringValue("Html_Response_C"))
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Pret)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             ElseIf Not ResultB11OK(oWsSheet, oRangeResult) Then
 
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", Resources.GetStringValue("Html_Response_D"))
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Pret)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
 
                 'l'exercice ne doit pas etre realisée avec l'outil AutoSomme
@@ -393,7 +393,7 @@ Friend Class AU4x4111
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_E")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", Resources.GetStringValue("Html_Response_E"))
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Pret)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
 
             Else
@@ -420,7 +420,7 @@ Friend Class AU4x4111
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Pret)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -431,14 +431,14 @@ Friend Class AU4x4111
         Try
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' A Fin state still closes the files in the Jalralor folders before returning. If
                 ' that closing fails, its state is returned in place of Fin.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Fin Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     Dim oReadyStateEnd As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If oReadyStateEnd.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+                    If oReadyStateEnd.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyStateEnd
                     End If
@@ -453,7 +453,7 @@ Friend Class AU4x4111
             ' Checked before any file is closed, so nothing is closed while the learner is still
             ' editing a cell.
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -464,7 +464,7 @@ Friend Class AU4x4111
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -474,7 +474,7 @@ Friend Class AU4x4111
 
             '5.6. Fermeture de fichiers "de secours" --------------------------------
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Pret Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

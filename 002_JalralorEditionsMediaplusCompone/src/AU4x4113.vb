@@ -401,7 +401,7 @@ Friend Class AU4x4113
             ' Jalralor folders.
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Le check d'une version antérieur renvoi un cancel
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.Cancel Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     ' When the common tasks cancel, the Jalralor folders are still closed. If that
                     ' close is not Ok, its state is returned instead of the Cancel.
                     Dim check As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)

@@ -350,7 +350,7 @@ Partial Friend Class AU4x4114
 
             Dim objRState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If objRState.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                If objRState.ReadyState = ReadyState.EnuReadyState.Dirty Then
+                If objRState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim objCloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If objCloseState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")

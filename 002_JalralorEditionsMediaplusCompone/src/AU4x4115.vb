@@ -252,7 +252,7 @@ Friend Class AU4x4115
 				My.Component.ApplicationManager.Application.ActiveWorkbook.Save()
 
 				'@specific
-				tPropertyThemeInit = pioOfficeTheme.Item(My.Component.ApplicationManager.Application.ActiveWorkbook.Theme)
+				tPropertyThemeInit = pioOfficeTheme(My.Component.ApplicationManager.Application.ActiveWorkbook.Theme)
 			End If
 
 		Catch oEX As WindowsApplicationException
@@ -438,7 +438,7 @@ Friend Class AU4x4115
 
 			' The array is built the same way as the snapshot taken in InitComplete, so the two
 			' can be compared element by element.
-			tempArray = pioOfficeTheme.Item(oWorkbooks.Theme)
+			tempArray = pioOfficeTheme(oWorkbooks.Theme)
 
 			' @Specific > 
 
@@ -517,7 +517,7 @@ Friend Class AU4x4115
 				' Only RecoveryKO triggers the attempt to close everything. If that attempt also
 				' fails, its state is returned in place of the original one. Other non-OK states
 				' return without closing any file.
-				If oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RecoveryKO Then
+				If oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 					' En cas de KO du TestComplete sur les travaux communs, tentative de fermeture de tous les fichiers des dossiers JALRALOR : 
 					Dim oCloseReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 					oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)

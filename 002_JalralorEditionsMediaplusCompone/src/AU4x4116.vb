@@ -58,7 +58,7 @@ Friend Class AU4x4116
             Dim loRet As Client.Plugin.Base.AssignedUnit.ReadyState
 
             loRet = My.Component.PreInit.IsValidApplication(Resources)
-            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' FinTrace is called on every exit path, including early returns and catches,
                 ' so that each DebutTrace has a matching end entry.
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -173,7 +173,7 @@ Friend Class AU4x4116
             ' Each check returns its state at the first failure, so later checks do not run.
             ' The order sets which problem the learner is told about first.
             loRet = My.Component.PreTest.CommonTasks(Resources)
-            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loRet
             End If
@@ -182,57 +182,57 @@ Friend Class AU4x4116
 
 
             loRet = My.Component.PreTest.IsInEditMode(Resources)
-            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loRet
             End If
 
             ' The checks after this one use loWorkBook.
             loRet = My.Component.PreTest.GetWorkBook(Resources, loWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loRet
             End If
 
             loRet = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loRet
             End If
 
             loRet = My.Component.PreTest.IsWorkBookActive(Resources, loWorkBook)
-            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loRet
             End If
 
             loRet = My.Component.PreTest.IsSheetNumberOK(Resources, loWorkBook)
-            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loRet
             End If
 
             loRet = My.Component.PreTest.IsSheetsNameOK(Resources, loWorkBook, 0)
-            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loRet
             End If
 
             ' The same cell D11 is checked on sheets 1 and 2.
             loRet = My.Component.PreTest.IsCommentOK(Resources, loWorkBook, 1, "D11")
-            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loRet
             End If
 
             loRet = My.Component.PreTest.IsCommentOK(Resources, loWorkBook, 2, "D11")
-            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loRet
             End If
 
             loRet = My.Component.PreTest.isMedianTheme(Resources, loWorkBook.Theme)
-            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loRet
             End If
@@ -277,7 +277,7 @@ Friend Class AU4x4116
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -288,7 +288,7 @@ Friend Class AU4x4116
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 ' Or evaluates both sides, which is harmless here because reading Font
                 ' properties has no side effects.
@@ -296,7 +296,7 @@ Friend Class AU4x4116
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -304,7 +304,7 @@ Friend Class AU4x4116
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -327,7 +327,7 @@ Friend Class AU4x4116
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -337,14 +337,14 @@ Friend Class AU4x4116
             Dim loRet As Client.Plugin.Base.AssignedUnit.ReadyState
 
             loRet = My.Component.TestComplete.CommonTasks(Resources)
-            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only eNotReady triggers closing the files in the working folders. If that
                 ' close fails, its state replaces the original one. Any other non-ready state
                 ' is returned with no cleanup.
-                If loRet.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eNotReady Then
+                If loRet.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim loRes As Client.Plugin.Base.AssignedUnit.ReadyState
                     loRes = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If loRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+                    If loRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return loRes
                     End If
@@ -354,7 +354,7 @@ Friend Class AU4x4116
             End If
 
             loRet = My.Component.PreTest.IsInEditMode(Resources)
-            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return loRet
             End If
@@ -364,7 +364,7 @@ Friend Class AU4x4116
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             loRet = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return loRet
             End If
@@ -376,7 +376,7 @@ Friend Class AU4x4116
 
 
             loRet = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If loRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return loRet
             End If

@@ -51,7 +51,7 @@ Friend Class AU4x4117
             PreInit = My.Component.PreInit.IsValidApplication(Resources)
             ' Stopping here returns the non-ready state without running the common tasks,
             ' without saving user parameters and without calling the base PreInit.
-            If PreInit.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If PreInit.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Exit Function
             End If
@@ -183,7 +183,7 @@ Friend Class AU4x4117
             ' Each check returns its own non-ready state at the first failure. Later checks
             ' run only on a ready session, and the base PreTest is reached only when all of
             ' them pass.
-            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
@@ -193,7 +193,7 @@ Friend Class AU4x4117
             My.Component.ApplicationManager.Activate()
 
             PreTest = My.Component.PreTest.IsInEditMode(Resources)
-            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
@@ -203,21 +203,21 @@ Friend Class AU4x4117
 
             ' GetWorkBook fills oWorkBook through its argument, and the checks below read that
             ' workbook, so this step must stay ahead of them.
-            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
 
             'Verification que le classeur ne soit pas masqué
             PreTest = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
 
             PreTest = My.Component.PreTest.IsWorkBookActive(Resources, oWorkBook)
 
-            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
@@ -225,7 +225,7 @@ Friend Class AU4x4117
             'Vérification que le classeurs contient bien 1 feuille
             PreTest = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkBook)
 
-            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
@@ -233,24 +233,24 @@ Friend Class AU4x4117
             'Verification que la feuille appelée porte bien le nom correspondant au nom attendu
             PreTest = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkBook, 0)
 
-            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
 
             'Vérification de la présence de commentaire
             PreTest = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 1, "D11")
-            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
             PreTest = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 2, "D11")
-            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
             PreTest = My.Component.PreTest.isMedianTheme(Resources, (oWorkBook.Theme))
-            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If PreTest.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
@@ -307,11 +307,11 @@ Friend Class AU4x4117
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
-                Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady)
+                Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérification de la police des cellules A1:Z100
-            If Not CheckFontSize(result, oSheet, "A1:Z100", "Html_Response_C") Then Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady)
+            If Not CheckFontSize(result, oSheet, "A1:Z100", "Html_Response_C") Then Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             'A2() : Sélectionnez la plage A1:Z100'
             If IsDBNull(oRange.Font.Name) Or oRange.Font.Name.ToString = Resources.GetStringValue("Var_Font") Then
@@ -322,20 +322,20 @@ Friend Class AU4x4117
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady)
+                Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérification de la police des cellules A2:A100
-            If Not CheckFontSize(result, oSheet, "A2:A100", "Html_Response_E") Then Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady)
+            If Not CheckFontSize(result, oSheet, "A2:A100", "Html_Response_E") Then Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             'Vérification de la police des cellules B1:Z1
-            If Not CheckFontSize(result, oSheet, "B1:Z1", "Html_Response_D") Then Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady)
+            If Not CheckFontSize(result, oSheet, "B1:Z1", "Html_Response_D") Then Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             'Vérification de la police des cellules A1:B1
-            If Not CheckFontSize(result, oSheet, "A1:B1", "Html_Response_F") Then Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady)
+            If Not CheckFontSize(result, oSheet, "A1:B1", "Html_Response_F") Then Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             'Vérification de la police des cellules A1:A2
-            If Not CheckFontSize(result, oSheet, "A1:A2", "Html_Response_F") Then Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady)
+            If Not CheckFontSize(result, oSheet, "A1:A2", "Html_Response_F") Then Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             If IsDBNull(oRange.Font.Size) Or oRange.Font.Size.ToString = Resources.GetStringValue("Var_Size") Then
                 ' This is the same pattern as the font name test on A1, applied to the size.
@@ -343,7 +343,7 @@ Friend Class AU4x4117
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_G")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_G")
-                Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady)
+                Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Si on arrive ici, alors l'exercice est juste
@@ -366,7 +366,7 @@ Friend Class AU4x4117
             oRange = Nothing
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady)
+        Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -377,16 +377,16 @@ Friend Class AU4x4117
             'On deffectue toutes les taches de TestComplete communes a tous les AU
             TestComplete = My.Component.TestComplete.CommonTasks(Resources)
 
-            If TestComplete.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If TestComplete.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' On a fatal state, the files in the Jalralor folders are closed first. If
                 ' that closing fails, its own state is returned instead of the common-tasks
                 ' state.
-                If TestComplete.ReadyState = Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuFatal Then
+                If TestComplete.ReadyState = Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'On ferme les fichiers ouverts dans les ePrima
                     Dim ReadyState As Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
                     ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If ReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+                    If ReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 
                         Return ReadyState
@@ -401,7 +401,7 @@ Friend Class AU4x4117
 
             'TestComplete spécifique du composant
             TestComplete = My.Component.PreTest.IsInEditMode(Resources)
-            If TestComplete.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If TestComplete.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Exit Function
             End If
@@ -414,7 +414,7 @@ Friend Class AU4x4117
             TestComplete = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' Stopping here skips RestoreParamUser, so the settings saved in PreInit are not
             ' put back on this path.
-            If TestComplete.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If TestComplete.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Exit Function
             End If
@@ -424,7 +424,7 @@ Friend Class AU4x4117
 
             'On ferme les activités jalralor ouvertes
             TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If TestComplete.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.enuReady Then
+            If TestComplete.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Exit Function
             End If

@@ -39,7 +39,7 @@ Friend Class AU4x4118
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
         Try
             Dim loReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return loReadyState
             End If
@@ -150,7 +150,7 @@ Friend Class AU4x4118
             ' Each check returns the first non-Ready state unchanged, so the later checks never
             ' run after an earlier one has rejected the state.
             loReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loReadyState
             End If
@@ -158,7 +158,7 @@ Friend Class AU4x4118
             My.Component.ApplicationManager.Activate()
             '---3.
             loReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loReadyState
             End If
@@ -166,49 +166,49 @@ Friend Class AU4x4118
             loReadyState = My.Component.PreTest.GetWorkBook(Resources, lowkBook, System.IO.Path.GetFullPath((System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1")))))
             ' lowkBook goes into GetWorkBook as Nothing, and steps 6 to 16 all use the workbook
             ' left there, so this step must stay ahead of them.
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loReadyState
             End If
             '---5.
             loReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loReadyState
             End If
             '---6.
             loReadyState = My.Component.PreTest.IsWorkBookActive(Resources, lowkBook)
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loReadyState
             End If
             '---7.
             loReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, lowkBook)
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loReadyState
             End If
             '---8.
             loReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, lowkBook, 0)
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loReadyState
             End If
             '---10.
             loReadyState = My.Component.PreTest.IsCommentOK(Resources, lowkBook, 1, "D11")
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loReadyState
             End If
             '---11.
             loReadyState = My.Component.PreTest.IsCommentOK(Resources, lowkBook, 2, "D11")
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loReadyState
             End If
             '---16.
             loReadyState = My.Component.PreTest.isMedianTheme(Resources, lowkBook.Theme)
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loReadyState
             End If
@@ -256,7 +256,7 @@ Friend Class AU4x4118
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' For a multi-cell range Excel reports HorizontalAlignment as Null when the cells
             ' differ, and it arrives here as DBNull. This test must come before CInt, which would
@@ -268,7 +268,7 @@ Friend Class AU4x4118
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 ' -4108 is XlHAlign.xlCenter. CInt is only reached once the DBNull case has been
                 ' handled above, and any other uniform alignment, left or right included, scores
@@ -277,7 +277,7 @@ Friend Class AU4x4118
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             End If
             '----4.On vérifie si l'alignement par défaut est toujours en place
@@ -289,7 +289,7 @@ Friend Class AU4x4118
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             '----5.
             result.Score = 100
@@ -310,7 +310,7 @@ Friend Class AU4x4118
             lort = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -318,14 +318,14 @@ Friend Class AU4x4118
         Try
             '---1.
             Dim loReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On ExitAssignmentToCloseAllFiles the files are closed, but the original state is
                 ' still returned when that succeeds. Steps 2 to 6 do not run on this path, so
                 ' RestoreParamUser is skipped.
-                If loReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ExitAssignmentToCloseAllFiles Then
+                If loReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' --- Fermeture de tout les fichiers JALRALOR
                     Dim loReadyStateC As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If loReadyStateC.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If loReadyStateC.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return loReadyStateC
                     End If
@@ -337,7 +337,7 @@ Friend Class AU4x4118
 
             '---2.
             loReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return loReadyState
             End If
@@ -347,7 +347,7 @@ Friend Class AU4x4118
 
             '---4.
             loReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return loReadyState
             End If
@@ -361,7 +361,7 @@ Friend Class AU4x4118
 
             ' This runs after RestoreParamUser, so the user's settings are already back even when
             ' this last sweep returns a non-Ready state.
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return loReadyState
             End If

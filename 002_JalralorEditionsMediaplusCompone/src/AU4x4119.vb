@@ -483,7 +483,7 @@ Friend Class AU4x4119 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
                 ' On AskAgain a second close of the Jalralor folders is tried. If that close
                 ' returns Ok, the original AskAgain state is still returned, so the caller
                 ' asks again.
-                If loReadyState.ReadyState = ReadyState.EnuReadyState.AskAgain Then 'Pas de classeur "Travail" fermé. On retente pour le classeur "Travail"
+                If loReadyState.ReadyState = ReadyState.EnuReadyState.None Then 'Pas de classeur "Travail" fermé. On retente pour le classeur "Travail"
                     Dim loCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
                     If (loCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")

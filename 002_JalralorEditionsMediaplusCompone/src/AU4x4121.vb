@@ -70,7 +70,7 @@ Friend Class AU4x4121
 
         Try
             Dim ioReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "PreInit")
                 Return ioReadyState
             End If
@@ -78,7 +78,7 @@ Friend Class AU4x4121
             My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName)
 
             ioReadyState = My.Component.ApplicationManager.IsPrinterExist(Resources)
-            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "PreInit")
                 Return ioReadyState
             End If
@@ -219,7 +219,7 @@ Friend Class AU4x4121
 
         Try
             ioReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -227,43 +227,43 @@ Friend Class AU4x4121
             My.Component.ApplicationManager.Activate()
 
             ioReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.ApplicationManager.IsPrinterExist(Resources)
-            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.GetWorkBook(Resources, iowbkBase, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.IsWorkBookActive(Resources, iowbkBase)
-            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, iowbkBase)
-            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, iowbkBase, 0)
-            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -271,13 +271,13 @@ Friend Class AU4x4121
             ' Cell D11 is checked twice, with 1 and then 2 as the third argument. Both checks
             ' must be Ready before Test runs.
             ioReadyState = My.Component.PreTest.IsCommentOK(Resources, iowbkBase, 1, "D11")
-            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.IsCommentOK(Resources, iowbkBase, 2, "D11")
-            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -331,7 +331,7 @@ Friend Class AU4x4121
                 ' The "Html_Response_A" trace label marks a failed attempt, while "Ok" at the
                 ' end of the method marks a pass.
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -357,7 +357,7 @@ Friend Class AU4x4121
 
         AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "Test", "Ok")
 
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -374,10 +374,10 @@ Friend Class AU4x4121
 
         Try
             ioReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
-                If (ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Quit) Then
+            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
+                If (ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None) Then
                     Dim ioCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If ioCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If ioCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "TestComplete")
                         Return ioCloseReadyState
                     End If
@@ -389,7 +389,7 @@ Friend Class AU4x4121
             End If
 
             ioReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "TestComplete")
                 Return ioReadyState
             End If
@@ -399,7 +399,7 @@ Friend Class AU4x4121
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             ioReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "TestComplete")
                 Return ioReadyState
             End If
@@ -409,7 +409,7 @@ Friend Class AU4x4121
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
 
             ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(MyClass.GetType().ToString, "TestComplete")
                 Return ioReadyState
             End If

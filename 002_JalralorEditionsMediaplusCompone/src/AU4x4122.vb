@@ -68,7 +68,7 @@ Class AU4x4122
             PreInit = My.Component.PreInit.IsValidApplication(Resources)
             ' Exit Function hands back the failing ReadyState held in PreInit. MyBase.PreInit runs
             ' only when every check returned Ready.
-            If PreInit.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreInit.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Exit Function
             End If
@@ -76,7 +76,7 @@ Class AU4x4122
             My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName)
 
             PreInit = My.Component.ApplicationManager.IsPrinterExist(Resources)
-            If PreInit.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreInit.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Exit Function
             End If
@@ -197,7 +197,7 @@ Class AU4x4122
         Try
             ' S’assurer que l’application soit dans le bon mode
             PreTest = My.Component.PreTest.CommonTasks(Resources)
-            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
@@ -206,38 +206,38 @@ Class AU4x4122
             ' that follow it.
             My.Component.ApplicationManager.Activate()
             PreTest = My.Component.PreTest.IsInEditMode(Resources)
-            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
 
             ' GetWorkBook must run first, because every check after it receives objWorkbook.
             PreTest = My.Component.PreTest.GetWorkBook(Resources, objWorkbook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
 
             PreTest = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
 
             PreTest = My.Component.PreTest.IsWorkBookActive(Resources, objWorkbook)
-            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
 
             PreTest = My.Component.PreTest.IsSheetNumberOK(Resources, objWorkbook)
-            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
 
             PreTest = My.Component.PreTest.IsSheetsNameOK(Resources, objWorkbook, 0)
-            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
@@ -245,12 +245,12 @@ Class AU4x4122
             ' The comment in cell D11 is checked on sheet 1 and on sheet 2. Both must pass for
             ' PreTest to be Ready.
             PreTest = My.Component.PreTest.IsCommentOK(Resources, objWorkbook, 1, "D11")
-            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
             PreTest = My.Component.PreTest.IsCommentOK(Resources, objWorkbook, 2, "D11")
-            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
@@ -296,7 +296,7 @@ Class AU4x4122
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' A wrong answer is still a normal scored result, so the phase reports Ready with
                 ' score 0 rather than an error state.
-                Return New C.AssignedUnit.ReadyState(C.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New C.AssignedUnit.ReadyState(C.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 result.Score = 100
                 result.Message = Resources.HtmlWellDone
@@ -315,7 +315,7 @@ Class AU4x4122
             objCommun = Nothing
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New C.AssignedUnit.ReadyState(C.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New C.AssignedUnit.ReadyState(C.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -331,13 +331,13 @@ Class AU4x4122
             ' the saved user settings are not restored. On a record-source error the exercise
             ' folders are still closed. A failure there is returned in place of the common-check
             ' state.
-            If TestComplete.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If TestComplete.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Teste si record source n'est pas bien lancé
-                If TestComplete.ReadyState = C.AssignedUnit.ReadyState.EnuReadyState.Ready_WithRecordSourceError Then
+                If TestComplete.ReadyState = C.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Exécute la fermeture des fichiers JALRALOR 
                     Dim objReadyState As C.AssignedUnit.ReadyState
                     objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If objReadyState.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If objReadyState.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return objReadyState
                     End If
@@ -349,7 +349,7 @@ Class AU4x4122
             End If
 
             TestComplete = My.Component.PreTest.IsInEditMode(Resources)
-            If TestComplete.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If TestComplete.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Exit Function
             End If
@@ -358,7 +358,7 @@ Class AU4x4122
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             TestComplete = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If TestComplete.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If TestComplete.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Exit Function
             End If
@@ -368,7 +368,7 @@ Class AU4x4122
 
             ' Exécute la fermeture des fichiers JALRALOR 
             TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If TestComplete.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If TestComplete.ReadyState <> C.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Exit Function
             End If

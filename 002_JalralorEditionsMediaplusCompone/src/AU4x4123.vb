@@ -68,7 +68,7 @@ Friend Class AU4x4123
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' A non-Ready state returns before any setting is saved, and MyBase.PreInit is not
             ' called.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then _
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then _
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit") : Return oReadyState
 
 
@@ -193,7 +193,7 @@ Friend Class AU4x4123
         Try
 
             oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then _
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then _
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
 
             My.Component.ApplicationManager.Activate()
@@ -202,11 +202,11 @@ Friend Class AU4x4123
             ' Excel refuses automation calls while a cell is being edited, so this runs after
             ' Activate and before the hidden-workbook check.
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then _
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then _
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
 
             oReadyState = My.Component.PreTest.IsWorkBookHide(Resources, "")
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then _
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then _
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
 
         Catch exApp As Common.Exceptions.WindowsApplicationException
@@ -256,7 +256,7 @@ Friend Class AU4x4123
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Sauvefarde du classeur
@@ -265,7 +265,7 @@ Friend Class AU4x4123
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' This reaches here only when the active workbook has no Path, so a correct name
@@ -275,7 +275,7 @@ Friend Class AU4x4123
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             result.Score = 100
             result.Message = Me.Resources.HtmlWellDone
@@ -296,7 +296,7 @@ Friend Class AU4x4123
             oWbk2 = Nothing
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -306,13 +306,13 @@ Friend Class AU4x4123
             Dim oReadyState As AssignedUnit.ReadyState
 
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only NotReady gets this attempt to close the files. If the close succeeds,
                 ' oReadyState now holds Ready and is returned below, without restoring the
                 ' user settings or calling MyBase.TestComplete.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oReadyState
                     End If
                 End If
@@ -323,20 +323,20 @@ Friend Class AU4x4123
             ' Edit mode is checked again because the files below are closed through the
             ' application.
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then _
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then _
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oReadyState
 
             My.Component.TestComplete.CloseNewFiles()
 
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then _
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then _
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oReadyState
 
             ' Restauration de la configuration utilisateur
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, Me.pioUserParameters)
 
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then _
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then _
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oReadyState
 
         Catch exApp As Common.Exceptions.WindowsApplicationException

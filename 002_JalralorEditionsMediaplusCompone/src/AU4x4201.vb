@@ -325,7 +325,7 @@ Friend Class AU4x4201
                 ' folders before returning. If that close itself fails, its state is returned
                 ' instead of the KO. Other non-Ok states return at once without closing
                 ' anything.
-                If loReadyState.ReadyState = MplusB.AssignedUnit.ReadyState.EnuReadyState.KO Then
+                If loReadyState.ReadyState = MplusB.AssignedUnit.ReadyState.EnuReadyState.None Then
                     loReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If loReadyState.ReadyState <> MplusB.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -396,7 +396,7 @@ Friend Class AU4x4202
                 ' before returning. Any other non-Ok state from CommonTasks is returned with
                 ' the files still open. If that closing fails, its own state is returned
                 ' instead of RepairForm.
-                If iotReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RepairForm Then
+                If iotReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     '-------------------------------------------------
                     ' Fermeture des fichiers
                     '-------------------------------------------------

@@ -71,7 +71,7 @@ Friend Class AU4x4203
             loReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Any state other than Ready ends the phase at once. The FinTrace call before each
             ' return keeps every DebutTrace matched.
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return loReadyState
             End If
@@ -224,7 +224,7 @@ Friend Class AU4x4203
         Try
             'Taches communes
             loRs = My.Component.PreTest.CommonTasks(Resources)
-            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loRs
             End If
@@ -235,7 +235,7 @@ Friend Class AU4x4203
 
             'Verification que l'utilisateur a activé le mode Edition
             loRs = My.Component.PreTest.IsInEditMode(Resources)
-            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loRs
             End If
@@ -243,25 +243,25 @@ Friend Class AU4x4203
             loRs = My.Component.PreTest.GetWorkBook(Resources, loWorkbook, IO.Path.GetFullPath(IO.Path.Combine(Paths.Item(Resources), CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
             ' The folder and file name must match the copy made in Init, or the workbook cannot be
             ' found.
-            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loRs
             End If
             'Verification que le fichier de production n'est pas masqué
             loRs = My.Component.PreTest.IsWorkBookHide(Resources, CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
-            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loRs
             End If
             'Verification que le classeur est actif
             loRs = My.Component.PreTest.IsWorkBookActive(Resources, loWorkbook)
-            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loRs
             End If
             'On vérifie que le classeur n'est pas propriétaire de moin de 3 feuilles 
             loRs = My.Component.PreTest.IsSheetNumberOK(Resources, loWorkbook)
-            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loRs
             End If
@@ -269,7 +269,7 @@ Friend Class AU4x4203
             loRs = My.Component.PreTest.IsSheetsNameOK(Resources, loWorkbook, 0)
             ' The sheet checks must pass before the comment checks below, which index sheets 1 to
             ' 4.
-            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loRs
             End If
@@ -289,7 +289,7 @@ Friend Class AU4x4203
             loRs7 = My.Component.PreTest.IsCommentOK(Resources, loWorkbook, 1, "D45")
             ' And joins all eight states, so the warning and restart happen only when every one of
             ' the eight checks fails. One passing check is enough to go on.
-            If loRs1.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready And loRs3.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready And loRs2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready And loRs6.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready And loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready And loRs4.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready And loRs5.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready And loRs7.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loRs1.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok And loRs3.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok And loRs2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok And loRs6.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok And loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok And loRs4.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok And loRs5.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok And loRs7.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Dim MessageContent As New MessageBoxContent
                 With MessageContent
@@ -307,17 +307,17 @@ Friend Class AU4x4203
             ' Sheets 2, 3 and 4 each need their own D11 comment, checked one at a time. The first
             ' failure is returned as is.
             loRs = My.Component.PreTest.IsCommentOK(Resources, loWorkbook, 2, "D11")
-            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loRs
             End If
             loRs = My.Component.PreTest.IsCommentOK(Resources, loWorkbook, 3, "D11")
-            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loRs
             End If
             loRs = My.Component.PreTest.IsCommentOK(Resources, loWorkbook, 4, "D11")
-            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loRs
             End If
@@ -365,7 +365,7 @@ Friend Class AU4x4203
                 result.Score = 0
                 result.Message = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' The same 500-row search range must cover wherever the column Z comments can move to.
             oRng3 = oSheet.Range("Z1:Z500")
@@ -375,7 +375,7 @@ Friend Class AU4x4203
                 result.Score = 0
                 result.Message = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Checked before noDeletedAllCells, so a comment pushed into row 5 is reported as
             ' Html_Response_D even if other targets also stayed in place.
@@ -383,7 +383,7 @@ Friend Class AU4x4203
                 result.Score = 0
                 result.Message = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_D")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_D")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Runs after offsetCells. At least one comment has moved by now, so this catches a
             ' partial answer where some of the five target comments did not shift.
@@ -391,7 +391,7 @@ Friend Class AU4x4203
                 result.Score = 0
                 result.Message = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' The defined name must survive the learner's edits, and its reference text must
             ' contain the Var_Ref resource string.
@@ -399,14 +399,14 @@ Friend Class AU4x4203
                 result.Score = 0
                 result.Message = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             'Toutes les cellules ont ete supprimees 
             If Not onlyDeletedCells(oSheet) Then
                 result.Score = 0
                 result.Message = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_E")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_E")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Scoring is all or nothing: 100 only when every earlier check passes, otherwise 0
             ' with the message of the first failed check.
@@ -428,7 +428,7 @@ Friend Class AU4x4203
             oRng = Nothing
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region
@@ -445,15 +445,15 @@ Friend Class AU4x4203
         Try
             'Tâches communes
             loRs = My.Component.TestComplete.CommonTasks(Resources)
-            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' ButDoSomethings still closes the exercise folder files. The CommonTasks state is
                 ' then returned, unless the closing step itself failed.
-                If loRs.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ButDoSomethings Then
+                If loRs.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim loReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
                     ' Same folders as the final cleanup below, so both exits leave the exercise
                     ' files closed.
                     loReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return loReadyState
                     End If
@@ -465,7 +465,7 @@ Friend Class AU4x4203
             'Tâches spécifiques à la classe
             'Verification que l'utilisateur a activé le mode Edition
             loRs = My.Component.PreTest.IsInEditMode(Resources)
-            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return loRs
             End If
@@ -475,7 +475,7 @@ Friend Class AU4x4203
 
             'Ferme les autres fichiers qui ne sont pas soumis à l'exercice
             loRs = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return loRs
             End If
@@ -486,7 +486,7 @@ Friend Class AU4x4203
             ' Runs after RestoreParamUser, so this final close is the last step before the base
             ' class call.
             loRs = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return loRs
             End If
 

@@ -496,7 +496,7 @@ Friend Class AU4x4204
                 ' On KoSecondary the files in the exercise and template folders are still closed
                 ' before returning. If that closing fails, its own state is returned in place of
                 ' KoSecondary.
-                If iReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.KoSecondary Then
+                If iReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim iReadyStateClose As AssignedUnit.ReadyState
                     iReadyStateClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
 

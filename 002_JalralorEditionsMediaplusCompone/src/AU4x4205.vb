@@ -433,7 +433,7 @@ Friend Class AU4x4205
 				' On Warning, the files in the working and template folders are closed before
 				' the warning is returned. If that close fails, its own state is returned
 				' instead of the warning.
-				If objJalralorAssignedUnitReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Warning Then
+				If objJalralorAssignedUnitReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 					Dim objCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
 					If objCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 						Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")

@@ -130,7 +130,7 @@ Friend Class AU4x4206
             ' is named by File_DestinationName_1, which PreTest uses again to find it.
             oFoldersInfos = New Client.Plugin.Base.Component.FolderInfos
             oFoldersInfos.SourceFolder = Paths.SourceFilePath
-            oFoldersInfos.DestinationFolder = Paths.DataFilePath(Me.Resources)
+            oFoldersInfos.DestinationFolder = Paths(Me.Resources)
 
             'Paramétre commun pour toutes les AU
             oFileInfos = New Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
@@ -269,7 +269,7 @@ Friend Class AU4x4206
             End If
 
             'On vérifie la présence du classeur
-            oReturn = My.Component.PreTest.GetWorkBook(Me.Resources, oWB, IO.Path.GetFullPath(IO.Path.Combine(Paths.DataFilePath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            oReturn = My.Component.PreTest.GetWorkBook(Me.Resources, oWB, IO.Path.GetFullPath(IO.Path.Combine(Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If oReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
@@ -494,8 +494,8 @@ Friend Class AU4x4206
             If oReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'On ferme tous les fichiers situés dans les dossiers de l'exercice et dans tous les dossiers
                 'L'Appel se fait avant la désactvation de appel PreTest
-                If oReturn.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Error Then
-                    Dim oReturnClose As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DataFilePath(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
+                If oReturn.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+                    Dim oReturnClose As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If oReturnClose.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return oReturnClose
@@ -534,7 +534,7 @@ Friend Class AU4x4206
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, pioUserParameters)
 
             'On ferme tous les fichiers situés dans les dossiers de l'exercice et dans tous les dossiers
-            oReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DataFilePath(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
+            oReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
             If oReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then : Return oReturn : End If
 
         Catch oExcept As Common.Exceptions.WindowsApplicationException

@@ -80,7 +80,7 @@ Friend Class AU4x4207
 
             Dim mRetour As ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Returning here skips the common tasks and the saving of user parameters.
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 
@@ -235,7 +235,7 @@ Friend Class AU4x4207
             ' Each gate returns the first non-Ready result unchanged and skips the later
             ' checks. The order therefore decides which message the learner sees.
             mRetour = My.Component.PreTest.CommonTasks(Me.Resources)
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -248,7 +248,7 @@ Friend Class AU4x4207
             ApplicationManager.Activate()
 
             mRetour = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -258,7 +258,7 @@ Friend Class AU4x4207
 
             ' The checks below use doc as set by this call.
             mRetour = My.Component.PreTest.GetWorkBook(Me.Resources, doc, Path.GetFullPath(Path.Combine(Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -267,7 +267,7 @@ Friend Class AU4x4207
             End If
 
             mRetour = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -278,7 +278,7 @@ Friend Class AU4x4207
             ' Test later grades ActiveWorkbook, so this gate is what ensures the graded
             ' workbook is the exercise copy.
             mRetour = My.Component.PreTest.IsWorkBookActive(Me.Resources, doc)
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -287,7 +287,7 @@ Friend Class AU4x4207
             End If
 
             mRetour = My.Component.PreTest.IsSheetNumberOK(Me.Resources, doc)
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -298,7 +298,7 @@ Friend Class AU4x4207
             ' The index passed here is 0, while the comment checks use 1 to 4. Keep each value
             ' as it stands when reordering calls.
             mRetour = My.Component.PreTest.IsSheetsNameOK(Me.Resources, doc, 0)
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -310,7 +310,7 @@ Friend Class AU4x4207
             Dim plage(,) As Object = {{1, "A5"}}
 
             mRetour = My.Component.PreTest.IsValidCell(Me.Resources, doc, plage)
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -320,7 +320,7 @@ Friend Class AU4x4207
 
             ' Vérification du commentaire
             mRetour = My.Component.PreTest.IsCommentOK(Me.Resources, doc, 1, "E12")
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -329,7 +329,7 @@ Friend Class AU4x4207
             End If
 
             mRetour = My.Component.PreTest.IsCommentOK(Me.Resources, doc, 1, "L11")
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -338,7 +338,7 @@ Friend Class AU4x4207
             End If
 
             mRetour = My.Component.PreTest.IsCommentOK(Me.Resources, doc, 2, "D11")
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -347,7 +347,7 @@ Friend Class AU4x4207
             End If
 
             mRetour = My.Component.PreTest.IsCommentOK(Me.Resources, doc, 3, "D11")
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -356,7 +356,7 @@ Friend Class AU4x4207
             End If
 
             mRetour = My.Component.PreTest.IsCommentOK(Me.Resources, doc, 4, "D11")
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
@@ -422,7 +422,7 @@ Friend Class AU4x4207
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' on verfi que la plage A5:A10 est bien fusionnée en A5:A10
@@ -434,7 +434,7 @@ Friend Class AU4x4207
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' On vérifie que la cellule A5 contient bien l'intitulé du TP
@@ -445,13 +445,13 @@ Friend Class AU4x4207
                     result.Score = 0
                     result.Message = Me.Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                    Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
                 End If
             Else
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -484,7 +484,7 @@ Friend Class AU4x4207
         ' Reached only when all three checks pass and the score is 100.
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -497,13 +497,13 @@ Friend Class AU4x4207
 
             ' Bloc Commun
             Dim mRetour As ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Success from the common block still ends the phase early. Before ending, the
                 ' files in the working and template folders are closed. If closing fails, that
                 ' result is returned instead of Success.
-                If mRetour.ReadyState = ReadyState.EnuReadyState.Success Then
+                If mRetour.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim mRetourClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If mRetourClose.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If mRetourClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return mRetourClose
                     End If
@@ -513,7 +513,7 @@ Friend Class AU4x4207
             End If
 
             mRetour = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return mRetour
             End If
@@ -523,7 +523,7 @@ Friend Class AU4x4207
 
             ' Fermeture de tous les classeurs restant
             mRetour = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return mRetour
             End If
@@ -532,7 +532,7 @@ Friend Class AU4x4207
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Paths.SourceFilePath, pioUserParameters)
 
             mRetour = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
-            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If mRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return mRetour
             End If

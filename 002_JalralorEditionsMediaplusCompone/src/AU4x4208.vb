@@ -438,7 +438,7 @@ Friend Class AU4x4208
             If Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' For ExerciseNotComplete the files in the folders are still closed. A failure
                 ' while closing them is returned in place of the original result.
-                If Result.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ExerciseNotComplete Then
+                If Result.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim Result2 As AssignedUnit.ReadyState
                     Result2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If Result2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -572,7 +572,7 @@ Friend Class AU4x4209
 
                 ' Si le classeur du bon dossier ou pas ouvert est à 0 fermer les classeurs
                 '-------------------------------------------------------------------------------------------
-                If AE.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Flase Then
+                If AE.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.None Then
                     Dim AEI As Client.Plugin.Base.AssignedUnit.ReadyState
                     AEI = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
 

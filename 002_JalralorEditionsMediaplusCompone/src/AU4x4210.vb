@@ -1,6 +1,7 @@
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp
 Imports System.IO
 Imports System.Reflection
 Imports ExcelInterop = Microsoft.Office.Interop.Excel
@@ -368,7 +369,7 @@ Friend Class AU4x4210
             If oResult.ReadyState <> [Base].AssignedUnit.ReadyState.enuReadyState.OK Then
                 ' Files in the exercise folders are closed only for NOK. Other non-OK states
                 ' return with those files left open.
-                If oResult.ReadyState = [Base].AssignedUnit.ReadyState.enuReadyState.NOK Then
+                If oResult.ReadyState = [Base].AssignedUnit.ReadyState.enuReadyState.None Then
                     Dim oResultClose As [Base].AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If oResultClose.ReadyState <> [Base].AssignedUnit.ReadyState.enuReadyState.OK Then
                         FinTrace(Me.GetType.ToString, "TestComplete")

@@ -122,7 +122,7 @@ Friend Class AU4x4211
             'comment: Instanciation objects
             oFoldersInfos = New Base.Component.FolderInfos
             oFoldersInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFoldersInfos.DestinationFolder = Me.Paths.DestinationFolder(Me.Resources)
+            oFoldersInfos.DestinationFolder = Me.Paths(Me.Resources)
             oItemToCopy = New Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             oFoldersInfos.FileInfosList.Add(oItemToCopy)
             ' The copy must exist before it is opened below. PreTest rebuilds the same
@@ -236,7 +236,7 @@ Friend Class AU4x4211
 
             ' Vérifie si le document cible a le focus
             oRetourData = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, _
-                                                        Path.GetFullPath(Path.Combine(Paths.DestinationFolder(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+                                                        Path.GetFullPath(Path.Combine(Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             ' The checks after this one use oWorkBook as set by GetWorkBook, so this call must
             ' stay ahead of them.
             If oRetourData.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -467,10 +467,10 @@ Friend Class AU4x4211
                 ' Only a Nok result triggers cleanup of the exercise folders before returning.
                 ' If that cleanup itself fails, its state is returned in place of err. Other
                 ' non-Ok states return with no cleanup.
-                If err.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Nok Then
+                If err.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim err_Ancestor As Base.AssignedUnit.ReadyState
 
-                    err_Ancestor = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.paths.DestinationFolder(Me.Resources), Me.paths.TemplateFolder(Me.resources), Me.Resources)
+                    err_Ancestor = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.paths(Me.Resources), Me.paths.TemplateFolder(Me.resources), Me.Resources)
                     If err_Ancestor.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, osMethodeName)
                         Return err_Ancestor
@@ -504,7 +504,7 @@ Friend Class AU4x4211
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, Me.pioUserParameters)
 
             ' Nettoyage du repertoire TemplateFolder
-            err = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.paths.DestinationFolder(Me.Resources), Me.paths.TemplateFolder(Me.resources), Me.Resources)
+            err = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.paths(Me.Resources), Me.paths.TemplateFolder(Me.resources), Me.Resources)
             ' User settings are restored before the folders are cleaned, so a failed cleanup
             ' still leaves them restored.
             If err.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

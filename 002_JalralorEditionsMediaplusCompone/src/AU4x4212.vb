@@ -374,7 +374,7 @@ Friend Class AU4x4212
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ErrorContinue Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
 
                     If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

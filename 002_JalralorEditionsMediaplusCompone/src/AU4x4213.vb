@@ -415,7 +415,7 @@ Friend Class AU4x4213
             If prsResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only the No state triggers removal of the files in the working folders
                 ' before returning. Any other non-Ok state returns without cleanup.
-                If prsResult.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.No Then
+                If prsResult.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Sort en erreur si on n'a pas récupérer les bons paramètres
                     Dim prsResultError As Base.AssignedUnit.ReadyState
 

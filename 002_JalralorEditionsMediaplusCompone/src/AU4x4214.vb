@@ -110,7 +110,7 @@ Friend Class AU4x4214
         Try
             oFolderInfos = New FolderInfos()
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.LocalFolderExercise(resources)
+            oFolderInfos.DestinationFolder = Paths(resources)
 
 
             oFileInfos = New FileInfos(resources.GetStringValue("File_SourceName_1"), resources.GetStringValue("File_DestinationName_1"))
@@ -200,7 +200,7 @@ Friend Class AU4x4214
 
             ' Each check returns the first non-Ok state it meets, so the later checks run only
             ' once the workbook has been found.
-            oReadyState = My.Component.PreTest.GetWorkBook(resources, obookCurrent, IO.Path.GetFullPath(IO.Path.Combine(Paths.LocalFolderExercise(resources), resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetWorkBook(resources, obookCurrent, IO.Path.GetFullPath(IO.Path.Combine(Paths(resources), resources.GetStringValue("File_DestinationName_1"))))
 
             If oReadyState.ReadyState <> AB.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -316,10 +316,10 @@ Friend Class AU4x4214
 
                 ' Only a Fin state closes the files in the exercise and template folders before
                 ' returning. Any other non-Ok state is returned with those files left open.
-                If oReadyState.ReadyState = AB.ReadyState.EnuReadyState.Fin Then
+                If oReadyState.ReadyState = AB.ReadyState.EnuReadyState.None Then
                     Dim Operation As AB.ReadyState
 
-                    Operation = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.LocalFolderExercise(resources), Paths.TemplateFolder(resources), resources)
+                    Operation = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(resources), Paths.TemplateFolder(resources), resources)
                     If (Operation.ReadyState) <> AB.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return Operation
@@ -353,7 +353,7 @@ Friend Class AU4x4214
             ' step in this method returns a non-Ok state.
             My.Component.TestComplete.RestoreParamUser(resources, Paths.SourceFilePath, pioUserParameters)
 
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.LocalFolderExercise(resources), Paths.TemplateFolder(resources), resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(resources), Paths.TemplateFolder(resources), resources)
             If (oReadyState.ReadyState) <> AB.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState

@@ -336,7 +336,7 @@ Friend Class AU4x4215
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' En cas d'erreur on quitte sans fermé le classeur (le template
                 ' étant fortmater on peut invalider une unité simplement en l'enregistrant)
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ignore Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' On ferme tout les classeurs dans le dossier de personalfolder et templatefolder
                     ' ATTENTION A NE PAS FERMER LE DOSSIER CONTENANT LE FICHIER EN LECTURE SEULE qui est fermé par le template
                     oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)

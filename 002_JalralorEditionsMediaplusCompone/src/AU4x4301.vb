@@ -42,7 +42,7 @@ Friend Class AU4x4301
         Try
             Dim oReady As Client.Plugin.Base.AssignedUnit.ReadyState = _
                     My.Component.PreInit.IsValidApplication(Resources)
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' No Finally closes the trace, so every early Return ends it itself.
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReady
@@ -184,7 +184,7 @@ Friend Class AU4x4301
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Try
             oReady = My.Component.PreTest.CommonTasks(Resources)
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReady
             End If
@@ -194,33 +194,33 @@ Friend Class AU4x4301
             ' Excel rejects automation calls while a cell is being edited, so this must pass
             ' before any workbook or cell is read.
             oReady = My.Component.PreTest.IsInEditMode(Resources)
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReady
             End If
 
             ' Fills oBook through its ByRef argument; every check after this one needs it.
             oReady = My.Component.PreTest.GetWorkBook(Resources, oBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReady
             End If
 
             oReady = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReady
             End If
 
             oReady = My.Component.PreTest.IsWorkBookActive(Resources, oBook)
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReady
             End If
 
             'Verifie que le Document comporte bien toutes les feuilles attendues
             oReady = My.Component.PreTest.IsSheetNumberOK(Resources, oBook)
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReady
             End If
@@ -228,7 +228,7 @@ Friend Class AU4x4301
             'Verifie qu'aucune des feuilles attendues n'a été renommée 
             'par défaut une seul feuille devrait exister
             oReady = My.Component.PreTest.IsSheetsNameOK(Resources, oBook, 0)
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReady
             End If
@@ -242,14 +242,14 @@ Friend Class AU4x4301
             VarValues(0, 1) = "B1"
 
             oReady = My.Component.PreTest.IsValidCell(Resources, oBook, VarValues)
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReady
             End If
 
             'Verifie que l'Instruction est bien présente
             oReady = My.Component.PreTest.IsCommentOK(Resources, oBook, 1, "N22")
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReady
             End If
@@ -309,7 +309,7 @@ Friend Class AU4x4301
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' An empty cell, or a value that Excel does not return as a date, fails here
@@ -318,7 +318,7 @@ Friend Class AU4x4301
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' FormulaR1C1 reports functions by their English names, not the localized names
@@ -328,7 +328,7 @@ Friend Class AU4x4301
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -352,7 +352,7 @@ Friend Class AU4x4301
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -366,13 +366,13 @@ Friend Class AU4x4301
             'Effectue les taches standard de la methode TestComplete
             Dim oReady As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only the Disabled state still closes the exercise files before returning;
                 ' other non-Enabled states return with files left open. If closing fails, its
                 ' state is returned instead of the original one.
-                If oReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Disabled Then
+                If oReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyClose As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If oReadyClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled Then
+                    If oReadyClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyClose
                     End If
@@ -387,7 +387,7 @@ Friend Class AU4x4301
             oReady = My.Component.PreTest.IsInEditMode(Resources)
             ' The edit-mode check above must pass before the working file is closed, since
             ' closing goes through Excel automation.
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReady
             End If
@@ -398,7 +398,7 @@ Friend Class AU4x4301
             'Ferme tous les autres documents thematique ouverts
             oReady = My.Component.TestComplete.CloseOtherFiles(Resources)
 
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReady
             End If
@@ -408,7 +408,7 @@ Friend Class AU4x4301
 
             'effectue les taches standard
             oReady = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Enabled Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReady
             End If

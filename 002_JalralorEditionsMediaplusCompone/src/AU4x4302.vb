@@ -80,7 +80,7 @@ Friend Class AU4x4302
             rsTask = My.Component.PreInit.IsValidApplication(MyBase.Resources)
             ' Any state other than ReadyOK, such as an unsupported Excel version, is returned
             ' as is and the rest of PreInit is skipped.
-            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return rsTask
@@ -211,7 +211,7 @@ Friend Class AU4x4302
         Try
             'CommonTasks
             rsTask = My.Component.PreTest.CommonTasks(Resources)
-            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 ' Each check stops PreTest at its first non-OK state and returns that state
@@ -226,7 +226,7 @@ Friend Class AU4x4302
             rsTask = My.Component.PreTest.IsInEditMode(Resources)
             ' Edit mode is checked before the workbook checks that follow, all of which read
             ' the workbook through the object model.
-            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTask
@@ -234,7 +234,7 @@ Friend Class AU4x4302
 
             ' Check if the workbook is the one expected
             rsTask = My.Component.PreTest.GetWorkBook(Resources, oWorkbook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTask
@@ -242,7 +242,7 @@ Friend Class AU4x4302
 
             'check if the workbook is invisible
             rsTask = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTask
@@ -250,7 +250,7 @@ Friend Class AU4x4302
 
             'Check if the workbook is activated
             rsTask = My.Component.PreTest.IsWorkBookActive(Resources, oWorkbook)
-            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTask
@@ -258,7 +258,7 @@ Friend Class AU4x4302
 
             'Check SheetsNumber
             rsTask = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkbook)
-            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTask
@@ -266,7 +266,7 @@ Friend Class AU4x4302
 
             'Check SheetsName
             rsTask = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkbook, 0)
-            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTask
@@ -274,7 +274,7 @@ Friend Class AU4x4302
 
             'Check Comment
             rsTask = My.Component.PreTest.IsCommentOK(Resources, oWorkbook, 1, "N22")
-            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTask
@@ -331,7 +331,7 @@ Friend Class AU4x4302
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'On vérifie si il y a IF dans la formule
@@ -343,7 +343,7 @@ Friend Class AU4x4302
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             Dim sFormula As String = ReplaceFormula(oRange)
@@ -360,7 +360,7 @@ Friend Class AU4x4302
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If FormuleOK(sFormula, sTab) = False Then
@@ -368,7 +368,7 @@ Friend Class AU4x4302
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Check error into the Formula
@@ -379,7 +379,7 @@ Friend Class AU4x4302
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' A score of 100 is reached only when every check above passed. All other outcomes
@@ -407,7 +407,7 @@ Friend Class AU4x4302
         End Try
         'Trace
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -421,12 +421,12 @@ Friend Class AU4x4302
         Try
             'Common
             rsTask = My.Component.TestComplete.CommonTasks(Resources)
-            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
-                If rsTask.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyKO Then
+            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If rsTask.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Only a ReadyKO from the common tasks closes the files in the Jalralor
                     ' folders first. Other non-OK states return without closing anything.
                     Dim rsClose As Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If rsClose.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+                    If rsClose.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'Trace
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return rsClose
@@ -441,7 +441,7 @@ Friend Class AU4x4302
             rsTask = My.Component.PreTest.IsInEditMode(Resources)
             ' Nothing is closed while a cell is still being edited; the non-OK state is
             ' returned instead.
-            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return rsTask
@@ -454,7 +454,7 @@ Friend Class AU4x4302
             rsTask = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' A non-OK state here returns before RestoreParamUser, so the learner's options
             ' are not restored on this path.
-            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return rsTask
@@ -465,7 +465,7 @@ Friend Class AU4x4302
 
             'Close all new files into the JalralorFolder
             rsTask = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If rsTask.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return rsTask

@@ -71,7 +71,7 @@ Friend Class AU4x4303
             ' Returning here skips SaveParamUser and the base PreInit, so the class goes no
             ' further until a later PreInit succeeds.
             Dim oState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return oState
             End If
@@ -218,7 +218,7 @@ Friend Class AU4x4303
 
             'Vérifie si l'environement Excel est OK pour continuer le test
             oState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oState
             End If
@@ -227,41 +227,41 @@ Friend Class AU4x4303
 
             'Vérifie si l'environement Office est OK pour continuer le test
             oState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oState
             End If
 
             ' The later checks use oWorkBook as set by this call.
             oState = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths(Me.Resources), CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).getStringValue("File_DestinationName_1"))))
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oState
             End If
 
             'Vérifie que plusieurs fichiers sont chargés avec le même nom
             oState = My.Component.PreTest.IsWorkBookHide(Me.Resources, CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).getStringValue("File_DestinationName_1"))
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oState
             End If
 
             ' Vérification si le classeur est bien actif 
             oState = My.Component.PreTest.IsWorkBookActive(Me.Resources, oWorkBook)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oState
             End If
 
             'Vérification si le nombre de feuilles est correct 
             oState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, oWorkBook)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oState
             End If
 
             oState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, oWorkBook, 0)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oState
             End If
@@ -271,14 +271,14 @@ Friend Class AU4x4303
             arrArray(0, 0) = 1
             arrArray(0, 1) = "B4:B18"
             oState = My.Component.PreTest.IsValidCell(Me.Resources, oWorkBook, arrArray)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oState
             End If
 
             'Vérification des commentaires de cellule
             oState = My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 1, "N22")
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oState
             End If
@@ -334,7 +334,7 @@ Friend Class AU4x4303
                 result.Score = 0
                 result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).getStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Every cell is known to have a value at this point, so ContentCellSTA can convert
@@ -343,7 +343,7 @@ Friend Class AU4x4303
                 result.Score = 0
                 result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).getStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Reached only when no cell is empty and none already contains the matricule, so a
@@ -352,7 +352,7 @@ Friend Class AU4x4303
                 result.Score = 0
                 result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).getStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Scoring is all or nothing. Any failed check above returns 0 with its own
@@ -375,7 +375,7 @@ Friend Class AU4x4303
             oRange = Nothing
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -388,13 +388,13 @@ Friend Class AU4x4303
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString(), "TestComplete")
         Try
             Dim oState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a NotReady state closes the files in the exercise and template folders
                 ' before returning. Other non-Ready states return untouched. If the close
                 ' itself fails, its state is returned in place of the original one.
-                If oState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+                If oState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oStateClose As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If oStateClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If oStateClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return oStateClose
                     End If
@@ -405,7 +405,7 @@ Friend Class AU4x4303
 
             'Vérifie si l'environement Excel est OK pour continuer le travail de restoration
             oState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oState
             End If
@@ -415,7 +415,7 @@ Friend Class AU4x4303
             My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 
             oState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oState
             End If
@@ -425,7 +425,7 @@ Friend Class AU4x4303
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, pioUserParameters)
 
             oState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oState
             End If

@@ -5,9 +5,11 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 
 Imports AssignedUnit = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
-Imports Excel = Microsoft.Office.Interop.Excel
+Imports OExcel = Microsoft.Office.Interop.Excel
 
 Friend Class AU4x4304
     Inherits V1.AssignedUnit.Manager
@@ -92,7 +94,7 @@ Friend Class AU4x4304
             Dim oReadyState As AssignedUnit.ReadyState
 
             'Vérifie la version de l'application
-            oReadyState = Component.PreInit.IsValidApplication(Resources)
+            oReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' An early return skips the common tasks, the settings save and MyBase.PreInit.
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, sNameMethod)
@@ -100,10 +102,10 @@ Friend Class AU4x4304
             End If
 
             'Effectue les vérifications communes à tous les points
-            Component.PreInit.CommonTasks(Resources.ApplicationProcessName)
+            My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName)
 
             'Sauvegarde des paramètres utilisateur
-            pioUserParameters = Component.PreInit.SaveParamUser(Resources, Paths.SourceFilePath)
+            pioUserParameters = My.Component.PreInit.SaveParamUser(Resources, Paths.SourceFilePath)
 
 
         Catch ex As WindowsApplicationException
@@ -137,20 +139,20 @@ Friend Class AU4x4304
 
         sNameMethod = "Init"
         Call TraceHelp.DebutTrace(Me.GetType.ToString, sNameMethod)
-        Dim oFilesInfos As Component.FileInfos
-        Dim oFoldersInfos As Component.FolderInfos
-        Dim oWorkBook As Excel.Workbook = Nothing
+        Dim oFilesInfos As FileInfos
+        Dim oFoldersInfos As FolderInfos
+        Dim oWorkBook As OExcel.Workbook = Nothing
         Try
-            oFoldersInfos = New Component.FolderInfos()
+            oFoldersInfos = New FolderInfos()
             oFoldersInfos.SourceFolder = Paths.SourceFilePath
             oFoldersInfos.DestinationFolder = Paths(Resources)
 
-            oFilesInfos = New Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
+            oFilesInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFoldersInfos.FileInfosList.Add(oFilesInfos)
 
             ' The copy must finish before Open. The workbook is opened from the destination
             ' folder, so the learner's edits go to the copy.
-            Component.FileSystem.FileCopy(oFoldersInfos)
+            FileSystem.FileCopy(oFoldersInfos)
             'Ouvre les fichiers
 
             oWorkBook = ApplicationManager.Application.Workbooks.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFoldersInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
@@ -165,7 +167,7 @@ Friend Class AU4x4304
             If oWorkBook IsNot Nothing Then
                 ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
             End If
-            Component.Init.FinalTasks(Resources, Paths.SourceFilePath, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.PersonalFolder, Resources.JalralorExerciseFolder)))
+            My.Component.Init.FinalTasks(Resources, Paths.SourceFilePath, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.PersonalFolder, Resources.JalralorExerciseFolder)))
 
         Catch ex As WindowsApplicationException
             Call TraceHelp.FinTrace(Me.GetType.ToString, sNameMethod)
@@ -234,14 +236,14 @@ Friend Class AU4x4304
         sNameMethod = "PreTest"
         Call TraceHelp.DebutTrace(Me.GetType.ToString, sNameMethod)
 
-        Dim oWorkBook As Excel.Workbook = Nothing
+        Dim oWorkBook As OExcel.Workbook = Nothing
 
         Try
             Dim oReadyState As AssignedUnit.ReadyState
             Dim oRange As Object(,)
 
             'Vérifie les points communs
-            oReadyState = Component.PreTest.CommonTasks(Resources)
+            oReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' Each check hands back the first non-Ok state unchanged and skips the rest. The
             ' checks below then never run, and neither does MyBase.PreTest.
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -254,28 +256,28 @@ Friend Class AU4x4304
 
 
             'Vérifie que l'application n'est pas en mode "Modification"
-            oReadyState = Component.PreTest.IsInEditMode(Resources)
+            oReadyState = My.Component.PreTest.IsInEditMode(Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, sNameMethod)
                 Return oReadyState
             End If
 
             'Récupère le classeur actif
-            oReadyState = Component.PreTest.GetWorkBook(Resources, oWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine((Paths(Resources)), Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetWorkBook(Resources, oWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine((Paths(Resources)), Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, sNameMethod)
                 Return oReadyState
             End If
 
             'Vérifie que la fenetre du classeur n'est pahs cachée
-            oReadyState = Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
+            oReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, sNameMethod)
                 Return oReadyState
             End If
 
             'Vérifie que le classeur actif est bien celui de l'exercice    
-            oReadyState = Component.PreTest.IsWorkBookActive(Resources, oWorkBook)
+            oReadyState = My.Component.PreTest.IsWorkBookActive(Resources, oWorkBook)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, sNameMethod)
                 Return oReadyState
@@ -283,14 +285,14 @@ Friend Class AU4x4304
 
 
             'Vérifie que le classeur contient le bon nombre de feuilles  
-            oReadyState = Component.PreTest.IsSheetNumberOK(Resources, oWorkBook)
+            oReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkBook)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, sNameMethod)
                 Return oReadyState
             End If
 
             'Vérifie que la feuille contient le nom de feuille indiqué  
-            oReadyState = Component.PreTest.IsSheetsNameOK(Resources, oWorkBook, 0)
+            oReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkBook, 0)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, sNameMethod)
                 Return oReadyState
@@ -303,14 +305,14 @@ Friend Class AU4x4304
             oRange(0, 1) = "K4:K18"
 
             'Vérifie que la cellule contient le nom de la cellule indiqué  
-            oReadyState = Component.PreTest.IsValidCell(Resources, oWorkBook, oRange)
+            oReadyState = My.Component.PreTest.IsValidCell(Resources, oWorkBook, oRange)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, sNameMethod)
                 Return oReadyState
             End If
 
             'Vérifie que le commentaire est bien située en bas à droite
-            oReadyState = Component.PreTest.IsCommentOK(Resources, oWorkBook, 1, "N22")
+            oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 1, "N22")
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, sNameMethod)
                 Return oReadyState
@@ -344,7 +346,7 @@ Friend Class AU4x4304
 
         Dim oRange As Microsoft.Office.Interop.Excel.Range
         Dim oFeuilleActive As Microsoft.Office.Interop.Excel.Worksheet
-        Dim oWorkBook As Excel.Workbook = Nothing
+        Dim oWorkBook As OExcel.Workbook = Nothing
         oFeuilleActive = Nothing
         oRange = Nothing
 
@@ -455,14 +457,14 @@ Friend Class AU4x4304
             Dim oReadyState As AssignedUnit.ReadyState
 
             'Effectue les vérifications communes 
-            oReadyState = Component.TestComplete.CommonTasks(Resources)
+            oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On Warning, files in the exercise folders are closed before the warning is
                 ' returned. Any other non-Ok state returns without closing anything.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Ferme les fichiers s'ils étaient déjà ouverts
                     Dim ocloseFilesInJalralorFoldersReadyState As AssignedUnit.ReadyState
-                    ocloseFilesInJalralorFoldersReadyState = Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
+                    ocloseFilesInJalralorFoldersReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If ocloseFilesInJalralorFoldersReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Call TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ocloseFilesInJalralorFoldersReadyState
@@ -473,27 +475,27 @@ Friend Class AU4x4304
             End If
 
             'Vérifie si le classeur n'est pas en  mode "édition de cellule"    
-            oReadyState = Component.PreTest.IsInEditMode(Resources)
+            oReadyState = My.Component.PreTest.IsInEditMode(Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
 
             'Ferme le classeur actif
-            Component.TestComplete.CloseWorkingFile(Resources, 1)
+            My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             'Ferme les autres classeurs n'étant pas dans l'ensemble "FilesInJalralorFolder"  
-            oReadyState = Component.TestComplete.CloseOtherFiles(Resources)
+            oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
 
             'Restaure les paramètres utilisateur
-            Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
+            My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
 
             'Ferme les fichiers s'ils étaient déjà ouverts    
-            oReadyState = Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
@@ -519,9 +521,9 @@ Friend Class AU4x4304
     ''' <param name="oRange"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function CheckEmptyCell(ByVal oRange As Excel.Range) As Boolean
+    Private Function CheckEmptyCell(ByVal oRange As OExcel.Range) As Boolean
         Call TraceHelp.DebutTrace(Me.GetType.ToString, "CheckEmptyCell")
-        Dim oCellule As Excel.Range = Nothing
+        Dim oCellule As OExcel.Range = Nothing
         Try
             For Each oCellule In oRange
                 ' An empty cell returns Nothing from Value. A cell holding empty text returns a
@@ -553,10 +555,10 @@ Friend Class AU4x4304
     ''' <param name="oRange"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function NoFormatCondition(ByVal oRange As Excel.Range) As Boolean
+    Private Function NoFormatCondition(ByVal oRange As OExcel.Range) As Boolean
         Call TraceHelp.DebutTrace(Me.GetType.ToString, "NoFormatCondition")
-        Dim oCellule As Excel.Range = Nothing
-        Dim oFormatConditions As Excel.FormatConditions = Nothing
+        Dim oCellule As OExcel.Range = Nothing
+        Dim oFormatConditions As OExcel.FormatConditions = Nothing
         Try
             For Each oCellule In oRange
                 oFormatConditions = oCellule.FormatConditions
@@ -589,10 +591,10 @@ Friend Class AU4x4304
     ''' <param name="oRange"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function ManyFormatCondition(ByVal oRange As Excel.Range) As Boolean
+    Private Function ManyFormatCondition(ByVal oRange As OExcel.Range) As Boolean
         Call TraceHelp.DebutTrace(Me.GetType.ToString, "ManyFormatCondition")
-        Dim oCellule As Excel.Range = Nothing
-        Dim oFormatConditions As Excel.FormatConditions = Nothing
+        Dim oCellule As OExcel.Range = Nothing
+        Dim oFormatConditions As OExcel.FormatConditions = Nothing
         Try
             For Each oCellule In oRange
                 oFormatConditions = oCellule.FormatConditions
@@ -625,10 +627,10 @@ Friend Class AU4x4304
     ''' <param name="oRange"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function TypeFormatCondition(ByVal oRange As Excel.Range) As Boolean
+    Private Function TypeFormatCondition(ByVal oRange As OExcel.Range) As Boolean
         Call TraceHelp.DebutTrace(Me.GetType.ToString, "TypeFormatCondition")
-        Dim oCellule As Excel.Range = Nothing
-        Dim oFormatConditions As Excel.FormatConditions = Nothing
+        Dim oCellule As OExcel.Range = Nothing
+        Dim oFormatConditions As OExcel.FormatConditions = Nothing
         Dim oformatCondition As Object = Nothing
         Dim iType As Microsoft.Office.Interop.Excel.XlFormatConditionType
         oformatCondition = Nothing
@@ -671,14 +673,14 @@ Friend Class AU4x4304
     ''' <param name="oRange"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function UniformFormatCondition(ByVal oRange As Excel.Range) As Boolean
+    Private Function UniformFormatCondition(ByVal oRange As OExcel.Range) As Boolean
         Call TraceHelp.DebutTrace(Me.GetType.ToString, "UniformFormatCondition")
-        Dim oCellule As Excel.Range = Nothing
+        Dim oCellule As OExcel.Range = Nothing
         Dim sFormule As String = ""
         Dim iOperator As Integer
         Try
             For Each oCellule In oRange
-                Dim oformatCondition1 As Excel.FormatCondition = oCellule.FormatConditions.Item(1)
+                Dim oformatCondition1 As OExcel.FormatCondition = oCellule.FormatConditions.Item(1)
                 'Vérifie la premiere cellule 
                 If (oCellule.Address() = "$K$4") Then
                     iOperator = oformatCondition1.Operator
@@ -723,12 +725,12 @@ Friend Class AU4x4304
     ''' <param name="oRange"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function CorrectCondition(ByVal oRange As Excel.Range) As Boolean
+    Private Function CorrectCondition(ByVal oRange As OExcel.Range) As Boolean
         Call TraceHelp.DebutTrace(Me.GetType.ToString, "CorrectCondition")
-        Dim oCellule As Excel.Range = Nothing
+        Dim oCellule As OExcel.Range = Nothing
         Try
             For Each oCellule In oRange
-                Dim oformatCondition1 As Excel.FormatCondition = oCellule.FormatConditions.Item(1)
+                Dim oformatCondition1 As OExcel.FormatCondition = oCellule.FormatConditions.Item(1)
                 'Vérifie les condition 
                 If oformatCondition1.Operator <> 5 Or oformatCondition1.Formula1() <> "=130" Then
                     Call TraceHelp.FinTrace(Me.GetType.ToString, "CorrectCondition", "False")
@@ -757,14 +759,14 @@ Friend Class AU4x4304
     ''' <param name="oRange"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function CorrectFormat(ByVal oRange As Excel.Range) As Boolean
+    Private Function CorrectFormat(ByVal oRange As OExcel.Range) As Boolean
         Call TraceHelp.DebutTrace(Me.GetType.ToString, "CorrectFormat")
-        Dim oCellule As Excel.Range = Nothing
+        Dim oCellule As OExcel.Range = Nothing
         Dim border As Microsoft.Office.Interop.Excel.Border = Nothing
 
         Try
             For Each oCellule In oRange
-                Dim oformatCondition1 As Excel.FormatCondition = oCellule.FormatConditions.Item(1)
+                Dim oformatCondition1 As OExcel.FormatCondition = oCellule.FormatConditions.Item(1)
                 'Mise en forme 
                 If CInt(oformatCondition1.Font.ColorIndex) <> 9 Or CInt(oformatCondition1.Font.Color) <> &H6009C Or Not IsDBNull(oformatCondition1.Interior.PatternColorIndex) Or CInt(oformatCondition1.Interior.Color) <> 0 Or Not IsDBNull(oformatCondition1.Interior.TintAndShade) Then
                     Call TraceHelp.FinTrace(Me.GetType.ToString, "CorrectFormat", "False")

@@ -74,7 +74,7 @@ Friend Class AU4x4305
             ioReturnResult = My.Component.PreInit.IsValidApplication(MyBase.Resources)
 
             ' Vérification que l'on est sur un poste configuré de façon correcte
-            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Returning here skips CommonTasks and SaveParamUser, so pioUserParameters is
                 ' not filled by this call.
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -209,7 +209,7 @@ Friend Class AU4x4305
 
             ' Tâches génériques de préparations du test
             ioReturnResult = My.Component.PreTest.CommonTasks(MyBase.Resources)
-            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReturnResult
             End If
@@ -218,7 +218,7 @@ Friend Class AU4x4305
 
             ' Tests si le mode édition est actif ou non
             ioReturnResult = My.Component.PreTest.IsInEditMode(MyBase.Resources)
-            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReturnResult
             End If
@@ -227,35 +227,35 @@ Friend Class AU4x4305
             ioReturnResult = My.Component.PreTest.GetWorkBook(MyBase.Resources, oWb, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(MyBase.Resources), MyBase.Resources.GetStringValue("File_DestinationName_1"))))
             ' GetWorkBook fills oWb, and every later check uses it. Returning here keeps those
             ' checks from running with oWb still Nothing.
-            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReturnResult
             End If
 
             ' Contrôle que le classeur utilisateur n'a pas été masqué
             ioReturnResult = My.Component.PreTest.IsWorkBookHide(MyBase.Resources, MyBase.Resources.GetStringValue("File_DestinationName_1"))
-            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReturnResult
             End If
 
             ' Contrôle que le classeur utilisateur soit le classeur actif
             ioReturnResult = My.Component.PreTest.IsWorkBookActive(MyBase.Resources, oWb)
-            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReturnResult
             End If
 
             ' Contrôler le bon nombre de feuilles
             ioReturnResult = My.Component.PreTest.IsSheetNumberOK(MyBase.Resources, oWb)
-            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReturnResult
             End If
 
             ' Contrôler le nom de l'ensemble des feuilles
             ioReturnResult = My.Component.PreTest.IsSheetsNameOK(MyBase.Resources, oWb, 0)
-            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReturnResult
             End If
@@ -270,14 +270,14 @@ Friend Class AU4x4305
             oCells(0, 1) = "K4:K18"
 
             ioReturnResult = My.Component.PreTest.IsValidCell(MyBase.Resources, oWb, oCells)
-            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReturnResult
             End If
 
             ' Tests si le commentaire existe et s'il est correct
             ioReturnResult = My.Component.PreTest.IsCommentOK(MyBase.Resources, oWb, 1, "N22")
-            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReturnResult
             End If
@@ -324,7 +324,7 @@ Friend Class AU4x4305
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Test l'absence de format conditionnel
@@ -332,7 +332,7 @@ Friend Class AU4x4305
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Test si plusieurs formats conditionnels sont utilisés
@@ -340,7 +340,7 @@ Friend Class AU4x4305
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Test le type de format conditionnel utilisé
@@ -348,7 +348,7 @@ Friend Class AU4x4305
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_D")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Test la valeur de la condition
@@ -356,7 +356,7 @@ Friend Class AU4x4305
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_D")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Test la similitude des formats conditionnels
@@ -364,7 +364,7 @@ Friend Class AU4x4305
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_E")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Test l'absence de modification des propritétés des polices
@@ -372,7 +372,7 @@ Friend Class AU4x4305
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_F")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Test la modification de la couleur des polices du format conditionnel
@@ -380,7 +380,7 @@ Friend Class AU4x4305
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_G")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Test la modification des attributs de la couleur de fond
@@ -388,7 +388,7 @@ Friend Class AU4x4305
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_H")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_H")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The score is all or nothing: 100 only when all nine checks pass, and 0 with the
@@ -414,7 +414,7 @@ Friend Class AU4x4305
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function ' Test
 
     Public Overrides Function TestComplete() As Base.AssignedUnit.ReadyState
@@ -426,13 +426,13 @@ Friend Class AU4x4305
 
             ' Tâches génériques de post-test
             ioReturnResult = My.Component.TestComplete.CommonTasks(MyBase.Resources)
-            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Si l'état envoyé est IsWarning, les fichiers sont fermés avant de retourner l'état
-                If ioReturnResult.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.IsWarning Then
+                If ioReturnResult.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     Dim ioCloseResult As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(MyBase.Resources), Paths.TemplateFolder(MyBase.Resources), MyBase.Resources)
                     ' If closing fails, the close state is returned instead of the warning.
-                    If ioCloseResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+                    If ioCloseResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ioCloseResult
                     End If
@@ -447,7 +447,7 @@ Friend Class AU4x4305
             ioReturnResult = My.Component.PreTest.IsInEditMode(MyBase.Resources)
             ' Checked again here so that the learner's workbook is saved and closed only once
             ' Excel is out of edit mode.
-            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReturnResult
             End If
@@ -457,7 +457,7 @@ Friend Class AU4x4305
 
             ' Fermeture des autres fichiers (classeur source et autres fichiers déclarés)
             ioReturnResult = My.Component.TestComplete.CloseOtherFiles(MyBase.Resources)
-            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReturnResult
             End If
@@ -469,7 +469,7 @@ Friend Class AU4x4305
             ioReturnResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(MyBase.Resources), Paths.TemplateFolder(MyBase.Resources), MyBase.Resources)
             ' This final sweep runs after the user settings have been restored, so a failure
             ' here is returned with the restoration already done.
-            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If ioReturnResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReturnResult
             End If

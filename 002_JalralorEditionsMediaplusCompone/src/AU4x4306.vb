@@ -393,7 +393,7 @@ Friend Class AU4x4306
             ' Only a KO state closes the files in the exercise folders before returning. Any other
             ' not-OK state returns with the files still open.
             If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
-                If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.KO Then
+                If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim CloseReadyState As AssignedUnit.ReadyState
                     CloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If CloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then

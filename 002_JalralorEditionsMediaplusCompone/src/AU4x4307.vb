@@ -94,7 +94,7 @@ Friend Class AU4x4307
             lResult = My.Component.PreInit.IsValidApplication(Me.Resources)
 
             'Traitement de la suite à donner au résultat
-            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.True Then
+            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace : Fin fonction PreInit
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return lResult
@@ -301,7 +301,7 @@ Friend Class AU4x4307
             'Lance les opérations communes du pré-test
             Dim lResult As MaPl.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             'Traitement de la suite à donner au résultat
-            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.True Then
+            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace : Fin fonction PreTest
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lResult
@@ -314,7 +314,7 @@ Friend Class AU4x4307
             'perdre des informations importantes
             lResult = My.Component.PreTest.IsInEditMode(Me.Resources)
             'Traitement de la suite à donner au résultat
-            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.True Then
+            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace : Fin fonction PreTest
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lResult
@@ -324,7 +324,7 @@ Friend Class AU4x4307
             lResult = My.Component.PreTest.GetWorkBook(Me.Resources, loWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
 
             ' If the working file cannot be obtained, the sheet and comment checks never run.
-            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.True Then
+            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace : Fin fonction PreTest
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lResult
@@ -334,7 +334,7 @@ Friend Class AU4x4307
             lResult = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
 
             'Traitement de la suite à donner au résultat
-            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.True Then
+            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace : Fin fonction PreTest
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lResult
@@ -344,7 +344,7 @@ Friend Class AU4x4307
             lResult = My.Component.PreTest.IsWorkBookActive(Me.Resources, loWorkBook)
 
             'Traitement de la suite à donner au résultat
-            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.True Then
+            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace : Fin fonction PreTest
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lResult
@@ -354,7 +354,7 @@ Friend Class AU4x4307
             lResult = My.Component.PreTest.IsSheetNumberOK(Me.Resources, loWorkBook)
 
             'Traitement de la suite à donner au résultat
-            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.True Then
+            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace : Fin fonction PreTest
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lResult
@@ -364,7 +364,7 @@ Friend Class AU4x4307
             lResult = My.Component.PreTest.IsSheetsNameOK(Me.Resources, loWorkBook, 0)
 
             'Traitement de la suite à donner au résultat
-            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.True Then
+            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace : Fin fonction PreTest
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lResult
@@ -374,7 +374,7 @@ Friend Class AU4x4307
             lResult = My.Component.PreTest.IsCommentOK(Me.Resources, loWorkBook, 1, "N22")
 
             'Traitement de la suite à donner au résultat
-            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.True Then
+            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace : Fin fonction PreTest
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lResult
@@ -454,7 +454,7 @@ Friend Class AU4x4307
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 'Trace : Fin fonction Test
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.True)
+                Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Test l'adresse de la zone nommée
@@ -463,7 +463,7 @@ Friend Class AU4x4307
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 'Trace : Fin fonction Test
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.True)
+                Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Test la cellule C19 (si elle contient une formule)
@@ -475,7 +475,7 @@ Friend Class AU4x4307
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 'Trace : Fin fonction Test
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.True)
+                Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérifie si la cellule C19 contient la bonne formule
@@ -486,7 +486,7 @@ Friend Class AU4x4307
                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 'Trace : Fin fonction Test
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.True)
+                Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' chainetest was lowercased, but this resource value is not. The function name
@@ -497,7 +497,7 @@ Friend Class AU4x4307
                 result.Message = Me.Resources.GetStringValue("Html_Response_E")
                 'Trace : Fin fonction Test
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.True)
+                Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' This needs the exact text function, "(", name, ")" with nothing in between. With
@@ -509,7 +509,7 @@ Friend Class AU4x4307
                 result.Message = Me.Resources.GetStringValue("Html_Response_F")
                 'Trace : Fin fonction Test
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.True)
+                Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -525,7 +525,7 @@ Friend Class AU4x4307
                 result.Message = Me.Resources.GetStringValue("Html_Response_G")
                 'Trace : Fin fonction Test
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
-                Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.True)
+                Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -566,7 +566,7 @@ Friend Class AU4x4307
 
         ' Reached after a full pass with score 100. Every early failure has already returned
         ' True from inside the Try.
-        Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.True)
+        Return New MaPl.AssignedUnit.ReadyState(MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -588,13 +588,13 @@ Friend Class AU4x4307
             Dim lResult As MaPl.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
             'Traitement de la suite à donner au résultat
-            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.True Then
+            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Si le pré-test est à False, on doit :
                 'fermer tous les fichiers du StudentFolder s'il en reste
-                If lResult.ReadyState = MaPl.AssignedUnit.ReadyState.EnuReadyState.False Then
+                If lResult.ReadyState = MaPl.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim loResult2 As MaPl.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     'Traitement de la suite à donner au résultat
-                    If loResult2.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.True Then
+                    If loResult2.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'Trace : Fin fonction TestComplete
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         ' A failure while closing replaces the original state in what the
@@ -610,7 +610,7 @@ Friend Class AU4x4307
             'Vérifie que l'utilisateur n'effectue pas une saisie courante
             lResult = My.Component.PreTest.IsInEditMode(Me.Resources)
             'Traitement de la suite à donner au résultat
-            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.True Then
+            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace : Fin fonction TestComplete
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lResult
@@ -623,7 +623,7 @@ Friend Class AU4x4307
             lResult = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
 
             'Traitement de la suite à donner au résultat
-            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.True Then
+            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace : Fin fonction TestComplete
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lResult
@@ -636,7 +636,7 @@ Friend Class AU4x4307
             lResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
 
             'Traitement de la suite à donner au résultat
-            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.True Then
+            If lResult.ReadyState <> MaPl.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace : Fin fonction TestComplete
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lResult

@@ -492,7 +492,7 @@ Friend Class AU4x4308
             If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' When the common checks return Eteint, files in the Jalralor folders are
                 ' still closed. If that close fails, its state is returned instead of Eteint.
-                If State.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Eteint Then
+                If State.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim StateClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If StateClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")

@@ -60,7 +60,7 @@ Friend Class AU4x4309
             Dim ioReadyState2 As ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' On a not-Ready state CommonTasks and SaveParamUser are skipped, so
             ' pioUserParameters stays Nothing.
-            If ioReadyState2.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState2.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ioReadyState2
             End If
@@ -181,7 +181,7 @@ Friend Class AU4x4309
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Try
             ioReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -192,7 +192,7 @@ Friend Class AU4x4309
             ' Checked after Excel is brought to the front and before any workbook is looked
             ' up.
             ioReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -201,38 +201,38 @@ Friend Class AU4x4309
             ' whatever this call leaves in it, so they must stay after it.
             ioReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, ioWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
 
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             'Test si le classeur de travail est actif, puis activation.
             ioReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, ioWorkBook)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, ioWorkBook)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, ioWorkBook, 0)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, ioWorkBook, 1, "N22")
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -278,7 +278,7 @@ Friend Class AU4x4309
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_G")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérifie que la fonction "Figer les volets"
@@ -286,7 +286,7 @@ Friend Class AU4x4309
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérifie que le volet est figé sur la colonne
@@ -294,7 +294,7 @@ Friend Class AU4x4309
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérifie s'il y a des colonnes masquées
@@ -302,7 +302,7 @@ Friend Class AU4x4309
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérifie que le volet n'est pas figé sur la 1re colonne
@@ -310,7 +310,7 @@ Friend Class AU4x4309
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérifie que le volet est figé sur la 2e colonne
@@ -318,7 +318,7 @@ Friend Class AU4x4309
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_E")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' With A:B frozen (SplitColumn 2), ScrollColumn is the first column of the
@@ -327,7 +327,7 @@ Friend Class AU4x4309
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_F")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Full marks only when every check above passed. There is no partial score.
@@ -349,7 +349,7 @@ Friend Class AU4x4309
             ioWindow = Nothing
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -365,15 +365,15 @@ Friend Class AU4x4309
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             ioReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Only NotReady from CommonTasks closes the exercise files first. Any other
                 ' state returns at once with nothing closed. If closing fails, its state
                 ' replaces the original one.
-                If ioReadyState.ReadyState = ReadyState.EnuReadyState.NotReady Then
+                If ioReadyState.ReadyState = ReadyState.EnuReadyState.None Then
 
                     ioReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     'S'il n'y a pas de classeurs en cours, on ferme Excel pour libérer de la mémoire.
-                    If ioReadyState2.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If ioReadyState2.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ioReadyState2
                     End If
@@ -385,7 +385,7 @@ Friend Class AU4x4309
 
             'Si le classeur de travail est toujours en cours d'édition
             ioReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If
@@ -395,7 +395,7 @@ Friend Class AU4x4309
             'Vérifie s'il y a d'autres classeurs ouverts. Si c'est le cas, demande à l'utilisateur s'il veut sauvegarder ses modifications. Si oui, les sauvegarde. Puis ferme ces classeurs.
             'Affiche, via une InfoBox, un message informant l'utilisateur du nom des documents ouverts.
             ioReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If
@@ -407,7 +407,7 @@ Friend Class AU4x4309
             ' closed, and before this final close. An early return above skips the restore.
             ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
             'S'il n'y a pas de classeurs en cours, on ferme Excel pour libérer de la mémoire.
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If

@@ -57,7 +57,7 @@ Friend Class AU4x4310
         Try
             Dim lioReadyState As ReadyState
             lioReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Every exit path calls FinTrace, so each DebutTrace entry has a matching end
                 ' in the trace, including early returns and rethrows.
                 FinTrace(Me.GetType.ToString, "PreInit")
@@ -70,7 +70,7 @@ Friend Class AU4x4310
 
             'Vérifie la présence d'une imprimante
             lioReadyState = My.Component.ApplicationManager.IsPrinterExist(Resources)
-            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreInit")
                 Return lioReadyState
             End If
@@ -104,7 +104,7 @@ Friend Class AU4x4310
 
             pioFolderInfos = New FolderInfos
             pioFolderInfos.SourceFolder = Paths.SourceFilePath
-            pioFolderInfos.DestinationFolder = Paths.WorkingFilePath(Resources)
+            pioFolderInfos.DestinationFolder = Paths(Resources)
             ' The destination name File_DestinationName_1 must match the name that Init opens
             ' and that PreTest looks up. If they differ, PreTest cannot find the workbook.
             pioFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
@@ -180,7 +180,7 @@ Friend Class AU4x4310
         Try
             'perform any common tasks
             lioReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lioReadyState
             End If
@@ -190,50 +190,50 @@ Friend Class AU4x4310
 
             'Check if the AU is in Edit Mode
             lioReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lioReadyState
             End If
 
             ' Each check returns on its first non-Ok state, so every later check can assume
             ' the earlier ones passed.
-            lioReadyState = My.Component.PreTest.GetWorkBook(Resources, pioWorkbook, IO.Path.GetFullPath(IO.Path.Combine(Paths.WorkingFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            lioReadyState = My.Component.PreTest.GetWorkBook(Resources, pioWorkbook, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lioReadyState
             End If
 
             'Check if the first workbook is Hide
             lioReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lioReadyState
             End If
 
             'en cours d'édition
             lioReadyState = My.Component.PreTest.IsWorkBookActive(Resources, pioWorkbook)
-            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lioReadyState
             End If
 
             'est-ce que tous les onglets on été créés
             lioReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, pioWorkbook)
-            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lioReadyState
             End If
 
             'Le nom des onglets
             lioReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, pioWorkbook, 0)
-            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lioReadyState
             End If
 
             'la valeur du commentaire de la cellule
             lioReadyState = My.Component.PreTest.IsCommentOK(Resources, pioWorkbook, 1, "N22")
-            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lioReadyState
             End If
@@ -276,12 +276,12 @@ Friend Class AU4x4310
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.ReadyOk)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             ElseIf pioWorksheet.PageSetup.PrintTitleColumns <> "$A:$B" Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.ReadyOk)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Si des lignes à répéter ont été saisies alors faute (C)
@@ -289,7 +289,7 @@ Friend Class AU4x4310
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.ReadyOk)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Si la zone d'impression n'est pas vide alors faute (D)
@@ -297,7 +297,7 @@ Friend Class AU4x4310
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New ReadyState(ReadyState.EnuReadyState.ReadyOk)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -323,7 +323,7 @@ Friend Class AU4x4310
         End Try
 
         FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.ReadyOk)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -335,13 +335,13 @@ Friend Class AU4x4310
         Try
             Dim lioReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
             lioReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Only ReadyNOk closes the working and template folder files first, and a
                 ' failure while closing is returned instead of the original state. Any other
                 ' non-Ok state returns without closing anything.
-                If lioReadyState.ReadyState = ReadyState.EnuReadyState.ReadyNOk Then
-                    Dim lioReturnState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If lioReturnState.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+                If lioReadyState.ReadyState = ReadyState.EnuReadyState.None Then
+                    Dim lioReturnState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
+                    If lioReturnState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, "TestComplete")
                         Return lioReturnState
                     End If
@@ -350,7 +350,7 @@ Friend Class AU4x4310
                 Return lioReadyState
             End If
             lioReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lioReadyState
             End If
@@ -361,7 +361,7 @@ Friend Class AU4x4310
 
             'Check if there are other files open
             lioReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lioReadyState
             End If
@@ -369,8 +369,8 @@ Friend Class AU4x4310
             ' saved before the exercise files were assigned.
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
 
-            lioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.TemplateFolder(Resources), Resources)
-            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            lioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
+            If lioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lioReadyState
             End If

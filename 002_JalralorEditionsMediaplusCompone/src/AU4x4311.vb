@@ -57,7 +57,7 @@ Friend Class AU4x4311
             Dim oReadyState As AssignedUnit.ReadyState
 
             oReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -192,7 +192,7 @@ Friend Class AU4x4311
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Try
             oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Unlike the other guards, this return skips FinTrace.
                 Return oReadyState
             End If
@@ -200,7 +200,7 @@ Friend Class AU4x4311
             My.Component.ApplicationManager.Activate()
 
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -208,7 +208,7 @@ Friend Class AU4x4311
             ' This path must match the one Init built: the same destination folder and the
             ' File_DestinationName_1 resource. Otherwise the opened workbook is not found.
             oReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, WbOpen, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -216,25 +216,25 @@ Friend Class AU4x4311
             ' Each guard returns its own non-NoError state as soon as it fails. Later checks
             ' assume the earlier ones passed, so keep this order.
             oReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, WbOpen)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, WbOpen)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, WbOpen, 0)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -250,14 +250,14 @@ Friend Class AU4x4311
             aoCellCheck(0, 1) = "A20:A21"
 
             oReadyState = My.Component.PreTest.IsValidCell(Me.Resources, WbOpen, aoCellCheck)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             ' 20/08/2008 - Ajout vérification présence commentaire
             oReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, WbOpen, 1, "N22")
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -309,7 +309,7 @@ Friend Class AU4x4311
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.NoError)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Verifier si la ligne 20 et 21 est cachée
@@ -318,7 +318,7 @@ Friend Class AU4x4311
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.NoError)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Verifier si la ligne 20 et 21 sont imbriquées sous une autre
@@ -331,7 +331,7 @@ Friend Class AU4x4311
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.NoError)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Verifier si les lignes différent de 20 et 21 sont cachée
@@ -341,7 +341,7 @@ Friend Class AU4x4311
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.NoError)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Tous les test sont exectués, la grilles réponses sont bonnes
@@ -367,7 +367,7 @@ Friend Class AU4x4311
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         ' A wrong answer still returns NoError. The grade travels in result, and ReadyState
         ' only reports whether the test itself could run.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.NoError)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -381,16 +381,16 @@ Friend Class AU4x4311
 
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' A DoAction state still closes every file in the exercise and template
                 ' folders before it is returned. Any other non-NoError state is returned as
                 ' is, with no cleanup.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.DoAction Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     Dim oCloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
 
-                    If oCloseState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+                    If oCloseState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseState
                     End If
@@ -401,7 +401,7 @@ Friend Class AU4x4311
 
             ' Vérification que la G.A. est en mode édition
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -411,7 +411,7 @@ Friend Class AU4x4311
 
             ' MAJ : 17/06/2008 - Ajout suppression de l'ensemble des classeurs
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -423,7 +423,7 @@ Friend Class AU4x4311
 
             ' MAJ : 19/06/2008 - Suppression des fichiers ouvert dans l'environnement : dossier destination et résultats
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

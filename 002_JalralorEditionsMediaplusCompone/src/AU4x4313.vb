@@ -323,7 +323,7 @@ Friend Class AU4x4313
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' On ReInit, the files in the exercise folders are closed before the ReInit state
                 ' is returned. If closing fails, its own state is returned instead.
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.ReInit Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim ors As ReadyState
                     ors = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If ors.ReadyState <> 1 Then

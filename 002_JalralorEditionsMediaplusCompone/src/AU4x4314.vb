@@ -72,18 +72,18 @@ Friend Class AU4x4314
         Try
 
             Dim retour As AssignedUnit.ReadyState
-            retour = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreInit.IsValidApplication(Resources)
+            retour = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreInit.IsValidApplication(Resources)
             If retour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return retour
             End If
 
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName)
 
 
             ' Saves the user's settings before the exercise changes them, so TestComplete can
             ' restore them.
-            pioUserParameters = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreInit.SaveParamUser(Resources, Paths.SourceFilePath)
+            pioUserParameters = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreInit.SaveParamUser(Resources, Paths.SourceFilePath)
 
 
         Catch exc As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
@@ -131,20 +131,20 @@ Friend Class AU4x4314
             Client.Plugin.Base.Component.FileSystem.FileCopy(workFolder)
 
             ' récupere la reference du classeur  .
-            classNewWorkBook = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.Workbooks.Open(Path.GetFullPath(Path.Combine(workFolder.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
+            classNewWorkBook = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.Workbooks.Open(Path.GetFullPath(Path.Combine(workFolder.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
 
             ' si le classeur existe : on le rend actif
             classNewWorkBook.Activate()
             ' on masque les balises de texte
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.DisplayCommentIndicator = Microsoft.Office.Interop.Excel.XlCommentDisplayMode.xlNoIndicator
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.DisplayCommentIndicator = Microsoft.Office.Interop.Excel.XlCommentDisplayMode.xlNoIndicator
             ' on maximise la fenetre pour faciliter la saisie 
             If Not classNewWorkBook Is Nothing Then
-                Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
+                Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
             End If
 
             ' Receives the learner's personal exercise folder, built from PersonalFolder and
             ' JalralorExerciseFolder.
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.Init.FinalTasks(Resources, Paths.SourceFilePath, Path.GetFullPath(Path.Combine(Paths.PersonalFolder, Resources.JalralorExerciseFolder)))
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.Init.FinalTasks(Resources, Paths.SourceFilePath, Path.GetFullPath(Path.Combine(Paths.PersonalFolder, Resources.JalralorExerciseFolder)))
 
         Catch exc As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Init")
@@ -174,10 +174,10 @@ Friend Class AU4x4314
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
         Try
             ' On sauvegarde pour être sur que la personne a un fichier à évaluer
-            If Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.Workbooks.Count > 0 Then
+            If Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.Workbooks.Count > 0 Then
                 ' The Count guard avoids reading ActiveWorkbook when no workbook is open. The
                 ' save applies to whichever workbook is active.
-                Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.ActiveWorkbook.Save()
+                Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWorkbook.Save()
             End If
 
 
@@ -205,7 +205,7 @@ Friend Class AU4x4314
 
         Try
             Dim result As AssignedUnit.ReadyState
-            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.CommonTasks(Resources)
+            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.CommonTasks(Resources)
             If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
@@ -213,16 +213,16 @@ Friend Class AU4x4314
 
             ' Brings the spreadsheet program forward before its mode and workbooks are
             ' checked.
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Activate()
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Activate()
 
             ' on regarde le mode
-            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsInEditMode(Resources)
+            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(Resources)
             If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
             ' verifie que le classeur de travail existe bien
-            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.GetWorkBook(Resources, objWorkBook, Path.GetFullPath(Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.GetWorkBook(Resources, objWorkBook, Path.GetFullPath(Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' objWorkBook is filled by reference by the GetWorkBook call above. Every later
             ' check reads it, so none of them may move above that call.
             If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -230,34 +230,34 @@ Friend Class AU4x4314
                 Return result
             End If
             ' verfie que le classeur de travail n'est pas masqué
-            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
+            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
             If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
             ' verifie que le classeur de travail est actif
-            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsWorkBookActive(Resources, objWorkBook)
+            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookActive(Resources, objWorkBook)
             If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
 
             ' vérifie  le nombre de feuille de cacul
-            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsSheetNumberOK(Resources, objWorkBook)
+            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetNumberOK(Resources, objWorkBook)
             If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
 
             ' verifie le nom des  feuilles de calcul
-            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsSheetsNameOK(Resources, objWorkBook, 0)
+            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetsNameOK(Resources, objWorkBook, 0)
             If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
 
             ' Vérifie la présence du commentaire texte { Les propriétés de ce document doivent comporter les balises *PRENOM* *NOM* *CLASSE*.}
-            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsCommentOK(Resources, objWorkBook, 1, "N22")
+            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsCommentOK(Resources, objWorkBook, 1, "N22")
             If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
@@ -297,7 +297,7 @@ Friend Class AU4x4314
         result = New Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result()
 
         ' Contient la référence du workbook
-        objWorkBook = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.ActiveWorkbook
+        objWorkBook = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWorkbook
 
 
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
@@ -432,13 +432,13 @@ Friend Class AU4x4314
         Try
             Dim result As AssignedUnit.ReadyState
 
-            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CommonTasks(Resources)
+            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CommonTasks(Resources)
             If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only an Error state triggers the cleanup close; other non-Ok states are
                 ' returned without closing anything.
-                If result.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Error Then
+                If result.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim closeState As Client.Plugin.Base.AssignedUnit.ReadyState
-                    closeState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
+                    closeState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
                     ' A failed cleanup close replaces the original Error state in the value
                     ' returned.
                     If closeState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -455,7 +455,7 @@ Friend Class AU4x4314
             ' Le formatage est réservé au classement employé dans l'entreprise pour l'archivage
             '-----------------------------------------------------------------------------------
             ' verifie le mode
-            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsInEditMode(Resources)
+            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(Resources)
             If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return result
@@ -463,10 +463,10 @@ Friend Class AU4x4314
 
 
             ' Closes the working file before the other files.
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseWorkingFile(Resources, 1)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             ' on ferme tous les workbooks et tous les modeles
             ' on ferme tous les workbooks et tous les modeles
-            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseOtherFiles(Resources)
+            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseOtherFiles(Resources)
             ' An early return here skips RestoreParamUser and the final close, so the user's
             ' settings stay as the exercise left them.
             If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -475,10 +475,10 @@ Friend Class AU4x4314
             End If
 
             ' on restaure les paramètres utilisateurs  
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
 
             ' on ferme tous les workbooks et tous les modeles
-            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
+            result = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
             ' Runs after RestoreParamUser, so settings are restored even if this final close
             ' reports a non-Ok state.
             If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

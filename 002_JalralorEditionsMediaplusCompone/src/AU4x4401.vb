@@ -468,7 +468,7 @@ Friend Class AU4x4401
 				' Only a CriticalKO also closes every file in the learner folders, and other
 				' non-OK states are returned as they are. If that closing step fails, its
 				' state is returned in place of the original one.
-				If _oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.CriticalKO Then
+				If _oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 					'Fermeture de tous les fichiers dans le répertoire du stagiaire
 					Dim _oReadyStateClose As Client.Plugin.Base.AssignedUnit.ReadyState
 					_oReadyStateClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)

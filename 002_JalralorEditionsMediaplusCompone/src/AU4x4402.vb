@@ -3,6 +3,7 @@ Option Strict On
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp
 ''' <summary>Classe de la tâche 4x4402</summary>
 Class AU4x4402
     Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
@@ -425,7 +426,7 @@ Class AU4x4402
 
                 ' On Abort the files in the working folders are closed before returning. If
                 ' closing fails, its state is returned in place of Abort.
-                If resultReadyState.ReadyState = ReadyState.enuReadyState.Abort Then
+                If resultReadyState.ReadyState = ReadyState.enuReadyState.None Then
 
                     Dim fermetureReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources) _
                     , Resources)

@@ -75,7 +75,7 @@ Friend Class AU4x4403
             ' The application is checked before CommonTasks runs. A non-Ready state stops PreInit
             ' and is returned to the caller as is.
             Dim pioReadyState As ReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Every early return calls FinTrace itself, because no Finally block closes the
                 ' trace opened by DebutTrace.
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -245,7 +245,7 @@ Friend Class AU4x4403
             ' The checks run in order, and the first non-Ready state is returned without running
             ' the rest.
             pioReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
@@ -255,7 +255,7 @@ Friend Class AU4x4403
             ' Excel refuses automation calls while a cell is being edited, so this check must come
             ' before any workbook access.
             pioReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
@@ -263,25 +263,25 @@ Friend Class AU4x4403
             ' GetWorkBook fills pioWorkBook ByRef. Every check below that receives pioWorkBook
             ' depends on it running first and returning Ready.
             pioReadyState = My.Component.PreTest.GetWorkBook(Resources, pioWorkBook, GetFullPath(Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
 
             pioReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
 
             pioReadyState = My.Component.PreTest.IsWorkBookActive(Resources, pioWorkBook)
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
 
             pioReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, pioWorkBook)
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
@@ -289,20 +289,20 @@ Friend Class AU4x4403
             ' The sheet indexes are passed as given: 0 here, and 1 for the comment and chart
             ' checks.
             pioReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, pioWorkBook, 0)
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
 
 
             pioReadyState = My.Component.PreTest.IsCommentOK(Resources, pioWorkBook, 1, "I9")
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
 
             pioReadyState = My.Component.PreTest.IsChartOK(Resources, pioWorkBook, 1)
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
@@ -376,7 +376,7 @@ Friend Class AU4x4403
                 result.Message = Resources.GetStringValue("Html_Response_A")
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End Try
 
             ' This is an exact string match against the resource value. If the read Name is
@@ -390,7 +390,7 @@ Friend Class AU4x4403
                 result.Message = Resources.GetStringValue("Html_Response_A")
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Grading is all or nothing: 100 when the selected object's name matches, otherwise 0.
@@ -418,7 +418,7 @@ Friend Class AU4x4403
 
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -439,13 +439,13 @@ Friend Class AU4x4403
             ' Only the Unknown state gets a second attempt to close the files in the exercise
             ' folders. Any other non-Ready state is returned at once.
             Dim pioReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
-                If pioReadyState.ReadyState = ReadyState.EnuReadyState.Unknown Then
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                If pioReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim pioReadyStateFichierUser As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
 
                     ' If closing those files fails, that failure is returned. Otherwise the
                     ' original Unknown state from CommonTasks is returned.
-                    If pioReadyStateFichierUser.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If pioReadyStateFichierUser.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return pioReadyStateFichierUser
                     End If
@@ -459,7 +459,7 @@ Friend Class AU4x4403
             ' The edit-mode check is repeated before closing files, for the same reason as in
             ' PreTest.
             pioReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return pioReadyState
             End If
@@ -467,7 +467,7 @@ Friend Class AU4x4403
             ' the sequence here.
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             pioReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return pioReadyState
             End If
@@ -478,7 +478,7 @@ Friend Class AU4x4403
 
             pioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
 
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return pioReadyState
             End If

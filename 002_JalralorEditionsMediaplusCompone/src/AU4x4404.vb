@@ -9,6 +9,7 @@ Imports System.Windows.Forms
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp
 
 
 #End Region
@@ -411,7 +412,7 @@ Friend Class AU4x4404
                 ' Only an Error state triggers closing the files in the Jalralor folders. If that
                 ' cleanup also fails, its state replaces the original one. Any other non-Ok state
                 ' is returned without cleanup.
-                If currentState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Error Then
+                If currentState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim finalState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If finalState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, "TestComplete")
@@ -513,7 +514,7 @@ Friend Class AU4x4404
                     FinTrace(Me.GetType.ToString, "Serie2OK", "ShowDialogAndStartAgain")
                     ' Rather than throwing, this returns BadDispositionError together with the
                     ' dialog content. The caller gets the warning to show instead of an error.
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.BadDispositionError, MsgBox)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndStartAgain, MsgBox)
                 End Try
 
                 ' Both values go through CType(String, Integer), which rounds, so "0.4" becomes 0
@@ -529,7 +530,7 @@ Friend Class AU4x4404
                         .Icon = MessageBoxIcon.Exclamation
                     End With
                     FinTrace(Me.GetType.ToString, "Serie2OK", "ShowDialogAndStartAgain")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.BadDispositionError, MsgBox)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndStartAgain, MsgBox)
                 End If
             Catch exp As WindowsApplicationException
                 FinTrace(Me.GetType.ToString, "Serie2OK")

@@ -449,7 +449,7 @@ Class AU4x4405
 				' Only a Restart result closes the files in the exercise folders before
 				' returning. Other states that are not Ok are returned with the files left
 				' open.
-				If oResultatLecture.ReadyState = ReadyState.EnuReadyState.Restart Then
+				If oResultatLecture.ReadyState = ReadyState.EnuReadyState.None Then
 					'S'il n'y a plus de fichiers ouverts alors on ferme le classeur de l'exercice
 					'a partir de cette ligne il va y avoir du nettoyage des fichiers jalralor, ceci devra être fait juste avant de rendre la main à un nouvel utilisateur
 					Dim oResultatFermeture As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)

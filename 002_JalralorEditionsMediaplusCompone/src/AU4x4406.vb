@@ -62,17 +62,17 @@ Friend Class AU4x4406
     Try
 
       'Recherche de la version d'Office
-      Dim ReadyStateObj = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreInit.IsValidApplication(Me.Resources)
+      Dim ReadyStateObj = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreInit.IsValidApplication(Me.Resources)
       ' Stops before CommonTasks and SaveParamUser, so nothing is changed on a machine that
       ' failed the application check.
-      If CType(ReadyStateObj.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+      If CType(ReadyStateObj.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
         Return ReadyStateObj
       End If
 
-      Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName)
+      Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName)
 
-      Me.pioUserParameters = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreInit.SaveParamUser(Me.Resources, Me.Paths.SourceFilePath)
+      Me.pioUserParameters = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreInit.SaveParamUser(Me.Resources, Me.Paths.SourceFilePath)
 
     Catch objExcept As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
 
@@ -120,16 +120,16 @@ Friend Class AU4x4406
 
       Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(folderInfo)
 
-      objWorkbook = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.Workbooks.Open(Path.GetFullPath(Path.Combine(folderInfo.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
+      objWorkbook = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.Workbooks.Open(Path.GetFullPath(Path.Combine(folderInfo.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
 
       objWorkbook.Activate()
       ' Hides comment indicators. PreTest later checks that a comment exists in I9, so the
       ' learner cannot rely on the red marker to find it.
-      Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.DisplayCommentIndicator = Microsoft.Office.Interop.Excel.XlCommentDisplayMode.xlNoIndicator
+      Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.DisplayCommentIndicator = Microsoft.Office.Interop.Excel.XlCommentDisplayMode.xlNoIndicator
 
-      If Not (objWorkbook Is Nothing) Then Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
+      If Not (objWorkbook Is Nothing) Then Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
 
-      Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.Init.FinalTasks(Me.Resources, Me.Paths.SourceFilePath, System.IO.Path.GetFullPath(Path.Combine(Me.Paths.PersonalFolder, Resources.JalralorExerciseFolder)))
+      Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.Init.FinalTasks(Me.Resources, Me.Paths.SourceFilePath, System.IO.Path.GetFullPath(Path.Combine(Me.Paths.PersonalFolder, Resources.JalralorExerciseFolder)))
 
     Catch objExcept As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
 
@@ -171,8 +171,8 @@ Friend Class AU4x4406
 
       ' With no workbook open, ActiveWorkbook would be Nothing and Save would fail, so the save
       ' is skipped.
-      If (Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.Workbooks.Count > 0) Then
-        Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.ActiveWorkbook.Save()
+      If (Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.Workbooks.Count > 0) Then
+        Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWorkbook.Save()
       End If
 
     Catch objExcept As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
@@ -208,7 +208,7 @@ Friend Class AU4x4406
     Try
 
       'Fermeture des fichiers dans le répertoire
-      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.CommonTasks(Me.Resources)
+      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.CommonTasks(Me.Resources)
       ' Every gate below returns the first state that is not 1. The order matters: files are
       ' closed and edit mode is checked before any workbook is read.
       If (CBool(objReadyState.ReadyState <> 1)) Then
@@ -217,37 +217,37 @@ Friend Class AU4x4406
       End If
 
       'Activation de l'application 
-      Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Activate()
+      Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Activate()
 
       'Application en mode Edition
-      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsInEditMode(Me.Resources)
+      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(Me.Resources)
       If (CBool(objReadyState.ReadyState <> 1)) Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Récupération du Document
-      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.GetWorkBook(Me.Resources, objWorkbook, System.IO.Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
+      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.GetWorkBook(Me.Resources, objWorkbook, System.IO.Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
       If (CBool(objReadyState.ReadyState <> 1)) Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
-      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsWorkBookHide(Me.Resources, Resources.GetStringValue("File_DestinationName_1"))
+      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookHide(Me.Resources, Resources.GetStringValue("File_DestinationName_1"))
       If (CBool(objReadyState.ReadyState <> 1)) Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Est ce qu'un document est actif ?
-      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsWorkBookActive(Me.Resources, objWorkbook)
+      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookActive(Me.Resources, objWorkbook)
       If (CBool(objReadyState.ReadyState <> 1)) Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Est ce que le fichier n'a pas trop de feuille de calcul
-      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsSheetNumberOK(Resources, objWorkbook)
+      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetNumberOK(Resources, objWorkbook)
       If (CBool(objReadyState.ReadyState <> 1)) Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
@@ -255,28 +255,28 @@ Friend Class AU4x4406
 
       ' IsSheetsNameOK takes 0 here while the later checks take 1. Keep each argument as it is
       ' when changing these calls.
-      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsSheetsNameOK(Resources, objWorkbook, 0)
+      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetsNameOK(Resources, objWorkbook, 0)
       If (CBool(objReadyState.ReadyState <> 1)) Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Vérification que le commentaire existe dans la cellule.
-      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsCommentOK(Me.Resources, objWorkbook, 1, "I9")
+      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsCommentOK(Me.Resources, objWorkbook, 1, "I9")
       If (CBool(objReadyState.ReadyState <> 1)) Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Vérification du graphique de la feuille
-      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsChartOK(Me.Resources, objWorkbook, 1)
+      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsChartOK(Me.Resources, objWorkbook, 1)
       If (CBool(objReadyState.ReadyState <> 1)) Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Vérification du nombre de séries
-      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.SeriesNb4OK(Me.Resources, objWorkbook, 1)
+      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.SeriesNb4OK(Me.Resources, objWorkbook, 1)
       If (CBool(objReadyState.ReadyState <> 1)) Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
@@ -325,7 +325,7 @@ Friend Class AU4x4406
 
     result = New Client.Plugin.Interfaces.AssignedUnit.Result
     ' Relies on PreTest having confirmed that the practice workbook is the active one.
-    objWorkbook = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.ActiveWorkbook
+    objWorkbook = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWorkbook
 
     TraceHelp.DebutTrace(Me.GetType.ToString(), "Test")
 
@@ -419,13 +419,13 @@ Friend Class AU4x4406
     Try
 
       'Lancement des taches communes
-      Dim objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CommonTasks(Me.Resources)
+      Dim objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CommonTasks(Me.Resources)
       ' When CommonTasks reports NotReady, the exercise folders are still closed before
       ' returning. A failure while closing takes precedence over the original state.
-      If CType(objReadyState.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
-        If CType(objReadyState.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NotReady Then
-          Dim objReadyState2 = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-          If CType(objReadyState2.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+      If CType(objReadyState.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+        If CType(objReadyState.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+          Dim objReadyState2 = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+          If CType(objReadyState2.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
             Return objReadyState2
           End If
@@ -435,26 +435,26 @@ Friend Class AU4x4406
       End If
 
       'Vérifie qu'il ne reste aucune  cellule en mode éditions
-      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsInEditMode(Resources)
+      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(Resources)
       If (CBool(objReadyState.ReadyState <> 1)) Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
         Return objReadyState
       End If
 
       'Fermeture du classeur de travail
-      Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
+      Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 
       'Fermeture de tous les classeurs actifs
-      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseOtherFiles(Me.Resources)
+      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseOtherFiles(Me.Resources)
       If (CBool(objReadyState.ReadyState <> 1)) Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
         Return objReadyState
       End If
 
       'récupération des paramétres utilisateur;
-      Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, Me.pioUserParameters)
+      Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, Me.pioUserParameters)
 
-      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+      objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
       If (CBool(objReadyState.ReadyState <> 1)) Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
         Return objReadyState

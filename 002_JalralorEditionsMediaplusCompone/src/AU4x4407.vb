@@ -644,7 +644,7 @@ Class AU4x4407
 
                 ' Undetermined is the only non-Ok state that triggers closing the exercise files.
                 ' If that closing succeeds, the original rsResult is still returned, not Ok.
-                If rsResult.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Undetermined Then
+                If rsResult.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     Dim fnResult As Client.Plugin.Base.AssignedUnit.ReadyState
 

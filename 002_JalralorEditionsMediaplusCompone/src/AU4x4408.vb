@@ -61,7 +61,7 @@ Friend Class AU4x4408
             ' An invalid application ends PreInit before the common tasks run and before any
             ' user parameters are saved.
             oReadystate = My.Component.PreInit.IsValidApplication(Resources)
-            If oReadystate.ReadyState <> ReadyState.EnuReadyState.Succeed Then
+            If oReadystate.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadystate
             End If
@@ -159,14 +159,14 @@ Friend Class AU4x4408
             ' The checks run in a fixed order, and the first state that is not Succeed is
             ' returned as is. Later checks are not reached in that case.
             oReadyState = My.Component.PreTest.CommonTasks(MyBase.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             My.Component.ApplicationManager.Activate()
 
             oReadyState = My.Component.PreTest.IsInEditMode(MyBase.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -175,31 +175,31 @@ Friend Class AU4x4408
             ' call. The path uses the same folder and file name that Init copied and opened.
             ' Changing either side breaks the lookup.
             oReadyState = My.Component.PreTest.GetWorkBook(MyBase.Resources, oWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(MyBase.Resources), MyBase.Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsWorkBookHide(MyBase.Resources, MyBase.Resources.GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsWorkBookActive(MyBase.Resources, oWorkBook)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsSheetNumberOK(MyBase.Resources, oWorkBook)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsSheetsNameOK(MyBase.Resources, oWorkBook, 0)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -207,19 +207,19 @@ Friend Class AU4x4408
             ' The comment is checked at cell I9 of sheet 1, the same sheet the chart checks
             ' use.
             oReadyState = My.Component.PreTest.IsCommentOK(MyBase.Resources, oWorkBook, 1, "I9")
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsChartOK(MyBase.Resources, oWorkBook, 1)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.SeriesNb4OK(MyBase.Resources, oWorkBook, 1)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -271,7 +271,7 @@ Friend Class AU4x4408
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 ' A wrong answer is a completed grading, not a failure. Every scoring branch
                 ' returns Succeed, and only the score and message tell them apart.
-                Return New ReadyState(ReadyState.EnuReadyState.Succeed)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             Else
                 ' The exact comparison with 400 runs before MajorUnitIsAuto is read. An
                 ' automatic major unit that happens to equal 400 therefore still scores 100.
@@ -282,7 +282,7 @@ Friend Class AU4x4408
                         result.Score = 0
                         result.Message = MyBase.Resources.GetStringValue("Html_Response_A")
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                        Return New ReadyState(ReadyState.EnuReadyState.Succeed)
+                        Return New ReadyState(ReadyState.EnuReadyState.Ok)
                     Else
                         result.Score = 0
                         ' For example, a manually set major unit of 500 yields response B with
@@ -290,7 +290,7 @@ Friend Class AU4x4408
                         ' a fractional unit may show a comma as the decimal separator.
                         result.Message = MyBase.Resources.GetStringValue("Html_Response_B").Replace("#1", oAxis.MajorUnit.ToString)
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                        Return New ReadyState(ReadyState.EnuReadyState.Succeed)
+                        Return New ReadyState(ReadyState.EnuReadyState.Ok)
                     End If
                 Else
                     ' The success path falls through to the trace and return after the Try
@@ -317,7 +317,7 @@ Friend Class AU4x4408
             oAxis = Nothing
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Succeed)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
@@ -327,11 +327,11 @@ Friend Class AU4x4408
             ' If that closing also fails, its own state is returned instead of the original
             ' one.
             oReadyState = My.Component.TestComplete.CommonTasks(MyBase.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.FatalError Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyState2 As Client.Plugin.Base.AssignedUnit.ReadyState
                     oReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(MyBase.Resources), Me.Paths.TemplateFolder(MyBase.Resources), MyBase.Resources)
-                    If oReadyState2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+                    If oReadyState2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyState2
                     End If
@@ -341,7 +341,7 @@ Friend Class AU4x4408
             End If
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
 
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -349,7 +349,7 @@ Friend Class AU4x4408
             My.Component.TestComplete.CloseWorkingFile(MyBase.Resources, 1)
 
             oReadyState = My.Component.TestComplete.CloseOtherFiles(MyBase.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -357,7 +357,7 @@ Friend Class AU4x4408
             ' CloseOtherFiles or IsInEditMode skips this restore.
             My.Component.TestComplete.RestoreParamUser(MyBase.Resources, Me.Paths.SourceFilePath, pioUserParameters)
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(MyBase.Resources), Me.Paths.TemplateFolder(MyBase.Resources), MyBase.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

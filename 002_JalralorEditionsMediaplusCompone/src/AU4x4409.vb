@@ -502,7 +502,7 @@ Friend Class AU4x4409
             If theReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' In the Budgetted state the working files are still closed, but the original
                 ' state is what gets returned, unless the close itself fails.
-                If theReadyState.ReadyState = ReadyState.EnuReadyState.Budgetted Then
+                If theReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     'fermer tous les fichiers Excel ouverts dans les dossiers de travail
                     theCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If theCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then

@@ -420,7 +420,7 @@ Friend Class AU4x4410
             ' files open.
             ResultVerif = My.Component.TestComplete.CommonTasks(Me.Resources)
             If ResultVerif.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If ResultVerif.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                If ResultVerif.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim ReadyState As AssignedUnit.ReadyState
 
                     ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)

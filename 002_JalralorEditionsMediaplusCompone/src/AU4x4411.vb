@@ -91,7 +91,7 @@ Friend Class AU4x4411
             oTestValidApp = My.Component.PreInit.IsValidApplication(Resources)
             ' An unusable application ends PreInit here, before the common tasks run and before
             ' the user's settings are saved.
-            If oTestValidApp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oTestValidApp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 
@@ -234,7 +234,7 @@ Friend Class AU4x4411
             ' once, so the later checks never run.
             oTestReadyState = My.Component.PreTest.CommonTasks(Resources)
 
-            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oTestReadyState
             End If
@@ -242,7 +242,7 @@ Friend Class AU4x4411
             My.Component.ApplicationManager.Activate()
 
             oTestReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oTestReadyState
             End If
@@ -250,38 +250,38 @@ Friend Class AU4x4411
             ' oXLSWkb is filled by this call and then passed to every check below, so this call
             ' must stay ahead of them.
             oTestReadyState = My.Component.PreTest.GetWorkBook(Resources, oXLSWkb, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oTestReadyState
             End If
 
             oTestReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oTestReadyState
             End If
 
             oTestReadyState = My.Component.PreTest.IsWorkBookActive(Resources, oXLSWkb)
-            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oTestReadyState
             End If
 
             oTestReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, oXLSWkb)
-            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oTestReadyState
             End If
 
             oTestReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, oXLSWkb, 0)
-            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oTestReadyState
             End If
 
             ' Expects a comment in cell I9 of sheet 1.
             oTestReadyState = My.Component.PreTest.IsCommentOK(Resources, oXLSWkb, 1, "I9")
-            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oTestReadyState
             End If
@@ -289,13 +289,13 @@ Friend Class AU4x4411
             ' These chart checks let Test read ChartObjects.Item(1) on sheet 1 without finding the
             ' collection empty.
             oTestReadyState = My.Component.PreTest.IsChartOK(Resources, oXLSWkb, 1)
-            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oTestReadyState
             End If
 
             oTestReadyState = My.Component.PreTest.SeriesNb5OK(Resources, oXLSWkb, 1)
-            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oTestReadyState
             End If
@@ -348,7 +348,7 @@ Friend Class AU4x4411
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Response B means the template exists but does not give the expected chart once
@@ -357,7 +357,7 @@ Friend Class AU4x4411
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The score is all or nothing: 0 for either failure above, and 100 only when both
@@ -386,7 +386,7 @@ Friend Class AU4x4411
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -399,13 +399,13 @@ Friend Class AU4x4411
 
             oTestReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' NeverDone still closes the files in the exercise and template folders. Other
                 ' states that are not ReadyOK return without closing anything.
-                If oTestReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NeverDone Then
+                If oTestReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     Dim oCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+                    If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseReadyState
                     End If
@@ -418,7 +418,7 @@ Friend Class AU4x4411
             ' Closing files while Excel is in edit mode is not attempted. The state is returned
             ' and the learner can try again.
             oTestReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oTestReadyState
             End If
@@ -428,7 +428,7 @@ Friend Class AU4x4411
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             oTestReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oTestReadyState
             End If
@@ -436,7 +436,7 @@ Friend Class AU4x4411
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
 
             oTestReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oTestReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oTestReadyState
             End If

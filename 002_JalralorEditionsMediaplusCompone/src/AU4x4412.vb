@@ -307,7 +307,7 @@ Friend Class AU4x4412
             Dim pioReadyState As Base.AssignedUnit.ReadyState
             pioReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If pioReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If pioReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.WithRestore Then
+                If pioReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     pioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If pioReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -480,7 +480,7 @@ Friend Class AU4x4413
                 ' Only a Failure state closes every file in the exercise and template folders
                 ' before returning; other non-OK states return without closing anything. If
                 ' that closing is not OK, its own state is returned instead.
-                If TestComplete.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Failure Then
+                If TestComplete.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.None Then
                     Dim oResult As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
                     If oResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.OK Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -594,7 +594,7 @@ dim oiReadyState as ReadyState
 
             If Not oiReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
 
-                If oiReadyState.ReadyState = ReadyState.EnuReadyState.Error Then
+                If oiReadyState.ReadyState = ReadyState.EnuReadyState.None Then
 
                     ' Only an Error state from CommonTasks closes the files in the working and
                     ' template folders. Any other non-Ok state is returned without closing

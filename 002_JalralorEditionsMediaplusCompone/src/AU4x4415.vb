@@ -473,7 +473,7 @@ Friend Class AU4x4415
                 ' Only a KO state closes every file in the exercise and template folders
                 ' before returning. Any other state that is not OK is returned without closing
                 ' anything.
-                If roReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.KO Then
+                If roReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim roCloseReadyState As AssignedUnit.ReadyState
                     roCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If roCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then

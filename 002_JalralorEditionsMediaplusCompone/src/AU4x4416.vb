@@ -91,7 +91,7 @@ Friend Class AU4x4416
 
             ' If the application is rejected, nothing below runs and pioUserParameters stays
             ' Nothing, which is the value TestComplete later hands to RestoreParamUser.
-            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK Then
+            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName)
                 Return oRet
@@ -245,7 +245,7 @@ Friend Class AU4x4416
 
             ' Each check returns the first non-OK state unchanged, so the learner sees only
             ' one problem at a time, in this order.
-            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK Then
+            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName)
 
@@ -258,7 +258,7 @@ Friend Class AU4x4416
             'Test si le document est en mode edition
             oRet = My.Component.PreTest.IsInEditMode(Resources)
 
-            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK Then
+            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName)
 
@@ -268,7 +268,7 @@ Friend Class AU4x4416
             'Verifie que le fichier de travail est charge dans Jalralor
             oRet = My.Component.PreTest.GetWorkBook(Resources, oWkbActive, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
-            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK Then
+            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName)
 
@@ -278,7 +278,7 @@ Friend Class AU4x4416
             'Verifie que le fichier de travail n'est pas charge 2 fois dans Jalralor
             oRet = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
 
-            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK Then
+            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName)
 
@@ -288,7 +288,7 @@ Friend Class AU4x4416
             'Verifie que le fichier de travail est le document actif
             oRet = My.Component.PreTest.IsWorkBookActive(Resources, oWkbActive)
 
-            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK Then
+            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName)
 
@@ -298,7 +298,7 @@ Friend Class AU4x4416
             'Vérifier si il n'y a qu'une seul feuille dans le classeur
             oRet = My.Component.PreTest.IsSheetNumberOK(Resources, oWkbActive)
 
-            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK Then
+            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName)
 
@@ -308,7 +308,7 @@ Friend Class AU4x4416
             'Vérifier que le nom des feuilles du classeurs correspond au datas
             oRet = My.Component.PreTest.IsSheetsNameOK(Resources, oWkbActive, 0)
 
-            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK Then
+            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName)
 
@@ -318,7 +318,7 @@ Friend Class AU4x4416
             'Test pour verifier que les commentaires modifies par l'apprenant sont enregcorrect
             oRet = My.Component.PreTest.IsCommentOK(Resources, oWkbActive, 1, "I9")
 
-            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK Then
+            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName)
 
@@ -328,7 +328,7 @@ Friend Class AU4x4416
             'Test si les textbox existent
             oRet = My.Component.PreTest.IsTextBoxOK(Resources, oWkbActive, 1)
 
-            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK Then
+            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName)
 
@@ -413,7 +413,7 @@ Friend Class AU4x4416
                 result.Message = Resources.GetStringValue("Html_Response_A")
 
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName, "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Width is only checked once height has matched, so a learner with both values
@@ -424,7 +424,7 @@ Friend Class AU4x4416
                 result.Message = Resources.GetStringValue("Html_Response_B")
 
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName, "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -456,7 +456,7 @@ Friend Class AU4x4416
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName, "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -470,14 +470,14 @@ Friend Class AU4x4416
             'Verifie si 1 document est ouvert 
             Dim oRet As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK Then
-                If oRet.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyKO Then
+            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If oRet.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Files in the exercise folders are closed only for bReadyKO. If closing
                     ' also fails, its state replaces oRet, and any other non-OK state is
                     ' returned without closing anything.
                     Dim oRet2 As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
 
-                    If oRet2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK Then
+                    If oRet2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                         TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName)
 
@@ -494,7 +494,7 @@ Friend Class AU4x4416
             'Test si le document est en mode edition
             oRet = My.Component.PreTest.IsInEditMode(Resources)
 
-            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK Then
+            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName)
 
@@ -510,7 +510,7 @@ Friend Class AU4x4416
             'Execute des traitements (save classeur normal, ...) avant la supression du fichier jalralor
 
             oRet = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK Then
+            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName)
 
@@ -523,7 +523,7 @@ Friend Class AU4x4416
             'Verifie que les fichiers Jalralor sont bien fermes 
             oRet = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
 
-            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.bReadyOK Then
+            If oRet.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrMethodName)
 

@@ -73,7 +73,7 @@ Friend Class AU4x4417
 
             'Vérifie que l'application est prête
             Dim retour As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return retour
@@ -221,7 +221,7 @@ Friend Class AU4x4417
         Try
             'Valide l'environnement de travail
             retour = My.Component.PreTest.CommonTasks(Me.Resources)
-            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return retour
@@ -232,7 +232,7 @@ Friend Class AU4x4417
 
             'On test s'il n'y a pas une édition en cours
             retour = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return retour
@@ -240,7 +240,7 @@ Friend Class AU4x4417
 
             'Récupère le document Excel. s'il n'est pas chargé, il est ouvert et  chargé.
             retour = My.Component.PreTest.GetWorkBook(Me.Resources, excelWorkBook, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return retour
@@ -248,7 +248,7 @@ Friend Class AU4x4417
 
             'On vérifie s'il y a aucune fenêtre masquée
             retour = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return retour
@@ -256,7 +256,7 @@ Friend Class AU4x4417
 
             'S'il n'y a pas de fichier actif, on sort
             retour = My.Component.PreTest.IsWorkBookActive(Me.Resources, excelWorkBook)
-            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return retour
@@ -264,7 +264,7 @@ Friend Class AU4x4417
 
             'Vérifie le nombre de feuilles
             retour = My.Component.PreTest.IsSheetNumberOK(Me.Resources, excelWorkBook)
-            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return retour
@@ -272,7 +272,7 @@ Friend Class AU4x4417
 
             'Vérifie les noms
             retour = My.Component.PreTest.IsSheetsNameOK(Me.Resources, excelWorkBook, 0)
-            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return retour
@@ -280,7 +280,7 @@ Friend Class AU4x4417
 
             'Vérifie le commentaire 
             retour = My.Component.PreTest.IsCommentOK(Me.Resources, excelWorkBook, 1, "I9")
-            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return retour
@@ -288,7 +288,7 @@ Friend Class AU4x4417
 
             'Vérifie la zone de texte
             retour = My.Component.PreTest.IsTextBoxOK(Me.Resources, excelWorkBook, 1)
-            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return retour
@@ -354,7 +354,7 @@ Friend Class AU4x4417
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 'Trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End Try
 
             ' Only a preset shape equal to 40 scores 100. Any other readable value gives
@@ -364,7 +364,7 @@ Friend Class AU4x4417
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 'Trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 result.Score = 100
                 result.Message = Me.Resources.HtmlWellDone
@@ -388,7 +388,7 @@ Friend Class AU4x4417
         End Try
         'Trace
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -405,12 +405,12 @@ Friend Class AU4x4417
         Try
             ' Valide l'environnement de travail
             retour = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only ReadyNok still triggers a cleanup of the working folders before returning.
                 ' Other non-OK states return without touching the files.
-                If retour.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyNok Then
+                If retour.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim returnTemp As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If returnTemp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+                    If returnTemp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'Trace
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return returnTemp
@@ -423,7 +423,7 @@ Friend Class AU4x4417
 
             'On test s'il n'y a pas une édition en cours
             retour = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return retour
@@ -433,7 +433,7 @@ Friend Class AU4x4417
             My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 
             retour = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return retour
@@ -444,7 +444,7 @@ Friend Class AU4x4417
 
             'Supprime les fichiers du dossier à la fin de l'exercice
             retour = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return retour
             End If
 

@@ -326,7 +326,7 @@ Friend Class AU4x4418
                 ' All files in the exercise folders are closed only for the Error state, and other
                 ' non-Ok states return without that cleanup. If the cleanup fails as well, its
                 ' state replaces the original one.
-                If _ReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Error Then
+                If _ReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim _ReadyState_bis As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If _ReadyState_bis.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)

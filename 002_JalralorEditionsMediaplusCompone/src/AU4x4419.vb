@@ -77,7 +77,7 @@ Friend Class AU4x4419
             '-----
             objReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             '-----
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 ' This early return skips SaveParamUser, so pioUserParameters stays unset.
                 ' RestoreParamUser in TestComplete is handed whatever the field holds.
@@ -230,7 +230,7 @@ Friend Class AU4x4419
             '-----
             objReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             '/////
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return objReadyState
             End If
@@ -241,7 +241,7 @@ Friend Class AU4x4419
             'Mode
             objReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
             '/////
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return objReadyState
             End If
@@ -249,7 +249,7 @@ Friend Class AU4x4419
             'on test le workbook avant le sheet 
             objReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, opdFullFilePath, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.TemplateFolder(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             '/////
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return objReadyState
             End If
@@ -257,14 +257,14 @@ Friend Class AU4x4419
             ' on test si le workbook est bien en cachée
             objReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
             '/////
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return objReadyState
             End If
             '-----
             objReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, opdFullFilePath)
             '/////
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return objReadyState
             End If
@@ -272,7 +272,7 @@ Friend Class AU4x4419
             'SheetNumber
             objReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, opdFullFilePath)
             '/////
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return objReadyState
             End If
@@ -280,7 +280,7 @@ Friend Class AU4x4419
             'SheetsName
             objReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, opdFullFilePath, 0)
             '/////
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return objReadyState
             End If
@@ -288,7 +288,7 @@ Friend Class AU4x4419
             'Verifier la presence d'un commentaire
             objReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, opdFullFilePath, 1, "I9")
             '/////
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return objReadyState
             End If
@@ -296,7 +296,7 @@ Friend Class AU4x4419
             'Textbox
             objReadyState = My.Component.PreTest.IsTextBoxOK(Me.Resources, opdFullFilePath, 1)
             '/////
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return objReadyState
             End If
@@ -369,7 +369,7 @@ Friend Class AU4x4419
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
                 ' A failed grade still returns TaskOK. The ready state only says the test ran; the
                 ' score and message carry the outcome.
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             '-----
             '-----
@@ -381,7 +381,7 @@ Friend Class AU4x4419
                 '-----
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             '-----
             '-----
@@ -391,7 +391,7 @@ Friend Class AU4x4419
                 '-----
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             '-----
 
@@ -417,7 +417,7 @@ Friend Class AU4x4419
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -434,16 +434,16 @@ Friend Class AU4x4419
             '-----
             objReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             '/////
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only TaskError closes the template files before returning. Any other non-OK
                 ' state returns with those files left open.
-                If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskError Then
+                If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim objCloseReadyState As Base.AssignedUnit.ReadyState
                     ' Both arguments are the template folder, so only files under it are closed
                     ' here.
                     objCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.TemplateFolder(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     '/////
-                    If objCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK Then
+                    If objCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         ' A failed close is returned in place of the original TaskError state.
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return objCloseReadyState
@@ -459,7 +459,7 @@ Friend Class AU4x4419
             'Mode
             objReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
             '/////
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return objReadyState
             End If
@@ -470,7 +470,7 @@ Friend Class AU4x4419
             ' RestoreParamUser, so the user's saved settings are not restored on that path.
             objReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             '/////
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return objReadyState
             End If
@@ -481,7 +481,7 @@ Friend Class AU4x4419
             ' fermer le fichier template
             objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.TemplateFolder(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
             '/////
-            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TaskOK Then
+            If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Template files are closed only after the user's settings have been restored, and
                 ' the same TemplateFolder is passed for both folder arguments.
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")

@@ -375,7 +375,7 @@ Friend Class AU4x4421
             ' user's settings.
             roReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If roReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If roReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                If roReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     roReadyStateClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If roReadyStateClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -344,7 +344,7 @@ Friend Class AU4x4422
             Dim leReadyStateTestComplete As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If leReadyStateTestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Permet de cloturer tous les documents dans le cas ou l'on a récupéré un fichier TELECHARGER
-                If leReadyStateTestComplete.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ask Then
+                If leReadyStateTestComplete.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim leReadyStateTestCompleteClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If leReadyStateTestCompleteClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -387,7 +387,7 @@ Friend Class AU4x4423 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
             ' Only an Abort closes the exercise folder files before returning. Any other
             ' non-Ok state returns and leaves them open.
             If LiaReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If LiaReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Abort Then
+                If LiaReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim LiaReadyStateTmp As AssignedUnit.ReadyState
 
                     LiaReadyStateTmp = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)

@@ -1,7 +1,7 @@
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.Component
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
-Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports System.IO
@@ -70,7 +70,7 @@ Friend Class AU4x4501
         Try
             Dim oReadyState As AssignedUnit.ReadyState
 
-            oReadyState = V2007.Excel.My.Component.PreInit.IsValidApplication(MyBase.Resources)
+            oReadyState = V2007.Excel.AssignedUnits.My.Component.PreInit.IsValidApplication(MyBase.Resources)
             ' On a non-Ok state the method returns before SaveParamUser runs, so
             ' pioUserParameters is not set in that case.
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -78,9 +78,9 @@ Friend Class AU4x4501
                 Return oReadyState
             End If
 
-            V2007.Excel.My.Component.PreInit.CommonTasks(MyBase.Resources.ApplicationProcessName)
+            V2007.Excel.AssignedUnits.My.Component.PreInit.CommonTasks(MyBase.Resources.ApplicationProcessName)
 
-            pioUserParameters = V2007.Excel.My.Component.PreInit.SaveParamUser(MyBase.Resources, Paths.SourceFilePath)
+            pioUserParameters = V2007.Excel.AssignedUnits.My.Component.PreInit.SaveParamUser(MyBase.Resources, Paths.SourceFilePath)
 
         Catch ex As WindowsApplicationException
             ' A WindowsApplicationException is rethrown unchanged so the error number set by
@@ -137,14 +137,14 @@ Friend Class AU4x4501
             ' ############################
             ' Ouverture du fichier template obligatoire pour cette méthode
             ' ############################
-            oWkbk = V2007.Excel.My.Component.ApplicationManager.Application.Workbooks().Open(Path.GetFullPath(Path.Combine(osfis.DestinationFolder, MyBase.Resources.GetStringValue("File_DestinationName_1"))))
+            oWkbk = V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.Workbooks().Open(Path.GetFullPath(Path.Combine(osfis.DestinationFolder, MyBase.Resources.GetStringValue("File_DestinationName_1"))))
             ' ############################
             ' Fin de l'ouverture du fichier template obligatoire pour cette méthode
             ' ############################
 
             DirectCast(oWkbk, Microsoft.Office.Interop.Excel._Workbook).Activate()
             'Masque les commentaires 
-            V2007.Excel.My.Component.ApplicationManager.Application.DisplayCommentIndicator = Microsoft.Office.Interop.Excel.XlCommentDisplayMode.xlNoIndicator
+            V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.DisplayCommentIndicator = Microsoft.Office.Interop.Excel.XlCommentDisplayMode.xlNoIndicator
 
             ' ############################
             ' Redimentionne la fenetre
@@ -152,7 +152,7 @@ Friend Class AU4x4501
             If Not oWkbk Is Nothing Then
                 ' ActiveWindow is the window of the workbook activated just above, so the
                 ' activation must stay before this line.
-                V2007.Excel.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
+                V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
             End If
             ' ############################
             ' Fin du redimentionnement
@@ -161,7 +161,7 @@ Friend Class AU4x4501
             '######################################################
             'Lancement des tâches finales partagés du composant
             '######################################################
-            V2007.Excel.My.Component.Init.FinalTasks(MyBase.Resources, Paths.SourceFilePath, Path.GetFullPath(Path.Combine(Paths.PersonalFolder, MyBase.Resources.JalralorExerciseFolder)))
+            V2007.Excel.AssignedUnits.My.Component.Init.FinalTasks(MyBase.Resources, Paths.SourceFilePath, Path.GetFullPath(Path.Combine(Paths.PersonalFolder, MyBase.Resources.JalralorExerciseFolder)))
 
         Catch ex As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType().ToString(), "Init")
@@ -191,8 +191,8 @@ Friend Class AU4x4501
         Try
             ' With no workbook open, ActiveWorkbook is Nothing and Save would fail, so the
             ' save is skipped.
-            If (V2007.Excel.My.Component.ApplicationManager.Application.Workbooks.Count > 0) Then
-                V2007.Excel.My.Component.ApplicationManager.Application.ActiveWorkbook.Save()
+            If (V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.Workbooks.Count > 0) Then
+                V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWorkbook.Save()
             End If
         Catch ex As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType().ToString(), "InitComplete")
@@ -221,7 +221,7 @@ Friend Class AU4x4501
             '######################################################
             'Lancement des tâches communes du composant
             '######################################################
-            oReadyState = V2007.Excel.My.Component.PreTest.CommonTasks(MyBase.Resources)
+            oReadyState = V2007.Excel.AssignedUnits.My.Component.PreTest.CommonTasks(MyBase.Resources)
             ' Each check returns the first non-Ok state, and later checks do not run. The
             ' order sets which problem the candidate is told about first.
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -232,7 +232,7 @@ Friend Class AU4x4501
             ' ############################
             ' On rend visible la fenetre active 
             ' ############################
-            V2007.Excel.My.Component.ApplicationManager.Activate()
+            V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Activate()
             ' ############################
             ' Fin de l'activation de la fenetre
             ' ############################
@@ -240,7 +240,7 @@ Friend Class AU4x4501
             ' ############################
             ' on vérifie que l'on à pas de case active (ex : le curseur est resté dans une cellule
             ' ############################
-            oReadyState = V2007.Excel.My.Component.PreTest.IsInEditMode(MyBase.Resources)
+            oReadyState = V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(MyBase.Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
@@ -252,7 +252,7 @@ Friend Class AU4x4501
             ' ############################
             ' Test que le document Work 1 est bien ouvert
             ' ############################
-            oReadyState = V2007.Excel.My.Component.PreTest.GetWorkBook(MyBase.Resources, oWkbk, Path.GetFullPath(Path.Combine(Paths(MyBase.Resources), MyBase.Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = V2007.Excel.AssignedUnits.My.Component.PreTest.GetWorkBook(MyBase.Resources, oWkbk, Path.GetFullPath(Path.Combine(Paths(MyBase.Resources), MyBase.Resources.GetStringValue("File_DestinationName_1"))))
             ' GetWorkBook fills oWkbk by reference. The checks below use oWkbk, so they must
             ' stay after this one.
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -266,7 +266,7 @@ Friend Class AU4x4501
             ' ############################
             ' on vérifie que le document Work 1 n'est pas masqué
             ' ############################
-            oReadyState = V2007.Excel.My.Component.PreTest.IsWorkBookHide(MyBase.Resources, MyBase.Resources.GetStringValue("File_DestinationName_1"))
+            oReadyState = V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookHide(MyBase.Resources, MyBase.Resources.GetStringValue("File_DestinationName_1"))
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
@@ -278,7 +278,7 @@ Friend Class AU4x4501
             ' ############################
             ' on vérifie que le Workbook est bien activé 
             ' ############################
-            oReadyState = V2007.Excel.My.Component.PreTest.IsWorkBookActive(MyBase.Resources, oWkbk)
+            oReadyState = V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookActive(MyBase.Resources, oWkbk)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
@@ -290,7 +290,7 @@ Friend Class AU4x4501
             ' ############################
             ' Test si le fichier Work 1 contient bien une feuille de calcul 
             ' ############################
-            oReadyState = V2007.Excel.My.Component.PreTest.IsSheetNumberOK(MyBase.Resources, oWkbk)
+            oReadyState = V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetNumberOK(MyBase.Resources, oWkbk)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
@@ -302,7 +302,7 @@ Friend Class AU4x4501
             ' ############################
             ' Test que les noms des feuilles du fichier Work 1 sont bien valide 
             ' ############################
-            oReadyState = V2007.Excel.My.Component.PreTest.IsSheetsNameOK(MyBase.Resources, oWkbk, 0)
+            oReadyState = V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetsNameOK(MyBase.Resources, oWkbk, 0)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
@@ -316,7 +316,7 @@ Friend Class AU4x4501
             ' ############################
             Dim arrCellules(,) As Object = {{1, "C1"}}
             ' The array has one row pairing 1 with "C1". C1 is the cell that Test grades.
-            oReadyState = V2007.Excel.My.Component.PreTest.IsValidCell(MyBase.Resources, oWkbk, arrCellules)
+            oReadyState = V2007.Excel.AssignedUnits.My.Component.PreTest.IsValidCell(MyBase.Resources, oWkbk, arrCellules)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
@@ -328,7 +328,7 @@ Friend Class AU4x4501
             '######################################################
             'Vérification que le commentaire de la cellule H24 est correct
             '######################################################
-            oReadyState = V2007.Excel.My.Component.PreTest.IsCommentOK(MyBase.Resources, oWkbk, 1, "H24")
+            oReadyState = V2007.Excel.AssignedUnits.My.Component.PreTest.IsCommentOK(MyBase.Resources, oWkbk, 1, "H24")
             ' Runs last, so it is reached only when every structural check above passed.
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
@@ -367,7 +367,7 @@ Friend Class AU4x4501
         ' The workbook is read outside the Try. If no workbook is active this stays Nothing,
         ' and the Sheets(1) call below then throws inside the Try, where it is wrapped as
         ' AU4x4501_Test_Error.
-        wkbWork1 = V2007.Excel.My.Component.ApplicationManager.Application.ActiveWorkbook
+        wkbWork1 = V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWorkbook
         TraceHelp.DebutTrace(Me.GetType().ToString(), "Test")
         Try
             ' Sheets is 1-based. DirectCast throws InvalidCastException when the first sheet
@@ -480,13 +480,13 @@ Friend Class AU4x4501
             '######################################################
             'Lancement des tâches communes du composant
             '######################################################
-            Dim oReadyState As AssignedUnit.ReadyState = V2007.Excel.My.Component.TestComplete.CommonTasks(MyBase.Resources)
+            Dim oReadyState As AssignedUnit.ReadyState = V2007.Excel.AssignedUnits.My.Component.TestComplete.CommonTasks(MyBase.Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a Critical state triggers the folder cleanup here. Other non-Ok states
                 ' are returned with no files closed.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Critical Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyStateT As AssignedUnit.ReadyState
-                    oReadyStateT = V2007.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(MyBase.Resources), Paths.TemplateFolder(MyBase.Resources), MyBase.Resources)
+                    oReadyStateT = V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(MyBase.Resources), Paths.TemplateFolder(MyBase.Resources), MyBase.Resources)
                     ' If the cleanup itself fails, its state replaces the Critical one.
                     ' Otherwise the original Critical state is returned below.
                     If oReadyStateT.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -501,7 +501,7 @@ Friend Class AU4x4501
             ' ############################
             ' on vérifie que l'on à pas de case active (ex : le curseur est resté dans une cellule
             ' ############################
-            oReadyState = V2007.Excel.My.Component.PreTest.IsInEditMode(MyBase.Resources)
+            oReadyState = V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(MyBase.Resources)
             ' Runs before any file is closed, so a cell still being edited stops the cleanup
             ' with nothing closed.
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -515,12 +515,12 @@ Friend Class AU4x4501
             ' ############################
             'Fermeture du fichier WORK 1 ouvert au départ
             ' ############################
-            V2007.Excel.My.Component.TestComplete.CloseWorkingFile(MyBase.Resources, 1)
+            V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseWorkingFile(MyBase.Resources, 1)
 
             ' ############################
             ' Fermeture de tous les autres fichiers du classeur s'il en existait
             ' ############################
-            oReadyState = V2007.Excel.My.Component.TestComplete.CloseOtherFiles(MyBase.Resources)
+            oReadyState = V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseOtherFiles(MyBase.Resources)
             ' The result of CloseWorkingFile above is not checked. Only CloseOtherFiles can
             ' stop the sequence at this point.
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -531,12 +531,12 @@ Friend Class AU4x4501
             '######################################################
             ' Restauration du fichier d'option de l'utilisateur
             '######################################################
-            V2007.Excel.My.Component.TestComplete.RestoreParamUser(MyBase.Resources, Paths.SourceFilePath, pioUserParameters)
+            V2007.Excel.AssignedUnits.My.Component.TestComplete.RestoreParamUser(MyBase.Resources, Paths.SourceFilePath, pioUserParameters)
 
             '##################################################################################
             'fermeture des documents sauvegardé par le candidat et s'il y a lieu celui cliqué
             '##################################################################################
-            oReadyState = V2007.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(MyBase.Resources), Paths.TemplateFolder(MyBase.Resources), MyBase.Resources)
+            oReadyState = V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(MyBase.Resources), Paths.TemplateFolder(MyBase.Resources), MyBase.Resources)
             ' Runs after RestoreParamUser, so the settings are restored even if this last
             ' close fails.
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

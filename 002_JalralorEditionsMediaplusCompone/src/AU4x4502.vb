@@ -436,7 +436,7 @@ Friend Class AU4x4502
             If ioRetourFonction.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' In the WarningAbort case the original ready state is still returned. The
                 ' extra close replaces it only when that close itself fails.
-                If ioRetourFonction.ReadyState = ReadyState.EnuReadyState.WarningAbort Then
+                If ioRetourFonction.ReadyState = ReadyState.EnuReadyState.None Then
                     'Par sécurité relancer une fermeture d'Jalralor car il semblerait que l'utilisateur a initié
                     'une fermeture d'Jalralor durant l'exercice.
                     Dim ioRetourFermeture As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)

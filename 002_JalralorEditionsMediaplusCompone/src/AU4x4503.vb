@@ -95,7 +95,7 @@ Friend Class AU4x4503
             ' Each check returns its non-Ready state as soon as it fails. FinTrace is called
             ' before every early return, because the closing trace at the end of the method is
             ' skipped on that path.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -257,7 +257,7 @@ Friend Class AU4x4503
 
             'Test de routine
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -266,42 +266,42 @@ Friend Class AU4x4503
 
             'Vérifie que l'application est en mode Saisie
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Récupère l'objet "Document" correspondant au classeur de travail
             oReadyState = My.Component.PreTest.GetWorkBook(Resources, oWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Test si le document est masqué
             oReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Test si le document est actif ( visible à l'écran )
             oReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, oWorkBook)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Vérifie que le nombre de feuilles de calcul est correct
             oReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, oWorkBook)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Test si les noms de feuilles de calcul
             oReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, oWorkBook, 0)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -313,14 +313,14 @@ Friend Class AU4x4503
             aoCell(0, 0) = 1
             aoCell(0, 1) = "B2"
             oReadyState = My.Component.PreTest.IsValidCell(Me.Resources, oWorkBook, aoCell)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Vérifie que les commentaires sont ajoutés
             oReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 1, "H24")
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -382,14 +382,14 @@ Friend Class AU4x4503
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                Return (New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready))
+                Return (New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok))
             End If
             'Vérifie qu'une formule soit présente
             If Not (Convert.ToBoolean(cellA.HasFormula)) Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_E")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_E")
-                Return (New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready))
+                Return (New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok))
             End If
 
             'Vérifie que la fonction utilisée est correcte
@@ -403,7 +403,7 @@ Friend Class AU4x4503
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")
-                Return (New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready))
+                Return (New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok))
             End If
 
             ' Value cannot be Nothing here, because isEmptyCell already returned for that case.
@@ -418,13 +418,13 @@ Friend Class AU4x4503
                     result.Score = 0
                     result.Message = Me.Resources.GetStringValue("Html_Response_B")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
-                    Return (New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready))
+                    Return (New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok))
                 End If
             Else
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_D")
-                Return (New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready))
+                Return (New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok))
             End If
 
             'Vérifie que la valeur calculée est correcte
@@ -435,7 +435,7 @@ Friend Class AU4x4503
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_D")
-                Return (New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready))
+                Return (New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok))
             End If
 
             result.Score = 100
@@ -467,7 +467,7 @@ Friend Class AU4x4503
         Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
 
         'Fin de la procédure
-        Return (New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready))
+        Return (New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok))
 
     End Function
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -479,13 +479,13 @@ Friend Class AU4x4503
 
             'Teste si la sauvegarde de vérification se passe correctement
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only Failure triggers a forced close of the files in the exercise and template
                 ' folders. Any other non-Ready state is returned without it.
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Failure Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Ferme tous les fichiers JalralorFolders laissés ouverts par la saisie.
                     Dim forceCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If forceCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If forceCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return forceCloseReadyState
                     End If
@@ -498,7 +498,7 @@ Friend Class AU4x4503
 
             'Vérifie que l'application est en mode Saisie
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -509,7 +509,7 @@ Friend Class AU4x4503
             'Fermeture du deuxième fichier
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' The working file and the other files are closed before RestoreParamUser runs.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -521,7 +521,7 @@ Friend Class AU4x4503
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
             ' This last sweep runs after the settings are restored and closes anything still open
             ' under the exercise or template folders.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return oReadyState
             End If

@@ -66,7 +66,7 @@ Friend Class AU4x4506
         Try
             'PreInit -> Pas d'unité d'affection
             Dim pioReadyState As ReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return pioReadyState
             End If
@@ -74,7 +74,7 @@ Friend Class AU4x4506
             ' Test sets and reads the PageSetup orientation and centring. When this check does
             ' not return ReadyOk, PreInit ends before the user's settings are saved.
             pioReadyState = ApplicationManager.IsPrinterExist(Resources)
-            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return pioReadyState
             End If
@@ -196,14 +196,14 @@ Friend Class AU4x4506
             ' The checks run in this order and return the first state that is not ReadyOk, so
             ' a later check never runs while an earlier one fails. MyBase.PreTest is reached
             ' only when all of them pass.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
 
             ApplicationManager.Activate()
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
@@ -212,37 +212,37 @@ Friend Class AU4x4506
             ' whatever it holds afterwards.
             oReadyState = My.Component.PreTest.GetWorkBook(Resources, oWorkbook, Path.GetFullPath(Path.Combine(Paths(Resources), _
                         Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsWorkBookActive(Resources, oWorkbook)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkbook)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkbook, 0)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkbook, 1, "H24")
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
@@ -297,7 +297,7 @@ Friend Class AU4x4506
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_F")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_F")
-                Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vue personnalisé             
@@ -305,7 +305,7 @@ Friend Class AU4x4506
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
-                Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Before the view is shown, the sheet is forced into the opposite of every
@@ -328,7 +328,7 @@ Friend Class AU4x4506
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
-                Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             oRange = oWorksheet.Range("A4:F22")
@@ -342,7 +342,7 @@ Friend Class AU4x4506
                         result.Score = 0
                         result.Message = Resources.GetStringValue("Html_Response_C")
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
-                        Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                        Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
                 End If
             Next iIndex
@@ -352,7 +352,7 @@ Friend Class AU4x4506
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_D")
-                Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Centrage horizontal 
@@ -360,7 +360,7 @@ Friend Class AU4x4506
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_E")
-                Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'TEST GLOBAL
@@ -384,7 +384,7 @@ Friend Class AU4x4506
             oRangeRow = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
-        Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+        Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -394,13 +394,13 @@ Friend Class AU4x4506
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             Dim pioReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a Warning closes the files in the working and template folders before
                 ' returning. Any other state that is not ReadyOk returns with them left open.
-                If pioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                If pioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Si warning, ignorer sauf au dernier point
                     Dim pioCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If pioCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+                    If pioCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return pioCloseReadyState
                     End If
@@ -410,14 +410,14 @@ Friend Class AU4x4506
             End If
 
             pioReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return pioReadyState
             End If
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             pioReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return pioReadyState
             End If
@@ -428,7 +428,7 @@ Friend Class AU4x4506
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
 
             pioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return pioReadyState
             End If

@@ -367,7 +367,7 @@ Friend Class AU4x4507
             ' instead. Other non-OK states return without closing anything.
             Dim oReadyState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
-                If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Blocking Then
+                If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If oCloseReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

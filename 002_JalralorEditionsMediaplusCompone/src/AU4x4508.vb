@@ -65,7 +65,7 @@ Friend Class AU4x4508
             lobjReadyState = My.[Component].PreInit.IsValidApplication(Me.Resources)
             ' A not-ready state is returned, not thrown, so the caller can report it.
             ' MyBase.PreInit is reached only when every check here passed.
-            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyForCodeExecution Then
+            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return lobjReadyState
             End If
@@ -184,7 +184,7 @@ Friend Class AU4x4508
         Try
             'Test si Excel est installé
             lobjReadyState = My.[Component].PreTest.CommonTasks(Me.Resources)
-            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyForCodeExecution Then
+            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lobjReadyState
             End If
@@ -198,7 +198,7 @@ Friend Class AU4x4508
             ' Test si l'éditeur de code est ouvert 
             '---------------------------------------------------------
             lobjReadyState = My.[Component].PreTest.IsInEditMode(Me.Resources)
-            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyForCodeExecution Then
+            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lobjReadyState
             End If
@@ -207,7 +207,7 @@ Friend Class AU4x4508
             ' Test si le classeur Travail existe
             '---------------------------------------------------------
             lobjReadyState = My.[Component].PreTest.GetWorkBook(Me.Resources, lobjWorkbook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyForCodeExecution Then
+            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lobjReadyState
             End If
@@ -216,7 +216,7 @@ Friend Class AU4x4508
             ' Test si le classeur de Travail possede l'attribut Window.Visible à False
             '------------------------------------------------------------------------------------------
             lobjReadyState = My.[Component].PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyForCodeExecution Then
+            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lobjReadyState
             End If
@@ -225,7 +225,7 @@ Friend Class AU4x4508
             ' Test si le classeur de Travail est actif
             '------------------------------------------------------------------------------------------
             lobjReadyState = My.[Component].PreTest.IsWorkBookActive(Me.Resources, lobjWorkbook)
-            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyForCodeExecution Then
+            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lobjReadyState
             End If
@@ -234,7 +234,7 @@ Friend Class AU4x4508
             ' Test si le classeur a le bon nombre de feuille
             '------------------------------------------------------------------------------------------
             lobjReadyState = My.[Component].PreTest.IsSheetNumberOK(Me.Resources, lobjWorkbook)
-            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyForCodeExecution Then
+            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lobjReadyState
             End If
@@ -243,7 +243,7 @@ Friend Class AU4x4508
             ' Test le nom de la 1ère feuille 
             '------------------------------------------------------------------------------------------
             lobjReadyState = My.[Component].PreTest.IsSheetsNameOK(Me.Resources, lobjWorkbook, 0)
-            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyForCodeExecution Then
+            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lobjReadyState
             End If
@@ -252,7 +252,7 @@ Friend Class AU4x4508
             ' Test si la case à cocher a était ajoutée et a le bon type
             '------------------------------------------------------------------------------------------
             lobjReadyState = My.[Component].PreTest.IsCheckBoxOK(Me.Resources, lobjWorkbook, 2, 3)
-            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyForCodeExecution Then
+            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lobjReadyState
             End If
@@ -261,7 +261,7 @@ Friend Class AU4x4508
             ' Test si le commentaire a été ajouté
             '------------------------------------------------------------------------------------------
             lobjReadyState = My.[Component].PreTest.IsCommentOK(Me.Resources, lobjWorkbook, 1, "H24")
-            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyForCodeExecution Then
+            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lobjReadyState
             End If
@@ -329,12 +329,12 @@ Friend Class AU4x4508
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.ReadyForCodeExecution)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             ElseIf Not (lintCodeRetour1 = Microsoft.Office.Interop.Excel.Constants.xlOn And lintCodeRetour2 = Microsoft.Office.Interop.Excel.Constants.xlOff And lintCodeRetour3 = Microsoft.Office.Interop.Excel.Constants.xlOn) Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.ReadyForCodeExecution)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             ' Only the exact pattern (1, -4146, 1) reaches this point. Box 1 on, box 2 off and
             ' box 3 on scores 100. Box 1 alone on, (1, -4146, -4146), was already answered
@@ -360,7 +360,7 @@ Friend Class AU4x4508
             lobjExcelControlFormat3 = Nothing
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.ReadyForCodeExecution)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -372,15 +372,15 @@ Friend Class AU4x4508
 
             'Test si Excel est installé
             lobjReadyState = My.[Component].TestComplete.CommonTasks(Me.Resources)
-            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyForCodeExecution Then
+            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 ' Even when not ready, an InitializedNotReady state still closes the files in
                 ' the exercise folders before returning. If that closing itself fails, its
                 ' state is returned instead of the original one.
-                If lobjReadyState.ReadyState = ReadyState.EnuReadyState.InitializedNotReady Then
+                If lobjReadyState.ReadyState = ReadyState.EnuReadyState.None Then
 
                     Dim lobjCloseReadyState As ReadyState = My.[Component].TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If lobjCloseReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyForCodeExecution Then
+                    If lobjCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return lobjCloseReadyState
                     End If
@@ -393,7 +393,7 @@ Friend Class AU4x4508
             ' Test si l'éditeur de code est ouvert 
             '---------------------------------------------------------------------------------------
             lobjReadyState = My.[Component].PreTest.IsInEditMode(Me.Resources)
-            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyForCodeExecution Then
+            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lobjReadyState
             End If
@@ -407,7 +407,7 @@ Friend Class AU4x4508
             ' Fermeture des autres fichiers
             '---------------------------------------------------------------------------------------
             lobjReadyState = My.[Component].TestComplete.CloseOtherFiles(Me.Resources)
-            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyForCodeExecution Then
+            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lobjReadyState
             End If
@@ -421,7 +421,7 @@ Friend Class AU4x4508
             ' Fermeture des fichiers ouverts dans les dossier Enis
             '--------------------------------------------------------------------------------------------------------------
             lobjReadyState = My.[Component].TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyForCodeExecution Then
+            If lobjReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lobjReadyState
             End If

@@ -70,7 +70,7 @@ Friend Class AU4x4509
             ' The installed version is checked before anything else. A non-Ready result returns at
             ' once, so the common tasks, the settings backup and MyBase.PreInit are all skipped.
             result = My.Component.PreInit.IsValidApplication(Resources)
-            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return result
             End If
@@ -301,7 +301,7 @@ Friend Class AU4x4509
             ' Each check returns the first non-Ready state it meets, so the learner sees one
             ' problem at a time, in this order. MyBase.PreTest is reached only when every check is
             ' Ready.
-            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return prsRetour
             End If
@@ -311,7 +311,7 @@ Friend Class AU4x4509
 
             '=> S'assurer que le mode édition c'est à dire que le fichier ne soit plus verouillé
             prsRetour = My.Component.PreTest.IsInEditMode(Resources)
-            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return prsRetour
             End If
@@ -319,35 +319,35 @@ Friend Class AU4x4509
             '=> Obtenir le Workbook du fichier appartenant au format (.xls, .xlt)
             '   -> Passage ByRef du classeur en cours d'utilisation
             prsRetour = My.Component.PreTest.GetWorkBook(Resources, piobjWorkbook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return prsRetour
             End If
 
             '=> S'assurer que le fichier que l'on doit corriger est toujours masqué
             prsRetour = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return prsRetour
             End If
 
             '=> S'assurer que le fichier est mis au premier plan
             prsRetour = My.Component.PreTest.IsWorkBookActive(Resources, piobjWorkbook)
-            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return prsRetour
             End If
 
             '=> S'assurer que le classeur ne contient pas plusieurs feuilles
             prsRetour = My.Component.PreTest.IsSheetNumberOK(Resources, piobjWorkbook)
-            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return prsRetour
             End If
 
             '=> S'assurer que le nom de la feuille n'a pas été modifié (ne pas utiliser un message d'erreur de tyoe 'non conforme' mais préciser le nom de la feuille)
             prsRetour = My.Component.PreTest.IsSheetsNameOK(Resources, piobjWorkbook, 0)
-            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return prsRetour
             End If
@@ -357,7 +357,7 @@ Friend Class AU4x4509
             prsRetour = My.Component.PreTest.IsCheckBoxOK(Resources, piobjWorkbook, 2, 3)
             ' If a check box was removed or renamed, the learner is told here, before Test tries
             ' to read the boxes by name.
-            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return prsRetour
             End If
@@ -365,7 +365,7 @@ Friend Class AU4x4509
 
             '=> S'assurer que les commentaires sont masqués
             prsRetour = My.Component.PreTest.IsCommentOK(Resources, piobjWorkbook, 1, "H24")
-            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prsRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return prsRetour
             End If
@@ -461,7 +461,7 @@ Friend Class AU4x4509
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 'Fin de trace
                 Call TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             '=> Cases mal cochées
@@ -474,7 +474,7 @@ Friend Class AU4x4509
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 'Fin de trace
                 Call TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             '=> SI AUCUNE ERREUR !!!
@@ -521,7 +521,7 @@ Friend Class AU4x4509
         'Fin de trace
         Call TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
 
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -544,14 +544,14 @@ Friend Class AU4x4509
             ' folders. If that closing fails, its state is returned instead of the original one;
             ' otherwise the original state is returned. Any other non-Ready state returns without
             ' closing anything.
-            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Cas particulier, on veut fermer tous les documents dans le dossier "Mes documents\jalralor"
-                If result.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+                If result.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim reTemp As Client.Plugin.Base.AssignedUnit.ReadyState
                     ' This sweep runs only for NotReady, and its failure takes precedence over the
                     ' original result.
                     reTemp = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If reTemp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If reTemp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Call TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return reTemp
                     End If
@@ -562,7 +562,7 @@ Friend Class AU4x4509
 
             '=> S'assurer que le mode édition c'est à dire que le fichier ne soit plus verouillé
             result = My.Component.PreTest.IsInEditMode(Resources)
-            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return result
             End If
@@ -573,7 +573,7 @@ Friend Class AU4x4509
 
             '=> Fermer tous les documents dans le dossier "Mes documents\jalralor" sauf le fichier modèle (.dotx)
             result = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return result
             End If
@@ -583,7 +583,7 @@ Friend Class AU4x4509
 
             '=> Fermer tous les documents dans le dossier "Mes documents\jalralor"
             result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return result
             End If

@@ -49,17 +49,16 @@ Friend Class AU4x4510
 
     Public Overrides Function PreInit() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
-        With Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreInit
             Try
-                Dim loReadyState = .IsValidApplication(Me.Resources)
+                Dim loReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
                 If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                     Return loReadyState
                 End If
-                .CommonTasks(Me.Resources.ApplicationProcessName)
+                My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName)
                 ' These settings are restored in TestComplete. If PreInit returns early on a
                 ' non-Ok state, pioUserParameters stays Nothing.
-                pioUserParameters = .SaveParamUser(Resources, Me.Paths.SourceFilePath)
+                pioUserParameters = My.Component.PreInit.SaveParamUser(Resources, Me.Paths.SourceFilePath)
             Catch ex As Exceptions.WindowsApplicationException
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Throw
@@ -70,7 +69,6 @@ Friend Class AU4x4510
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Throw loEx
             End Try
-        End With
 
         TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
         Return MyBase.PreInit
@@ -102,9 +100,7 @@ Friend Class AU4x4510
                 My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
             End If
 
-            With My.Component.Init
-                .FinalTasks(Me.Resources, Me.Paths.SourceFilePath, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.PersonalFolder, Me.Resources.JalralorExerciseFolder)))
-            End With
+                My.Component.Init.FinalTasks(Me.Resources, Me.Paths.SourceFilePath, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.PersonalFolder, Me.Resources.JalralorExerciseFolder)))
 
         Catch ex As Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "Init")
@@ -159,51 +155,50 @@ Friend Class AU4x4510
         ' The checks run in order and stop at the first non-Ok state, returning it unchanged.
         ' loWB starts as Nothing and is handed to GetWorkBook before any check that takes it,
         ' so GetWorkBook must stay ahead of them.
-        With Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest
             Try
-                loReadyState = .CommonTasks(Resources)
+                loReadyState = My.Component.PreTest.CommonTasks(Resources)
                 If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return loReadyState
                 End If
                 ' Excel is activated before the edit-mode check.
                 My.Component.ApplicationManager.Activate()
-                loReadyState = .IsInEditMode(Resources)
+                loReadyState = My.Component.PreTest.IsInEditMode(Resources)
                 If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return loReadyState
                 End If
 
-                loReadyState = .GetWorkBook(Resources, loWB, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+                loReadyState = My.Component.PreTest.GetWorkBook(Resources, loWB, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
                 If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return loReadyState
                 End If
-                loReadyState = .IsWorkBookHide(Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-                If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                    TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-                    Return loReadyState
-                End If
-
-                loReadyState = .IsWorkBookActive(Resources, loWB)
+                loReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
                 If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return loReadyState
                 End If
 
-                loReadyState = .IsSheetNumberOK(Resources, loWB)
+                loReadyState = My.Component.PreTest.IsWorkBookActive(Resources, loWB)
                 If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return loReadyState
                 End If
 
-                loReadyState = .IsSheetsNameOK(Resources, loWB, 0)
+                loReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, loWB)
                 If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return loReadyState
                 End If
 
-                loReadyState = .IsCommentOK(Resources, loWB, 1, "H24")
+                loReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, loWB, 0)
+                If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
+                    Return loReadyState
+                End If
+
+                loReadyState = My.Component.PreTest.IsCommentOK(Resources, loWB, 1, "H24")
                 If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return loReadyState
@@ -221,7 +216,6 @@ Friend Class AU4x4510
             Finally
                 loWB = Nothing
             End Try
-        End With
 
         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
         Return MyBase.PreTest
@@ -310,16 +304,15 @@ Friend Class AU4x4510
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
-        With Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete
             Try
-                Dim loReadyState = .CommonTasks(Me.Resources)
+                Dim loReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
                 If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     ' On Warning, the exercise files are still closed. The warning is then
                     ' returned, unless the close itself gives a non-Ok state, which is
                     ' returned instead. Any other non-Ok state returns at once without
                     ' closing.
-                    If loReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Warning Then
-                        Dim loCloseReadyState = .CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+                    If loReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+                        Dim loCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                         If loCloseReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                             Return loCloseReadyState
@@ -332,7 +325,7 @@ Friend Class AU4x4510
 
                 ' This reuses the PreTest edit-mode check. Files are only closed when Excel is
                 ' not in edit mode.
-                loReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsInEditMode(Resources)
+                loReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(Resources)
                 If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                     Return loReadyState
@@ -340,17 +333,17 @@ Friend Class AU4x4510
 
                 ' The working files are closed before RestoreParamUser runs. Every file in the
                 ' exercise folders is closed after it.
-                .CloseWorkingFile(Me.Resources, 1)
+                My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 
-                loReadyState = .CloseOtherFiles(Me.Resources)
+                loReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
                 If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                     Return loReadyState
                 End If
 
                 ' This uses the settings saved by PreInit for the same instance.
-                .RestoreParamUser(Resources, Me.Paths.SourceFilePath, pioUserParameters)
-                loReadyState = .CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+                My.Component.TestComplete.RestoreParamUser(Resources, Me.Paths.SourceFilePath, pioUserParameters)
+                loReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                 If loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                     Return loReadyState
@@ -366,7 +359,6 @@ Friend Class AU4x4510
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Throw loEx
             End Try
-        End With
 
         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
         Return MyBase.TestComplete

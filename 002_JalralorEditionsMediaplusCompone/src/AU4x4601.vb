@@ -75,7 +75,7 @@ Friend Class AU4x4601
             '' Vérifier si l'application du client est la bonne
             objReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' An early return skips SaveParamUser and MyBase.PreInit.
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes Then
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '' Fin des traces
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return objReadyState
@@ -237,7 +237,7 @@ Friend Class AU4x4601
 
             '' Tâches communes à tout les pretests
             objReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 '' Fin des traces
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return objReadyState
@@ -248,7 +248,7 @@ Friend Class AU4x4601
 
             '' Vérifier si le client est en mode Edition
             objReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 '' Fin des traces
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return objReadyState
@@ -256,7 +256,7 @@ Friend Class AU4x4601
 
             '' Vérifier si le fichier de travail existe
             objReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, objWorkbook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 '' Fin des traces
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return objReadyState
@@ -264,7 +264,7 @@ Friend Class AU4x4601
 
             '' Vérifier si le fichier de travail est masqué
             objReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 '' Fin des traces
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return objReadyState
@@ -272,7 +272,7 @@ Friend Class AU4x4601
 
             '' Vérifier si le fichier de travail est aussi le fichier actif
             objReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, objWorkbook)
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 '' Fin des traces
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return objReadyState
@@ -280,7 +280,7 @@ Friend Class AU4x4601
 
             '' Vérifier que le nombre de feuille n'a pas changé
             objReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, objWorkbook)
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 '' Fin des traces
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return objReadyState
@@ -288,7 +288,7 @@ Friend Class AU4x4601
 
             '' Vérifier que le nom des feuilles n'a pas changé
             objReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, objWorkbook, 0)
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 '' Fin des traces
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return objReadyState
@@ -296,7 +296,7 @@ Friend Class AU4x4601
 
             '' Vérifier que le commentaire n'a pas été modifié
             objReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, objWorkbook, 1, "D90")
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 '' Fin des traces
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return objReadyState
@@ -353,7 +353,7 @@ Friend Class AU4x4601
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
                 ' A wrong answer still returns Succes. The ReadyState only says the test ran, and
                 ' the score and message travel back through the ByRef result.
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Succes)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             '' Rechercher le ListObject attedndu par l'exercice
@@ -363,7 +363,7 @@ Friend Class AU4x4601
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Succes)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             '' Test du style de ListObject
@@ -371,7 +371,7 @@ Friend Class AU4x4601
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Succes)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             '' Bravo !
@@ -400,7 +400,7 @@ Friend Class AU4x4601
 
         '' Fin des traces
         Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Succes)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -417,12 +417,12 @@ Friend Class AU4x4601
         Try
             '' Tâches communes à tout les testsComplete
             Dim objReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes Then
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '' Fermer tous les fichiers dans les dossiers Jalralor
-                If objReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                If objReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim objReadyState2 As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
                     objReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If objReadyState2.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes Then
+                    If objReadyState2.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         '' Fin des traces
                         Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return objReadyState2
@@ -436,7 +436,7 @@ Friend Class AU4x4601
 
             '' Vérifier si le client est en mode Edition
             objReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 '' Fin des traces
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return objReadyState
@@ -448,7 +448,7 @@ Friend Class AU4x4601
             '' Fermer tous les autres fichiers de JalralorExercice
             objReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
 
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes Then
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '' Fin des traces
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return objReadyState
@@ -459,7 +459,7 @@ Friend Class AU4x4601
 
             '' Fermer tous les fichiers dans les dossiers Jalralor
             objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes Then
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return objReadyState
             End If
 

@@ -6,7 +6,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.V1.Component
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component
-Imports Interop = Microsoft.Office.Interop
+Imports OInterop = Microsoft.Office.Interop
 Imports System.Runtime.InteropServices.Marshal
 
 ''' <summary>
@@ -100,7 +100,7 @@ Friend Class AU4x4602
 
             objFolderInfos = New FolderInfos() : With objFolderInfos
                 .SourceFolder = Me.Paths.SourceFilePath
-                .DestinationFolder = Me.Paths.DestinationPath(Me.Resources)
+                .DestinationFolder = Me.Paths(Me.Resources)
             End With
             objFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             objFolderInfos.FileInfosList.Add(objFileInfos)
@@ -118,9 +118,9 @@ Friend Class AU4x4602
 
             ' This setting applies to the whole Excel application, not just this workbook.
             ApplicationManager.Application.DisplayCommentIndicator = _
-                Interop.Excel.XlCommentDisplayMode.xlNoIndicator
+                OInterop.Excel.XlCommentDisplayMode.xlNoIndicator
             If (objWorkBook Is Nothing = False) Then
-                ApplicationManager.Application.ActiveWindow.WindowState = Interop.Excel.XlWindowState.xlMaximized
+                ApplicationManager.Application.ActiveWindow.WindowState = OInterop.Excel.XlWindowState.xlMaximized
             End If
 
             'Final tasks .
@@ -168,7 +168,7 @@ Friend Class AU4x4602
     Public Overrides Function PreTest() As ReadyState
         Call TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Dim objReadyState As ReadyState
-        Dim objWorkBook As Interop.Excel.Workbook = Nothing
+        Dim objWorkBook As OInterop.Excel.Workbook = Nothing
         Try
 
             'Verify documents are closed.
@@ -188,7 +188,7 @@ Friend Class AU4x4602
 
             'Verify the file.
             objReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, objWorkBook, _
-                            System.IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.DestinationPath(Me.Resources), _
+                            System.IO.Path.GetFullPath(IO.Path.Combine(Me.Paths(Me.Resources), _
                                         Me.Resources.GetStringValue("File_DestinationName_1"))))
 
             If (objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
@@ -230,7 +230,7 @@ Friend Class AU4x4602
 
             ' Test reads ListObjects(1) on this same sheet without its own guard, so this check
             ' must stay before Test.
-            objReadyState = My.Component.PreTest.IsListObjectsNumberOk(Me.Resources, CType(objWorkBook.Sheets(1), Interop.Excel.Worksheet))
+            objReadyState = My.Component.PreTest.IsListObjectsNumberOk(Me.Resources, CType(objWorkBook.Sheets(1), OInterop.Excel.Worksheet))
             If (objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return objReadyState
             End If
@@ -250,16 +250,16 @@ Friend Class AU4x4602
         Return MyBase.PreTest()
     End Function
     Public Overrides Function Test(ByRef result As Result) As ReadyState
-        Dim objWorkBook As Interop.Excel.Workbook = Nothing
-        Dim objListObject As Interop.Excel.ListObject = Nothing
-        Dim objWorksheet As Interop.Excel.Worksheet = Nothing
+        Dim objWorkBook As OInterop.Excel.Workbook = Nothing
+        Dim objListObject As OInterop.Excel.ListObject = Nothing
+        Dim objWorksheet As OInterop.Excel.Worksheet = Nothing
         result = New Result()
 
         ' These lookups sit outside the Try. They depend on PreTest having confirmed the active
         ' workbook and a table on sheet 1.
         objWorkBook = ApplicationManager.Application.ActiveWorkbook
 
-        objWorksheet = CType(objWorkBook.Sheets(1), Interop.Excel.Worksheet)
+        objWorksheet = CType(objWorkBook.Sheets(1), OInterop.Excel.Worksheet)
 
         'Get List Objects.
         objListObject = objWorksheet.ListObjects(1)
@@ -312,8 +312,8 @@ Friend Class AU4x4602
             If (objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 ' Only a Ko result sweeps the exercise folders before returning. Any other non-Ok
                 ' state is returned with files left as they are.
-                If (objReadyState.ReadyState = ReadyState.EnuReadyState.Ko) Then
-                    Dim objReadyStateClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationPath(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+                If (objReadyState.ReadyState = ReadyState.EnuReadyState.None) Then
+                    Dim objReadyStateClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If (objReadyStateClose.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                         ' A failed sweep is reported in place of the original Ko.
                         Call TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return objReadyStateClose
@@ -344,7 +344,7 @@ Friend Class AU4x4602
 
 
             '3]Close all files in Jalralor folders.
-            objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationPath(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+            objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
             If (objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return objReadyState
             End If

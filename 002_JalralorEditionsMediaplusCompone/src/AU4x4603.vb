@@ -437,7 +437,7 @@ Friend Class AU4x4603
             ' On Cancel, files in the working and template folders are closed before returning. If
             ' that close fails, its result is returned instead of the Cancel.
             If oRetour.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                If oRetour.ReadyState = ReadyState.EnuReadyState.Cancel Then
+                If oRetour.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oRetourFermeture As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
 
                     If oRetourFermeture.ReadyState <> ReadyState.EnuReadyState.Ok Then

@@ -137,7 +137,7 @@ Friend Class AU4x4606
             'Dossier source des fichiers sources
             lroFolderInfos.SourceFolder = Me.Paths.SourceFilePath
             'Dossier de destination des fichiers sources
-            lroFolderInfos.DestinationFolder = Me.Paths.JalralorExercisePath(Resources)
+            lroFolderInfos.DestinationFolder = Me.Paths(Resources)
 
             ' The destination name here must match the one PreTest uses to find the workbook,
             ' or PreTest will not find the copy.
@@ -264,7 +264,7 @@ Friend Class AU4x4606
             End If
             ' The path is rebuilt the same way Init built it, so it points to the copy that
             ' Init opened; lroWorkbook is then used by the checks that follow.
-            lroReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, lroWorkbook, Path.GetFullPath(Path.Combine(Me.Paths.JalralorExercisePath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            lroReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, lroWorkbook, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If lroReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'On trace les informations
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -499,11 +499,11 @@ Friend Class AU4x4606
             ' exercise and template folders; any other state returns at once.
             If lroReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Si erreur sur VérifyJalralorApplication on ne cherche pas à fermer les classeurs
-                If lroReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+                If lroReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim lroCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
                     ' If this close fails, its state is returned in place of the one from
                     ' CommonTasks.
-                    lroCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.JalralorExercisePath(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+                    lroCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     'Si le retour est autre chose que ok alors on sort...
                     If lroCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'On trace les informations
@@ -552,7 +552,7 @@ Friend Class AU4x4606
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, Me.pioUserParameters)
 
             ' The last step closes anything still open from the exercise and template folders.
-            lroReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.JalralorExercisePath(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+            lroReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
             If lroReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'On trace les informations
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

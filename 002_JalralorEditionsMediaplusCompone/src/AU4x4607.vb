@@ -385,7 +385,7 @@ Friend Class AU4x4607
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Si l'exercice est en echec,
                 ' à la suite de la fermeture totale de l'application, on effectue le nettoyage du poste 
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Failed Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyState1 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), _
                                                                                                                       Me.Resources)
                     ' A failed cleanup takes priority, and its state is returned instead of the

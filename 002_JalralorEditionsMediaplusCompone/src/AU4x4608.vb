@@ -741,7 +741,7 @@ Friend Class AU4x4608
                 ' are closed, then OkToActivate itself is returned, so CloseWorkingFile,
                 ' CloseOtherFiles and RestoreParamUser do not run. If the closing fails, its
                 ' state is returned instead.
-                If oReadyState.ReadyState = EnuReadyState.OkToActivate Then
+                If oReadyState.ReadyState = EnuReadyState.None Then
                     '\\ Fermeture des fichiers non fermés par la procédure
                     '\\ CloseAllFilesInJalralorFolders
                     Dim oCloseReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)

@@ -542,7 +542,7 @@ Friend Class AU4x4610
                 ' Only a No state closes every file in the exercise and template folders before
                 ' returning. Any other state that is not Ok returns at once and leaves the files
                 ' open.
-                If oState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.No Then
+                If oState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'Commentaire de traçage

@@ -5,6 +5,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports System.IO
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit
 Imports Microsoft.Office.Interop
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.V1.Component
@@ -66,7 +67,7 @@ Friend Class AU4x4612
             ' Any state other than Instrumented goes back to the caller unchanged. The common
             ' tasks are then skipped and the user settings are not saved, so pioUserParameters
             ' stays Nothing.
-            If ourReadyState.ReadyState <> ReadyState.enuReadyState.Instrumented Then
+            If ourReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ourReadyState
             End If
@@ -132,7 +133,7 @@ Friend Class AU4x4612
             oFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), _
                                        Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
-            Component.FileSystem.FileCopy(oFolderInfos)
+            FileSystem.FileCopy(oFolderInfos)
 
             ' This opens the copy in the working folder, never the source file. The same resource
             ' name locates it again in PreTest.
@@ -239,7 +240,7 @@ Friend Class AU4x4612
             ' Each check returns the first state other than Instrumented straight to the caller
             ' and skips every check after it, so the order of these calls sets which problem the
             ' learner is told about.
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.Instrumented Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -249,7 +250,7 @@ Friend Class AU4x4612
 
             ' la feuile de calcul doit être obligatoirement en mode Prêt
             ReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Instrumented Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -258,7 +259,7 @@ Friend Class AU4x4612
             ' step must stay ahead of them. The path must match the one built in Init, or the
             ' working copy is not found.
             ReadyState = My.Component.PreTest.GetWorkBook(Resources, oWorkbook, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.Instrumented Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -266,26 +267,26 @@ Friend Class AU4x4612
 
             ' Test de la visibilité du classeur
             ReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Instrumented Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreTest.IsWorkBookActive(Resources, oWorkbook)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Instrumented Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
 
             ' Test de la presence des feuilles
             ReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkbook)
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.Instrumented Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkbook, 0)
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.Instrumented Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -295,19 +296,19 @@ Friend Class AU4x4612
             ' check below uses the same index, so both must change together if the sheet order
             ' changes.
             ReadyState = My.Component.PreTest.IsSheetActive(Resources, CType(oWorkbook.Sheets(2), Microsoft.Office.Interop.Excel.Worksheet))
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.Instrumented Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkbook, 1, "K79")
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.Instrumented Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreTest.IsPivotTableNumberOK(Resources, CType(oWorkbook.Sheets(2), Microsoft.Office.Interop.Excel.Worksheet))
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.Instrumented Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -349,7 +350,7 @@ Friend Class AU4x4612
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.enuReadyState.Instrumented)
+                Return New ReadyState(ReadyState.enuReadyState.Ok)
             Else
                 result.Score = 100
                 result.Message = Resources.HtmlWellDone
@@ -369,7 +370,7 @@ Friend Class AU4x4612
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.enuReadyState.Instrumented)
+        Return New ReadyState(ReadyState.enuReadyState.Ok)
 
     End Function
 
@@ -389,10 +390,10 @@ Friend Class AU4x4612
             ' When the common tasks report Uninstrumented, the files in the exercise folders are
             ' still closed. If that close fails, its own state is returned instead. Any other
             ' non-Instrumented state returns without closing anything.
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.Instrumented Then
-                If ReadyState.ReadyState = ReadyState.enuReadyState.Uninstrumented Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
+                If ReadyState.ReadyState = ReadyState.enuReadyState.None Then
                     Dim ReadySate2 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If ReadySate2.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Instrumented Then
+                    If ReadySate2.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ReadySate2
                     End If
@@ -403,7 +404,7 @@ Friend Class AU4x4612
 
             'Vérific on est en mode edit
             ReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.Instrumented Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyState
             End If
@@ -413,7 +414,7 @@ Friend Class AU4x4612
 
             ' Fermeture d'autres fichiers Excel avec le même nom  sauvegarde si modifié
             ReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.Instrumented Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyState
             End If
@@ -425,7 +426,7 @@ Friend Class AU4x4612
             ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
             ' The user settings are restored before the exercise files are closed, so a failure
             ' here still leaves them restored.
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.Instrumented Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyState
             End If

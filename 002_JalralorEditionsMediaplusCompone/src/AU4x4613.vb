@@ -50,7 +50,7 @@ Friend Class AU4x4613
             Dim v_ReadynessComposant As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' A non-Ready version check returns before CommonTasks and SaveParamUser, so no
             ' user settings are captured.
-            If v_ReadynessComposant.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If v_ReadynessComposant.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return v_ReadynessComposant
             End If
@@ -161,7 +161,7 @@ Friend Class AU4x4613
         ' Traitements du prétest
         Try
             va_Readyness = My.Component.PreTest.CommonTasks(Me.Resources)
-            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return va_Readyness
             End If
@@ -169,7 +169,7 @@ Friend Class AU4x4613
             My.Component.ApplicationManager.Activate()
 
             va_Readyness = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return va_Readyness
             End If
@@ -178,60 +178,60 @@ Friend Class AU4x4613
             ' rely on it being filled here. The folder and the File_DestinationName_1 file
             ' name must match the ones Init used to copy and open the workbook.
             va_Readyness = My.Component.PreTest.GetWorkBook(Me.Resources, pvt_wb, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If Not va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return va_Readyness
             End If
 
             va_Readyness = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If Not va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return va_Readyness
             End If
 
             ' Vérifie si le classeur et actif
             va_Readyness = My.Component.PreTest.IsWorkBookActive(Me.Resources, pvt_wb)
-            If Not va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return va_Readyness
             End If
 
             ' Vérifie si le nombre de feuille ne change pas
             va_Readyness = My.Component.PreTest.IsSheetNumberOK(Me.Resources, pvt_wb)
-            If Not va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return va_Readyness
             End If
 
             ' Vérifie si les noms des feuilles ne changent pas
             va_Readyness = My.Component.PreTest.IsSheetsNameOK(Me.Resources, pvt_wb, 0)
-            If Not va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return va_Readyness
             End If
 
             ' Vérifie si la feuille active est la bonne
             va_Readyness = My.Component.PreTest.IsSheetActive(Me.Resources, pvt_wb.Sheets(2))
-            If Not va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return va_Readyness
             End If
 
             va_Readyness = My.Component.PreTest.IsCommentOK(Me.Resources, pvt_wb, 1, "K79")
-            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return va_Readyness
             End If
 
             va_Readyness = My.Component.PreTest.IsCommentOK(Me.Resources, pvt_wb, 2, "K13")
-            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return va_Readyness
             End If
 
             'Verifie si le tableau croisé dynamique a été supprimé
             va_Readyness = My.Component.PreTest.IsPivotTableNumberOK(Me.Resources, pvt_wb.Sheets(2))
-            If Not va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return va_Readyness
             End If
@@ -281,13 +281,13 @@ Friend Class AU4x4613
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' Ready means grading finished, not that the answer was right. A wrong layout
                 ' is reported only through Score and Message.
-                Return New Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
                 ' 2 - ligne
             ElseIf (pvt_PivotTable.LayoutRowDefault <> XL.XlLayoutRowType.xlTabularRow) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
                 ' 3 - bon
             Else
                 result.Score = 100
@@ -311,7 +311,7 @@ Friend Class AU4x4613
             pvt_PivotTable = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
@@ -321,15 +321,15 @@ Friend Class AU4x4613
         Try
 
             va_Readyness = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a CriticalError triggers the cleanup of workbooks in the JALRALOR
                 ' folders before returning. Other non-Ready states return with the workbooks
                 ' still open. If the cleanup itself fails, its result is returned instead of
                 ' the CriticalError.
-                If va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.CriticalError Then
+                If va_Readyness.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Fermeture des classeurs ouverts dans les dossiers JALRALOR
                     Dim va_Ready As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If va_Ready.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If va_Ready.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return va_Ready
                     End If
@@ -339,7 +339,7 @@ Friend Class AU4x4613
             End If
             ' This repeats the PreTest check before any workbook is closed.
             va_Readyness = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return va_Readyness
             End If
@@ -347,7 +347,7 @@ Friend Class AU4x4613
             My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
             'On ferme les autres classeurs
             va_Readyness = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return va_Readyness
             End If
@@ -357,7 +357,7 @@ Friend Class AU4x4613
 
             ' Fermeture des classeurs ouverts dans les dossiers JALRALOR
             va_Readyness = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If va_Readyness.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return va_Readyness
             End If

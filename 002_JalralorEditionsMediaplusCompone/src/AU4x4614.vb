@@ -3,6 +3,7 @@ Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Common.MiscFunctions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
@@ -64,7 +65,7 @@ Class AU4x4614
             roReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' On a non-Ready state, CommonTasks and SaveParamUser are skipped, so no user settings
             ' are saved.
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreInit")
                 Return roReadyState
             End If
@@ -257,7 +258,7 @@ Class AU4x4614
             roReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             ' Each check returns its own non-Ready state at once, so only the first failing check
             ' is reported.
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roReadyState
             End If
@@ -267,7 +268,7 @@ Class AU4x4614
             ' A cell still being edited blocks most Excel object model calls, so this is checked
             ' before any workbook is read.
             roReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roReadyState
             End If
@@ -276,14 +277,14 @@ Class AU4x4614
             roReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, roWkb, System.IO.Path.GetFullPath( _
                                      System.IO.Path.Combine(Me.Paths(Me.Resources), _
                                                 Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roReadyState
             End If
 
             'Verifie que le classeur est caché
             roReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roReadyState
             End If
@@ -291,21 +292,21 @@ Class AU4x4614
 
             'Verifie que le classeur qui doit être actif est actif
             roReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, roWkb)
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roReadyState
             End If
 
             'Verifie que le classeur a le nombre de feuilles attendues
             roReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, roWkb)
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roReadyState
             End If
 
             'Verifie le nom des feuilles
             roReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, roWkb, 0)
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roReadyState
             End If
@@ -313,14 +314,14 @@ Class AU4x4614
             'Verifie que la feuille active est la bonne
             roReadyState = My.Component.PreTest.IsSheetActive(Me.Resources, _
                                     CType(roWkb.Sheets(2), Microsoft.Office.Interop.Excel.Worksheet))
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roReadyState
             End If
 
             'Vérifie que le commentaire existe
             roReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, roWkb, 1, "K79")
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roReadyState
             End If
@@ -328,14 +329,14 @@ Class AU4x4614
 
             'Vérifie que le commentaire existe
             roReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, roWkb, 2, "K13")
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roReadyState
             End If
 
             'Verifie le nombre d'objets tableau croisé dynamique de la feuille
             roReadyState = My.Component.PreTest.IsPivotTableNumberOK(Me.Resources, CType(roWkb.Sheets(2), Microsoft.Office.Interop.Excel.Worksheet))
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roReadyState
             End If
@@ -405,7 +406,7 @@ Class AU4x4614
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' More than one chart is rejected before any chart is read, so a learner with two
@@ -415,7 +416,7 @@ Class AU4x4614
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 FinTrace(Me.GetType().ToString(), "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' ChartObjects is 1-based and Count is exactly 1 here, so Item(1) is the only chart.
@@ -427,7 +428,7 @@ Class AU4x4614
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -456,7 +457,7 @@ Class AU4x4614
             roOCht = Nothing
         End Try
         FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region ' Test Methods
@@ -481,12 +482,12 @@ Class AU4x4614
             roReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             ' An Abort still closes the files in the working and template folders before the abort
             ' state is returned. If that closing itself fails, its state is returned instead.
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
-                If roReadyState.ReadyState = ReadyState.EnuReadyState.Abort Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                If roReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim roReady As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), _
                                                                                       Me.Paths.TemplateFolder(Me.Resources), _
                                                                                       Me.Resources)
-                    If roReady.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If roReady.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return roReady
                     End If
@@ -498,7 +499,7 @@ Class AU4x4614
 
             'Verifie qu'il n'y a pas un enregistrement en attente
             roReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return roReadyState
             End If
@@ -508,7 +509,7 @@ Class AU4x4614
 
             'Ferme les autres classeurs qui sont ouverts
             roReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return roReadyState
             End If
@@ -524,7 +525,7 @@ Class AU4x4614
                                                                                Me.Resources)
             ' This state is checked last, so it confirms that the working file and the template
             ' are closed after the user's settings have been restored.
-            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return roReadyState
             End If

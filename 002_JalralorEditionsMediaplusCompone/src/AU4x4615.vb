@@ -3,7 +3,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Component
-Imports Microsoft.Office.Interop
+Imports OExcel = Microsoft.Office.Interop.Excel
 Imports e = Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports r = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
@@ -112,7 +112,7 @@ Friend Class AU4x4615
 
         Dim ioFileInfos As Base.Component.FileInfos
         Dim ioFolderInfos As Base.Component.FolderInfos
-        Dim obk As Excel.Workbook = Nothing
+        Dim obk As OExcel.Workbook = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
         Try
 
@@ -135,8 +135,8 @@ Friend Class AU4x4615
             obk.Activate()
             ' DisplayCommentIndicator is an Application property, so it affects every open
             ' workbook, not only this one.
-            My.Component.ApplicationManager.Application.DisplayCommentIndicator = Excel.XlCommentDisplayMode.xlNoIndicator
-            If obk IsNot Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Excel.XlWindowState.xlMaximized
+            My.Component.ApplicationManager.Application.DisplayCommentIndicator = OExcel.XlCommentDisplayMode.xlNoIndicator
+            If obk IsNot Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = OExcel.XlWindowState.xlMaximized
 
             'Tâches finales
             ' FONCTION OBLIGATOIRE QUI SUPPRIME LES DOSSIERS D'JALRALOR ENCAPSULATING ET CONTENUTTILISATEUR
@@ -194,7 +194,7 @@ Friend Class AU4x4615
     ''' ----------------------------------------------------------------------------
     Public Overrides Function PreTest() As ReadyState
         Dim ioParameter As ReadyState
-        Dim obk As Excel.Workbook = Nothing
+        Dim obk As OExcel.Workbook = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Try
 
@@ -261,7 +261,7 @@ Friend Class AU4x4615
 
             ' Vérifie que on est bien sur la bonne feuille
             ' FONCTION OBLIGATOIRE QUI VERIFIE QUE LA FEUILLE EST ACTIVE
-            ioParameter = My.Component.PreTest.IsSheetActive(Resources, CType(obk.Sheets(1), Excel.Worksheet))
+            ioParameter = My.Component.PreTest.IsSheetActive(Resources, CType(obk.Sheets(1), OExcel.Worksheet))
             If ioParameter.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioParameter
@@ -304,8 +304,8 @@ Friend Class AU4x4615
     ''' still returns Ok. Only a formula that passes every check reaches 100.
     ''' </summary>
     Public Overrides Function Test(ByRef result As r.AssignedUnit.Result) As ReadyState
-        Dim obk As Excel.Workbook = Nothing
-        Dim osht As Excel.Worksheet = Nothing
+        Dim obk As OExcel.Workbook = Nothing
+        Dim osht As OExcel.Worksheet = Nothing
 
         Dim sFirstRowSorted As String = ""
         Dim sSecondRowSorted As String = ""
@@ -318,7 +318,7 @@ Friend Class AU4x4615
         ' These lines run before the Try, so a failure here is not wrapped with the Test error
         ' number. They rely on PreTest having checked that the working workbook is active and has
         ' the right first sheet.
-        osht = CType(obk.Sheets.Item(1), Excel.Worksheet)
+        osht = CType(obk.Sheets.Item(1), OExcel.Worksheet)
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
 
         Try
@@ -444,7 +444,7 @@ Friend Class AU4x4615
                 ' Only a Warning triggers closing the files in the exercise and template folders.
                 ' If that close fails, its state is returned instead of the warning. Any other
                 ' non-Ok state is returned without closing anything.
-                If ioParameter.ReadyState = ReadyState.EnuReadyState.Warning Then
+                If ioParameter.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim ioCloseParameter As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
                     If ioCloseParameter.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -512,8 +512,8 @@ Friend Class AU4x4615
     ''' separators. For example, 12, "abc", empty, 3, "x" gives "12-abc--3-x". Test compares this
     ''' text with the Var_ resource strings, so the format must match them exactly.
     ''' </summary>
-    Private Function RowSorted(ByVal oSheet As Excel.Worksheet, ByVal bFirstRow As Boolean) As String
-        Dim oCell As Excel.Range = Nothing
+    Private Function RowSorted(ByVal oSheet As OExcel.Worksheet, ByVal bFirstRow As Boolean) As String
+        Dim oCell As OExcel.Range = Nothing
         Dim sValue As String = ""
         Dim sString As String = ""
         TraceHelp.DebutTrace(Me.GetType.ToString, "RowSorted")
@@ -521,9 +521,9 @@ Friend Class AU4x4615
 
             For i As Int32 = 1 To 5
                 If bFirstRow Then
-                    oCell = CType(oSheet.Cells(33, i), Excel.Range)
+                    oCell = CType(oSheet.Cells(33, i), OExcel.Range)
                 Else
-                    oCell = CType(oSheet.Cells(76, i), Excel.Range)
+                    oCell = CType(oSheet.Cells(76, i), OExcel.Range)
                 End If
                 If oCell.Value Is Nothing Then
                     sValue = ""

@@ -335,7 +335,7 @@ Class AU4x4701
         Dim nopWorkBook As Workbook = Nothing
         Dim nopCurrentWks As Worksheet = Nothing
 
-        Dim npCommon As New Common
+        Dim npCommon As New Tools.Common
 
         result = New Client.Plugin.Interfaces.AssignedUnit.Result
 
@@ -463,7 +463,7 @@ Class AU4x4701
             If nopReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 'Ferme tous les classeurs ouverts dans les dossiers de travail et de modèles
-                If nopReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.EndTest Then
+                If nopReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim nopReadyState2 As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(CType(Paths(Resources), String), CType(Paths.TemplateFolder(Resources), String), Resources)
                     If nopReadyState2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'Trace fin de la méthode.

@@ -386,7 +386,7 @@ Friend Class AU4x4702
       Try
          oReadyState = My.Component.TestComplete.CommonTasks(Resources)
          If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-            If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Cancel Then
+            If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                Dim oCloseReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
                oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(CType(Paths(Resources), String), Paths.TemplateFolder(Resources), Resources)
                If oCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -51,7 +51,7 @@ Friend Class AU4x4704
             ' When the application is not valid, its state is returned directly. The common
             ' tasks and the saving of user settings are then skipped.
             Dim ready As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If ready.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If ready.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ready
             End If
@@ -180,7 +180,7 @@ Friend Class AU4x4704
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Try
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -189,7 +189,7 @@ Friend Class AU4x4704
 
             'Vérifier que la barre de saisies en ligne est ouverte
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -198,50 +198,50 @@ Friend Class AU4x4704
             oReadyState = My.Component.PreTest.GetWorkBook(Resources, oWorkBook, IO.Path.GetFullPath(IO.Path.Combine(Paths.Item(Resources), DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
             ' oWorkBook was filled by reference in the call above. Every check below uses it,
             ' so that call must stay ahead of them.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérifier que le Workbook n'a pas été masqué
             oReadyState = My.Component.PreTest.IsWorkBookHide(Resources, DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérifier que le workbook est Actif
             oReadyState = My.Component.PreTest.IsWorkBookActive(Resources, oWorkBook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérifier que le Workbook dispose du bon nombre de feuilles
             oReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkBook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérifier que les feuilles disposent du bon nom
             oReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkBook, 0)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérifier que le commentaire de la cellule D8 est correcte.
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 1, "D8")
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérifier que le commentaire de la cellule K84 est correcte.
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 2, "K84")
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Vérifier que le commentaire de la cellule G21 est correcte.
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 3, "G21")
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -295,7 +295,7 @@ Friend Class AU4x4704
             oRange = oWorkSheet.Range("F33:F77")
 
             If Not CheckRangeContent(result, oRange) Then
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Reached only when all 45 cells, rows 33 to 77, pass every check.
             result.Score = 100
@@ -316,7 +316,7 @@ Friend Class AU4x4704
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
     ''' <summary>
     ''' Opérations à la suite d'une tentative de validation (test) de l'exercice par l'utilisateur :
@@ -332,13 +332,13 @@ Friend Class AU4x4704
         Try
             Dim oReadyState As AssignedUnit.ReadyState
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only IsNotReady still closes every file in the exercise and template folders
                 ' before the state is returned. Any other non-ready state returns without
                 ' closing anything.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsNotReady Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+                    If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseReadyState
                     End If
@@ -349,7 +349,7 @@ Friend Class AU4x4704
             ' If this check fails, the method returns before any file is closed or any setting
             ' is restored.
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -358,7 +358,7 @@ Friend Class AU4x4704
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -369,7 +369,7 @@ Friend Class AU4x4704
             'fermer tous les fichiers de l'exercice
             'on commence par [Application.DataTest]
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

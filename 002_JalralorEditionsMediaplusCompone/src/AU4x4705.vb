@@ -50,20 +50,20 @@ Friend Class AU4x4705
         Try
 
             'Compatibilité avec la version d'office
-            Dim oReadyState As AssignedUnit.ReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreInit.IsValidApplication(Me.Resources)
+            Dim oReadyState As AssignedUnit.ReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreInit.IsValidApplication(Me.Resources)
             ' When the version check fails, CommonTasks and SaveParamUser are skipped and the base
             ' PreInit is not called. pioUserParameters then keeps its previous value, which
             ' TestComplete passes to RestoreParamUser.
-            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
 
             'Démarre l'application et termine les processus inutiles
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName)
 
             ' Enregistre l'environnement de l'utilisateur (layout et registre)
-            pioUserParameters = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreInit.SaveParamUser(Me.Resources, Me.Paths.SourceFilePath)
+            pioUserParameters = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreInit.SaveParamUser(Me.Resources, Me.Paths.SourceFilePath)
 
         Catch ioException As Exceptions.WindowsApplicationException
             Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -113,23 +113,23 @@ Friend Class AU4x4705
             Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(ioFolderInfos)
 
             'On ouvre le document Office
-            oWorkBook = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.Workbooks.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(ioFolderInfos.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))))
+            oWorkBook = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.Workbooks.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(ioFolderInfos.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))))
             ' PreTest fails unless this workbook is still the active one when marking starts.
             oWorkBook.Activate()
 
 
             '---------------------------------------------------------------------------------
             'Personnalisation de l’affichage des commentaires-------------------------------
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.DisplayCommentIndicator = Microsoft.Office.Interop.Excel.XlCommentDisplayMode.xlNoIndicator
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.DisplayCommentIndicator = Microsoft.Office.Interop.Excel.XlCommentDisplayMode.xlNoIndicator
 
             If Not oWorkBook Is Nothing Then
                 'On maximise Excel
-                Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
+                Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
             End If
 
             'Fermeture de tous les documents Excel ouverts en dehors du répertoire de travail de la leçon.
             'Sauvegarde du Layout et du registre Microsoft Office Excel 2007.
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.Init.FinalTasks(Me.Resources, Me.Paths.SourceFilePath, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.PersonalFolder, Me.Resources.JalralorExerciseFolder)))
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.Init.FinalTasks(Me.Resources, Me.Paths.SourceFilePath, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.PersonalFolder, Me.Resources.JalralorExerciseFolder)))
 
         Catch ioException As Exceptions.WindowsApplicationException
             Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Init")
@@ -165,9 +165,9 @@ Friend Class AU4x4705
 
         Try
             'Enregistre le document pour écraser les fichiers de l'exercice
-            If Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.Workbooks.Count > 0 Then
+            If Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.Workbooks.Count > 0 Then
                 ' With no workbook open, nothing is saved and no error is raised.
-                Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.ActiveWorkbook.Save()
+                Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWorkbook.Save()
             End If
 
         Catch ioException As Exceptions.WindowsApplicationException
@@ -202,27 +202,27 @@ Friend Class AU4x4705
         Try
 
             'Démarre l'application et termine les processus inutiles
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.CommonTasks(Me.Resources)
+            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'On active la fenêtre de l'application
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Activate()
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Activate()
 
             ' Vérifie si l'application est en mode edition
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(Me.Resources)
+            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'On récupère le classeur Excel utilisé
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             ' GetWorkBook supplies the workbook that every later check uses, so this lookup must
             ' stay ahead of them.
-            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -230,50 +230,50 @@ Friend Class AU4x4705
             'PreTasks complémentaires------------------------------------------------------
 
             'Vérifie que les classeurs ne  sont pas cachés
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
+            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Vérifie si le document est actif
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsWorkBookActive(Me.Resources, oWorkBook)
-            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookActive(Me.Resources, oWorkBook)
+            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'On vérifie que le nombre de feuille du document est correct
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsSheetNumberOK(Me.Resources, oWorkBook)
-            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetNumberOK(Me.Resources, oWorkBook)
+            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'On vérifie que le nom de la première feuille du document est correct
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsSheetsNameOK(Me.Resources, oWorkBook, 0)
-            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetsNameOK(Me.Resources, oWorkBook, 0)
+            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'On vérifie que le commentaire de la feuille 2 cellule D8 est correct
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 1, "D8")
-            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 1, "D8")
+            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'On vérifie que le commentaire de la feuille 3 cellule K84 est correct
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 2, "K84")
-            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 2, "K84")
+            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'On vérifie que le commentaire de la feuille 4 cellule G21 est correct
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 3, "G21")
-            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 3, "G21")
+            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -315,7 +315,7 @@ Friend Class AU4x4705
         ' Takes the active workbook rather than looking it up by path. PreTest has already checked
         ' that the exercise workbook is the active one, so Test must only run after PreTest
         ' returned ReadyOk.
-        oWorkBook = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.ApplicationManager.Application.ActiveWorkbook()
+        oWorkBook = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWorkbook()
         ' Sheets is indexed from 1 in Excel, so this is the second sheet. PreTest passes 0-based
         ' indexes to its helpers, where index 1 names this same sheet.
         oSheet = oWorkBook.Sheets(2)
@@ -328,12 +328,12 @@ Friend Class AU4x4705
             ' feedback message at a time. The helper has already set Score to 0 and the message.
             ' ReadyOk is still returned because a wrong answer is a graded result, not an error.
             If checkCellB81content(result, oSheet) = False Then
-                Return New AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                Return New AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' B82 is only checked once B81 has passed.
             If checkCellB82content(result, oSheet) = False Then
-                Return New AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                Return New AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Maximum points
@@ -363,7 +363,7 @@ Friend Class AU4x4705
         End Try
         Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+        Return New AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 
@@ -379,15 +379,15 @@ Friend Class AU4x4705
 
         Try
 
-            Dim oReadyState As AssignedUnit.ReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            Dim oReadyState As AssignedUnit.ReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CommonTasks(Me.Resources)
+            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a raised error leads to closing the lesson files here; other states that
                 ' are not ready return with the files left open. If the closing itself fails, its
                 ' state is returned instead of the original one.
-                If oReadyState.ReadyState = Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RaisedError Then
+                If oReadyState.ReadyState = Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'On ferme tous les fichiers excel dans TestComplete
-                    Dim oCloseReadyState As AssignedUnit.ReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If oCloseReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+                    Dim oCloseReadyState As AssignedUnit.ReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+                    If oCloseReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseReadyState
                     End If
@@ -397,32 +397,32 @@ Friend Class AU4x4705
             End If
 
             ' Vérifie si l'application est en mode edition
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.PreTest.IsInEditMode(Me.Resources)
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(Me.Resources)
             ' Nothing is closed while the application is in edit mode, so this check must stay
             ' ahead of the closing steps below.
-            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
 
             'On ferme les documents Excel ouvert(P1)
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 
             'On ferme les documents Excel ouvert dans l'application
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseOtherFiles(Me.Resources)
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             ' The working file is closed first, then any other workbook still open. Only the state
             ' of this second step can stop the sequence.
-            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
 
             ' Restaure l'environnement de l'étudiant(le layout et registre)
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, pioUserParameters)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, pioUserParameters)
 
             'On ferme tous les fichiers Excel ouverts dans TestComplete
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+            If oReadyState.ReadyState <> Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

@@ -482,7 +482,7 @@ Friend Class AU4x4706
 
             oState = My.Component.TestComplete.CommonTasks(Resources)
             If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If oState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                If oState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     oState = My.Component.TestComplete.CloseAllFilesInJalralorFolders _
                     (Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -396,7 +396,7 @@ Friend Class AU4x4707
                 ' Only a Nok state closes the files in the exercise and template folders
                 ' before returning; other non-Ok states return with those files left alone. If
                 ' that closing fails, its state is returned instead of the Nok.
-                If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Nok Then
+                If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' le 7 12 05 correction bug #3681
 

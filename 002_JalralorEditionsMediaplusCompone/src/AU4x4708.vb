@@ -403,7 +403,7 @@ Friend Class AU4x4708
             If loRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' On KoForAll the exercise files are closed first. If that close fails, its
                 ' result is returned instead of loRes.
-                If loRes.ReadyState = ReadyState.EnuReadyState.KoForAll Then
+                If loRes.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim loRes2 As ReadyState
                     loRes2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If loRes2.ReadyState <> ReadyState.EnuReadyState.Ok Then

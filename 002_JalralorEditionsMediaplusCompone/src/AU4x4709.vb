@@ -96,7 +96,7 @@ Friend Class AU4x4709
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
             ' PreTest and TestComplete compute this same destination with getPath, so all of
             ' them must agree.
-            oFolderInfos.DestinationFolder = Me.Paths.getPath(Me.Resources)
+            oFolderInfos.DestinationFolder = Me.Paths(Me.Resources)
             'Create Source file and dest file to rename for each file
             oFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
@@ -192,7 +192,7 @@ Friend Class AU4x4709
                 Return oRes
             End If
             'Get WorkBook
-            oRes = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkbook, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.getPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            oRes = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkbook, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If oRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRes
@@ -383,9 +383,9 @@ Friend Class AU4x4709
             If oRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' On TryLater the files in the folders are still closed before returning. If
                 ' that close fails, its state is returned instead of TryLater.
-                If oRes.ReadyState = ReadyState.EnuReadyState.TryLater Then
+                If oRes.ReadyState = ReadyState.EnuReadyState.None Then
                     'Close All files in Jalralor folders in case of TryLater
-                    Dim oCloseRes As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.getPath(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+                    Dim oCloseRes As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If oCloseRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseRes
@@ -416,7 +416,7 @@ Friend Class AU4x4709
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, Me.pioUserParameters)
 
             'Close All files in Jalralor folders
-            oRes = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.getPath(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+            oRes = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
             If oRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oRes

@@ -87,7 +87,7 @@ Friend Class AU4x4710
             Dim n_ReadyState As ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' A non-Ready state returns before CommonTasks and SaveParamUser, so pioUserParameters
             ' is not set on this path.
-            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
 
@@ -301,7 +301,7 @@ Friend Class AU4x4710
             Dim n_ReadyState As ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             ' Each check returns its first non-Ready state at once, so later checks assume the
             ' earlier ones passed. Keep their order.
-            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
@@ -313,7 +313,7 @@ Friend Class AU4x4710
 
             ' Focus sur le workbook du scénario
             n_ReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
@@ -325,7 +325,7 @@ Friend Class AU4x4710
             ' The path built above must match the one Init opened, with the same destination
             ' folder from Paths.Item(Resources) and the same File_DestinationName_1. The checks
             ' below read nwbClasseur, so they must stay after this call.
-            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
@@ -334,7 +334,7 @@ Friend Class AU4x4710
 
             ' Takes the file name alone, not the full path used for GetWorkBook.
             n_ReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
@@ -343,7 +343,7 @@ Friend Class AU4x4710
 
             ' Le classeur du scénario doit être actif
             n_ReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, nwbClasseur)
-            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
@@ -352,7 +352,7 @@ Friend Class AU4x4710
 
             ' Vérification du nombre de feuille
             n_ReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, nwbClasseur)
-            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
@@ -361,7 +361,7 @@ Friend Class AU4x4710
 
             ' Vérification du nom des feuilles
             n_ReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, nwbClasseur, 0)
-            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
@@ -373,7 +373,7 @@ Friend Class AU4x4710
             ' Each row pairs a sheet index with a cell address. A7 and C9 are the cells Test reads
             ' from Sheets(1), so changing an address here needs the same change in Test.
             n_ReadyState = My.Component.PreTest.IsValidCell(Me.Resources, nwbClasseur, avRange)
-            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
@@ -382,7 +382,7 @@ Friend Class AU4x4710
 
             ' Affichage du commentaire
             n_ReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, nwbClasseur, 1, "L20")
-            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
@@ -474,7 +474,7 @@ Friend Class AU4x4710
 
                 ' Ready means the test ran. A wrong answer is reported only through result.Score
                 ' and result.Message, and every branch returns Ready with a score of 0 or 100.
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             Else
                 'Sinon Si la formule contient $
                 If nrg1.Formula.ToString.StartsWith(Me.Resources.GetStringValue("Var_AbsCondition")) Then
@@ -489,7 +489,7 @@ Friend Class AU4x4710
                         ' Trace
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_D")
 
-                        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                        Return New ReadyState(ReadyState.EnuReadyState.Ok)
                     End If
                 Else
                     'Sinon Si la formule est différente de la formule attendue
@@ -503,7 +503,7 @@ Friend Class AU4x4710
                         ' Trace
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_D")
 
-                        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                        Return New ReadyState(ReadyState.EnuReadyState.Ok)
                     End If
                 End If
 
@@ -518,7 +518,7 @@ Friend Class AU4x4710
                     ' Trace
                     TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
 
-                    Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
                 End If
 
                 'Initialisation de la plage C9
@@ -535,7 +535,7 @@ Friend Class AU4x4710
                     ' Trace
                     TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_E")
 
-                    Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
                 Else
                     'Si C9 ne contient pas de formule matricielle
                     If Convert.ToBoolean(nrg2.HasFormula) = False Then
@@ -555,7 +555,7 @@ Friend Class AU4x4710
                         ' formula needs at least 7 characters. A shorter formula makes Substring
                         ' throw ArgumentOutOfRangeException, which the generic handler below turns
                         ' into AU4x4710_Test_Error instead of a score.
-                        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                        Return New ReadyState(ReadyState.EnuReadyState.Ok)
                     ElseIf nrg2.Formula.ToString.Substring(Me.Resources.GetStringValue("Var_ArrayFunction").Length - 1, Me.Resources.GetStringValue("Var_FirstCondition").Length) <> Me.Resources.GetStringValue("Var_FirstCondition") Then
                         'Le score de la réponse égale 0
                         result.Score = 0
@@ -566,7 +566,7 @@ Friend Class AU4x4710
                         ' Trace
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_F")
 
-                        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                        Return New ReadyState(ReadyState.EnuReadyState.Ok)
                     Else
                         'Si la formule matricielle ne se termine pas par la seconde condition attendue
                         If Not nrg2.Formula.ToString.EndsWith(Me.Resources.GetStringValue("Var_SecondCondition")) Then
@@ -579,7 +579,7 @@ Friend Class AU4x4710
                             ' Trace
                             TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_G")
 
-                            Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                            Return New ReadyState(ReadyState.EnuReadyState.Ok)
                         End If
                     End If
                 End If
@@ -626,7 +626,7 @@ Friend Class AU4x4710
         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
 
         ' Retour : Etat de prêt ("Unité prête !" ou "Incident technique !" => voir propriétés de la classe ReadyState)
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     '*************************************************************************************************************
@@ -648,14 +648,14 @@ Friend Class AU4x4710
             ' ***
 
             Dim n_ReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Others is the one non-Ready state that triggers closing the files in the
                 ' exercise and template folders before returning. If that close fails, its own
                 ' state is returned in place of the original one.
-                If n_ReadyState.ReadyState = ReadyState.EnuReadyState.Others Then
+                If n_ReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     'Ferme tous les classeur dans les références
                     Dim n_ReadyStateInner As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Resources), Me.Paths.TemplateFolder(Resources), Me.Resources)
-                    If n_ReadyStateInner.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If n_ReadyStateInner.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         ' Trace
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
 
@@ -670,7 +670,7 @@ Friend Class AU4x4710
 
             ' IsInEditMode
             n_ReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
 
@@ -682,7 +682,7 @@ Friend Class AU4x4710
 
             'Ferme tous les classeur dans les références
             n_ReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
 
@@ -697,7 +697,7 @@ Friend Class AU4x4710
             ' The order here is: close the working file, close other files, restore user settings,
             ' then sweep the exercise and template folders. Nothing above checks whether
             ' CloseWorkingFile succeeded, so execution continues unless it throws.
-            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If n_ReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
 

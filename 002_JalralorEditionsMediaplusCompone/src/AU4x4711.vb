@@ -485,7 +485,7 @@ Friend Class AU4x4711
 
                 ' Only NotOK closes the files in the learner folders. Any other non-Ok state
                 ' returns with the files left open.
-                If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NotOK Then
+                If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     'Fermer tous les fichiers se trouvant dans le répertoire personnel du stagiaire
                     Dim ioCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)

@@ -325,7 +325,7 @@ Friend Class AU4x4712
                 ' Only a Cancel state triggers closing the files in the folders. Any other
                 ' state that is not Ok returns at once and leaves files open. Neither path
                 ' restores the user parameters.
-                If io_ready.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Cancel Then
+                If io_ready.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Close all other files in any folders
                     io_ready = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If io_ready.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

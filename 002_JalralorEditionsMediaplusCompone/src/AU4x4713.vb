@@ -416,7 +416,7 @@ Friend Class AU4x4713
             If moReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a Failed state triggers closing the exercise folders before returning.
                 ' If that cleanup is not Ok, its state is returned instead of the original.
-                If moReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Failed Then
+                If moReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim moReadyState2 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If moReadyState2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

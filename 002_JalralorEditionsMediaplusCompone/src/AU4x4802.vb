@@ -114,7 +114,7 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             ' When the application is not valid, it returns before the user parameters are
             ' saved. pioUserParameters then stays Nothing for the later restore.
             Dim Result As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If Not Result.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then : FinTrace(Me.GetType.ToString, "PreInit") : Return Result : End If
+            If Not Result.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then : FinTrace(Me.GetType.ToString, "PreInit") : Return Result : End If
 
             'Information specific of Product Excel
             My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName)
@@ -257,50 +257,50 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             oResultat = My.Component.PreTest.CommonTasks(Resources)
             ' Each check returns its own non-ready state at once, so the first failing check
             ' is the one reported.
-            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
+            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
 
             My.Component.ApplicationManager.Activate()
 
             '----------------------------------------------
             ' L'application doit être dans état EditMode
             oResultat = My.Component.PreTest.IsInEditMode(Resources)
-            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
+            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
 
             '----------------------------------------------
             ' The WorkBook must exists
             oResultat = My.Component.PreTest.GetWorkBook(Resources, oWb, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
+            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
 
             '----------------------------------------------
             ' The WorkBook must be hide
             oResultat = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
+            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
 
             '----------------------------------------------
             ' The WorkBook must be active
             oResultat = My.Component.PreTest.IsWorkBookActive(Resources, oWb)
-            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
+            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
 
             '----------------------------------------------
             ' Verify the number of Sheets
             oResultat = My.Component.PreTest.IsSheetNumberOK(Resources, oWb)
-            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
+            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
 
             '----------------------------------------------
             ' Verify the name of Sheets
             oResultat = My.Component.PreTest.IsSheetsNameOK(Resources, oWb, 0)
-            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
+            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
 
             '----------------------------------------------
             ' Is the cell active of the Sheet ?
             Dim oCell(,) As Object = New Object(2, 1) {{1, "D11"}, {1, "D13"}, {1, "C31"}}
             oResultat = My.Component.PreTest.IsValidCell(Resources, oWb, oCell)
-            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
+            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
 
             '----------------------------------------------
             ' Verify the Comment is missing
             oResultat = My.Component.PreTest.IsCommentOK(Resources, oWb, 1, "K50")
-            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
+            If Not oResultat.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then : FinTrace(Me.GetType.ToString, "PreTest") : Return oResultat : End If
 
 
         Catch ex As WindowsApplicationException
@@ -347,7 +347,7 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             oRange = oWsh.Range("D13")
@@ -355,7 +355,7 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             oRange = oWsh.Range("C31")
@@ -363,7 +363,7 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             '----------------------------------------------
@@ -388,7 +388,7 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
         End Try
 
         FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -406,12 +406,12 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             ' On a failed common check, the registry is restored only if the application is no
             ' longer visible or has exited. Otherwise the user's dictionaries stay replaced
             ' and the method returns without changing them.
-            If Not pioResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
-                If pioResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsError Then
+            If Not pioResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If pioResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'On force la fermeture des fichiers ouverts dans le dossier Jalralor
                     'Et vérifiant que le fichier n'est pas déjà ouvert
                     Dim oResult As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then : FinTrace(Me.GetType.ToString, "TestComplete") : Return oResult : End If
+                    If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then : FinTrace(Me.GetType.ToString, "TestComplete") : Return oResult : End If
                 End If
                 pieAppState = My.Component.ApplicationManager.IsApplicationAlive
                 If pieAppState = My.Component.ApplicationManager.EnuApplicationSate.NotVisible Or pieAppState = My.Component.ApplicationManager.EnuApplicationSate.HasExited Then
@@ -423,7 +423,7 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             '----------------------------------------------
             ' L'application doit être dans état EditMode
             pioResult = My.Component.PreTest.IsInEditMode(Resources)
-            If Not pioResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then : FinTrace(Me.GetType.ToString, "TestComplete") : Return pioResult : End If
+            If Not pioResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then : FinTrace(Me.GetType.ToString, "TestComplete") : Return pioResult : End If
 
             '----------------------------------------------
             'Fermeture du WorkBook de Travail
@@ -432,7 +432,7 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             '----------------------------------------------
             'Fermeture des autres Workbooks
             pioResult = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If Not pioResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then : FinTrace(Me.GetType.ToString, "TestComplete") : Return pioResult : End If
+            If Not pioResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then : FinTrace(Me.GetType.ToString, "TestComplete") : Return pioResult : End If
 
             '----------------------------------------------
             'Restore des paramètres utilisateurs
@@ -442,7 +442,7 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             'Suppression de l'ensemble des fichiers des
             'dossiers template et exercice de l'utilisateur
             pioResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If Not pioResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then : FinTrace(Me.GetType.ToString, "TestComplete") : Return pioResult : End If
+            If Not pioResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then : FinTrace(Me.GetType.ToString, "TestComplete") : Return pioResult : End If
 
             '----------------------------------------------
             ' Rétablissement de la base de registre

@@ -65,7 +65,7 @@ Partial Friend Class AU4x4803
 
             ReadyState = My.Component.PreInit.IsValidApplication(Resources)
 
-            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return ReadyState
             End If
@@ -206,7 +206,7 @@ Partial Friend Class AU4x4803
             ' Each check returns the first non-Success state unchanged, and the remaining
             ' checks are skipped.
             ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return ReadyState
             End If
@@ -215,7 +215,7 @@ Partial Friend Class AU4x4803
             ApplicationManager.Activate()
 
             ReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return ReadyState
             End If
@@ -223,38 +223,38 @@ Partial Friend Class AU4x4803
             ' GetWorkBook fills oWorkBook by reference. Every later check depends on it, so it
             ' must stay ahead of them.
             ReadyState = My.Component.PreTest.GetWorkBook(Resources, oWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreTest.IsWorkBookActive(Resources, oWorkBook)
-            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkBook)
-            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkBook, 0)
-            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return ReadyState
             End If
 
             ' Checks the comment in cell K50 of sheet 1 before the answer is scored.
             ReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 1, "K50")
-            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return ReadyState
             End If
@@ -311,7 +311,7 @@ Partial Friend Class AU4x4803
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérification lien hypertexte vers le fichier 2
@@ -319,7 +319,7 @@ Partial Friend Class AU4x4803
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérification aucune infobulle
@@ -327,7 +327,7 @@ Partial Friend Class AU4x4803
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -348,7 +348,7 @@ Partial Friend Class AU4x4803
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
 
     End Function
@@ -366,12 +366,12 @@ Partial Friend Class AU4x4803
             ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' Only a Retry result closes every file in the exercise folders before returning.
             ' Other non-Success states are returned with files left as they are.
-            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-                If ReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Retry Then
+                If ReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim CloseReadyState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
                     ' If closing fails, its state is returned in place of Retry.
-                    If CloseReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+                    If CloseReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return CloseReadyState
                     End If
@@ -384,7 +384,7 @@ Partial Friend Class AU4x4803
             ' Re-checked here because closing files is not attempted while Excel is in edit
             ' mode.
             ReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return ReadyState
             End If
@@ -394,7 +394,7 @@ Partial Friend Class AU4x4803
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             ReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return ReadyState
             End If
@@ -408,7 +408,7 @@ Partial Friend Class AU4x4803
             ' Runs last, after Word is closed, as a final sweep of both the exercise folder
             ' and the template folder.
             ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return ReadyState
             End If

@@ -81,7 +81,7 @@ Friend Class AU4x4804
 
             ' A non-ready state is returned as is and skips common tasks and saving user
             ' settings.
-            If _retour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If _retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return _retour
             End If
@@ -222,7 +222,7 @@ Friend Class AU4x4804
             ' Each check returns the first non-ready state it meets, so later checks can
             ' assume the earlier ones passed.
             _retour = My.Component.PreTest.CommonTasks(Resources)
-            If _retour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If _retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return _retour
             End If
@@ -232,7 +232,7 @@ Friend Class AU4x4804
             My.Component.ApplicationManager.Activate()
 
             _retour = My.Component.PreTest.IsInEditMode(Resources)
-            If _retour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If _retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return _retour
             End If
@@ -240,37 +240,37 @@ Friend Class AU4x4804
             ' _oWkBook is handed to GetWorkBook, and the sheet, name and comment checks below
             ' use it, so they must stay after this call.
             _retour = My.Component.PreTest.GetWorkBook(Resources, _oWkBook, Path.GetFullPath(Path.Combine(Paths(Resources), (DirectCast(Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)).GetStringValue("File_DestinationName_1"))))
-            If _retour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If _retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return _retour
             End If
 
             _retour = My.Component.PreTest.IsWorkBookHide(Resources, (DirectCast(Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)).GetStringValue("File_DestinationName_1"))
-            If _retour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If _retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return _retour
             End If
 
             _retour = My.Component.PreTest.IsWorkBookActive(Resources, _oWkBook)
-            If _retour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If _retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return _retour
             End If
 
             _retour = My.Component.PreTest.IsSheetNumberOK(Resources, _oWkBook)
-            If _retour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If _retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return _retour
             End If
 
             _retour = My.Component.PreTest.IsSheetsNameOK(Resources, _oWkBook, 0)
-            If _retour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If _retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return _retour
             End If
 
             _retour = My.Component.PreTest.IsCommentOK(Resources, _oWkBook, 1, "K50")
-            If _retour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If _retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return _retour
             End If
@@ -328,7 +328,7 @@ Friend Class AU4x4804
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' A wrong answer still returns Ready, because it is a scored result and not a
                 ' failure of the step. Only unexpected exceptions are raised.
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -352,7 +352,7 @@ Friend Class AU4x4804
                 Trace.TraceError("Error : " & ex.ToString())
                 result.Message = (DirectCast(Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)).GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End Try
 
 
@@ -366,7 +366,7 @@ Friend Class AU4x4804
                 result.Score = 0
                 result.Message = (DirectCast(Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)).GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             _oWkBookWork.Close(False)
             ' Only 100 shows the check mark, so a pass must set exactly 100 and not a partial
@@ -391,7 +391,7 @@ Friend Class AU4x4804
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -402,12 +402,12 @@ Friend Class AU4x4804
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             Dim _retour As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If _retour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If _retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Only NotReady triggers closing the files in the exercise folders before
                 ' returning. Any other non-ready state returns with the files left open.
-                If _retour.ReadyState = ReadyState.EnuReadyState.NotReady Then
+                If _retour.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim _retourClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If _retourClose.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If _retourClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return _retourClose
                     End If
@@ -419,7 +419,7 @@ Friend Class AU4x4804
             ' The edit-mode check runs before closing anything, since closing files while a
             ' cell is being edited is blocked.
             _retour = My.Component.PreTest.IsInEditMode(Resources)
-            If _retour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If _retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return _retour
             End If
@@ -429,7 +429,7 @@ Friend Class AU4x4804
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             _retour = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If _retour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If _retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return _retour
             End If
@@ -440,7 +440,7 @@ Friend Class AU4x4804
             ' This runs after settings are restored, as the final step before the base
             ' TestComplete.
             _retour = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If _retour.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If _retour.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return _retour
             End If

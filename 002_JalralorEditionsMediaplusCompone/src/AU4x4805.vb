@@ -63,7 +63,7 @@ Friend Class AU4x4805
 			Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
 			oReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
 			' On failure this returns before SaveParamUser, so pioUserParameters stays unset.
-			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 				Return oReadyState
 			End If
@@ -197,14 +197,14 @@ Friend Class AU4x4805
 
 		Try
 			oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return oReadyState
 			End If
 			' The application is brought forward before the edit-mode check runs.
 			My.Component.ApplicationManager.Activate()
 			oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return oReadyState
 			End If
@@ -254,7 +254,7 @@ Friend Class AU4x4805
 				result.Score = 0
 				result.Message = Resources.GetStringValue("Html_Response_A")
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 			' Excel's Workbooks collection is 1-based.
@@ -273,7 +273,7 @@ Friend Class AU4x4805
 				result.Score = 0
 				result.Message = Resources.GetStringValue("Html_Response_B")
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 			'' Vérification de la date de sauvegarde
@@ -286,7 +286,7 @@ Friend Class AU4x4805
 				result.Score = 0
 				result.Message = Resources.GetStringValue("Html_Response_C")
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 			' The check uses whichever sheet is active at test time, and the note text must
@@ -296,7 +296,7 @@ Friend Class AU4x4805
 				result.Score = 0
 				result.Message = Resources.GetStringValue("Html_Response_D")
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 			result.Score = 100
@@ -316,7 +316,7 @@ Friend Class AU4x4805
 		End Try
 
 		Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-		Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+		Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
 	End Function
 #End Region
@@ -328,12 +328,12 @@ Friend Class AU4x4805
 
 			Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
 			oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' On the WellDone path only the folder cleanup runs. RestoreParamUser and the
 				' individual file closes below are skipped.
-				If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.WellDone Then
+				If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 					Dim oSousReadyJalralor As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Me.Paths.TemplateFolder(Resources), Resources)
-					If oSousReadyJalralor.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+					If oSousReadyJalralor.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 						Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 					End If
 					Return oSousReadyJalralor
@@ -343,7 +343,7 @@ Friend Class AU4x4805
 			End If
 
 			oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 				Return oReadyState
 			End If
@@ -353,7 +353,7 @@ Friend Class AU4x4805
 			My.Component.TestComplete.CloseFileName(Me.Resources.GetStringValue("Var_TemplateFile"))
 			My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 			oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 				Return oReadyState
 			End If
@@ -363,7 +363,7 @@ Friend Class AU4x4805
 			My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, pioUserParameters)
 
 			oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Me.Paths.TemplateFolder(Resources), Resources)
-			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 				Return oReadyState
 			End If

@@ -414,7 +414,7 @@ Friend Class AU4x4806
             'Test le résultat
             If prsState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fermeture de tous les fichiers et dossiers de l'exercice dans le cas ou l'utilisateur est en mode édition
-                If prsState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.UserInEditMode Then
+                If prsState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Fermeture des fichiers de l'exercice
                     Dim prsStateWork As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     'Test le résultat de la function de fermeture

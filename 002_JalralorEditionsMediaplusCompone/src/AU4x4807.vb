@@ -4,7 +4,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
 Imports Jalralor.Editions.Common.Exceptions
-Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.My
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My
 Imports System.Windows.Forms
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports Office = Microsoft.Office.Core
@@ -339,7 +339,7 @@ Friend Class AU4x4807
                 ' A Stop state closes every file in the working and template folders before
                 ' the method returns. If that close fails, its own state is returned instead
                 ' of Stop.
-                If poReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Stop Then
+                If poReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim poReadyStateClose As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If poReadyStateClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -70,7 +70,7 @@ Friend Class AU4x4808
             ' If the application check fails, the method returns before user settings are
             ' saved, so pioUserParameters is left unset.
             FuncReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If FuncReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If FuncReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' FinTrace is written before every return and throw so that each DebutTrace
                 ' has a matching end entry.
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -207,7 +207,7 @@ Friend Class AU4x4808
             FunctionReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' If the common pre-test tasks fail, the method returns before Excel is activated
             ' or the edit-mode check is run.
-            If FunctionReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If FunctionReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return FunctionReadyState
             End If
@@ -216,7 +216,7 @@ Friend Class AU4x4808
             My.Component.ApplicationManager.Activate()
 
             FunctionReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If FunctionReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If FunctionReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return FunctionReadyState
             End If
@@ -259,7 +259,7 @@ Friend Class AU4x4808
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' A failed exercise is a normal outcome. The state is still Yes, and the
                 ' failure is reported only through result.Score and result.Message.
-                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes)
+                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 ' If Excel already has the converted file open, that instance is reused rather
                 ' than opened a second time.
@@ -285,7 +285,7 @@ Friend Class AU4x4808
                 result.Score = 0
                 result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes)
+                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Tous les tests sont passés, unité réussie
@@ -308,7 +308,7 @@ Friend Class AU4x4808
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes)
+        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>Post-traitement de la vérification de l'unité affectée.</summary>
@@ -323,14 +323,14 @@ Friend Class AU4x4808
 
             ' Etape 1 : Fermer les documents
             FunctionReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If FunctionReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If FunctionReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a No state from CommonTasks triggers closing the files in the learner
                 ' and template folders. If that closing also fails, its state is returned
                 ' instead. Any other non-Yes state is returned with no closing.
-                If FunctionReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.No Then
+                If FunctionReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim result As Plugin.Base.AssignedUnit.ReadyState
                     result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+                    If result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return result
                     End If
@@ -344,7 +344,7 @@ Friend Class AU4x4808
             FunctionReadyState = My.Component.PreTest.IsInEditMode(Resources)
             ' This runs before CloseWorkingFile so that the workbook is not closed while a
             ' cell is still being edited.
-            If FunctionReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If FunctionReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return FunctionReadyState
             End If
@@ -354,7 +354,7 @@ Friend Class AU4x4808
 
             ' Etape 4 : fermer les autres fichiers s'ils sont ouverts
             FunctionReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If FunctionReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If FunctionReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return FunctionReadyState
             End If
@@ -366,7 +366,7 @@ Friend Class AU4x4808
             ' Settings are restored before the final close, using the object saved in PreInit
             ' and the same SourceFilePath.
             FunctionReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If FunctionReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If FunctionReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return FunctionReadyState
             End If

@@ -416,7 +416,7 @@ Friend Class AU4x4809
                 ' On a fatal state, all files in the working and template folders are closed
                 ' first. If that close fails, its state is returned instead of the original
                 ' one.
-                If oReady.ReadyState = AssignedUnit.ReadyState.EnuReadyState.KoFatal Then
+                If oReady.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If oReadyClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -502,7 +502,7 @@ Friend Class AU4x4810
             If lioReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On Not_Valid, the files in the exercise folders are closed before returning.
                 ' If that closing fails, its state replaces the original one.
-                If lioReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Not_Valid Then
+                If lioReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim lioTmpReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If lioTmpReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")

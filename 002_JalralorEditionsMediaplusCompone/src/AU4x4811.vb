@@ -78,7 +78,7 @@ Friend Class AU4x4811
             ' The application check runs first. If it fails, no folders are cleaned, no settings
             ' are saved and pioUserParameters is not assigned.
             oReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return oReadyState
             End If
@@ -132,7 +132,7 @@ Friend Class AU4x4811
             ' Copie de fichiers
             ' -----------------
             oFoldersInfos.SourceFolder = Paths.SourceFilePath()
-            oFoldersInfos.DestinationFolder = Paths.SkinFolder(Me.Resources)
+            oFoldersInfos.DestinationFolder = Paths(Me.Resources)
             ' File_DestinationName_1 also names the file opened below and the workbook PreTest
             ' looks for in SkinFolder, so these uses must agree.
             oFilesInfos = New FileInfos(CType(Me.Resources, ResourceManager).GetStringValue("File_SourceName_1"), CType(Me.Resources, ResourceManager).GetStringValue("File_DestinationName_1"))
@@ -243,7 +243,7 @@ Friend Class AU4x4811
             ' Each check returns the first non-Ok state it gets, and the later checks are skipped.
             ' The order of these checks therefore decides which problem the learner is told about.
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -255,17 +255,17 @@ Friend Class AU4x4811
             ' Vérifie si l'application est prête et si l'utilisateur à utiliser la bonne méthode
             ' ----------------------------------------------------------------------------------
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Vérifie que le workbook existent
             ' --------------------------------
-            oReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, IO.Path.GetFullPath(System.IO.Path.Combine(Paths.SkinFolder(Me.Resources), CType(Me.Resources, ResourceManager).GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Me.Resources), CType(Me.Resources, ResourceManager).GetStringValue("File_DestinationName_1"))))
             ' oWorkBook is Nothing before GetWorkBook, and the later checks receive it, so
             ' GetWorkBook must stay ahead of them.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -273,7 +273,7 @@ Friend Class AU4x4811
             ' Vérifie si un workbook est caché
             ' --------------------------------
             oReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, CType(Me.Resources, ResourceManager).GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -281,7 +281,7 @@ Friend Class AU4x4811
             ' Vérifie que le workbook est actif (CF 17277)
             ' --------------------------------------------
             oReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, oWorkBook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -289,13 +289,13 @@ Friend Class AU4x4811
             ' On vérifie les feuilles
             ' -----------------------
             oReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkBook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkBook, 0)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -303,13 +303,13 @@ Friend Class AU4x4811
             ' On vérifie les commentaires
             ' ---------------------------
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 1, "L13")
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 2, "J16")
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -377,7 +377,7 @@ Friend Class AU4x4811
                 result.Score = 0
                 result.Message = CType(Me.Resources, ResourceManager).GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' on vérifie que l'on retrouve bien le nom de propriété (propriété tg)
@@ -387,7 +387,7 @@ Friend Class AU4x4811
                 result.Score = 0
                 result.Message = CType(Me.Resources, ResourceManager).GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' on vérifie que l'on retrouve bien le type de propriété (valeur entière)
@@ -395,7 +395,7 @@ Friend Class AU4x4811
                 result.Score = 0
                 result.Message = CType(Me.Resources, ResourceManager).GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Résultat 100
@@ -423,7 +423,7 @@ Friend Class AU4x4811
         End Try
 
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -445,16 +445,16 @@ Friend Class AU4x4811
 
             ' Only ReadyError triggers the folder cleanup. Any other non-Ok state is returned with
             ' the files left as they are.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' On laisse le temps de faire certaines opérations permettant le recover
                 ' ferme tous les fichiers possibles
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyError Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As AssignedUnit.ReadyState
-                    oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.SkinFolder(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
+                    oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
                     ' A failed cleanup replaces the original state, so the caller sees the close
                     ' failure and not the earlier error.
-                    If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+                    If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return oCloseReadyState
                     End If
@@ -468,7 +468,7 @@ Friend Class AU4x4811
             ' On vérifie si l'application est prête et si l'utilisateur à utiliser la bonne méthode
             ' ------------------------------------------------------------------------------------
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -479,7 +479,7 @@ Friend Class AU4x4811
             ' Stops here when other files cannot be closed, so the user settings are then not
             ' restored and the folder sweep below does not run.
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -490,8 +490,8 @@ Friend Class AU4x4811
 
             ' Ferme tous les fichiers possibles
             ' ---------------------------------
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.SkinFolder(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If

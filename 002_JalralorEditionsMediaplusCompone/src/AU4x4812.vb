@@ -59,7 +59,7 @@ Friend Class AU4x4812
             maRetourReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Every exit path calls FinTrace so that each DebutTrace stays paired with an end
             ' trace.
-            If maRetourReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If maRetourReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return maRetourReadyState
             End If
@@ -194,7 +194,7 @@ Friend Class AU4x4812
         Try
             ' Commun
             myResultReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return myResultReadyState
             End If
@@ -204,40 +204,40 @@ Friend Class AU4x4812
 
             ' Il ne doit pas y avoir de modification en cours
             myResultReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return myResultReadyState
             End If
 
             ' Returning the workbook
             myResultReadyState = My.Component.PreTest.GetWorkBook(Resources, myWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return myResultReadyState
             End If
 
             ' workbook should not be hide
             myResultReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return myResultReadyState
             End If
 
             ' workbook should be the active one
             myResultReadyState = My.Component.PreTest.IsWorkBookActive(Resources, myWorkBook)
-            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return myResultReadyState
             End If
 
             myResultReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, myWorkBook)
-            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return myResultReadyState
             End If
 
             myResultReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, myWorkBook, 0)
-            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return myResultReadyState
             End If
@@ -245,13 +245,13 @@ Friend Class AU4x4812
             ' Sheet indexes and cell addresses here are tied to the exercise workbook and must
             ' change with that file.
             myResultReadyState = My.Component.PreTest.IsCommentOK(Resources, myWorkBook, 1, "L13")
-            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return myResultReadyState
             End If
 
             myResultReadyState = My.Component.PreTest.IsCommentOK(Resources, myWorkBook, 2, "J16")
-            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return myResultReadyState
             End If
@@ -300,7 +300,7 @@ Friend Class AU4x4812
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' Ready here only means the test ran. A wrong answer is carried by Score 0 and the
                 ' message, not by the ready state.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -324,7 +324,7 @@ Friend Class AU4x4812
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -335,15 +335,15 @@ Friend Class AU4x4812
         Try
             ' Commun
             myResultReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a Failure from the common tasks triggers closing the files in the exercise
                 ' folders. Any other non-Ready state returns at once without closing anything.
-                If myResultReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Failure Then
+                If myResultReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim myResultReadyState2 As AssignedUnit.ReadyState
                     myResultReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     ' If that clean-up fails, its own state is returned in place of the original
                     ' Failure.
-                    If myResultReadyState2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If myResultReadyState2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return myResultReadyState2
                     End If
@@ -354,7 +354,7 @@ Friend Class AU4x4812
 
             ' il ne doit pas y avoir de modification en cours dans les documents
             myResultReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return myResultReadyState
             End If
@@ -365,7 +365,7 @@ Friend Class AU4x4812
             ' A non-Ready result here returns before RestoreParamUser, so the learner's settings
             ' are not restored on this path.
             myResultReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return myResultReadyState
             End If
@@ -375,7 +375,7 @@ Friend Class AU4x4812
 
             ' Fermeture des fichiers résiduels
             myResultReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If myResultReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return myResultReadyState
             End If

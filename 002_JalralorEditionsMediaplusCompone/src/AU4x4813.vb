@@ -85,7 +85,7 @@ Friend Class AU4x4813
             oReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' An invalid application stops the phase here with that status. The common tasks,
             ' the parameter save and the base PreInit are skipped.
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return (oReadyState)
             End If
@@ -238,7 +238,7 @@ Friend Class AU4x4813
         Try
             'Actions communes aux xx unites affectees
             oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (oReadyState)
             End If
@@ -250,7 +250,7 @@ Friend Class AU4x4813
 
             'Verifie que l'application n'est pas en mode edition
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (oReadyState)
             End If
@@ -259,28 +259,28 @@ Friend Class AU4x4813
             oReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             ' Later checks receive oWorkBook, so GetWorkBook must stay ahead of them. Its path
             ' is built from the same folder and resource name that Init used.
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (oReadyState)
             End If
 
             'Vérifie si feuille hide
             oReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (oReadyState)
             End If
 
             'Verifie si doc actif
             oReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, oWorkBook)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (oReadyState)
             End If
 
             'Vérifie le nombre de feuilles
             oReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, oWorkBook)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (oReadyState)
             End If
@@ -289,21 +289,21 @@ Friend Class AU4x4813
             oReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, oWorkBook, 0)
             ' The sheet names are checked before the comment checks, which look at fixed
             ' cells.
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (oReadyState)
             End If
 
             'Vérifie la présence de commentaire
             oReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 1, "L13")
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (oReadyState)
             End If
             ' The addresses L13 and J16 are tied to the layout of the exercise file and must
             ' change along with it.
             oReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 2, "J16")
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (oReadyState)
             End If
@@ -364,7 +364,7 @@ Friend Class AU4x4813
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return (New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid))
+                Return (New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok))
             End If
 
             ' The border around C4:G13, including its corners, must be entirely locked.
@@ -372,7 +372,7 @@ Friend Class AU4x4813
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return (New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid))
+                Return (New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok))
             End If
 
             ' Full marks are given only when the area is fully unlocked and the whole border
@@ -397,7 +397,7 @@ Friend Class AU4x4813
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         ' The base Test is not called.
-        Return (New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid))
+        Return (New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok))
 
     End Function
 
@@ -419,18 +419,18 @@ Friend Class AU4x4813
             ' On ARS_CheckRawScore, all files in the exercise and template folders are closed
             ' first. If that succeeds, oReadyState still holds ARS_CheckRawScore, so the next
             ' check returns it and the closing steps below are skipped.
-            If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ARS_CheckRawScore Then
+            If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                 Dim oReadyStateTemp As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
 
-                If oReadyStateTemp.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid Then
+                If oReadyStateTemp.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                     Return (oReadyStateTemp)
                 End If
             End If
 
             ' Any other non-valid status from the common tasks also stops the phase here.
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return (oReadyState)
             End If
@@ -439,7 +439,7 @@ Friend Class AU4x4813
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
             ' Files are closed only after this check passes. A pending cell edit ends the
             ' phase with its status.
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return (oReadyState)
             End If
@@ -451,7 +451,7 @@ Friend Class AU4x4813
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             ' The status of CloseWorkingFile is not checked. Only the result of closing the
             ' other files decides the return.
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ARS_Valid Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return (oReadyState)
             End If

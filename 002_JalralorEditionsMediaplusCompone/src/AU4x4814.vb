@@ -63,7 +63,7 @@ Friend Class AU4x4814
             Dim roReadyState As Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Returning here skips the common tasks, leaves pioUserParameters unset and does
             ' not call MyBase.PreInit.
-            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return roReadyState
             End If
@@ -216,7 +216,7 @@ Friend Class AU4x4814
         Try
             'Les taches communes
             roReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return roReadyState
             End If
@@ -226,7 +226,7 @@ Friend Class AU4x4814
 
             'Vérifier si en mode édition
             roReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return roReadyState
             End If
@@ -234,44 +234,44 @@ Friend Class AU4x4814
             ' The checks below use roWorkbook after this call. The path is built the same way
             ' as the copy destination in Init.
             roReadyState = My.Component.PreTest.GetWorkBook(Resources, roWorkbook, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return roReadyState
             End If
 
             roReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return roReadyState
             End If
 
             roReadyState = My.Component.PreTest.IsWorkBookActive(Resources, roWorkbook)
-            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return roReadyState
             End If
 
             roReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, roWorkbook)
-            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return roReadyState
             End If
 
             roReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, roWorkbook, 0)
-            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return roReadyState
             End If
 
             ' A failed check at L13 returns before J16 is checked.
             roReadyState = My.Component.PreTest.IsCommentOK(Resources, roWorkbook, 1, "L13")
-            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return roReadyState
             End If
 
             roReadyState = My.Component.PreTest.IsCommentOK(Resources, roWorkbook, 2, "J16")
-            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return roReadyState
             End If
@@ -324,7 +324,7 @@ Friend Class AU4x4814
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
                 ' An unshared workbook is still a finished grading, so the state is Readied.
                 ' The Finally block clears rAppExcel on this return too.
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Readied)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -355,7 +355,7 @@ Friend Class AU4x4814
 
         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
         ' This is reached only for a shared workbook, after the score has been set to 100.
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Readied)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -373,13 +373,13 @@ Friend Class AU4x4814
             ' When the common tasks are not Readied, the exercise files are closed only in the
             ' NotReadied state. Any other state is returned without closing anything. If the
             ' closing itself fails, its state is returned instead of the original one.
-            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'fermer tous les fichiers qui se trouvent dans le répertoire reponses
-                If roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.NotReadied Then
+                If roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' The same folder sweep as at the end of the normal path, run here so
                     ' files are not left open when the common tasks report NotReadied.
                     Dim rReadyState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If Not rReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Readied Then
+                    If Not rReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return rReadyState
@@ -392,7 +392,7 @@ Friend Class AU4x4814
 
             'Vérifier si en mode édition
             roReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return roReadyState
             End If
@@ -403,7 +403,7 @@ Friend Class AU4x4814
 
             ' A not-Readied result here stops TestComplete before user settings are restored.
             roReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return roReadyState
             End If
@@ -414,7 +414,7 @@ Friend Class AU4x4814
 
             'fermer tous les fichiers qui se trouvent dans le répertoire reponses
             roReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If Not roReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return roReadyState
             End If

@@ -400,7 +400,7 @@ Class AU4x4815
             pioReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only Cancel triggers the cleanup. Other non-Ok states are returned as they are.
-                If pioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Cancel Then
+                If pioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' On Cancel, files in the exercise and template folders are closed before
                     ' Cancel is returned. If that closing fails, its state is returned instead of
                     ' Cancel. Any other non-Ok state returns with the files left open.

@@ -16,7 +16,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit
 ''' put back in TestComplete.
 ''' </summary>
 Friend Class AU4x4816
-    Inherits Base.V1.AssignedUnit.Manager
+    Inherits V1.AssignedUnit.Manager
 
 #Region " Member data "
     ''' <summary>
@@ -60,7 +60,7 @@ Friend Class AU4x4816
             oReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Returning early skips CommonTasks and SaveParamUser, so pioUserParameters is not
             ' set on this path.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin trace
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
@@ -216,7 +216,7 @@ Friend Class AU4x4816
             ' Each check returns its own non-Ready state at the first failure, so the learner
             ' is told about only the first problem found. Later checks assume that the earlier
             ' ones passed.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -227,7 +227,7 @@ Friend Class AU4x4816
             ' Edit mode is checked before any workbook access, because Excel rejects
             ' automation calls while a cell is being edited.
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -236,27 +236,27 @@ Friend Class AU4x4816
 
             ' This fills oWorkBook, which every check below uses. It must stay ahead of them.
             oReadyState = My.Component.PreTest.GetWorkBook(Resources, oWorkBook, Path.GetFullPath(Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             oReadyState = My.Component.PreTest.IsWorkBookActive(Resources, oWorkBook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkBook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -265,19 +265,19 @@ Friend Class AU4x4816
             ' the comments are checked at L13 and J16. All of them must pass before sharing is
             ' checked.
             oReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkBook, 0)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 1, "L13")
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 2, "J16")
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -285,7 +285,7 @@ Friend Class AU4x4816
             ' Sharing is checked last. The change-tracking calls in Test depend on the
             ' workbook being shared.
             oReadyState = My.Component.PreTest.IsShared(Resources, oWorkBook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -350,7 +350,7 @@ Friend Class AU4x4816
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             oWorkBook.HighlightChangesOptions(Microsoft.Office.Interop.Excel.XlHighlightChangesTime.xlAllChanges)
             oWorkBook.HighlightChangesOnScreen = False
@@ -378,7 +378,7 @@ Friend Class AU4x4816
         End Try
         'Fin trace
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -392,15 +392,15 @@ Friend Class AU4x4816
 
             Dim oReadyState As AssignedUnit.ReadyState
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a NotReady state triggers closing the files in the exercise folders
                 ' before reporting. If that closing fails, its own state is returned in place
                 ' of the original one. Other non-Ready states are returned with the files left
                 ' open.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyState_temp As AssignedUnit.ReadyState
                     oReadyState_temp = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If oReadyState_temp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If oReadyState_temp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyState_temp
                     End If
@@ -412,7 +412,7 @@ Friend Class AU4x4816
             ' This runs again here because closing workbooks while a cell is being edited
             ' fails through automation.
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -421,7 +421,7 @@ Friend Class AU4x4816
             My.Component.TestComplete.CloseWorkingFile(Resources, 2)
 
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -429,7 +429,7 @@ Friend Class AU4x4816
             ' réinitialisation du pseudo 
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

@@ -70,7 +70,7 @@ Friend Class AU4x4817
             oReturn = My.Component.PreInit.IsValidApplication(Resources)
             ' Returning here skips CommonTasks and SaveParamUser, so no user parameters are saved
             ' for TestComplete.
-            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReturn
             End If
@@ -212,7 +212,7 @@ Friend Class AU4x4817
         Try
             ' Tache commune de pre_test
             oReturn = My.Component.PreTest.CommonTasks(Resources)
-            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReturn
             End If
@@ -222,42 +222,42 @@ Friend Class AU4x4817
 
             ' Verification de la position du fichier
             oReturn = My.Component.PreTest.IsInEditMode(Resources)
-            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReturn
             End If
 
             ' Verification du nom du fichier
             oReturn = My.Component.PreTest.GetWorkBook(Resources, moWorkingFile, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReturn
             End If
 
             ' Verifie si le workbook qui nous interesse est present et visible.
             oReturn = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReturn
             End If
 
             ' Verifie si le workbook est bien actif
             oReturn = My.Component.PreTest.IsWorkBookActive(Resources, moWorkingFile)
-            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReturn
             End If
 
             'Vérification du nombre de feuilles du classeur 
             oReturn = My.Component.PreTest.IsSheetNumberOK(Resources, moWorkingFile)
-            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReturn
             End If
 
             'Vérification du nom des feuilles du classeur 
             oReturn = My.Component.PreTest.IsSheetsNameOK(Resources, moWorkingFile, 0)
-            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReturn
             End If
@@ -265,14 +265,14 @@ Friend Class AU4x4817
 
             ' Vérifier si le commentaire de la cellule L13 a bien été supprimé
             oReturn = My.Component.PreTest.IsCommentOK(Resources, moWorkingFile, 1, "L13")
-            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReturn
             End If
 
             ' Vérifier si le commentaire de la cellule J16 a bien été supprimé
             oReturn = My.Component.PreTest.IsCommentOK(Resources, moWorkingFile, 2, "J16")
-            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReturn
             End If
@@ -319,7 +319,7 @@ Friend Class AU4x4817
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' The Finally block still runs on this early return.
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 result.Score = 100
                 result.Message = Resources.HtmlWellDone
@@ -348,7 +348,7 @@ Friend Class AU4x4817
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -358,14 +358,14 @@ Friend Class AU4x4817
 
         Try
             oReturn = My.Component.TestComplete.CommonTasks(Resources)
-            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a NotOk state closes the files in the Jalralor folders before returning.
                 ' Other non-OK states return with files left open. If closing fails, its state is
                 ' returned instead of the original.
-                If oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateNotOk Then
+                If oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Fermeture de tous les fichiers présents dans les dossiers de Jalralor.
                     Dim oCloseReturn As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.TemplateFolder(Resources), Resources)
-                    If Not oCloseReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+                    If Not oCloseReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseReturn
                     End If
@@ -376,7 +376,7 @@ Friend Class AU4x4817
 
             ' Verification de la position du fichier
             oReturn = My.Component.PreTest.IsInEditMode(Resources)
-            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReturn
             End If
@@ -386,7 +386,7 @@ Friend Class AU4x4817
 
             ' Ferme tout les fichiers ouverts
             oReturn = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReturn
             End If
@@ -396,7 +396,7 @@ Friend Class AU4x4817
 
             ' Fermeture de tous les fichiers Jalralor
             oReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.TemplateFolder(Resources), Resources)
-            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If Not oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReturn
             End If

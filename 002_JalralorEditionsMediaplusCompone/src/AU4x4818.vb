@@ -425,7 +425,7 @@ Friend Class AU4x4818
             ' leave the files open.
             If oReturn.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Suppresion des fichiers du dossier 'Mes Documents\Jalralor Institut\Jalralor Exercices'
-                If oReturn.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ko Then
+                If oReturn.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Fermeture des documents des dossiers 'template' et destination
                     oCloseReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders( _
                                    Me.Paths.Item(Me.Resources), _

@@ -57,7 +57,7 @@ Friend Class AU4x4819
             status = My.Component.PreInit.IsValidApplication(Resources)
 
             ' When the application is not valid, the user parameters are not saved.
-            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return status
             End If
@@ -207,7 +207,7 @@ Friend Class AU4x4819
         Try
 
             status = My.Component.PreTest.CommonTasks(Resources)
-            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return status
             End If
@@ -215,7 +215,7 @@ Friend Class AU4x4819
             My.Component.ApplicationManager.Activate()
 
             status = My.Component.PreTest.IsInEditMode(Resources)
-            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return status
             End If
@@ -223,19 +223,19 @@ Friend Class AU4x4819
             ' wobjWorkbook starts as Nothing; the checks below receive whatever GetWorkBook leaves
             ' in it.
             status = My.Component.PreTest.GetWorkBook(Resources, wobjWorkbook, Path.GetFullPath(Path.Combine(Paths(Resources), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return status
             End If
 
             status = My.Component.PreTest.IsWorkBookHide(Resources, CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
-            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return status
             End If
 
             status = My.Component.PreTest.IsWorkBookActive(Resources, wobjWorkbook)
-            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return status
             End If
@@ -243,26 +243,26 @@ Friend Class AU4x4819
             ' Checks run in a fixed order and the first non-Ready status is returned, so the
             ' learner sees one problem at a time.
             status = My.Component.PreTest.IsSheetNumberOK(Resources, wobjWorkbook)
-            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return status
             End If
 
             status = My.Component.PreTest.IsSheetsNameOK(Resources, wobjWorkbook, 0)
-            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return status
             End If
 
             ' Comments are checked on cell L13 of sheet 1, then on J16 of sheet 2.
             status = My.Component.PreTest.IsCommentOK(Resources, wobjWorkbook, 1, "L13")
-            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return status
             End If
 
             status = My.Component.PreTest.IsCommentOK(Resources, wobjWorkbook, 2, "J16")
-            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return status
             End If
@@ -319,7 +319,7 @@ Friend Class AU4x4819
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End Try
 
@@ -331,7 +331,7 @@ Friend Class AU4x4819
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             Catch
 
@@ -361,7 +361,7 @@ Friend Class AU4x4819
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
 
         ' Test returns Ready whatever the score; pass or fail is carried only by result.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -374,14 +374,14 @@ Friend Class AU4x4819
             Dim status As ReadyState
 
             status = My.Component.TestComplete.CommonTasks(Resources)
-            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' In Edit state, all files in the Jalralor folders are closed first. A failed
                 ' close is returned in place of the Edit status; otherwise the Edit status itself
                 ' is returned.
-                If status.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Edit Then
+                If status.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim statusClose As ReadyState
                     statusClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If statusClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If statusClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return statusClose
                     End If
@@ -391,7 +391,7 @@ Friend Class AU4x4819
             End If
 
             status = My.Component.PreTest.IsInEditMode(Resources)
-            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return status
             End If
@@ -400,7 +400,7 @@ Friend Class AU4x4819
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             status = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return status
             End If
@@ -411,7 +411,7 @@ Friend Class AU4x4819
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
 
             status = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If status.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return status
             End If

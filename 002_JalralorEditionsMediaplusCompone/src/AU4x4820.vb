@@ -48,7 +48,7 @@ Friend Class AU4x4820
             Dim moErreur As ReadyState
 
             moErreur = My.Component.PreInit.IsValidApplication(Resources)
-            If moErreur.ReadyState <> ReadyState.EnuReadyState.True Then
+            If moErreur.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 ' An invalid application returns here, before the common tasks run and before user
                 ' settings are saved.
@@ -188,7 +188,7 @@ Friend Class AU4x4820
 
             ' Each check returns the first non-True state unchanged, so the learner sees only the
             ' first problem found, in this order.
-            If piProblem.ReadyState <> ReadyState.EnuReadyState.True Then
+            If piProblem.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return piProblem
             End If
@@ -199,7 +199,7 @@ Friend Class AU4x4820
 
             piProblem = My.Component.PreTest.IsInEditMode(Resources)
 
-            If piProblem.ReadyState <> ReadyState.EnuReadyState.True Then
+            If piProblem.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return piProblem
             End If
@@ -209,39 +209,39 @@ Friend Class AU4x4820
             ' must stay ahead of them.
             piProblem = My.Component.PreTest.GetWorkBook(Resources, poWorkBook, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
-            If piProblem.ReadyState <> ReadyState.EnuReadyState.True Then
+            If piProblem.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return piProblem
             End If
 
             piProblem = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If piProblem.ReadyState <> ReadyState.EnuReadyState.True Then
+            If piProblem.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return piProblem
             End If
 
             piProblem = My.Component.PreTest.IsWorkBookActive(Resources, poWorkBook)
 
-            If piProblem.ReadyState <> ReadyState.EnuReadyState.True Then
+            If piProblem.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return piProblem
             End If
 
             piProblem = My.Component.PreTest.IsSheetNumberOK(Resources, poWorkBook)
 
-            If piProblem.ReadyState <> ReadyState.EnuReadyState.True Then
+            If piProblem.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return piProblem
             End If
 
             piProblem = My.Component.PreTest.IsSheetsNameOK(Resources, poWorkBook, 0)
-            If piProblem.ReadyState <> ReadyState.EnuReadyState.True Then
+            If piProblem.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return piProblem
             End If
 
             piProblem = My.Component.PreTest.IsCheckBoxOK(Resources, poWorkBook, 1, 4)
-            If piProblem.ReadyState <> ReadyState.EnuReadyState.True Then
+            If piProblem.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return piProblem
             End If
@@ -314,7 +314,7 @@ Friend Class AU4x4820
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.True)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Only one answer earns 100: boxes 1 and 4 checked, 2 and 3 unchecked. Any other
@@ -324,7 +324,7 @@ Friend Class AU4x4820
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.True)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -353,7 +353,7 @@ Friend Class AU4x4820
             poshape4 = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.True)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -365,12 +365,12 @@ Friend Class AU4x4820
 
             piProblem = My.Component.TestComplete.CommonTasks(Resources)
 
-            If piProblem.ReadyState <> ReadyState.EnuReadyState.True Then
+            If piProblem.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Only a False state closes the exercise and template folder files before
                 ' returning. Other non-True states return with the files left open.
-                If piProblem.ReadyState = ReadyState.EnuReadyState.False Then
+                If piProblem.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim piCloseProblem As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If piCloseProblem.ReadyState <> ReadyState.EnuReadyState.True Then
+                    If piCloseProblem.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return piCloseProblem
                     End If
@@ -382,7 +382,7 @@ Friend Class AU4x4820
 
             piProblem = My.Component.PreTest.IsInEditMode(Resources)
 
-            If piProblem.ReadyState <> ReadyState.EnuReadyState.True Then
+            If piProblem.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return piProblem
             End If
@@ -391,7 +391,7 @@ Friend Class AU4x4820
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             piProblem = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If piProblem.ReadyState <> ReadyState.EnuReadyState.True Then
+            If piProblem.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return piProblem
             End If
@@ -401,7 +401,7 @@ Friend Class AU4x4820
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
 
             piProblem = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If piProblem.ReadyState <> ReadyState.EnuReadyState.True Then
+            If piProblem.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return piProblem
             End If

@@ -511,7 +511,7 @@ Friend Class AU4x4821
 
                 ' On a critical error it also tries to close all exercise files. If that close
                 ' itself fails, its state is returned instead of the original error.
-                If pioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.CritcalError Then
+                If pioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim pioCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If pioCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

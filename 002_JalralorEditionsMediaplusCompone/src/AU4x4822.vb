@@ -79,7 +79,7 @@ Friend Class AU4x4822
             Result = My.Component.PreInit.IsValidApplication(Resources)
             ' A non-Ready state from IsValidApplication is returned as is, so CommonTasks and
             ' SaveParamUser are both skipped.
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return Result
             End If
@@ -263,7 +263,7 @@ Friend Class AU4x4822
         Try
             ' Actions Communes
             Result = My.Component.PreTest.CommonTasks(Resources)
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
@@ -273,49 +273,49 @@ Friend Class AU4x4822
 
             ' Tâches communes à effectuer juste avant d'effectuer le test
             Result = My.Component.PreTest.IsInEditMode(Resources)
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
 
             ' Prétraitement pour le testcomplete : récuperer le work book
             Result = My.Component.PreTest.GetWorkBook(Resources, objWorkbook, Path.GetFullPath(Path.Combine(Me.Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
 
             ' Prétraitement pour le testcomplete : vérifier si le workbook de params de la formation  est masqué
             Result = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
 
             'vérifier que le workbook actif est bien le fichier de la formation
             Result = My.Component.PreTest.IsWorkBookActive(Resources, objWorkbook)
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
 
             ' vérifie que le bon nombre de feuilles est présent dans le workbook
             Result = My.Component.PreTest.IsSheetNumberOK(Resources, objWorkbook)
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
 
             ' vérifie que le nom des feuilles est conforme
             Result = My.Component.PreTest.IsSheetsNameOK(Resources, objWorkbook, 0)
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
 
             ' vérifie que la checkbox existe avec le bon nom et appartient à la bonne feuille 
             Result = My.Component.PreTest.IsCheckBoxOK(Resources, objWorkbook, 1, 2)
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
@@ -391,7 +391,7 @@ Friend Class AU4x4822
                 Result.Score = 0
                 Result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Reached only when the boxes are not both off. Examples: 1 on and 2 off gives B,
@@ -401,7 +401,7 @@ Friend Class AU4x4822
                 Result.Score = 0
                 Result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             Result.Score = 100
@@ -427,7 +427,7 @@ Friend Class AU4x4822
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         ' Reached only on the full-score path. Score and message were already set above, and
         ' both wrong-answer branches return earlier.
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
@@ -442,11 +442,11 @@ Friend Class AU4x4822
             ' Paths.TemplateFolder(Resources) before returning. If that call is not Ready, its
             ' state is returned in place of Failure_Final. Any other non-Ready state returns
             ' without that call.
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
-                If Result.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Failure_Final Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If Result.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim ResultCloseAllFiles As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
                     ResultCloseAllFiles = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Resources), Me.Paths.TemplateFolder(Resources), Resources)
-                    If ResultCloseAllFiles.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If ResultCloseAllFiles.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ResultCloseAllFiles
                     End If
@@ -460,7 +460,7 @@ Friend Class AU4x4822
             Result = My.Component.PreTest.IsInEditMode(Resources)
             ' Closing and restoring below run only while IsInEditMode reports Ready. Otherwise
             ' the phase returns with the workbook still open and the settings not restored.
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return Result
             End If
@@ -470,7 +470,7 @@ Friend Class AU4x4822
 
             ' fermer les autres classeur
             Result = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return Result
             End If
@@ -480,7 +480,7 @@ Friend Class AU4x4822
 
             ' vérifier qu'il n'y a plus de workbooks
             Result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Resources), Me.Paths.TemplateFolder(Resources), Resources)
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return Result
             End If

@@ -497,7 +497,7 @@ pioUserParameters = My.Component.PreInit.SaveParamUser(Resources, Paths.SourceFi
                 ' Cas du serveur COM occupé
                 ' Ce cas de figure correspond au cas ou le robot test n'a pas réussi à contacter le serveur COM
                 ' Donc pas la peine de fermer les fichiers dans le serveur.
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.KO Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyState2 As Client.Plugin.Base.AssignedUnit.ReadyState
                     ' This looks in the learner's working folder and in the template folder.
                     oReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)

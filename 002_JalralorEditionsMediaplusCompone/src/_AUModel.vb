@@ -1,7 +1,7 @@
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
 Imports CompMPOffice = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component
 Imports CompMPOfficePath = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.Component.Paths
-Imports Excel = Microsoft.Office.Interop.Excel
+Imports OExcel = Microsoft.Office.Interop.Excel
 Imports ExcelApp = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager
 Imports System.IO
 Imports mdl = Jalralor.Editions.Common.Exceptions
@@ -61,7 +61,7 @@ Friend Class _AUModel
     End Function
     Public Overrides Function Init() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
-        Dim WorkBook As Excel.Workbook = Nothing
+        Dim WorkBook As OExcel.Workbook = Nothing
         Dim FilesInfos As Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos
         Dim FoldersInfos As Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
 
@@ -84,10 +84,10 @@ Friend Class _AUModel
             ' the active workbook.
             WorkBook.Activate()
             ' On desactive l'affichage des commentaires
-            ExcelApp.Application.DisplayCommentIndicator = Excel.XlCommentDisplayMode.xlNoIndicator
+            ExcelApp.Application.DisplayCommentIndicator = OExcel.XlCommentDisplayMode.xlNoIndicator
             'Le classeur est agrandi 
             If WorkBook IsNot Nothing Then
-                ExcelApp.Application.ActiveWindow.WindowState = Excel.XlWindowState.xlMaximized
+                ExcelApp.Application.ActiveWindow.WindowState = OExcel.XlWindowState.xlMaximized
             End If
             'Taches finales d'initialisation
             CompMPOffice.Init.FinalTasks(Resources, Paths.SourceFilePath, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.PersonalFolder, Resources.JalralorExerciseFolder)))
@@ -122,7 +122,7 @@ Friend Class _AUModel
     End Function
     Public Overrides Function PreTest() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
-        Dim WorkBook As Excel.Workbook = Nothing
+        Dim WorkBook As OExcel.Workbook = Nothing
         Dim ReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Try
             'Tache pre test classique (vérification de la présence d.office, de la version d.office, du mode encapsulé ...)
@@ -181,7 +181,7 @@ Friend Class _AUModel
     ''' object the caller passed in is dropped.
     ''' </summary>
     Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim wb As Excel.Workbook = Nothing
+        Dim wb As OExcel.Workbook = Nothing
 
         result = New Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result
         wb = ExcelApp.Application.ActiveWorkbook
@@ -209,7 +209,7 @@ Friend Class _AUModel
             If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ok Then
                 ' On a precondition state, files in the exercise folders are still closed. A
                 ' failed close returns its own state in place of the original one.
-                If ReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.precondition Then
+                If ReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim ReadyState2 As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
                     ReadyState2 = CompMPOffice.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If ReadyState2.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ok Then

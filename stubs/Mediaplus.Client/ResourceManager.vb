@@ -36,6 +36,11 @@ Namespace Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
             Return pioShared(key)
         End Function
 
+        ''' <summary>A string value, read as GetStringValue reads it.</summary>
+        Public Function GetTypedStringValue(ByVal key As String) As String
+            Return GetStringValue(key)
+        End Function
+
         Public ReadOnly Property ApplicationProcessName As String
             Get
                 Return GetStringValue("ApplicationProcessName")

@@ -29,7 +29,7 @@ Namespace Global.Microsoft.Office.Core
         Public Property Visible As Boolean
         Public ReadOnly Property Controls As New CommandBarControls
 
-        Public Function FindControl(Optional ByVal Type As Object = Nothing, Optional ByVal Id As Object = Nothing) As CommandBarControl
+        Public Function FindControl(Optional ByVal Type As Object = Nothing, Optional ByVal Id As Object = Nothing, Optional ByVal Tag As Object = Nothing, Optional ByVal Visible As Object = Nothing, Optional ByVal Recursive As Object = Nothing) As CommandBarControl
             Return Controls.Find(Function(c) Id Is Nothing OrElse c.Id = CInt(Id))
         End Function
     End Class
@@ -47,7 +47,7 @@ Namespace Global.Microsoft.Office.Core
             End Get
         End Property
 
-        Public Function FindControl(Optional ByVal Type As Object = Nothing, Optional ByVal Id As Object = Nothing) As CommandBarControl
+        Public Function FindControl(Optional ByVal Type As Object = Nothing, Optional ByVal Id As Object = Nothing, Optional ByVal Tag As Object = Nothing, Optional ByVal Visible As Object = Nothing, Optional ByVal Recursive As Object = Nothing) As CommandBarControl
             For Each oBar As CommandBar In Me
                 Dim oControl As CommandBarControl = oBar.FindControl(Type, Id)
                 If oControl IsNot Nothing Then Return oControl

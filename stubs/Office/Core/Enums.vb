@@ -68,4 +68,70 @@ Namespace Global.Microsoft.Office.Core
         msoFillPicture = 6
     End Enum
 
+    Public Enum MsoLineDashStyle
+        msoLineDashStyleMixed = -2
+        msoLineSolid = 1
+        msoLineSquareDot = 2
+        msoLineRoundDot = 3
+        msoLineDash = 4
+        msoLineDashDot = 5
+        msoLineDashDotDot = 6
+        msoLineLongDash = 7
+        msoLineLongDashDot = 8
+        msoLineSysDash = 10
+        msoLineSysDot = 11
+        msoLineSysDashDot = 12
+    End Enum
+
+    Public Enum MsoLineStyle
+        msoLineStyleMixed = -2
+        msoLineSingle = 1
+        msoLineThinThin = 2
+    End Enum
+
+    Public Enum MsoShadowStyle
+        msoShadowStyleMixed = -2
+        msoShadowStyleInnerShadow = 1
+        msoShadowStyleOuterShadow = 2
+    End Enum
+
+    Public Enum MsoShadowType
+        msoShadowMixed = -2
+        msoShadow1 = 1
+        msoShadow2 = 2
+    End Enum
+
+    Public Enum MsoPictureColorType
+        msoPictureMixed = -2
+        msoPictureAutomatic = 1
+        msoPictureGrayscale = 2
+        msoPictureBlackAndWhite = 3
+        msoPictureWatermark = 4
+    End Enum
+
+    Public Enum MsoAutoShapeType
+        msoShapeRectangle = 1
+        msoShapeRightArrow = 33
+        msoShapeNotchedRightArrow = 50
+        msoShapeMixed = -2
+        msoShapeIsoscelesTriangle = 7
+        msoShapeFlowchartProcess = 61
+        msoShapeFlowchartAlternateProcess = 62
+        msoShapeFlowchartPredefinedProcess = 65
+        msoShapeFlowchartInternalStorage = 66
+        msoShapeHorizontalScroll = 102
+        msoShapeActionButtonSound = 135
+    End Enum
+
+    Public Enum MsoPresetTextEffectShape
+        msoTextEffectShapePlainText = 1
+    End Enum
+
+    Public Enum MsoPresetCamera
+        msoCameraOrthographicFront = 1
+        msoCameraIsometricLeftDown = 25
+        msoPresetCameraMixed = -2
+        msoCameraPerspectiveFront = 45
+    End Enum
+
 End Namespace

@@ -4,7 +4,7 @@ Imports Microsoft.Win32
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
-Imports Excel = Microsoft.Office.Interop.Excel
+Imports OExcel = Microsoft.Office.Interop.Excel
 
 Namespace My.Component
 
@@ -37,7 +37,7 @@ Namespace My.Component
 
             Dim state As ApplicationManager.EnuApplicationSate
 
-            Dim currentWorkbook As Excel.Workbook = Nothing
+            Dim currentWorkbook As OExcel.Workbook = Nothing
 
             TraceHelp.DebutTrace("PreInit", "CommonTasks")
 
@@ -54,7 +54,7 @@ Namespace My.Component
                 End If
 
                 ' On ferme tous les classeurs excels s'ils étaient déja ouverts
-                For Each currentWorkbook In CType(ApplicationManager.Application, Excel._Application).Workbooks
+                For Each currentWorkbook In CType(ApplicationManager.Application, OExcel._Application).Workbooks
                     ' Every workbook open in the attached instance is closed, so the exercise
                     ' starts with none left from earlier work.
                     currentWorkbook.Close()
@@ -100,7 +100,7 @@ Namespace My.Component
                                                 ByVal sPathFileMacro As String) _
                                 As UserParameters
 
-            Dim workBook As Excel.Workbook = Nothing
+            Dim workBook As OExcel.Workbook = Nothing
             Dim userPath As Microsoft.Win32.RegistryKey = Nothing
 
             TraceHelp.DebutTrace("PreInit", "SaveParamUser")
@@ -111,13 +111,13 @@ Namespace My.Component
                 Dim userParameters As New UserParameters
 
                 ' Ouverture du classeur contenant les macros et lecture du chemin d'accès par défaut à l'environnement de travail
-                workBook = CType(ApplicationManager.Application, Excel._Application).Workbooks.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(sPathFileMacro, resources.GetStringValue("File_Macro"))))
-                CType(ApplicationManager.Application, Excel._Application).Visible = True
+                workBook = CType(ApplicationManager.Application, OExcel._Application).Workbooks.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(sPathFileMacro, resources.GetStringValue("File_Macro"))))
+                CType(ApplicationManager.Application, OExcel._Application).Visible = True
                 ' The macro name is built as file!module.GetRep, e.g. File_Macro "M.xlsm" and
                 ' ModuleName_Macro "Mod1" give "M.xlsm!Mod1.GetRep". The workbook must be open for
                 ' Run to find it. A macro that returns Nothing makes ToString throw, which
                 ' surfaces as PreInit_SaveParamUser_Error.
-                userParameters.OldFilePath = CType(ApplicationManager.Application, Excel._Application).Run(resources.GetStringValue("File_Macro") & "!" & resources.GetStringValue("ModuleName_Macro") & ".GetRep").ToString()
+                userParameters.OldFilePath = CType(ApplicationManager.Application, OExcel._Application).Run(resources.GetStringValue("File_Macro") & "!" & resources.GetStringValue("ModuleName_Macro") & ".GetRep").ToString()
 
                 ' Closed only after the macro result has been read into OldFilePath.
                 workBook.Close()
@@ -140,7 +140,7 @@ Namespace My.Component
                 End If
 
                 ' Sauvegarder les commentaires sous forme d'indicateurs
-                userParameters.CommentStatus = CType(ApplicationManager.Application, Excel._Application).DisplayCommentIndicator
+                userParameters.CommentStatus = CType(ApplicationManager.Application, OExcel._Application).DisplayCommentIndicator
 
                 Trace.TraceInformation("Retour : OK")
                 TraceHelp.FinTrace("PreInit", "SaveParamUser", "userParameters")
@@ -283,8 +283,8 @@ Namespace My.Component
 
             Try
                 ' Si l'application est masquée, on la rend visible
-                If CType(ApplicationManager.Application, Excel._Application).Visible = False Then
-                    CType(ApplicationManager.Application, Excel._Application).Visible = True
+                If CType(ApplicationManager.Application, OExcel._Application).Visible = False Then
+                    CType(ApplicationManager.Application, OExcel._Application).Visible = True
                 End If
 
                 ' Refresh drops the cached process data, so MainWindowHandle is read again after

@@ -1,5 +1,5 @@
 Imports System.Windows.Forms
-Imports Excel = Microsoft.Office.Interop.Excel
+Imports OExcel = Microsoft.Office.Interop.Excel
 Imports ediv1 = Jalralor.Editions.Mediaplus.Client
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
@@ -117,7 +117,7 @@ Friend NotInheritable Class PreTest
     ''' The workbook found is handed back through the ByRef oWorkBook, which the later checks take
     ''' as input. It holds the exercise workbook only when the returned state is Ok.
     ''' </summary>
-    Friend Overloads Shared Function GetWorkBook(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByRef oWorkBook As Excel.Workbook, ByVal sWorkBookName As String) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function GetWorkBook(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByRef oWorkBook As OExcel.Workbook, ByVal sWorkBookName As String) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
         TraceHelp.DebutTrace("PreTest", "GetWorkBook")
         Try
@@ -167,7 +167,7 @@ Friend NotInheritable Class PreTest
         End Try
     End Function
 
-    Friend Overloads Shared Function IsWorkBookActive(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkBook As Excel.Workbook) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function IsWorkBookActive(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkBook As OExcel.Workbook) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
         TraceHelp.DebutTrace("PreTest", "IsWorkBookActive")
         Try
@@ -206,12 +206,12 @@ Friend NotInheritable Class PreTest
     ''' </summary>
     Friend Overloads Shared Function IsWorkBookHide(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, Optional ByVal sNameWorkbook As String = "") As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
-        Dim oWindow As Excel.Window = Nothing
+        Dim oWindow As OExcel.Window = Nothing
         Dim IsWindowHide As Boolean = False
         TraceHelp.DebutTrace("PreTest", "IsWorkBookHide")
         Try
             ' Parcour de tous les classeur du document
-            For Each oCurrentWorkBook As Excel.Workbook In ApplicationManager.Application.Workbooks
+            For Each oCurrentWorkBook As OExcel.Workbook In ApplicationManager.Application.Workbooks
 
                 ' An empty sNameWorkbook widens the check to every open workbook, so a hidden
                 ' window in any other workbook also fails it. With a name given, only the workbook
@@ -271,7 +271,7 @@ Friend NotInheritable Class PreTest
         End Try
     End Function
 
-    Friend Overloads Shared Function IsSheetNumberOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oworkBook As Excel.Workbook) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function IsSheetNumberOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oworkBook As OExcel.Workbook) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
         TraceHelp.DebutTrace("PreTest", "IsSheetNumberOK")
         Try
@@ -309,9 +309,9 @@ Friend NotInheritable Class PreTest
     ''' Compares sheet names with the resource list by position, optionally leaving out one sheet
     ''' index.
     ''' </summary>
-    Friend Overloads Shared Function IsSheetsNameOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As Excel.Workbook, Optional ByVal iSheetNumberExclude As Integer = 0) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function IsSheetsNameOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As OExcel.Workbook, Optional ByVal iSheetNumberExclude As Integer = 0) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
-        Dim oSheet As Excel.Worksheet = Nothing
+        Dim oSheet As OExcel.Worksheet = Nothing
         Dim iIndex As Integer = 1
         Dim IsOK As Boolean = True
         TraceHelp.DebutTrace("PreTest", "IsSheetsNameOK")
@@ -360,9 +360,9 @@ Friend NotInheritable Class PreTest
         End Try
     End Function
 
-    Friend Overloads Shared Function IsCommentOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As Excel.Workbook, ByVal NumSheet As Integer, ByVal RefCell As String) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function IsCommentOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As OExcel.Workbook, ByVal NumSheet As Integer, ByVal RefCell As String) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
-        Dim oSheet As Excel.Worksheet = Nothing
+        Dim oSheet As OExcel.Worksheet = Nothing
         TraceHelp.DebutTrace("PreTest", "IsCommentOK")
         Try
             ' Récupération de la feuille passée en paramètre
@@ -547,10 +547,10 @@ Friend NotInheritable Class PreTest
         End Try
     End Function
 
-    Friend Overloads Shared Function IsCheckBoxOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As Excel.Workbook, ByVal NumSheet As Integer, ByVal iCheckBoxCount As Integer) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function IsCheckBoxOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As OExcel.Workbook, ByVal NumSheet As Integer, ByVal iCheckBoxCount As Integer) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
-        Dim oSheet As Excel.Worksheet = Nothing
-        Dim oShape As Excel.Shape = Nothing
+        Dim oSheet As OExcel.Worksheet = Nothing
+        Dim oShape As OExcel.Shape = Nothing
         Dim iIndex As Integer
         ' An array declared with upper bound -1 has no elements and UBound -1. UBound + 1 below is
         ' therefore the number of checkboxes found, and 0 when there are none.
@@ -627,10 +627,10 @@ Friend NotInheritable Class PreTest
         End Try
     End Function
 
-    Friend Overloads Shared Function IsOptionButtonOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As Excel.Workbook, ByVal NumSheet As Integer, ByVal iOptionButtonCount As Integer) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function IsOptionButtonOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As OExcel.Workbook, ByVal NumSheet As Integer, ByVal iOptionButtonCount As Integer) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
-        Dim oSheet As Excel.Worksheet = Nothing
-        Dim oShape As Excel.Shape = Nothing
+        Dim oSheet As OExcel.Worksheet = Nothing
+        Dim oShape As OExcel.Shape = Nothing
         Dim iIndex As Integer
         ' The array keeps the name tCheckBox but holds option button names here. They are expected
         ' as the QCMOptionButton resource value followed by 1 up to iOptionButtonCount, with the
@@ -707,9 +707,9 @@ Friend NotInheritable Class PreTest
         End Try
     End Function
 
-    Friend Overloads Shared Function IsChartOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As Excel.Workbook, ByVal NumSheet As Integer) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function IsChartOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As OExcel.Workbook, ByVal NumSheet As Integer) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
-        Dim oWorksheet As Excel.Worksheet = Nothing
+        Dim oWorksheet As OExcel.Worksheet = Nothing
         TraceHelp.DebutTrace("PreTest", "IsChartOK")
         Try
             oWorksheet = oWorkbook.Sheets(NumSheet)
@@ -749,15 +749,15 @@ Friend NotInheritable Class PreTest
     ''' Checks the first chart on the sheet. It must have exactly four series, and their formulas
     ''' must match Var_SeriesFormula1 to Var_SeriesFormula4 in that order.
     ''' </summary>
-    Friend Overloads Shared Function SeriesNb4OK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As Excel.Workbook, ByVal NumSheet As Integer) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function SeriesNb4OK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As OExcel.Workbook, ByVal NumSheet As Integer) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
-        Dim oWorksheet As Excel.Worksheet = Nothing
-        Dim oChartObjects As Excel.ChartObjects = Nothing
-        Dim oChart As Excel.Chart = Nothing
-        Dim Series1 As Excel.Series = Nothing
-        Dim Series2 As Excel.Series = Nothing
-        Dim Series3 As Excel.Series = Nothing
-        Dim Series4 As Excel.Series = Nothing
+        Dim oWorksheet As OExcel.Worksheet = Nothing
+        Dim oChartObjects As OExcel.ChartObjects = Nothing
+        Dim oChart As OExcel.Chart = Nothing
+        Dim Series1 As OExcel.Series = Nothing
+        Dim Series2 As OExcel.Series = Nothing
+        Dim Series3 As OExcel.Series = Nothing
+        Dim Series4 As OExcel.Series = Nothing
         System.Diagnostics.Trace.WriteLine("DEBUT function SeriesNb4OK")
         System.Diagnostics.Trace.Indent()
         Try
@@ -837,13 +837,13 @@ Friend NotInheritable Class PreTest
     ''' Checks the first chart on the sheet in three steps, and the first failing step returns. It
     ''' must have one chart group, five series, and a category array whose upper bound is 2.
     ''' </summary>
-    Friend Overloads Shared Function SeriesNb5OK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As Excel.Workbook, ByVal NumSheet As Integer) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function SeriesNb5OK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As OExcel.Workbook, ByVal NumSheet As Integer) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
-        Dim oWorkSheet As Excel.Worksheet = Nothing
-        Dim oChartObjects As Excel.ChartObjects = Nothing
-        Dim oChart As Excel.Chart = Nothing
-        Dim ChartGroup As Excel.ChartGroup = Nothing
-        Dim oaxes As Excel.Axis = Nothing
+        Dim oWorkSheet As OExcel.Worksheet = Nothing
+        Dim oChartObjects As OExcel.ChartObjects = Nothing
+        Dim oChart As OExcel.Chart = Nothing
+        Dim ChartGroup As OExcel.ChartGroup = Nothing
+        Dim oaxes As OExcel.Axis = Nothing
         Dim tCategory As Object = Nothing
         TraceHelp.DebutTrace("PreTest", "SeriesNb5OK")
         Try
@@ -922,10 +922,10 @@ Friend NotInheritable Class PreTest
     ''' <summary>
     ''' Checks that the sheet holds at least one text box or freeform named Var_NameTextBox.
     ''' </summary>
-    Friend Overloads Shared Function IsTextBoxOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As Excel.Workbook, ByVal NumSheet As Integer) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function IsTextBoxOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As OExcel.Workbook, ByVal NumSheet As Integer) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
-        Dim oWorksheet As Excel.Worksheet = Nothing
-        Dim oShape As Excel.Shape = Nothing
+        Dim oWorksheet As OExcel.Worksheet = Nothing
+        Dim oShape As OExcel.Shape = Nothing
         Dim iIndex As Integer
         Dim IsExist As Boolean = False
         TraceHelp.DebutTrace("PreTest", "IsTextBoxOK")
@@ -977,10 +977,10 @@ Friend NotInheritable Class PreTest
     ''' <summary>
     ''' Checks that the sheet holds at least one embedded picture named Var_PictureName.
     ''' </summary>
-    Friend Overloads Shared Function IsPictureOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As Excel.Workbook, ByVal NumSheet As Integer) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function IsPictureOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As OExcel.Workbook, ByVal NumSheet As Integer) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
-        Dim oWorksheet As Excel.Worksheet = Nothing
-        Dim oShape As Excel.Shape = Nothing
+        Dim oWorksheet As OExcel.Worksheet = Nothing
+        Dim oShape As OExcel.Shape = Nothing
         Dim iIndex As Integer
         Dim IsExist As Boolean = False
         TraceHelp.DebutTrace("PreTest", "IsPictureOK")
@@ -1030,7 +1030,7 @@ Friend NotInheritable Class PreTest
     ''' <summary>
     ''' Takes the worksheet itself, not a workbook and sheet index like the shape checks do.
     ''' </summary>
-    Friend Overloads Shared Function IsListObjectsNumberOk(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorksheet As Excel.Worksheet) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function IsListObjectsNumberOk(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorksheet As OExcel.Worksheet) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
         TraceHelp.DebutTrace("PreTest", "IsListObjectsNumberOk")
         Try
@@ -1063,12 +1063,12 @@ Friend NotInheritable Class PreTest
         End Try
     End Function
 
-    Friend Overloads Shared Function IsSheetActive(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByRef oSheet As Excel.Worksheet) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function IsSheetActive(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByRef oSheet As OExcel.Worksheet) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
         TraceHelp.DebutTrace("PreTest", "IsSheetActive")
         Try
             ' Test que la feuille passé en parameter est active
-            If Not CType(ApplicationManager.Application.ActiveSheet, Excel.Worksheet).Equals(oSheet) Then
+            If Not CType(ApplicationManager.Application.ActiveSheet, OExcel.Worksheet).Equals(oSheet) Then
                 MessageContent = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent With _
                 {
                     .Message = resources.GetStringValue("General_Message_K"),
@@ -1097,9 +1097,9 @@ Friend NotInheritable Class PreTest
         End Try
     End Function
 
-    Friend Overloads Shared Function IsPivotTableNumberOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oSheet As Excel.Worksheet) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function IsPivotTableNumberOK(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oSheet As OExcel.Worksheet) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
-        Dim oPivotTables As Excel.PivotTables = Nothing
+        Dim oPivotTables As OExcel.PivotTables = Nothing
         TraceHelp.DebutTrace("PreTest", "IsPivotTableNumberOK")
         Try
             oPivotTables = oSheet.PivotTables
@@ -1135,7 +1135,7 @@ Friend NotInheritable Class PreTest
         End Try
     End Function
 
-    Friend Overloads Shared Function IsShared(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As Excel.Workbook) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function IsShared(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As OExcel.Workbook) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
         TraceHelp.DebutTrace("PreTest", "IsShared")
         Try
@@ -1173,12 +1173,12 @@ Friend NotInheritable Class PreTest
     ''' Checks that none of the listed cells holds an error value or an error formula, as judged by
     ''' the Tools Common class.
     ''' </summary>
-    Friend Overloads Shared Function IsValidCell(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As Excel.Workbook, ByVal tCells(,) As Object) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Overloads Shared Function IsValidCell(ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oWorkbook As OExcel.Workbook, ByVal tCells(,) As Object) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim MessageContent As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
-        Dim oSheet As Excel.Worksheet = Nothing
-        Dim oCurrentRange As Excel.Range = Nothing
-        Dim oRange As Excel.Range = Nothing
+        Dim oSheet As OExcel.Worksheet = Nothing
+        Dim oCurrentRange As OExcel.Range = Nothing
+        Dim oRange As OExcel.Range = Nothing
         Dim oTestCommon As New Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.Common
         Dim iIndex As Integer
         TraceHelp.DebutTrace("PreTest", "IsValidCell")

@@ -1,6 +1,7 @@
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
+Imports System.Windows.Forms
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
 Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel
 
@@ -22,18 +23,18 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel
 			MyBase.SetPaths()
 		End Sub
 		Protected Overrides Sub SetFocusApplication()
-			My.Component.ApplicationManager.Activate()
+			AssignedUnits.My.Component.ApplicationManager.Activate()
 		End Sub
 		Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
 			MyBase.Dispose(disposing)
 			' Runs after the base dispose, whatever the value of disposing.
-			My.Component.ApplicationManager.Dispose() '453949
+			AssignedUnits.My.Component.ApplicationManager.Dispose() '453949
 		End Sub
 		Protected Overrides Sub HideApplication()
-			My.Component.ApplicationManager.HideApplication()
+			AssignedUnits.My.Component.ApplicationManager.HideApplication()
 		End Sub
 		Protected Overrides Sub ShowApplication()
-			My.Component.ApplicationManager.ShowApplication()
+			AssignedUnits.My.Component.ApplicationManager.ShowApplication()
 		End Sub
 		''' <summary>
 		''' Returns False to refuse quitting and fills msgboxContent for the caller to show.
@@ -41,7 +42,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel
 		''' </summary>
 		Protected Overrides Function BeforeQuit(ByRef msgboxContent As Forms.MessageBoxContent) As Boolean
 			TraceHelp.DebutTrace(Me.GetType.ToString, "BeforeQuit")
-			If My.Component.ApplicationManager.IsApplicationAlive() = My.Component.ApplicationManager.EnuApplicationSate.IsBusy Then '453949
+			If AssignedUnits.My.Component.ApplicationManager.IsApplicationAlive() = AssignedUnits.My.Component.ApplicationManager.EnuApplicationSate.IsBusy Then '453949
 				msgboxContent = New Forms.MessageBoxContent
 				With msgboxContent
 					.Buttons = MessageBoxButtons.OK
@@ -54,8 +55,8 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel
 			End If
 			' Reached only when the application is not busy. Any state other than FullReadyState
 			' blocks quitting with the same message as the busy case.
-			Dim lcReadyState As AssignedUnit.ReadyState = My.Component.PreTest.IsInEditMode(Resources)
-			If lcReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.FullReadyState Then
+			Dim lcReadyState As AssignedUnit.ReadyState = AssignedUnits.My.Component.PreTest.IsInEditMode(Resources)
+			If lcReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				msgboxContent = New Forms.MessageBoxContent
 				With msgboxContent
 					.Buttons = MessageBoxButtons.OK
@@ -72,14 +73,14 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel
 		Protected Overrides Sub ResumeApplicationLayout()
 			' Any exception is ignored, so resuming never throws.
 			Try
-				CType(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.Excel._Application).ScreenUpdating = True
+				CType(AssignedUnits.My.Component.ApplicationManager.Application, Microsoft.Office.Interop.Excel._Application).ScreenUpdating = True
 			Catch ex As Exception
 			End Try
 		End Sub
 		Protected Overrides Sub SuspendApplicationLayout()
 			' Any exception is ignored, so suspending never throws.
 			Try
-				CType(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.Excel._Application).ScreenUpdating = False
+				CType(AssignedUnits.My.Component.ApplicationManager.Application, Microsoft.Office.Interop.Excel._Application).ScreenUpdating = False
 			Catch ex As Exception
 			End Try
 		End Sub

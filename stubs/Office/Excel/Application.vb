@@ -1,0 +1,813 @@
+' Stand-in for Microsoft.Office.Interop.Excel (Excel 2007 through COM interop): the application, its workbooks
+' and windows. The application runs as a process named after the program (EXCEL) from creation to Quit, and a
+' workbook file is the plain XML form of the stand-in's state.
+Imports System.IO
+Imports Microsoft.Office.Core
+
+Namespace Global.Microsoft.Office.Interop.Excel
+
+    Public Class _Application
+        Inherits StandInObject
+
+        ''' <summary>The name the program's process has, as a real install runs it.</summary>
+        Public Const ProcessName As String = "EXCEL"
+
+        Private pioProcess As Process
+        Private ReadOnly pioWorkbooks As Workbooks
+        Private ReadOnly pioCustomLists As New List(Of String())
+        Friend ReadOnly Bars As New ApplicationCommandBars
+        Private ReadOnly pioWatches As New Watches
+
+        Friend Sub New()
+            pioWorkbooks = New Workbooks(Me)
+            pioProcess = OfficeStandIn.Installation.StartProcess(ProcessName)
+            ' A fresh install has the built-in day and month lists.
+            pioCustomLists.Add(New String() {"Sun", "Mon", "Tue", "Wed", "Thu", "Fri", "Sat"})
+            pioCustomLists.Add(New String() {"Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sep", "Oct", "Nov", "Dec"})
+            SetP("DefaultFilePath", Environment.GetFolderPath(Environment.SpecialFolder.Personal))
+            For Each sBar As String In New String() {"Standard", "Formatting", "Clipboard", "Task Pane"}
+                Bars.Add(New CommandBar With {.Name = sBar})
+            Next
+        End Sub
+
+        Public ReadOnly Property Workbooks As Workbooks
+            Get
+                Return pioWorkbooks
+            End Get
+        End Property
+
+        Public ReadOnly Property Application As Application
+            Get
+                Return CType(Me, Application)
+            End Get
+        End Property
+
+        Public ReadOnly Property ActiveWorkbook As Workbook
+            Get
+                Return pioWorkbooks.Active
+            End Get
+        End Property
+
+        Public ReadOnly Property ActiveSheet As Object
+            Get
+                If ActiveWorkbook Is Nothing Then Return Nothing
+                Return ActiveWorkbook.ActiveSheet
+            End Get
+        End Property
+
+        Public ReadOnly Property ActiveWindow As Window
+            Get
+                If ActiveWorkbook Is Nothing Then Return Nothing
+                Return ActiveWorkbook.Windows(1)
+            End Get
+        End Property
+
+        Public ReadOnly Property ActiveCell As Range
+            Get
+                Dim oSheet As Worksheet = TryCast(ActiveSheet, Worksheet)
+                If oSheet Is Nothing Then Return Nothing
+                Return oSheet.Range(oSheet.ActiveCellAddress)
+            End Get
+        End Property
+
+        ''' <summary>What is selected in the active window: a range or a chart part.</summary>
+        Public ReadOnly Property Selection As Object
+            Get
+                Dim oSheet As Worksheet = TryCast(ActiveSheet, Worksheet)
+                If oSheet Is Nothing Then Return Nothing
+                If oSheet.SelectedObject IsNot Nothing Then Return oSheet.SelectedObject
+                Return oSheet.Range(oSheet.SelectionAddress)
+            End Get
+        End Property
+
+        Public ReadOnly Property Range(ByVal Cell1 As Object, Optional ByVal Cell2 As Object = Nothing) As Range
+            Get
+                Return CType(ActiveSheet, Worksheet).Range(Cell1, Cell2)
+            End Get
+        End Property
+
+        Public Property Visible As Boolean
+            Get
+                Return CBool(GetP("Visible", False))
+            End Get
+            Set(ByVal value As Boolean)
+                SetP("Visible", value)
+            End Set
+        End Property
+
+        ''' <summary>False while a cell is being edited or a dialog is open.</summary>
+        Public Property Ready As Boolean
+            Get
+                Return Not CBool(GetP("EditMode", False))
+            End Get
+            Friend Set(ByVal value As Boolean)
+                SetP("EditMode", Not value)
+            End Set
+        End Property
+
+        ''' <summary>Puts the application in (or out of) cell edit mode, as a learner typing in a cell does.</summary>
+        Public Sub SetEditMode(ByVal editing As Boolean)
+            Ready = Not editing
+        End Sub
+
+        Public Property ScreenUpdating As Boolean
+            Get
+                Return CBool(GetP("ScreenUpdating", True))
+            End Get
+            Set(ByVal value As Boolean)
+                SetP("ScreenUpdating", value)
+            End Set
+        End Property
+
+        Public Property DisplayCommentIndicator As XlCommentDisplayMode
+            Get
+                Return CType(GetP("DisplayCommentIndicator", XlCommentDisplayMode.xlCommentIndicatorOnly), XlCommentDisplayMode)
+            End Get
+            Set(ByVal value As XlCommentDisplayMode)
+                SetP("DisplayCommentIndicator", CInt(value))
+            End Set
+        End Property
+
+        Public Property WindowState As XlWindowState
+            Get
+                Return CType(GetP("WindowState", XlWindowState.xlNormal), XlWindowState)
+            End Get
+            Set(ByVal value As XlWindowState)
+                SetP("WindowState", CInt(value))
+            End Set
+        End Property
+
+        Public Property DefaultFilePath As String
+            Get
+                Return CStr(GetP("DefaultFilePath"))
+            End Get
+            Set(ByVal value As String)
+                SetP("DefaultFilePath", value)
+            End Set
+        End Property
+
+        Public Property ActivePrinter As String
+            Get
+                Return CStr(GetP("ActivePrinter", "Printer on Ne00:"))
+            End Get
+            Set(ByVal value As String)
+                SetP("ActivePrinter", value)
+            End Set
+        End Property
+
+        Public Property MeasurementUnit As Integer
+            Get
+                Return CInt(GetP("MeasurementUnit", 0))
+            End Get
+            Set(ByVal value As Integer)
+                SetP("MeasurementUnit", value)
+            End Set
+        End Property
+
+        Public Property PivotTableSelection As Boolean
+            Get
+                Return CBool(GetP("PivotTableSelection", False))
+            End Get
+            Set(ByVal value As Boolean)
+                SetP("PivotTableSelection", value)
+            End Set
+        End Property
+
+        Public ReadOnly Property TemplatesPath As String
+            Get
+                Return CStr(GetP("TemplatesPath", Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft", "Templates"))) & Path.DirectorySeparatorChar
+            End Get
+        End Property
+
+        Public ReadOnly Property CommandBars As CommandBars
+            Get
+                Return Bars
+            End Get
+        End Property
+
+        Public ReadOnly Property Watches As Watches
+            Get
+                Return pioWatches
+            End Get
+        End Property
+
+        Public ReadOnly Property CustomListCount As Integer
+            Get
+                Return pioCustomLists.Count
+            End Get
+        End Property
+
+        Public Sub AddCustomList(ByVal ListArray As Object, Optional ByVal ByRow As Object = Nothing)
+            pioCustomLists.Add(CType(ListArray, IEnumerable).Cast(Of Object).Select(Function(o) CStr(o)).ToArray())
+        End Sub
+
+        ''' <summary>The number of the custom list that is exactly the given items, 0 when there is none.</summary>
+        Public Function GetCustomListNum(ByVal ListArray As Object) As Integer
+            Dim tItems As String() = CType(ListArray, IEnumerable).Cast(Of Object).Select(Function(o) CStr(o)).ToArray()
+            For i As Integer = 0 To pioCustomLists.Count - 1
+                If pioCustomLists(i).SequenceEqual(tItems, StringComparer.OrdinalIgnoreCase) Then Return i + 1
+            Next
+            Return 0
+        End Function
+
+        Public Sub DeleteCustomList(ByVal ListNum As Integer)
+            pioCustomLists.RemoveAt(ListNum - 1)
+        End Sub
+
+        Public Function GetCustomListContents(ByVal ListNum As Integer) As Object
+            Return pioCustomLists(ListNum - 1)
+        End Function
+
+        ''' <summary>Runs "book!Module.Macro": the macro is a Macro element of that open workbook's file, which
+        ''' reads (Get) or sets (Set, from the first argument) one property of the application.</summary>
+        Public Function Run(Optional ByVal Macro As Object = Nothing, Optional ByVal Arg1 As Object = Nothing, Optional ByVal Arg2 As Object = Nothing) As Object
+            Dim sMacro As String = CStr(Macro)
+            Dim iBang As Integer = sMacro.IndexOf("!"c)
+            Dim oBook As Workbook = If(iBang < 0, ActiveWorkbook, pioWorkbooks.Find(sMacro.Substring(0, iBang)))
+            If oBook Is Nothing Then Throw New System.Runtime.InteropServices.COMException("Cannot run the macro '" & sMacro & "'.")
+            Dim sName As String = sMacro.Substring(iBang + 1)
+            Dim oMacro As Macro = oBook.KidsOf(Of Macro)().FirstOrDefault(Function(m) String.Equals(m.Name, sName, StringComparison.OrdinalIgnoreCase) OrElse sName.EndsWith("." & m.Name, StringComparison.OrdinalIgnoreCase))
+            If oMacro Is Nothing Then Throw New System.Runtime.InteropServices.COMException("Cannot run the macro '" & sMacro & "'.")
+            Return oMacro.Execute(Me, Arg1)
+        End Function
+
+        Public Sub Quit()
+            For Each oBook As Workbook In pioWorkbooks.ToList()
+                oBook.Close(False)
+            Next
+            If pioProcess IsNot Nothing AndAlso Not pioProcess.HasExited Then
+                pioProcess.Kill()
+                pioProcess.WaitForExit()
+            End If
+            pioProcess = Nothing
+        End Sub
+
+    End Class
+
+    Public Class Application
+        Inherits _Application
+        Friend Sub New()
+        End Sub
+    End Class
+
+    ''' <summary>Creating one starts the program.</summary>
+    Public Class ApplicationClass
+        Inherits Application
+    End Class
+
+    ''' <summary>The application's command bars; a few ribbon commands act on the workbook.</summary>
+    Public Class ApplicationCommandBars
+        Inherits CommandBars
+    End Class
+
+    ''' <summary>A recorded macro of a workbook: Kind Get returns the application property named Property, Kind Set
+    ''' sets it to the macro's argument.</summary>
+    Public Class Macro
+        Inherits StandInObject
+
+        Public Property Name As String
+            Get
+                Return CStr(GetP("Name"))
+            End Get
+            Set(ByVal value As String)
+                SetP("Name", value)
+            End Set
+        End Property
+
+        Friend Function Execute(ByVal application As _Application, ByVal argument As Object) As Object
+            Dim sProperty As String = CStr(GetP("Property"))
+            If String.Equals(CStr(GetP("Kind")), "Set", StringComparison.OrdinalIgnoreCase) Then
+                CallByName(application, sProperty, CallType.Let, argument)
+                Return Nothing
+            End If
+            Return CallByName(application, sProperty, CallType.Get)
+        End Function
+    End Class
+
+    Public Class Workbooks
+        Inherits StandInObject
+        Implements IEnumerable
+
+        Private ReadOnly pioApplication As _Application
+        Private ReadOnly pioBooks As New List(Of Workbook)
+        Friend Active As Workbook
+
+        Friend Sub New(ByVal application As _Application)
+            pioApplication = application
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return pioBooks.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(ByVal Index As Object) As Workbook
+            Get
+                If TypeOf Index Is String Then
+                    Dim oBook As Workbook = Find(CStr(Index))
+                    If oBook Is Nothing Then Throw New System.Runtime.InteropServices.COMException("Subscript out of range")
+                    Return oBook
+                End If
+                Return pioBooks(CInt(Index) - 1)
+            End Get
+        End Property
+
+        Friend Function Find(ByVal name As String) As Workbook
+            Return pioBooks.FirstOrDefault(Function(b) String.Equals(b.Name, name, StringComparison.OrdinalIgnoreCase))
+        End Function
+
+        Friend Function ToList() As List(Of Workbook)
+            Return New List(Of Workbook)(pioBooks)
+        End Function
+
+        ''' <summary>Opens a workbook file; the file must exist. A workbook already open is activated.</summary>
+        Public Function Open(ByVal Filename As String, Optional ByVal UpdateLinks As Object = Nothing, Optional ByVal [ReadOnly] As Object = Nothing, Optional ByVal Format As Object = Nothing, Optional ByVal Password As Object = Nothing, Optional ByVal WriteResPassword As Object = Nothing, Optional ByVal IgnoreReadOnlyRecommended As Object = Nothing, Optional ByVal Origin As Object = Nothing, Optional ByVal Delimiter As Object = Nothing, Optional ByVal Editable As Object = Nothing, Optional ByVal Notify As Object = Nothing, Optional ByVal Converter As Object = Nothing, Optional ByVal AddToMru As Object = Nothing, Optional ByVal Local As Object = Nothing, Optional ByVal CorruptLoad As Object = Nothing) As Workbook
+            Dim sFull As String = Path.GetFullPath(Filename)
+            Dim oOpen As Workbook = pioBooks.FirstOrDefault(Function(b) String.Equals(b.FullName, sFull, StringComparison.OrdinalIgnoreCase))
+            If oOpen IsNot Nothing Then
+                oOpen.Activate()
+                Return oOpen
+            End If
+            If Not File.Exists(sFull) Then Throw New System.Runtime.InteropServices.COMException("'" & sFull & "' could not be found.")
+            Dim oBook As Workbook = CType(FromXml(XElement.Load(sFull), Me), Workbook)
+            oBook.Attach(pioApplication, sFull)
+            pioBooks.Add(oBook)
+            oBook.Activate()
+            Return oBook
+        End Function
+
+        ''' <summary>A new workbook with three sheets, not yet saved.</summary>
+        Public Function Add(Optional ByVal Template As Object = Nothing) As Workbook
+            Dim oBook As New Workbook
+            oBook.Owner = Me
+            For i As Integer = 1 To 3
+                oBook.AddKid(Of Worksheet)().Name = "Sheet" & i
+            Next
+            Dim iNumber As Integer = 1
+            While pioBooks.Any(Function(b) b.Name = "Book" & iNumber)
+                iNumber += 1
+            End While
+            oBook.Loaded()
+            oBook.Attach(pioApplication, Nothing)
+            oBook.SetP("NewName", "Book" & iNumber)
+            pioBooks.Add(oBook)
+            oBook.Activate()
+            Return oBook
+        End Function
+
+        Friend Sub Remove(ByVal book As Workbook)
+            pioBooks.Remove(book)
+            If Active Is book Then Active = pioBooks.LastOrDefault()
+        End Sub
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return ToList().GetEnumerator()
+        End Function
+    End Class
+
+    Public Class _Workbook
+        Inherits StandInObject
+
+        Private pisFullName As String
+        Private pioApplication As _Application
+        Friend ReadOnly WindowList As New List(Of Window)
+
+        Friend Sub Attach(ByVal application As _Application, ByVal fullName As String)
+            pioApplication = application
+            pisFullName = fullName
+            If Not KidsOf(Of Window)().Any() Then AddKid(Of Window)()
+            Props("Saved") = True
+        End Sub
+
+        Public ReadOnly Property Application As Application
+            Get
+                Return CType(pioApplication, Application)
+            End Get
+        End Property
+
+        Public ReadOnly Property Name As String
+            Get
+                If pisFullName Is Nothing Then Return CStr(GetP("NewName"))
+                Return System.IO.Path.GetFileName(pisFullName)
+            End Get
+        End Property
+
+        Public ReadOnly Property FullName As String
+            Get
+                If pisFullName Is Nothing Then Return Name
+                Return pisFullName
+            End Get
+        End Property
+
+        Public ReadOnly Property Path As String
+            Get
+                If pisFullName Is Nothing Then Return ""
+                Return System.IO.Path.GetDirectoryName(pisFullName)
+            End Get
+        End Property
+
+        Public ReadOnly Property Sheets As Sheets
+            Get
+                Return New Sheets(Me, False)
+            End Get
+        End Property
+
+        Public ReadOnly Property Worksheets As Sheets
+            Get
+                Return New Sheets(Me, True)
+            End Get
+        End Property
+
+        Public ReadOnly Property Charts As Sheets
+            Get
+                Return New Sheets(Me, False, True)
+            End Get
+        End Property
+
+        Friend ReadOnly Property AllSheets As List(Of StandInObject)
+            Get
+                Return Kids.Where(Function(k) TypeOf k Is Worksheet OrElse TypeOf k Is Chart).ToList()
+            End Get
+        End Property
+
+        Public ReadOnly Property ActiveSheet As Object
+            Get
+                Dim tSheets = AllSheets
+                Dim iActive As Integer = CInt(GetP("ActiveSheet", 1))
+                If iActive < 1 OrElse iActive > tSheets.Count Then iActive = 1
+                Return If(tSheets.Count = 0, Nothing, tSheets(iActive - 1))
+            End Get
+        End Property
+
+        Friend Sub ActivateSheet(ByVal sheet As StandInObject)
+            SetP("ActiveSheet", AllSheets.IndexOf(sheet) + 1)
+        End Sub
+
+        Public ReadOnly Property Windows As Windows
+            Get
+                Return New Windows(KidsOf(Of Window)())
+            End Get
+        End Property
+
+        Public ReadOnly Property Names As Names
+            Get
+                Return New Names(Me)
+            End Get
+        End Property
+
+        Public ReadOnly Property CustomViews As CustomViews
+            Get
+                Return New CustomViews(Me)
+            End Get
+        End Property
+
+        Public ReadOnly Property BuiltinDocumentProperties As Object
+            Get
+                Return New DocumentPropertyBag(Me, "Builtin.")
+            End Get
+        End Property
+
+        Public ReadOnly Property CustomDocumentProperties As Object
+            Get
+                Return New DocumentPropertyBag(Me, "Custom.")
+            End Get
+        End Property
+
+        Public ReadOnly Property Signatures As SignatureSet
+            Get
+                Dim oSet As New SignatureSet
+                For Each oSignature In KidsOf(Of WorkbookSignature)()
+                    Dim o As New Signature
+                    o.Details.SignatureText = CStr(oSignature.GetP("SignatureText", ""))
+                    oSet.Add(o)
+                Next
+                Return oSet
+            End Get
+        End Property
+
+        Public ReadOnly Property Theme As OfficeTheme
+            Get
+                Dim oTheme As New OfficeTheme
+                Dim sColors As String = CStr(GetP("Theme.Colors", "1F497D,EEECE1,4F81BD,C0504D,9BBB59,8064A2,4BACC6,F79646,0000FF,800080,000000,FFFFFF"))
+                Dim tColors As String() = sColors.Split(","c)
+                For i As Integer = 0 To tColors.Length - 1
+                    oTheme.ThemeColorScheme.Colors(CType(i + 1, MsoThemeColorSchemeIndex)).RGB = Convert.ToInt32(tColors(i), 16)
+                Next
+                Dim tMajor As String() = CStr(GetP("Theme.MajorFonts", "Cambria,,")).Split(","c)
+                Dim tMinor As String() = CStr(GetP("Theme.MinorFonts", "Calibri,,")).Split(","c)
+                For i As Integer = 0 To 2
+                    oTheme.ThemeFontScheme.MajorFont(CType(i + 1, MsoFontLanguageIndex)).Name = If(i < tMajor.Length, tMajor(i), "")
+                    oTheme.ThemeFontScheme.MinorFont(CType(i + 1, MsoFontLanguageIndex)).Name = If(i < tMinor.Length, tMinor(i), "")
+                Next
+                Return oTheme
+            End Get
+        End Property
+
+        ''' <summary>Applies a theme file of the stand-in (an XML Theme element with Colors, MajorFonts, MinorFonts).</summary>
+        Public Sub ApplyTheme(ByVal Filename As String)
+            Dim e As XElement = XElement.Load(Filename)
+            For Each sKey As String In New String() {"Colors", "MajorFonts", "MinorFonts"}
+                If e.Attribute(sKey) IsNot Nothing Then SetP("Theme." & sKey, e.Attribute(sKey).Value)
+            Next
+            Changed()
+        End Sub
+
+        Public Property Saved As Boolean
+            Get
+                Return CBool(GetP("Saved", True))
+            End Get
+            Set(ByVal value As Boolean)
+                Props("Saved") = value
+            End Set
+        End Property
+
+        Friend Sub Changed()
+            Props("Saved") = False
+        End Sub
+
+        Friend Overrides Sub SetP(ByVal key As String, ByVal value As Object)
+            MyBase.SetP(key, value)
+            If Not String.Equals(key, "Saved", StringComparison.OrdinalIgnoreCase) AndAlso Not String.Equals(key, "ActiveSheet", StringComparison.OrdinalIgnoreCase) Then Props("Saved") = False
+        End Sub
+
+        Public Property Final As Boolean
+            Get
+                Return CBool(GetP("Final", False))
+            End Get
+            Set(ByVal value As Boolean)
+                SetP("Final", value)
+            End Set
+        End Property
+
+        Public ReadOnly Property HasPassword As Boolean
+            Get
+                Return Not String.IsNullOrEmpty(CStr(GetP("Password", "")))
+            End Get
+        End Property
+
+        Public WriteOnly Property Password As String
+            Set(ByVal value As String)
+                SetP("Password", value)
+            End Set
+        End Property
+
+        Public ReadOnly Property MultiUserEditing As Boolean
+            Get
+                Return CBool(GetP("MultiUserEditing", False))
+            End Get
+        End Property
+
+        Public Property HighlightChangesOnScreen As Boolean
+            Get
+                Return CBool(GetP("HighlightChangesOnScreen", False))
+            End Get
+            Set(ByVal value As Boolean)
+                SetP("HighlightChangesOnScreen", value)
+            End Set
+        End Property
+
+        Public Property ListChangesOnNewSheet As Boolean
+            Get
+                Return CBool(GetP("ListChangesOnNewSheet", False))
+            End Get
+            Set(ByVal value As Boolean)
+                SetP("ListChangesOnNewSheet", value)
+            End Set
+        End Property
+
+        Public Sub HighlightChangesOptions(Optional ByVal [When] As Object = Nothing, Optional ByVal Who As Object = Nothing, Optional ByVal Where As Object = Nothing)
+            SetP("HighlightChanges.When", [When])
+            SetP("HighlightChanges.Who", Who)
+            SetP("HighlightChanges.Where", Where)
+        End Sub
+
+        Public Sub Activate()
+            Dim oBooks As Workbooks = TryCast(Owner, Workbooks)
+            If oBooks IsNot Nothing Then oBooks.Active = CType(Me, Workbook)
+        End Sub
+
+        Public Sub Save()
+            If pisFullName Is Nothing Then Throw New System.Runtime.InteropServices.COMException("A new workbook needs SaveAs.")
+            SaveAs(pisFullName)
+        End Sub
+
+        ''' <summary>Writes the workbook file; AccessMode xlShared (2) shares the workbook.</summary>
+        Public Sub SaveAs(Optional ByVal Filename As Object = Nothing, Optional ByVal FileFormat As Object = Nothing, Optional ByVal Password As Object = Nothing, Optional ByVal WriteResPassword As Object = Nothing, Optional ByVal ReadOnlyRecommended As Object = Nothing, Optional ByVal CreateBackup As Object = Nothing, Optional ByVal AccessMode As Object = Nothing)
+            If Password IsNot Nothing Then SetP("Password", CStr(Password))
+            If AccessMode IsNot Nothing AndAlso CInt(AccessMode) = XlSaveAsAccessMode.xlShared Then SetP("MultiUserEditing", True)
+            If FileFormat IsNot Nothing Then SetP("FileFormat", CInt(FileFormat))
+            pisFullName = System.IO.Path.GetFullPath(CStr(Filename))
+            Props("Saved") = True
+            ToXml().Save(pisFullName)
+        End Sub
+
+        Public Sub SaveCopyAs(ByVal Filename As String)
+            ToXml().Save(System.IO.Path.GetFullPath(Filename))
+        End Sub
+
+        Public Sub Close(Optional ByVal SaveChanges As Object = Nothing, Optional ByVal Filename As Object = Nothing, Optional ByVal RouteWorkbook As Object = Nothing)
+            If SaveChanges IsNot Nothing AndAlso CBool(SaveChanges) AndAlso Not Saved Then
+                If Filename IsNot Nothing Then SaveAs(Filename) Else Save()
+            End If
+            Dim oBooks As Workbooks = TryCast(Owner, Workbooks)
+            If oBooks IsNot Nothing Then oBooks.Remove(CType(Me, Workbook))
+        End Sub
+
+        Friend Overrides Sub Loaded()
+            For Each oWindow In KidsOf(Of Window)()
+                oWindow.Owner = Me
+            Next
+        End Sub
+    End Class
+
+    Public Class Workbook
+        Inherits _Workbook
+    End Class
+
+    ''' <summary>A digital signature added to a workbook.</summary>
+    Public Class WorkbookSignature
+        Inherits StandInObject
+    End Class
+
+    ''' <summary>The workbook's built-in or custom document properties, as the late-bound collection of the object model.</summary>
+    Public Class DocumentPropertyBag
+        Implements IEnumerable
+
+        Private ReadOnly pioBook As _Workbook
+        Private ReadOnly pisPrefix As String
+
+        Friend Sub New(ByVal book As _Workbook, ByVal prefix As String)
+            pioBook = book
+            pisPrefix = prefix
+        End Sub
+
+        Default Public ReadOnly Property Item(ByVal Index As Object) As DocumentProperty
+            Get
+                Dim tProps = List()
+                If TypeOf Index Is String Then
+                    Dim o = tProps.FirstOrDefault(Function(p) String.Equals(p.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
+                    If o Is Nothing Then Throw New ArgumentException("No document property named " & CStr(Index))
+                    Return o
+                End If
+                Return tProps(CInt(Index) - 1)
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return List().Count
+            End Get
+        End Property
+
+        Public Function Add(ByVal Name As String, ByVal LinkToContent As Boolean, Optional ByVal Type As Object = Nothing, Optional ByVal Value As Object = Nothing, Optional ByVal LinkSource As Object = Nothing) As DocumentProperty
+            pioBook.SetP(pisPrefix & Name, Value)
+            Return Item(Name)
+        End Function
+
+        Private Function List() As List(Of DocumentProperty)
+            Return pioBook.Props.Where(Function(kv) kv.Key.StartsWith(pisPrefix, StringComparison.OrdinalIgnoreCase)).Select(Function(kv) New DocumentProperty With {.Name = kv.Key.Substring(pisPrefix.Length), .Value = kv.Value}).ToList()
+        End Function
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return List().GetEnumerator()
+        End Function
+    End Class
+
+    Public Class Window
+        Inherits StandInObject
+
+        Public Property Caption As Object
+            Get
+                Dim oBook As _Workbook = TryCast(Owner, _Workbook)
+                Return GetP("Caption", If(oBook Is Nothing, "", oBook.Name))
+            End Get
+            Set(ByVal value As Object)
+                SetP("Caption", value)
+            End Set
+        End Property
+
+        Public Property Visible As Boolean
+            Get
+                Return CBool(GetP("Visible", True))
+            End Get
+            Set(ByVal value As Boolean)
+                SetP("Visible", value)
+            End Set
+        End Property
+
+        Public Property WindowState As XlWindowState
+            Get
+                Return CType(GetP("WindowState", XlWindowState.xlNormal), XlWindowState)
+            End Get
+            Set(ByVal value As XlWindowState)
+                SetP("WindowState", CInt(value))
+            End Set
+        End Property
+
+        Public Property Zoom As Object
+            Get
+                Return GetP("Zoom", 100.0)
+            End Get
+            Set(ByVal value As Object)
+                SetP("Zoom", value)
+            End Set
+        End Property
+
+        Public Property View As XlWindowView
+            Get
+                Return CType(GetP("View", XlWindowView.xlNormalView), XlWindowView)
+            End Get
+            Set(ByVal value As XlWindowView)
+                SetP("View", CInt(value))
+            End Set
+        End Property
+
+        Public Property FreezePanes As Boolean
+            Get
+                Return CBool(GetP("FreezePanes", False))
+            End Get
+            Set(ByVal value As Boolean)
+                SetP("FreezePanes", value)
+            End Set
+        End Property
+
+        Public Property Split As Boolean
+            Get
+                Return CBool(GetP("Split", False))
+            End Get
+            Set(ByVal value As Boolean)
+                SetP("Split", value)
+            End Set
+        End Property
+
+        Public Property SplitColumn As Integer
+            Get
+                Return CInt(GetP("SplitColumn", 0))
+            End Get
+            Set(ByVal value As Integer)
+                SetP("SplitColumn", value)
+            End Set
+        End Property
+
+        Public Property SplitRow As Integer
+            Get
+                Return CInt(GetP("SplitRow", 0))
+            End Get
+            Set(ByVal value As Integer)
+                SetP("SplitRow", value)
+            End Set
+        End Property
+
+        Public Property ScrollColumn As Integer
+            Get
+                Return CInt(GetP("ScrollColumn", 1))
+            End Get
+            Set(ByVal value As Integer)
+                SetP("ScrollColumn", value)
+            End Set
+        End Property
+
+        Public Property ScrollRow As Integer
+            Get
+                Return CInt(GetP("ScrollRow", 1))
+            End Get
+            Set(ByVal value As Integer)
+                SetP("ScrollRow", value)
+            End Set
+        End Property
+
+        Friend Overrides Sub SetP(ByVal key As String, ByVal value As Object)
+            MyBase.SetP(key, value)
+            Dim oBook As _Workbook = TryCast(Owner, _Workbook)
+            If oBook IsNot Nothing Then oBook.Changed()
+        End Sub
+    End Class
+
+    Public Class Windows
+        Implements IEnumerable
+
+        Private ReadOnly pioWindows As List(Of Window)
+
+        Friend Sub New(ByVal windows As List(Of Window))
+            pioWindows = windows
+        End Sub
+
+        Default Public ReadOnly Property Item(ByVal Index As Object) As Window
+            Get
+                Return pioWindows(CInt(Index) - 1)
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return pioWindows.Count
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return pioWindows.GetEnumerator()
+        End Function
+    End Class
+
+End Namespace
