@@ -25,9 +25,11 @@ Namespace Global.Microsoft.Office.Interop.Excel
             pioCustomLists.Add(New String() {"Sun", "Mon", "Tue", "Wed", "Thu", "Fri", "Sat"})
             pioCustomLists.Add(New String() {"Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sep", "Oct", "Nov", "Dec"})
             SetP("DefaultFilePath", Environment.GetFolderPath(Environment.SpecialFolder.Personal))
-            For Each sBar As String In New String() {"Standard", "Formatting", "Clipboard", "Task Pane"}
-                Bars.Add(New CommandBar With {.Name = sBar})
+            For Each sBar As String In New String() {"Worksheet Menu Bar", "Standard", "Formatting", "Clipboard", "Task Pane"}
+                Bars.Add(New CommandBar With {.Name = sBar, .Visible = sBar <> "Clipboard"})
             Next
+            ' The menu bar's File menu (control 18) is disabled while a cell is being edited.
+            Bars.Item("Worksheet Menu Bar").Controls.Add(New CommandBarControl With {.Id = 18, .Caption = "&File"})
         End Sub
 
         Public ReadOnly Property Workbooks As Workbooks
@@ -108,6 +110,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         ''' <summary>Puts the application in (or out of) cell edit mode, as a learner typing in a cell does.</summary>
         Public Sub SetEditMode(ByVal editing As Boolean)
             Ready = Not editing
+            Bars.Item("Worksheet Menu Bar").FindControl(1, 18).Enabled = Not editing
         End Sub
 
         Public Property ScreenUpdating As Boolean

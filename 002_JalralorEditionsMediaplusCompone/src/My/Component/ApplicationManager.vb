@@ -203,8 +203,8 @@ Namespace My.Component
         Friend Shared Sub ReleaseObject(ByVal o As Object)
             Tools.TraceHelp.DebutTrace("ApplicationManager", "ReleaseObject")
             Try
-                If Object.Equals(o, Nothing) = False Then
-                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(pioApplication)
+                If Object.Equals(o, Nothing) = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(o) Then
+                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(o)
                 End If
             Catch ex As Exception
                 Dim ouncatchedException As New WindowsApplicationException("Une erreur est survenue durant le déchargement d'un objet Interop", ex)

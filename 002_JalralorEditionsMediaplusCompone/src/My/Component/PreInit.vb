@@ -194,7 +194,7 @@ Namespace My.Component
             Try
 
                 ' Vérification que l'app Excel est installée sur le poste
-                If Type.GetTypeFromProgID("Excel.Application.12") Is Nothing Then
+                If Type.GetType("Microsoft.Office.Interop.Excel.ApplicationClass, Microsoft.Office.Interop.Excel") Is Nothing Then
 
                     With content
 

@@ -1,0 +1,45 @@
+' Runs a unit of the spreadsheet part as the client does (component Manager, unit, six phases), with the
+' learner's work done through the spreadsheet stand-in between InitComplete and PreTest.
+Imports Jalralor.Editions.Mediaplus.Client.Host
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
+Imports Microsoft.Office.Interop.Excel
+Imports AppManager = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.ApplicationManager
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module Host
+
+    ''' <summary>The spreadsheet application the part drives.</summary>
+    Public ReadOnly Property App As Application
+        Get
+            Return AppManager.Application
+        End Get
+    End Property
+
+    ''' <summary>The workbook the learner works in (the active one).</summary>
+    Public ReadOnly Property Book As Workbook
+        Get
+            Return App.ActiveWorkbook
+        End Get
+    End Property
+
+    Public Function Sheet(Optional ByVal index As Object = 1) As Worksheet
+        Return CType(Book.Sheets(index), Worksheet)
+    End Function
+
+    ''' <summary>Runs the unit's six phases; learner is the work done before PreTest.</summary>
+    Public Function RunUnit(ByVal unit As String, Optional ByVal learner As Action = Nothing) As UnitRun
+        OfficeStandIn.Installation.Ensure()
+        Return HostRunner.Run(GetType(Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.Manager).Assembly, unit, learner, Console.Out)
+    End Function
+
+    ''' <summary>The score of a run that went through Test with every phase Ok.</summary>
+    Public Function Score(ByVal run As UnitRun) As Integer
+        Assert.NotNull(run.Result)
+        For Each kv In run.States
+            If kv.Key <> "Test" Then Assert.True(kv.Value.ReadyState = ReadyState.EnuReadyState.Ok, kv.Key & ": " & kv.Value.ReadyState.ToString())
+        Next
+        Return run.Result.Score
+    End Function
+
+End Module
