@@ -1,3 +1,4 @@
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Microsoft.Office.Interop
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
@@ -89,7 +90,7 @@ Friend Class AU2x4401
             '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
             'Controle que powerpoint est bien installé sur le poste
             '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-            Dim rdystate As ReadyState = Component.PreInit.isApplicationInstalled(Me.Resources)
+            Dim rdystate As ReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
             ' A failed check returns its own state and skips MyBase.PreInit. The template folder
             ' is not emptied and pioUserParameters stays unset on this path.
             If rdystate.ReadyState <> ReadyState.enuReadyState.Ok Then
@@ -101,12 +102,12 @@ Friend Class AU2x4401
             'Contrôle qu'aucun autre template n'est ouvert : isTemplateOpen
             'Vide le dossier template
             '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-            Component.FileSystem.EmptyTheFolder(Me.Paths.FullTemplatePath(Me.Resources))
+            FileSystem.EmptyTheFolder(Me.Paths.FullTemplatePath(Me.Resources))
 
             '''''''''''''''''''''''''''''''''''''''''
             'Controle que d'autres fenêtres sont fermée : isDialogBoxClosed
             '''''''''''''''''''''''''''''''''''''''''
-            rdystate = Component.PreInit.IsDialogBoxClosed(Me.Resources)
+            rdystate = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
             If rdystate.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, THIS_METHODNAME)
                 Return rdystate
@@ -118,11 +119,11 @@ Friend Class AU2x4401
             'Récupérer l'instance Propre de Powerpoint
             'Désactiver la fenêtre Principlale
             '''''''''''''''''''''''''''''''''''''''''''''''''''''
-            Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
+            My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
             '''''''''''''''''''''''''''''''''''''''''''''
             'Enrengistrer les variables de l'application
             '''''''''''''''''''''''''''''''''''''''''''''
-            pioUserParameters = Component.PreInit.SaveParamApplication(Me.Resources)
+            pioUserParameters = My.Component.PreInit.SaveParamApplication(Me.Resources)
 
 
         Catch ex As WindowsApplicationException
@@ -167,9 +168,9 @@ Friend Class AU2x4401
     Public Overrides Function Init() As ReadyState
 
         Const THIS_METHODNAME As String = "Init"
-        Dim pioFileInfos As Component.FileInfos
-        Dim pioFolderInfos As Component.FolderInfos
-        Dim pioPreTempFolderInfos As Component.FolderInfos
+        Dim pioFileInfos As FileInfos
+        Dim pioFolderInfos As FolderInfos
+        Dim pioPreTempFolderInfos As FolderInfos
         Dim pioPresenattion As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         TraceHelp.DebutTrace(Me.GetType.ToString, THIS_METHODNAME)
@@ -180,42 +181,42 @@ Friend Class AU2x4401
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''
             'copy des fichiers dans le répertoire working k
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-            Dim pioFolders As Component.FolderInfos
+            Dim pioFolders As FolderInfos
 
 
-            pioFolders = New Component.FolderInfos
+            pioFolders = New FolderInfos
             pioFolders.SourceFolder = Me.Paths.SourceFilePath
-            pioFolders.DestinationFolder = Me.Paths.WorkingFilesPath(Me.Resources)
+            pioFolders.DestinationFolder = Me.Paths(Me.Resources)
 
             ' The destination name must match the one PreTest combines with the working path, or
             ' the learner's file will not be found.
-            pioFileInfos = New Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
+            pioFileInfos = New FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             pioFolders.FileInfosList.Add(pioFileInfos)
 
-            Component.FileSystem.FileCopy(pioFolders)
+            FileSystem.FileCopy(pioFolders)
 
             'ouverture de la presentation dans l'application powerpoint
-            Component.ApplicationManager.Application.Activate()
+            My.Component.ApplicationManager.Application.Activate()
 
             ' The Open arguments are ReadOnly false, Untitled false and WithWindow true. The copy
             ' is editable, keeps its file name so saves go to the working file, and gets a window,
             ' so ActiveWindow below refers to it.
-            pioPresenattion = Component.ApplicationManager.Application.Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(pioFolders.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
+            pioPresenattion = My.Component.ApplicationManager.Application.Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(pioFolders.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
 
             'la fenetre peut avoir été crée sous une forme reduit
             If Not pioPresenattion Is Nothing Then
-                Component.ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
 
             '''''''''''''''''''''''''''''''''''''''''''
             'Enrengistrer les variables de la présentation
             '''''''''''''''''''''''''''''''''''''''''''
-            Component.Init.SaveParamPresentation(pioUserParameters)
+            My.Component.Init.SaveParamPresentation(pioUserParameters)
 
             '''''''''''''''''''''''''''''''''''''''''''''''''''''
             'Tanches communes de fin de la phase d'initialisation
             '''''''''''''''''''''''''''''''''''''''''''''''''''''
-            Component.Init.FinalTasks(Me.Resources, Me.Paths, pioUserParameters)
+            My.Component.Init.FinalTasks(Me.Resources, Me.Paths, pioUserParameters)
 
         Catch ex As WindowsApplicationException
 
@@ -271,29 +272,29 @@ Friend Class AU2x4401
         Try
 
             'Controle si des documents sont ouvert dans l'application
-            If Component.ApplicationManager.Application.Presentations.Count > 0 Then
+            If My.Component.ApplicationManager.Application.Presentations.Count > 0 Then
 
-                Dim pioPresentation As PowerPoint.Presentation
+                Dim pioPresentation As Microsoft.Office.Interop.PowerPoint.Presentation
 
                 ' The active presentation is taken to be the exercise file opened in Init.
-                pioPresentation = Component.ApplicationManager.Application.ActivePresentation
+                pioPresentation = My.Component.ApplicationManager.Application.ActivePresentation
 
                 '''''''''''''''''''''''''''''''''''''''''''''''''''''
                 'Taches Communes avant la méthode InitComplete
                 '''''''''''''''''''''''''''''''''''''''''''''''''''''
-                Component.InitComplete.CommonTasks(pioPresentation)
+                My.Component.InitComplete.CommonTasks(pioPresentation)
 
                 '''''''''''''''''''''''''''''''''''''''''''''''''''''
                 'Mise a jour de la vue endy
                 '''''''''''''''''''''''''''''''''''''''''''''''''''''
-                Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 4, True)
+                My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 4, True)
 
                 ''''''''''''''''''''''''''''''''''''''''''
                 'Efface le flag de modificcation
                 'Evite de dire que la présentation a 
                 'été créé a plusieurs reprises
                 ''''''''''''''''''''''''''''''''''''''''''
-                Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
+                My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
 
             End If
 
@@ -338,7 +339,7 @@ Friend Class AU2x4401
             '''''''''''''''''''''''''''''
             'Taches communes de pré Test
             '''''''''''''''''''''''''''''
-            Dim rdystate As ReadyState = Component.PreTest.CommonTasks(Me.Resources)
+            Dim rdystate As ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             ' Each check returns at its first failure with its own state. Later checks do not run,
             ' and neither does MyBase.PreTest.
             If rdystate.ReadyState <> ReadyState.enuReadyState.Ok Then
@@ -349,12 +350,12 @@ Friend Class AU2x4401
             ''''''''''''''''''''''''''''''''''''''
             'Active la fenêtre PowerPoint
             ''''''''''''''''''''''''''''''''''''''
-            Component.ApplicationManager.Activate()
+            My.Component.ApplicationManager.Activate()
 
             ''''''''''''''''''''''''''
             'Récupére la présentation
             ''''''''''''''''''''''''''
-            rdystate = Component.PreTest.GetPresentation(Me.Resources, pioPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.WorkingFilesPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            rdystate = My.Component.PreTest.GetPresentation(Me.Resources, pioPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             ' The path above must be built the same way as the file opened in Init: working folder
             ' plus File_DestinationName_1.
             If rdystate.ReadyState <> ReadyState.enuReadyState.Ok Then
@@ -366,7 +367,7 @@ Friend Class AU2x4401
             'Controle que la présentation
             'à tester est active
             ''''''''''''''''''''''''''''
-            rdystate = Component.PreTest.IsPresentationActive(Me.Resources, pioPresentation)
+            rdystate = My.Component.PreTest.IsPresentationActive(Me.Resources, pioPresentation)
             If rdystate.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, THIS_METHODNAME)
                 Return rdystate
@@ -375,7 +376,7 @@ Friend Class AU2x4401
             ''''''''''''''''''''''''''''
             'teste la présence du Tag
             ''''''''''''''''''''''''''''
-            rdystate = Component.PreTest.TagOk(Me.Resources, pioPresentation)
+            rdystate = My.Component.PreTest.TagOk(Me.Resources, pioPresentation)
             If rdystate.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, THIS_METHODNAME)
                 Return rdystate
@@ -384,7 +385,7 @@ Friend Class AU2x4401
             ''''''''''''''''''''''''''''''''''
             'On verifie les ids ou plutot les slide
             '''''''''''''''''''''''''''''''''
-            rdystate = Component.PreTest.SlidesOk(Me.Resources, pioPresentation, 5)
+            rdystate = My.Component.PreTest.SlidesOk(Me.Resources, pioPresentation, 5)
             If rdystate.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, THIS_METHODNAME)
                 Return rdystate
@@ -446,7 +447,7 @@ Friend Class AU2x4401
         Dim myResults As Tools.Common.GraphResult
         Dim oCommon As Tools.Common
         Dim bIsIFCagarder As Boolean
-        Dim pioPresentation As PowerPoint.Presentation = Nothing
+        Dim pioPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim arioResults As List(Of Tools.Common.GraphResult)
 
         oCommon = New Tools.Common
@@ -460,7 +461,7 @@ Friend Class AU2x4401
 
         ' This read sits outside the Try. An error here reaches the caller as thrown, without the
         ' Test error number and without the closing trace.
-        pioPresentation = Component.ApplicationManager.Application.ActivePresentation
+        pioPresentation = My.Component.ApplicationManager.Application.ActivePresentation
 
         Try
 
@@ -558,15 +559,15 @@ Friend Class AU2x4401
             ''''''''''''''''''''''''
             'Tâches de test complet
             ''''''''''''''''''''''''
-            Dim rdystate As ReadyState = Component.TestComplete.CommonTasks(Me.Resources)
+            Dim rdystate As ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             ' Any state other than Ok returns here, so the settings saved in PreInit and Init are
             ' not restored on this path.
             If rdystate.ReadyState <> ReadyState.enuReadyState.Ok Then
                 ' On a WindowsException state, the files in the working and template folders are
                 ' closed before returning. If that closing fails, its state is returned instead of
                 ' the original one.
-                If rdystate.ReadyState = ReadyState.enuReadyState.WindowsException Then
-                    Dim rdystateClose As ReadyState = Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilesPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                If rdystate.ReadyState = ReadyState.enuReadyState.None Then
+                    Dim rdystateClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If rdystateClose.ReadyState <> ReadyState.enuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, THIS_METHODNAME)
                         Return rdystateClose
@@ -579,19 +580,19 @@ Friend Class AU2x4401
             '''''''''''''''''''''''''''''''''''''
             'Reactive les variables du fichier
             '''''''''''''''''''''''''''''''''''''
-            Component.TestComplete.RestoreParamPresentation(pioUserParameters)
+            My.Component.TestComplete.RestoreParamPresentation(pioUserParameters)
 
             ''''''''''''''''''''''''''''''''''''''''''
             'Ferme le document OF_ii_AA_MM_PP.pptx
             ''''''''''''''''''''''''''''''''''''''''''
-            Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
+            My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 
 
             ''''''''''''''''''''''''''''''''''''''
             'Controle si une autre présentation
             'est ouverte
             ''''''''''''''''''''''''''''''''''''''
-            rdystate = Component.TestComplete.CloseOtherFiles(Me.Resources)
+            rdystate = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             ' The presentation settings were restored above while the working file was still open.
             ' Returning here leaves the application settings unrestored, because
             ' RestoreParamApplication comes after this check.
@@ -603,13 +604,13 @@ Friend Class AU2x4401
             '''''''''''''''''''''''''''''''''''''
             'Reactive les variables de l'application
             '''''''''''''''''''''''''''''''''''''
-            Component.TestComplete.RestoreParamApplication(pioUserParameters)
+            My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ''''''''''''''''''''''''''''''''''''
             'Ferme les fichiers du dossier template
             'Ferme les fichiers du dossier output
             ''''''''''''''''''''''''''''''''''''
-            rdystate = Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilesPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            rdystate = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             ' The application is quit only after both folders were closed successfully. A failure
             ' here returns with PowerPoint still running.
             If rdystate.ReadyState <> ReadyState.enuReadyState.Ok Then
@@ -620,7 +621,7 @@ Friend Class AU2x4401
             '''''''''''''''''''''''''''''''''
             'Quitte l'application 
             '''''''''''''''''''''''''''''''''
-            Component.TestComplete.QuitAppForHiddenPresentation()
+            My.Component.TestComplete.QuitAppForHiddenPresentation()
 
 
         Catch ex As WindowsApplicationException

@@ -106,7 +106,7 @@ Friend Class AU2x4604
             oReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
             ' Returns before the template folder is emptied, so nothing is removed when a required
             ' application is missing.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -116,7 +116,7 @@ Friend Class AU2x4604
 
             ' On teste si aucun dialogbox n'est ouvert
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -279,7 +279,7 @@ Friend Class AU2x4604
             ' On fait les taches communes du PreTest
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
 
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             Else : My.Component.ApplicationManager.Activate()
@@ -349,7 +349,7 @@ Friend Class AU2x4604
                 ' Récupération du message d'erreur
                 result.Message = Me.Resources().GetStringValue("Html_Response_F")
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' On test que le bon fichier est utilisé (si l'éditeur n'est pas tombé sur une autre presentation)
@@ -360,7 +360,7 @@ Friend Class AU2x4604
                 ' Récupération du message d'erreur
                 result.Message = Me.Resources().GetStringValue("Html_Response_G")
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'ETAPE2
@@ -375,7 +375,7 @@ Friend Class AU2x4604
                 ' Récupération du message d'erreur
                 result.Message = Me.Resources().GetStringValue("Html_Response_A")
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'ETAPE3
@@ -390,7 +390,7 @@ Friend Class AU2x4604
                 ' Récupération du message d'erreur
                 result.Message = Me.Resources().GetStringValue("Html_Response_B")
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Tester si le titre a été modifié
@@ -400,7 +400,7 @@ Friend Class AU2x4604
                 ' Récupération du message d'erreur
                 result.Message = Me.Resources().GetStringValue("Html_Response_C")
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Tester si les slides de la sousection existent
@@ -410,7 +410,7 @@ Friend Class AU2x4604
                 ' Récupération du message d'erreur
                 result.Message = Me.Resources().GetStringValue("Html_Response_E")
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Tester si les slides de la sousection n'existent pas
@@ -420,7 +420,7 @@ Friend Class AU2x4604
                 ' Récupération du message d'erreur
                 result.Message = Me.Resources().GetStringValue("Html_Response_D")
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Mettre le score à 100                     
@@ -445,7 +445,7 @@ Friend Class AU2x4604
         End Try
 
         Call Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -469,14 +469,14 @@ Friend Class AU2x4604
         Try
             ' --> Fermeture des fichiers de la méthode
             Dim oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On a Nothing state, files left open in the work and template folders are closed
                 ' first. A failure there is returned instead of the original state. Any other
                 ' non-Ready state is returned with no cleanup.
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.[Nothing] Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' On ferme les fichiers ouverts dans style Jalralor
                     Dim oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If oCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If oCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Call Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseReadyState
                     End If
@@ -492,7 +492,7 @@ Friend Class AU2x4604
 
             ' On ferme les autres fichiers
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -503,7 +503,7 @@ Friend Class AU2x4604
             ' Si l'utilisateur a enregistré son document sous un autre nom avec le dossier Jalralor
             ' On le ferme
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

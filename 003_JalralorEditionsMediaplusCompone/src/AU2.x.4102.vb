@@ -82,7 +82,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
       ' Effectuons les taches communes
       Dim result As Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
       ' Si ce n'est pas la valeur par defaut
-      If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+      If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
         ' This returns before the template folder is emptied and before settings are saved, so
         ' pioUserParameters stays Nothing on this path.
@@ -95,7 +95,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
       ' Vérifie que dialog box n'est pas visible
       result = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
       ' Si ce n'est pas la valeur par defaut
-      If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+      If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
         ' The application settings are saved last, after every check has reported Ready.
         Return result
@@ -272,7 +272,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
       ' Taches communes 
       Dim result As Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
       ' Si ce n'est pas la valeur par defaut
-      If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+      If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
         Return result
       End If
@@ -324,7 +324,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
         result.Score = 0
         result.Message = Me.Resources.GetStringValue("Html_Response_A")
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
       End If
 
       ' Boucle travail des présentations ouvertes
@@ -360,7 +360,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
         result.Score = 0
         result.Message = Me.Resources.GetStringValue("Html_Response_B")
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
       End If
 
       ' Si le fichier n'est pas au bon emplacement 
@@ -371,7 +371,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
         result.Score = 0
         result.Message = Me.Resources.GetStringValue("Html_Response_D")
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_D")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
       End If
 
       ' si ce n'est pas le fichier utilisé pour le travail 
@@ -381,7 +381,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
         result.Score = 0
         result.Message = Me.Resources.GetStringValue("Html_Response_C")
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_C")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
       End If
 
       ' Teste si le nombre de diapo est correct
@@ -392,7 +392,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
         result.Score = 0
         result.Message = Me.Resources.GetStringValue("Html_Response_E")
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_E")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
       End If
 
       ' Note Ok
@@ -418,7 +418,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
     ' response key.
     TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
 
-    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
   End Function
 
@@ -436,15 +436,15 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
       result = My.Component.TestComplete.CommonTasks(Me.Resources)
 
       ' Pas OK Alors
-      If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+      If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
         ' Si Warning 
-        If result.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Warning Then
+        If result.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
           ' Supprimons tous les fichiers présents dans les dossiers _Mediaplus.
           Dim resultComplement As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
           ' Si ce n'est pas la valeur par defaut
-          If resultComplement.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+          If resultComplement.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
             ' The cleanup result replaces the warning only when the cleanup itself is not Ready.
             Return resultComplement
@@ -471,7 +471,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
       ' Fermeture des autres présentations
       result = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
       ' Pas OK Alors
-      If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+      If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
         ' Returning here leaves application settings unrestored and the working folders
         ' uncleaned, since those steps come later.
@@ -484,7 +484,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
       ' Supprimons tous les fichiers présents dans les dossiers _Mediaplus.
       Dim resultComplement2 As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
       ' Pas OK Alors
-      If resultComplement2.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+      If resultComplement2.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
         ' The settings have already been restored at this point; only the folder cleanup and the
         ' final quit are skipped.

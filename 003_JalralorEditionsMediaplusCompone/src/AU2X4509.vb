@@ -70,7 +70,7 @@ Friend Class AU2x4509
             ' Checked before the template folder is emptied, so a missing application leaves
             ' that folder untouched.
             EtatReady = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If Not EtatReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not EtatReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return EtatReady
             End If
@@ -79,7 +79,7 @@ Friend Class AU2x4509
             FileSystem.EmptyTheFolder(Me.Paths.FullTemplatePath(Me.Resources))
 
             EtatReady = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If Not EtatReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not EtatReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return EtatReady
             End If
@@ -217,7 +217,7 @@ Friend Class AU2x4509
             ' Each check below returns the first non-Ready state it gets; the base PreTest
             ' runs only if all pass.
             myReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If Not myReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not myReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return (myReadyState)
             End If
@@ -227,25 +227,25 @@ Friend Class AU2x4509
             ' This path must match where Init copied and opened the file: the same folder and
             ' the same destination name.
             myReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths(Me.Resources), (Me.Resources.GetStringValue("File_DestinationName_1")))))
-            If Not myReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not myReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return (myReadyState)
             End If
 
             myReadyState = My.Component.PreTest.IsPresentationActive(Me.Resources, oPresentation)
-            If Not myReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not myReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return (myReadyState)
             End If
 
             myReadyState = My.Component.PreTest.TagOk(Me.Resources, oPresentation)
-            If Not myReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not myReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return (myReadyState)
             End If
 
             myReadyState = My.Component.PreTest.SlidesOk(Me.Resources, oPresentation, 5)
-            If Not myReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not myReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return (myReadyState)
             End If
@@ -293,7 +293,7 @@ Friend Class AU2x4509
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
                 ' A wrong answer is still returned as Ready: it is a graded result, not a
                 ' failure of the step.
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Slides must be landscape (horizontal).
@@ -301,7 +301,7 @@ Friend Class AU2x4509
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Notes pages must be portrait (vertical).
@@ -309,7 +309,7 @@ Friend Class AU2x4509
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -330,7 +330,7 @@ Friend Class AU2x4509
         End Try
 
         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 #End Region
@@ -348,11 +348,11 @@ Friend Class AU2x4509
             ' close is returned instead; a successful close still returns the original
             ' Blocking state.
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If Not oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Blocking Then
+            If Not oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
                     oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If Not oCloseReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If Not oCloseReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return oCloseReadyState
                     End If
@@ -367,7 +367,7 @@ Friend Class AU2x4509
             My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If Not oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -377,7 +377,7 @@ Friend Class AU2x4509
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If Not oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return oReadyState
             End If

@@ -362,7 +362,7 @@ Friend Class AU2x4101
             If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On KO, the files in the working folders are still closed. If that close also
                 ' fails, its state is returned instead of the KO.
-                If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.KO Then
+                If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim ioTempReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
                     ioTempReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If ioTempReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -10,7 +10,7 @@ Imports PP = Microsoft.Office.Interop.PowerPoint
 Imports Interfaces = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 
 Friend Class AU2x4103
-    Inherits Manager
+    Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
 
 #Region "Déclarations"
 
@@ -133,7 +133,7 @@ Friend Class AU2x4103
             ' ######################################## 
             oFolderInfos = New FolderInfos
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.WorkingFilesPath(Resources)
+            oFolderInfos.DestinationFolder = Paths(Resources)
             ' Copier les fichiers connexes du corrigé 
             oFileInfos = New FileInfos(DirectCast(Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), DirectCast(Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
             ' Only this one file is copied; the folder copy handles just the files listed
@@ -230,7 +230,7 @@ Friend Class AU2x4103
             ' Récupérer la fenêtre active
             My.Component.ApplicationManager.Activate()
             ' Récupérer la présentation de travail
-            structReadyState = My.Component.PreTest.GetPresentation(Resources, oPres, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.WorkingFilesPath(Resources), DirectCast(Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            structReadyState = My.Component.PreTest.GetPresentation(Resources, oPres, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), DirectCast(Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
             If structReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return structReadyState
@@ -337,8 +337,8 @@ Friend Class AU2x4103
                 ' template folders before returning. Any other non-Ok state returns at once
                 ' and leaves those files open. If the close itself fails, its state is
                 ' returned in place of the original one.
-                If structReadyState.ReadyState = ReadyState.EnuReadyState.DoneWithSpecificMessage Then
-                    structReadyStateClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilesPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                If structReadyState.ReadyState = ReadyState.EnuReadyState.None Then
+                    structReadyStateClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If structReadyStateClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return structReadyStateClose
@@ -364,7 +364,7 @@ Friend Class AU2x4103
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' Fermer tous les fichier Jalralor ouverts
-            structReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilesPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            structReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' QuitAppForHiddenPresentation is reached only when every close above succeeded.
             If structReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -84,7 +84,7 @@ Friend Class AU2x4104
         Try
 
             Dim oRetour = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If oRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oRetour
             End If
@@ -94,7 +94,7 @@ Friend Class AU2x4104
             FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Me.Resources))
 
             oRetour = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If oRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oRetour
             End If
@@ -137,7 +137,7 @@ Friend Class AU2x4104
             '---Chemin source du fichier à chercher
             ofoSrcFold.SourceFolder = Me.Paths.SourceFilePath
             '---Chemin destination du fichier à poser
-            ofoSrcFold.DestinationFolder = Me.Paths.WorkingFilePath(Me.Resources)
+            ofoSrcFold.DestinationFolder = Me.Paths(Me.Resources)
             '---Chemin des fichiers
             ofiList = New FileInfos(CType(Resources, ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))
             '---Ajouter le chemin du fichier dans la liste
@@ -243,7 +243,7 @@ Friend Class AU2x4104
             ' Each check returns early on the first not-ready state, so later checks run only if
             ' the earlier ones passed.
             ore = My.Component.PreTest.CommonTasks(Resources)
-            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ore
             End If
@@ -252,29 +252,29 @@ Friend Class AU2x4104
             My.Component.ApplicationManager.Activate()
 
             'Get the presentation whether open or close
-            ore = My.Component.PreTest.GetPresentation(Resources, opoPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.WorkingFilePath(Resources), CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            ore = My.Component.PreTest.GetPresentation(Resources, opoPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))))
+            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ore
             End If
 
             'presentation is active or not
             ore = My.Component.PreTest.IsPresentationActive(Resources, opoPresentation)
-            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ore
             End If
 
             'Is tag ok...
             ore = My.Component.PreTest.TagOk(Resources, opoPresentation)
-            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ore
             End If
 
             'Slide count
             ore = My.Component.PreTest.SlidesOk(Resources, opoPresentation, 3)
-            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ore
             End If
@@ -332,7 +332,7 @@ Friend Class AU2x4104
 
                 ' A wrong answer still returns Ready. Only the score and the message mark it as
                 ' failed.
-                oRetour = New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                oRetour = New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 Return oRetour
 
             Else
@@ -354,7 +354,7 @@ Friend Class AU2x4104
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
 
-        oRetour = New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        oRetour = New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
         Return oRetour
 
     End Function
@@ -371,13 +371,13 @@ Friend Class AU2x4104
             ' On a not-ready state, nothing is restored. Only for NotReady are the files left in
             ' the working and template folders closed before the state is returned.
             ore = My.Component.TestComplete.CommonTasks(Resources)
-            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
-                If ore.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If ore.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oreDestroy As Client.Plugin.Base.AssignedUnit.ReadyState
 
                     'PowerPoint is running but some files might not be closed
-                    oreDestroy = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Me.Resources), Resources)
-                    If oreDestroy.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    oreDestroy = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Me.Resources), Resources)
+                    If oreDestroy.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oreDestroy
                     End If
@@ -393,7 +393,7 @@ Friend Class AU2x4104
 
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             ore = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ore
             End If
@@ -402,8 +402,8 @@ Friend Class AU2x4104
             ' saved in PreInit are left unrestored.
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            ore = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Me.Resources), Resources)
-            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            ore = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Me.Resources), Resources)
+            If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ore
             End If

@@ -66,7 +66,7 @@ Friend Class AU2x4105
             Dim ReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(MyBase.Resources)
             ' A failed install check returns before the template folder is emptied and before the
             ' settings are saved. In that case pioUserParameters stays Nothing.
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return (ReadyState)
             End If
@@ -76,7 +76,7 @@ Friend Class AU2x4105
 
             ' on teste si les dialogBox du formats sont bien fermes 
             ReadyState = My.Component.PreInit.IsDialogBoxClosed(MyBase.Resources)
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return ReadyState
             End If
@@ -113,7 +113,7 @@ Friend Class AU2x4105
         Dim pioFileInfos As FileInfos
         Dim pioFilesToCopy As FolderInfos
         Dim pioFolderstoCreate As FolderInfos
-        Dim pipAppPres As PowerPoint.Presentation = Nothing
+        Dim pipAppPres As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         TraceHelp.DebutTrace(Me.GetType().ToString, "Init")
 
         Try
@@ -123,7 +123,7 @@ Friend Class AU2x4105
             pioFilesToCopy.SourceFolder = Paths.SourceFilePath
 
             ' destination : le dossier « Exercices » pour l’unité 2 Powerpoint 
-            pioFilesToCopy.DestinationFolder = Paths.WorkingPath(MyBase.Resources)
+            pioFilesToCopy.DestinationFolder = Paths(MyBase.Resources)
 
             ' création de l’élément à copier (FileInfos) : 
             ' SourceFile : le nom du fichier source obtenu par la resource : <File_SourceName_1> 
@@ -151,7 +151,7 @@ Friend Class AU2x4105
             If Not (pipAppPres Is Nothing) Then
                 ' This maximizes ActiveWindow, so it relies on the presentation just opened being
                 ' the active one.
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
 
             ' paramètre les paramètres de la présentation
@@ -198,7 +198,7 @@ Friend Class AU2x4105
 
                 ' This leaves the learner in normal view on slide 1, the state that Test later
                 ' measures against.
-                My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 1, True)
+                My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 1, True)
 
                 ' sauvegarde le document 
                 My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
@@ -223,7 +223,7 @@ Friend Class AU2x4105
     End Function
 
     Public Overrides Function PreTest() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim pipPresentationToCheck As PowerPoint.Presentation = Nothing
+        Dim pipPresentationToCheck As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
 
         Try
@@ -231,7 +231,7 @@ Friend Class AU2x4105
             Dim ReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(MyBase.Resources)
             ' Checks run in sequence, and the first state that is not ReadyOk is returned
             ' unchanged. Later checks only run once the earlier ones pass.
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return ReadyState
             End If
@@ -240,29 +240,29 @@ Friend Class AU2x4105
             My.Component.ApplicationManager.Activate()
 
             ' récupére la présentation active 
-            ReadyState = My.Component.PreTest.GetPresentation(MyBase.Resources, pipPresentationToCheck, IO.Path.GetFullPath(IO.Path.Combine(Paths.WorkingPath(MyBase.Resources), MyBase.Resources.GetStringValue("File_DestinationName_1"))))
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            ReadyState = My.Component.PreTest.GetPresentation(MyBase.Resources, pipPresentationToCheck, IO.Path.GetFullPath(IO.Path.Combine(Paths(MyBase.Resources), MyBase.Resources.GetStringValue("File_DestinationName_1"))))
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
 
             ' teste si la présentation attendue est active 
             ReadyState = My.Component.PreTest.IsPresentationActive(MyBase.Resources, pipPresentationToCheck)
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
 
             ' vérifie que le tag existe 
             ReadyState = My.Component.PreTest.TagOk(MyBase.Resources, pipPresentationToCheck)
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
 
             ' vérifie que les modifs ont été effectuées depuis le slide attendu 
             ReadyState = My.Component.PreTest.SlidesOk(MyBase.Resources, pipPresentationToCheck, 3)
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -315,20 +315,20 @@ Friend Class AU2x4105
             Next i
 
             ' teste si la présentation n’est pas screenpresentation et que la vue normale n’est pas affiché 
-            If bFound OrElse My.Component.ApplicationManager.Application.ActiveWindow.ViewType <> PowerPoint.PpViewType.ppViewNormal Then
+            If bFound OrElse My.Component.ApplicationManager.Application.ActiveWindow.ViewType <> Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal Then
 
                 ' A wrong attempt is reported through the score and message. The phase itself
                 ' still returns ReadyOk, so only exceptions count as errors.
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Teste si l'un des volets affiche la vue « diapositive » 
             For i As Integer = 1 To My.Component.ApplicationManager.Application.ActiveWindow.Panes.Count
 
-                If My.Component.ApplicationManager.Application.ActiveWindow.Panes(i).ViewType = PowerPoint.PpViewType.ppViewSlide Then
+                If My.Component.ApplicationManager.Application.ActiveWindow.Panes(i).ViewType = Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewSlide Then
                     ' activewindow = true 
                     bFound = True
                     Exit For
@@ -342,7 +342,7 @@ Friend Class AU2x4105
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' si un slide est sélectionner / si l’un des slides sélectionner est le slide dont le nom à été attribué par l’unité 
@@ -358,7 +358,7 @@ Friend Class AU2x4105
                         result.Message = MyBase.Resources.GetStringValue("Html_Response_B")
 
                         TraceHelp.FinTrace(Me.GetType.ToString, "Test", ("Html_Response_B"))
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
                 End If
             Catch ex As System.Runtime.InteropServices.COMException
@@ -366,7 +366,7 @@ Friend Class AU2x4105
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End Try
 
             ' Full marks are given only after the view, pane and selection checks have all passed.
@@ -388,7 +388,7 @@ Friend Class AU2x4105
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
@@ -397,13 +397,13 @@ Friend Class AU2x4105
         Try
             ' COMMON TASKS
             Dim ReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(MyBase.Resources)
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On ErrorButWeContinue the files in the working and template folders are still
                 ' closed. The original state is returned unless closing fails, in which case the
                 ' close state is returned.
-                If ReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ErrorButWeContinue Then
-                    Dim CloseState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingPath(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
-                    If CloseState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+                If ReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+                    Dim CloseState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
+                    If CloseState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return CloseState
                     End If
@@ -422,7 +422,7 @@ Friend Class AU2x4105
             ReadyState = My.Component.TestComplete.CloseOtherFiles(MyBase.Resources)
             ' If this fails, RestoreParamApplication and the folder cleanup below are skipped, so
             ' the application settings saved in PreInit are not restored.
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return ReadyState
             End If
@@ -431,8 +431,8 @@ Friend Class AU2x4105
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' supprimer les fichiers se trouvant dans le dossier unit/exercices
-            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingPath(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return ReadyState
             End If

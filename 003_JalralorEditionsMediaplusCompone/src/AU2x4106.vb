@@ -286,7 +286,7 @@ Friend Class AU2x4106
         Try
             Dim oResultState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If oResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If oResultState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Cancel Then
+                If oResultState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' On Cancel the files in the work and template folders are closed first;
                     ' if that fails, its state is returned in place of Cancel. Other non-Ok
                     ' states return without closing anything.

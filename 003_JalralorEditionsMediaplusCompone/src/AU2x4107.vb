@@ -19,7 +19,7 @@ Imports jalralorResourceManager = Jalralor.Editions.Mediaplus.Client.Plugin.Base
 ''' TestComplete. Test scores 0 or 100, and each failing check sets its own feedback message.
 ''' </summary>
 Friend Class AU2x4107
-    Inherits Manager
+    Inherits V1.AssignedUnit.Manager
 
 #Region "Membres"
     ''' <summary>
@@ -342,7 +342,7 @@ Friend Class AU2x4107
                 ' Only the False state triggers a folder cleanup before returning. If that cleanup
                 ' fails, its state is returned instead of the original one. Other non-Ok states
                 ' return without cleanup.
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.False Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If Not oCloseReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -113,7 +113,7 @@ Class AU2x4109
             objReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' An early return here leaves the template folder untouched and pioUserParameters
             ' unset, since both steps come later.
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.EnuOk Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la sortie de la fonction
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return objReadyState
@@ -126,7 +126,7 @@ Class AU2x4109
             objReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
             ' Checked after the template folder has been emptied, so a not-Ok state here still
             ' leaves it empty.
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.EnuOk Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la sortie de la fonction
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return objReadyState
@@ -372,7 +372,7 @@ Class AU2x4109
             'Vérifications de base pour l'ensemble des AU
             objReadyState = My.Component.PreTest.CommonTasks(Resources)
 
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.EnuOk Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la sortie de la fonction
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return objReadyState
@@ -387,7 +387,7 @@ Class AU2x4109
             ' for another file.
             objReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentationActive, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.EnuOk Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la sortie de la fonction
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return objReadyState
@@ -396,7 +396,7 @@ Class AU2x4109
             'Vérification que la présentation destination 
             'est active
             objReadyState = My.Component.PreTest.IsPresentationActive(Resources, oPresentationActive)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.EnuOk Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la sortie de la fonction
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return objReadyState
@@ -404,7 +404,7 @@ Class AU2x4109
 
             'Vérifie que la diapositive contient les TAGs.
             objReadyState = My.Component.PreTest.TagOk(Resources, oPresentationActive)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.EnuOk Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la sortie de la fonction
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return objReadyState
@@ -414,7 +414,7 @@ Class AU2x4109
             objReadyState = My.Component.PreTest.SlidesOk(Resources, oPresentationActive, 3)
             ' The 3 passed here is the same slide index tagged in InitComplete and read
             ' throughout Test, so all three must change together.
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.EnuOk Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la sortie de la fonction
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return objReadyState
@@ -503,7 +503,7 @@ Class AU2x4109
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
                 'Retour
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.EnuOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -522,7 +522,7 @@ Class AU2x4109
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
                 'Retour
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.EnuOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Controle si presence de texte avant et après.
@@ -542,7 +542,7 @@ Class AU2x4109
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_F")
                 'Retour
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.EnuOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If sContenu.Substring(0, 1) = " " Or sContenu.Substring(0, 1) = vbTab Then
@@ -553,7 +553,7 @@ Class AU2x4109
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_G")
                 'Retour
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.EnuOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -569,7 +569,7 @@ Class AU2x4109
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_H")
                 'Retour
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.EnuOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -588,7 +588,7 @@ Class AU2x4109
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_K")
                 'Retour
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.EnuOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -609,7 +609,7 @@ Class AU2x4109
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")
                 'Retour
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.EnuOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -626,7 +626,7 @@ Class AU2x4109
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_D")
                 'Retour
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.EnuOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -641,7 +641,7 @@ Class AU2x4109
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_L")
                 'Retour
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.EnuOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Location de paragraphe 2 vide
@@ -657,7 +657,7 @@ Class AU2x4109
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_E")
                 'Retour
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.EnuOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -680,7 +680,7 @@ Class AU2x4109
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_M")
                 'Retour
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.EnuOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -699,7 +699,7 @@ Class AU2x4109
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_N")
                 'Retour
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.EnuOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -716,7 +716,7 @@ Class AU2x4109
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_I")
                 'Retour
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.EnuOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -729,7 +729,7 @@ Class AU2x4109
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_J")
                 'Retour
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.EnuOk)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -766,7 +766,7 @@ Class AU2x4109
 
         ' Unlike the other phases, Test returns its own Ok state instead of the base class
         ' result.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.EnuOk)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -797,14 +797,14 @@ Class AU2x4109
         Try
             'Vérifications de base pour l'ensemble des AU
             objReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.EnuOk Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a Ko state closes every file in the working and template folders before
                 ' returning, and other non-Ok states return as they are. If that close itself
                 ' fails, its state replaces the Ko.
-                If objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.EnuKo Then
+                If objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim objReadyStateClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
-                    If objReadyStateClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.EnuOk Then
+                    If objReadyStateClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'Trace de la sortie de la fonction
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return objReadyStateClose
@@ -831,7 +831,7 @@ Class AU2x4109
             'pendant le test de l'exercice quant ce dernier n'était 
             'pas finalisé
             objReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.EnuOk Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la sortie de la fonction
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return objReadyState
@@ -847,7 +847,7 @@ Class AU2x4109
             objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' Reached after the application settings are restored, so a leftover presentation
             ' reported here does not prevent that restore.
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.EnuOk Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la sortie de la fonction
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return objReadyState

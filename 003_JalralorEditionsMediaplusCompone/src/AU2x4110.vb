@@ -160,7 +160,7 @@ Friend Class AU2x4110
             poFoldersInfos = New FolderInfos()
 
             poFoldersInfos.SourceFolder = Paths.SourceFilePath
-            poFoldersInfos.DestinationFolder = Paths.DestinationFolder(Resources)
+            poFoldersInfos.DestinationFolder = Paths(Resources)
 
             poFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
 
@@ -263,7 +263,7 @@ Friend Class AU2x4110
 
             '   Get the opened presentation
             '   ____________________________________________________________________________________________
-            result = My.Component.PreTest.GetPresentation(Resources, ppOPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.DestinationFolder(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            result = My.Component.PreTest.GetPresentation(Resources, ppOPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If result.ReadyState <> 1 Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
@@ -414,10 +414,10 @@ Friend Class AU2x4110
                 ' On FaultHandled the working folders are still emptied of open files before
                 ' returning. A failure while closing replaces the original result; otherwise
                 ' the original fault result is returned.
-                If result.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.FaultHandled Then
+                If result.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.None Then
 
                     'Closes all the files
-                    Dim closeResult As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFolder(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim closeResult As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If closeResult.ReadyState <> 1 Then
                         'Trace
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
@@ -453,7 +453,7 @@ Friend Class AU2x4110
 
             '   Close all the files in the working folders
             '   ____________________________________________________________________
-            result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFolder(Resources), Paths.FullTemplatePath(Resources), Resources)
+            result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             If result.ReadyState <> 1 Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")

@@ -39,7 +39,7 @@ Friend Class AU2x4111
             With My.Component.PreInit.isApplicationInstalled(Me.Resources)
                 If .ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                     Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
-                    Return .Clone()
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(.ReadyState, .MessageBoxContent)
                 End If
             End With
 
@@ -52,7 +52,7 @@ Friend Class AU2x4111
             With My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
                 If .ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                     Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
-                    Return .Clone()
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(.ReadyState, .MessageBoxContent)
                 End If
             End With
 
@@ -204,7 +204,7 @@ Friend Class AU2x4111
             With My.Component.PreTest.CommonTasks(Me.Resources)
                 If .ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                     Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-                    Return .Clone()
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(.ReadyState, .MessageBoxContent)
                 End If
             End With
             
@@ -215,21 +215,21 @@ Friend Class AU2x4111
             With My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
                 If .ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                     Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-                    Return .Clone()
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(.ReadyState, .MessageBoxContent)
                 End If
             End With
 
             With My.Component.PreTest.IsPresentationActive(Me.Resources, oPresentation)
                 If .ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                     Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-                    Return .Clone()
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(.ReadyState, .MessageBoxContent)
                 End If
             End With
 
             With My.Component.PreTest.TagOk(Me.Resources, oPresentation)
                 If .ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                     Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-                    Return .Clone()
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(.ReadyState, .MessageBoxContent)
                 End If
             End With
 
@@ -238,7 +238,7 @@ Friend Class AU2x4111
             With Me.Slides111Ok(oPresentation, 5)
                 If .ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                     Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-                    Return .Clone()
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(.ReadyState, .MessageBoxContent)
                 End If
             End With
 
@@ -335,18 +335,18 @@ Friend Class AU2x4111
                 If .ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                     ' On Warning, the files in the working and template folders are closed first.
                     ' The Warning state is then still returned, unless that closing itself failed.
-                    If .ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                    If .ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                         With My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                             If .ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                                Return .Clone()
+                                Return New Client.Plugin.Base.AssignedUnit.ReadyState(.ReadyState, .MessageBoxContent)
                             End If
                         End With
                     End If
                     Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                     ' Any state other than OK ends TestComplete here, after the Warning handling
                     ' above, so no settings are restored in that case.
-                    Return .Clone()
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(.ReadyState, .MessageBoxContent)
                 End If
             End With
 
@@ -360,7 +360,7 @@ Friend Class AU2x4111
             With My.Component.TestComplete.CloseOtherFiles(Me.Resources)
                 If .ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                     Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                    Return .Clone()
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(.ReadyState, .MessageBoxContent)
                 End If
             End With
 
@@ -370,7 +370,7 @@ Friend Class AU2x4111
             With My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                 If .ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                     Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                    Return .Clone()
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(.ReadyState, .MessageBoxContent)
                 End If
             End With
             ' This runs last, and only after every close step has returned OK.

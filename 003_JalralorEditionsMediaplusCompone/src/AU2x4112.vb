@@ -110,7 +110,7 @@ Class AU2x4112
             'Check if Office Application is installing
             PreInit = My.Component.PreInit.isApplicationInstalled(Me.Resources)
             ' The first failing check is returned as is, and MyBase.PreInit is not reached.
-            If PreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If PreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Exit Function
             End If
@@ -122,7 +122,7 @@ Class AU2x4112
 
             'Check if a dialogbox is opened
             PreInit = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If PreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If PreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Exit Function
             End If
@@ -282,7 +282,7 @@ Class AU2x4112
             PreTest = My.Component.PreTest.CommonTasks(Me.Resources)
             ' PreTest checks run in order. The first non-Succeed result is returned, and the
             ' base PreTest is skipped.
-            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
@@ -292,26 +292,26 @@ Class AU2x4112
 
             'Get presentation
             PreTest = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(MyClass.Paths(Me.Resources), CType(Me.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
 
             PreTest = My.Component.PreTest.IsPresentationActive(Me.Resources, oPresentation)
-            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
 
 
             PreTest = My.Component.PreTest.TagOk(Me.Resources, oPresentation)
-            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
 
             PreTest = My.Component.PreTest.SlidesOk(Me.Resources, oPresentation, 5)
-            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
@@ -360,7 +360,7 @@ Class AU2x4112
                 result.Score = 0
                 result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The loop stops at the first missing tag, so afterwards curTag holds the result
@@ -384,7 +384,7 @@ Class AU2x4112
                 result.Score = 0
                 result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -400,7 +400,7 @@ Class AU2x4112
                 result.Score = 0
                 result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_G")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -412,7 +412,7 @@ Class AU2x4112
                 result.Score = 0
                 result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -423,7 +423,7 @@ Class AU2x4112
                 result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -433,7 +433,7 @@ Class AU2x4112
                 result.Score = 0
                 result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_F")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -445,7 +445,7 @@ Class AU2x4112
                 ' feedback quotes what was typed.
                 result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_E").Replace("#1", titleTxtFrame.TextRange.Lines(2, 1).TrimText.Text)
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -475,7 +475,7 @@ Class AU2x4112
             titleTxtFrame = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -486,11 +486,11 @@ Class AU2x4112
             ' When CommonTasks reports failed, files in the folders are force-closed and the
             ' method returns early. The user parameters are then never restored on this path.
             TestComplete = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
-                If TestComplete.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.failed Then
+            If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If TestComplete.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Close all files in the Jalralor Folders -  For GDI GDP and QDP
                     Dim readyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+                    If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return readyState
                     End If
@@ -508,7 +508,7 @@ Class AU2x4112
 
             'Close all files (po, ppt, doc)
             TestComplete = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Exit Function
             End If
@@ -517,8 +517,8 @@ Class AU2x4112
             My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
             'Close all files in the Jalralor Folders -  For GDI GDP and QDP
-            TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Paths(Resources), Paths.FullTemplatePath(Resources), Me.Resources)
-            If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeed Then
+            TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Me.Resources)
+            If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Exit Function
             End If

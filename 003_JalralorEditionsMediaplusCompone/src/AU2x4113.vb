@@ -55,7 +55,7 @@ Friend Class AU2x4113
             'Commons
 
             PreInit = My.Component.PreInit.isApplicationInstalled(Resources)
-            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Exit Function
             End If
@@ -65,7 +65,7 @@ Friend Class AU2x4113
             Client.Plugin.Base.Component.FileSystem.EmptyTheFolder(Me.Paths.FullTemplatePath(Resources))
 
             PreInit = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Exit Function
             End If
@@ -211,7 +211,7 @@ Friend Class AU2x4113
         Try
 
             PreTest = My.Component.PreTest.CommonTasks(Resources)
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
@@ -219,25 +219,25 @@ Friend Class AU2x4113
             My.Component.ApplicationManager.Activate()
             ' Finds the presentation by the same destination path that Init copied to.
             PreTest = My.Component.PreTest.GetPresentation(Resources, myPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
 
             PreTest = My.Component.PreTest.IsPresentationActive(Resources, myPresentation)
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
 
             PreTest = My.Component.PreTest.TagOk(Resources, myPresentation)
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
 
             PreTest = My.Component.PreTest.SlidesOk(Resources, myPresentation, 5)
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
@@ -289,7 +289,7 @@ Friend Class AU2x4113
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'find the correct shape, to test its content
@@ -305,7 +305,7 @@ Friend Class AU2x4113
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_E")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Is there some text in the shape?
@@ -313,7 +313,7 @@ Friend Class AU2x4113
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'is there a space or a tabulation at the beginning or at the end of the sentence
@@ -321,7 +321,7 @@ Friend Class AU2x4113
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_F")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Score 100 is reached only after all four checks pass.
@@ -346,7 +346,7 @@ Friend Class AU2x4113
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -357,13 +357,13 @@ Friend Class AU2x4113
         Try
 
             TestComplete = My.Component.TestComplete.CommonTasks(Resources)
-            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' When the common tasks report Undone, the working folders are still closed.
                 ' The Undone state is returned unless the closing itself fails, in which case
                 ' that state is returned instead.
-                If TestComplete.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Undone Then
+                If TestComplete.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim tmpState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
-                    If tmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If tmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return tmpState
                     End If
@@ -379,7 +379,7 @@ Friend Class AU2x4113
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             TestComplete = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Exit Function
             End If
@@ -390,7 +390,7 @@ Friend Class AU2x4113
             ' Closes every file left in the working and template folders. A state other than
             ' Ready stops the phase before QuitAppForHiddenPresentation runs.
             TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
-            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Exit Function
             End If

@@ -5,6 +5,7 @@ Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 
 Imports System.Environment
 Imports System.IO
@@ -12,7 +13,7 @@ Imports Microsoft.Win32
 Imports Microsoft.Win32.Registry
 
 Friend Class AU2x4114
-    Inherits Manager
+    Inherits V1.AssignedUnit.Manager
 
 #Region "Constantes"
 
@@ -113,7 +114,7 @@ Friend Class AU2x4114
             oReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
             ' Each check returns its own non-OK state at once, so the caller learns why the
             ' exercise cannot start and later steps do not run.
-            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.AU_Ok Then
+            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return oReadyState
             End If
@@ -122,7 +123,7 @@ Friend Class AU2x4114
             FileSystem.EmptyTheFolder(Me.Paths.FullTemplatePath(Resources))
 
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.AU_Ok Then
+            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return oReadyState
             End If
@@ -250,7 +251,7 @@ Friend Class AU2x4114
         Try
             Dim oReadyState As ReadyState
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.AU_Ok Then
+            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -261,19 +262,19 @@ Friend Class AU2x4114
             ' File_DestinationName_1, made absolute. Otherwise the opened copy will not be
             ' found.
             oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullTemplatePath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.AU_Ok Then
+            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsPresentationActive(Me.Resources, oPresentation)
-            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.AU_Ok Then
+            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.TagOk(Me.Resources, oPresentation)
-            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.AU_Ok Then
+            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -281,7 +282,7 @@ Friend Class AU2x4114
             ' Every check must return AU_Ok before Test runs, and the first failure is
             ' returned as is.
             oReadyState = My.Component.PreTest.SlidesOk(Me.Resources, oPresentation, 5)
-            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.AU_Ok Then
+            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -343,7 +344,7 @@ Friend Class AU2x4114
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.AU_Ok)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Response B applies only once both wrong words are gone but Var_CorrectWord1 is
@@ -353,7 +354,7 @@ Friend Class AU2x4114
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.AU_Ok)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Grading is all or nothing: the score is either 0 or 100.
@@ -374,7 +375,7 @@ Friend Class AU2x4114
             oCommon = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.AU_Ok)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
 
     End Function
@@ -387,12 +388,12 @@ Friend Class AU2x4114
             Dim oReadyState As ReadyState
 
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.AU_Ok Then
+            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On AU_Nok, files in the working folder are still closed. If that close
                 ' fails, its state is returned instead of the original one.
-                If oReadyState.readyState = AssignedUnit.ReadyState.EnuReadyState.AU_Nok Then
-                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.AU_Ok Then
+                If oReadyState.readyState = AssignedUnit.ReadyState.EnuReadyState.None Then
+                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return oReadyState
                     End If
@@ -408,7 +409,7 @@ Friend Class AU2x4114
             My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.AU_Ok Then
+            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -418,8 +419,8 @@ Friend Class AU2x4114
             ' the working folder is emptied of open files.
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.AU_Ok Then
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return oReadyState
             End If

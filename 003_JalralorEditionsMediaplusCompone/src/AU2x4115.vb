@@ -92,7 +92,7 @@ Friend Class AU2x4115
             ' Any state other than NoError is returned at once, so the later steps and base
             ' PreInit do not run.
             oReaRetour = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If oReaRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReaRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReaRetour
             End If
@@ -101,7 +101,7 @@ Friend Class AU2x4115
             FileSystem.EmptyTheFolder(Me.Paths.FullTemplatePath(Me.Resources))
 
             oReaRetour = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If oReaRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReaRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReaRetour
             End If
@@ -265,7 +265,7 @@ Friend Class AU2x4115
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
             oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
 
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -275,25 +275,25 @@ Friend Class AU2x4115
             ' The presentation is looked up by the full path of the working copy. Test later
             ' reads ActivePresentation instead of this reference.
             oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsPresentationActive(Me.Resources, oPresentation)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.TagOk(Me.Resources, oPresentation)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.SlidesOk(Me.Resources, oPresentation, 5)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -343,7 +343,7 @@ Friend Class AU2x4115
                 result.Message = Me.Resources.GetStringValue("Html_Response_E")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState( _
-                Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NoError)
+                Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The count must equal the one recorded in InitComplete. Adding or removing a
@@ -353,7 +353,7 @@ Friend Class AU2x4115
                 result.Message = Me.Resources.GetStringValue("Html_Response_G")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState( _
-                Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NoError)
+                Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' More than one word in paragraph 4 ends with response E before any text
@@ -363,7 +363,7 @@ Friend Class AU2x4115
                 result.Message = Me.Resources.GetStringValue("Html_Response_E")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState( _
-                Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NoError)
+                Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Spaces are removed before comparing. A paragraph's text here includes its
@@ -374,7 +374,7 @@ Friend Class AU2x4115
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState( _
-                Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NoError)
+                Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' This comparison ignores case but not spaces. "Synonym" & vbCr matches "synonym"
@@ -384,7 +384,7 @@ Friend Class AU2x4115
                 result.Message = Me.Resources.GetStringValue("Html_Response_F")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState( _
-                Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NoError)
+                Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' A score of 100 is reached only when every check above has passed. Each failed
@@ -410,7 +410,7 @@ Friend Class AU2x4115
             oPresentation = Nothing
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NoError)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -427,13 +427,13 @@ Friend Class AU2x4115
 
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On OpeningError, all files in the working folders are closed. If that close
                 ' succeeds, its NoError replaces OpeningError and is returned below, and the
                 ' restore steps that follow are skipped.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.OpeningError Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+                    If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyState
                     End If
@@ -449,7 +449,7 @@ Friend Class AU2x4115
             My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -458,7 +458,7 @@ Friend Class AU2x4115
 
             ' ferme application si aucune présentation n'est ouverte de façon visible
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.NoError Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

@@ -136,7 +136,7 @@ Friend Class AU2x4116
             Next
 
             TraceHelp.FinTrace(Me.GetType.ToString, "ShapesOk", "Ok")
-            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyToNext)
+            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
         Catch objException As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "ShapesOk")
@@ -260,7 +260,7 @@ Friend Class AU2x4116
 
             ' Teste si l'application office est installée
             Dim objReadyState As AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(MyClass.Resources)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToNext Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return objReadyState
             End If
@@ -270,7 +270,7 @@ Friend Class AU2x4116
 
             ' On vérifie que le dialogue du test n'est pas affiché avant de continuer
             objReadyState = My.Component.PreInit.IsDialogBoxClosed(MyClass.Resources)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToNext Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return objReadyState
             End If
@@ -433,7 +433,7 @@ Friend Class AU2x4116
 
             ' Vérifie si Powerpoint et le document sont toujours ouverts
             Dim objReadyState As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(MyClass.Resources)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToNext Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
@@ -443,35 +443,35 @@ Friend Class AU2x4116
 
             ' Récupére la présentation
             objReadyState = My.Component.PreTest.GetPresentation(Resources, oPres, Path.GetFullPath(Path.Combine(MyClass.Paths(MyClass.Resources), MyClass.Resources.GetStringValue("File_DestinationName_1"))))
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToNext Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
 
             ' Vérifie si la présentation de nom est toujours active
             objReadyState = My.Component.PreTest.IsPresentationActive(Resources, oPres)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToNext Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
 
             ' Controle que le tag est toujours correct
             objReadyState = My.Component.PreTest.TagOk(Resources, oPres)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToNext Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
 
             ' Vérifie que le nombre de slide est toujours de 5
             objReadyState = My.Component.PreTest.SlidesOk(Resources, oPres, 5)
-            If Not objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyToNext Then
+            If Not objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
 
             ' Vérifie que le nombre de shape est toujours de 2
             objReadyState = ShapesOk(oPres)
-            If Not objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyToNext Then
+            If Not objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objReadyState
             End If
@@ -525,7 +525,7 @@ Friend Class AU2x4116
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_G")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyToNext)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Compte les occurrences du texte à remplacer et du texte de remplacement.
@@ -545,13 +545,13 @@ Friend Class AU2x4116
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyToNext)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             If lngReplace = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyToNext)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Var_ReplacementCount is read as text and converted with CInt. A non-numeric resource
             ' raises an error that ends as AU2x4116_Test_Error. "#1" in the message is replaced by
@@ -561,7 +561,7 @@ Friend Class AU2x4116
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C").Replace("#1", lngReplace.ToString)
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyToNext)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -584,7 +584,7 @@ Friend Class AU2x4116
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyToNext)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -604,14 +604,14 @@ Friend Class AU2x4116
             ' Vérifie si PowerPoint et le fichier sont au premier plan
             Dim objReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToNext Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only ReadyToQuit closes the files in the working folders before returning. Any
                 ' other state that is not ReadyToNext returns without cleanup.
-                If objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyToQuit Then
+                If objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Purge de la class avant quitter l'application
                     ' Ferme tous les fichiers dans les répertoires de travail.
                     Dim objCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If objCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToNext Then
+                    If objCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return objCloseReadyState
                     End If
@@ -628,7 +628,7 @@ Friend Class AU2x4116
 
             ' Ferme tous les autres fichiers ouverts.
             objReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToNext Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objReadyState
             End If
@@ -638,7 +638,7 @@ Friend Class AU2x4116
 
             ' Ferme tous les fichiers dans les répertoires de travail.
             objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToNext Then
+            If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objReadyState
             End If

@@ -487,7 +487,7 @@ Partial Friend Class AU2x4117
             If oResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' Vérifie que l'exercice est fermé 
-                If oResult.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.HasChanged Then
+                If oResult.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(resources), Paths.FullTemplatePath(resources), resources)
                     If oResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, "TestComplete")

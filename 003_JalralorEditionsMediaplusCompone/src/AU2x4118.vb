@@ -1,3 +1,4 @@
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
@@ -116,11 +117,11 @@ Friend Class AU2x4118
             'Copie des fichiers sur le poste de l utilsiateur
             pioFoldersInfos = New FolderInfos
             pioFoldersInfos.SourceFolder = Paths.SourceFilePath
-            pioFoldersInfos.DestinationFolder = Paths.DestinationFileDirectory(Resources)
+            pioFoldersInfos.DestinationFolder = Paths(Resources)
 
             ' File_DestinationName_1 also builds the path opened below and the path PreTest looks
             ' up, so all three must name the same file.
-            pioFilesInfos = New FileInfos(Resources.StringValue("File_SourceName_1"), Resources.StringValue("File_DestinationName_1"))
+            pioFilesInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             pioFoldersInfos.FileInfosList.Add(pioFilesInfos)
 
             FileSystem.FileCopy(pioFoldersInfos)
@@ -132,7 +133,7 @@ Friend Class AU2x4118
             ' The arguments open the file as not read-only and not untitled, and with a window.
             ' The window is needed because ActiveWindow is used just below.
             pioPptPresentation = My.Component.ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(pioFoldersInfos.DestinationFolder, _
-                Resources.StringValue("File_DestinationName_1"))), False, False, True)
+                Resources.GetStringValue("File_DestinationName_1"))), False, False, True)
 
 
             'Maximisation de la fênêtre PowerPoint
@@ -230,8 +231,8 @@ Friend Class AU2x4118
             My.Component.ApplicationManager.Activate()
 
             ' The path is built the same way as in Init, so it names the same working copy.
-            pioReadyState = My.Component.PreTest.GetPresentation(Resources, pioPptPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.DestinationFileDirectory(Resources), _
-            Resources.StringValue("File_DestinationName_1"))))
+            pioReadyState = My.Component.PreTest.GetPresentation(Resources, pioPptPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), _
+            Resources.GetStringValue("File_DestinationName_1"))))
             If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return pioReadyState
@@ -343,8 +344,8 @@ Friend Class AU2x4118
                 ' A Warning from CommonTasks is returned as is, with no cleanup. Any other non-Ok
                 ' state first closes the files in both folders. If that close fails, its state is
                 ' returned in place of the original one.
-                If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Warning Then
-                    pioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFileDirectory(Resources), Paths.FullTemplatePath(Resources), Resources)
+                If pioReadyState.ReadyState <> ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction Then
+                    pioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return pioReadyState
@@ -375,7 +376,7 @@ Friend Class AU2x4118
 
             ' This runs after both restores, so the folders are emptied only once the settings are
             ' back.
-            pioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFileDirectory(Resources), Paths.FullTemplatePath(Resources), Resources)
+            pioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return pioReadyState

@@ -112,7 +112,7 @@ Friend Class AU2x4119
             'Copier les fichiers de la présentation dans le dossier appropié
             oFolderInfos = New FolderInfos
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.DestinationFilePath(Resources)
+            oFolderInfos.DestinationFolder = Paths(Resources)
 
             'Création d´infos des fichiers source + destination + ajout à la collection        
             oFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
@@ -219,7 +219,7 @@ Friend Class AU2x4119
 
             ' oEditor is assigned only through this call, and TagOk, IsPresentationActive and
             ' SlidesOk all read it, so this check must run before them.
-            oReadyState = My.Component.PreTest.GetPresentation(Resources, oEditor, IO.Path.GetFullPath(IO.Path.Combine(Paths.DestinationFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Resources, oEditor, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
@@ -357,9 +357,9 @@ Friend Class AU2x4119
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On KoNeedReinit the unit's folders are closed before the original state is
                 ' returned. If closing fails, the closing state is returned instead.
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.KoNeedReinit Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
-                    oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oCloseReadyState
                     End If
@@ -382,7 +382,7 @@ Friend Class AU2x4119
             ' successfully. An early return above leaves them as the unit set them.
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationFilePath(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oReadyState
             End If

@@ -10,7 +10,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit
 ''' saved in one phase is read in a later one.
 ''' </summary>
 Friend Class AU2x4120
-    Inherits Manager
+    Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
 
 #Region " Membres "
 
@@ -116,7 +116,7 @@ Friend Class AU2x4120
 
             oFolder = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
             oFolder.SourceFolder = Paths.SourceFilePath
-            oFolder.DestinationFolder = Paths.DestinationFolder(Resources)
+            oFolder.DestinationFolder = Paths(Resources)
 
             'Sauvegarde des paramètres de la présentation
             My.Component.Init.SaveParamPresentation(pioUserParameters)
@@ -300,8 +300,8 @@ Friend Class AU2x4120
             ' returns at once, with nothing restored or closed.
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If Not (oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
-                If (oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Incomplete) Then
-                    Dim oCloseState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFolder(Resources), Paths.FullTemplatePath(Resources), Resources)
+                If (oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None) Then
+                    Dim oCloseState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If Not (oCloseState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return oCloseState
@@ -329,7 +329,7 @@ Friend Class AU2x4120
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'Ferme les documents des répertoires jalralor
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFolder(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             If Not (oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState

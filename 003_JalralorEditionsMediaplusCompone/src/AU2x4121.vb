@@ -305,7 +305,7 @@ Friend Class AU2x4121
                 ' On cancel, the files in the exercise folders are still closed. If closing
                 ' fails, its state is returned instead of IsCancel. Other non-Ok states return
                 ' without closing anything.
-                If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.IsCancel Then
+                If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If oCloseReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -398,10 +398,10 @@ Friend Class AU2x4121
                 End With
                 If Not bIsOpen Then
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "IsPresentationActive", "ShowDialogAndStartAgain")
-                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsShowDialogAndStartAgain, oMessageBox)
+                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndStartAgain, oMessageBox)
                 Else
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "IsPresentationActive", "ShowDialogAndWaitForManualAction")
-                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsShowDialogAndWaitForManualAction, oMessageBox)
+                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, oMessageBox)
                 End If
 
             End If

@@ -92,7 +92,7 @@ Friend Class AU2x4201
             ' state the template folder is left as it is.
             rs = My.Component.PreInit.isApplicationInstalled(Me.Resources)
 
-            If rs.ReadyState <> ReadyState.EnuReadyState.PRERS_OK Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return rs
             End If
@@ -104,7 +104,7 @@ Friend Class AU2x4201
             ' saved values are not read while a dialog box is still open.
             rs = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
 
-            If rs.ReadyState <> ReadyState.EnuReadyState.PRERS_OK Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return rs
             End If
@@ -155,7 +155,7 @@ Friend Class AU2x4201
             iFolderInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
 
             iFolderInfos.SourceFolder = Paths.SourceFilePath
-            iFolderInfos.DestinationFolder = Paths.TemporaryPath(Me.Resources)
+            iFolderInfos.DestinationFolder = Paths(Me.Resources)
 
             ' File_DestinationName_1 names the working copy. PreTest rebuilds the same path
             ' from the same key, so both must keep pointing to the temporary folder.
@@ -274,7 +274,7 @@ Friend Class AU2x4201
             ' returning that state unchanged.
             rs = My.Component.PreTest.CommonTasks(Resources)
 
-            If rs.ReadyState <> ReadyState.EnuReadyState.PRERS_OK Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return rs
             End If
@@ -284,23 +284,23 @@ Friend Class AU2x4201
 
             ' GetPresentation must supply iPres. Every later check reads it, so this call has
             ' to come first.
-            rs = My.Component.PreTest.GetPresentation(Resources, iPres, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.TemporaryPath(Resources), CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            rs = My.Component.PreTest.GetPresentation(Resources, iPres, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
 
-            If rs.ReadyState <> ReadyState.EnuReadyState.PRERS_OK Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return rs
             End If
 
             rs = My.Component.PreTest.IsPresentationActive(Resources, iPres)
 
-            If rs.ReadyState <> ReadyState.EnuReadyState.PRERS_OK Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return rs
             End If
 
             rs = My.Component.PreTest.TagOk(Resources, iPres)
 
-            If rs.ReadyState <> ReadyState.EnuReadyState.PRERS_OK Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return rs
             End If
@@ -309,7 +309,7 @@ Friend Class AU2x4201
             ' slide 3, which only exists if there are at least three slides.
             rs = My.Component.PreTest.SlidesOk(Resources, iPres, 5)
 
-            If rs.ReadyState <> ReadyState.EnuReadyState.PRERS_OK Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return rs
             End If
@@ -318,7 +318,7 @@ Friend Class AU2x4201
             ' slides does not count here.
             rs = My.Component.PreTest.isUrbainTheme(Resources, iPres.SlideMaster.Theme)
 
-            If rs.ReadyState <> ReadyState.EnuReadyState.PRERS_OK Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return rs
             End If
@@ -387,7 +387,7 @@ Friend Class AU2x4201
                 result.Score = 0
                 result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_K")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_K")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TSTRS_OK)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' ShapeIndex is passed as Object so the Shapes collection treats it as an index.
@@ -401,7 +401,7 @@ Friend Class AU2x4201
                 result.Score = 0
                 result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_L")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_L")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TSTRS_OK)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -413,7 +413,7 @@ Friend Class AU2x4201
                 result.Score = 0
                 result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TSTRS_OK)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The first character's underline value is the reference that the following
@@ -426,7 +426,7 @@ Friend Class AU2x4201
                     result.Score = 0
                     result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
                     TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TSTRS_OK)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             Next i1
 
@@ -436,7 +436,7 @@ Friend Class AU2x4201
                 result.Score = 0
                 result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_D")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TSTRS_OK)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'verify only the one word is underline in title and in body
@@ -444,7 +444,7 @@ Friend Class AU2x4201
                 result.Score = 0
                 result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_M")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_M")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TSTRS_OK)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'verify the underlined word has no other formatting
@@ -452,7 +452,7 @@ Friend Class AU2x4201
                 result.Score = 0
                 result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_H")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_H")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TSTRS_OK)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Verified if the color of word underLine has been modifiied whitout the other word in the title
@@ -460,7 +460,7 @@ Friend Class AU2x4201
                 result.Score = 0
                 result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_J")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_J")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TSTRS_OK)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The first character's colour is the reference. Every other character of the word
@@ -472,7 +472,7 @@ Friend Class AU2x4201
                     result.Score = 0
                     result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_F")
                     TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_F")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TSTRS_OK)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             Next i2
 
@@ -482,7 +482,7 @@ Friend Class AU2x4201
                 result.Score = 0
                 result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TSTRS_OK)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The score is only ever 0 or 100. There is no partial credit.
@@ -511,7 +511,7 @@ Friend Class AU2x4201
 
         ' The success path returns TSTRS_OK directly and does not call MyBase.Test.
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.TSTRS_OK)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -538,12 +538,12 @@ Friend Class AU2x4201
             ' warning. Any other non-OK state is returned without cleanup.
             rs = My.Component.TestComplete.CommonTasks(Resources)
 
-            If rs.ReadyState <> ReadyState.EnuReadyState.PRERS_OK Then
-                If rs.ReadyState = ReadyState.EnuReadyState.PRERS_WARNING Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                If rs.ReadyState = ReadyState.EnuReadyState.None Then
 
-                    Dim rsClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.TemporaryPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim rsClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
-                    If rsClose.ReadyState <> ReadyState.EnuReadyState.PRERS_OK Then
+                    If rsClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return rsClose
                     End If
@@ -562,7 +562,7 @@ Friend Class AU2x4201
             ' -- Close every other non-saved presentation
             rs = My.Component.TestComplete.CloseOtherFiles(Resources)
 
-            If rs.ReadyState <> ReadyState.EnuReadyState.PRERS_OK Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return rs
             End If
@@ -571,9 +571,9 @@ Friend Class AU2x4201
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' -- Close every other non-saved presentation inside the Jalralor folder
-            rs = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.TemporaryPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            rs = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
-            If rs.ReadyState <> ReadyState.EnuReadyState.PRERS_OK Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return rs
             End If

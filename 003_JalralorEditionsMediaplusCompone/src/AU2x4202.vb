@@ -11,7 +11,7 @@ Imports MsoCore = Microsoft.Office.Core
 Imports PPT = Microsoft.Office.Interop.PowerPoint
 
 Friend Class AU2x4202
-    Inherits Manager
+    Inherits V1.AssignedUnit.Manager
 
 #Region " Declaration "
 
@@ -281,7 +281,7 @@ Friend Class AU2x4202
             '---------------------------------------------------------------
             'Récupérer la présentation avec laquelle on travaille
             '---------------------------------------------------------------
-            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.DestinationFolder(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
 
 
@@ -553,8 +553,8 @@ Friend Class AU2x4202
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-                If oReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ko Then
-                    Dim retour As Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationFolder(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
+                If oReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+                    Dim retour As Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
                     If retour.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return retour
@@ -584,7 +584,7 @@ Friend Class AU2x4202
             ' restore power point application user parameters
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationFolder(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
             If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState

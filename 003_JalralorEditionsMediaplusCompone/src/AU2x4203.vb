@@ -318,15 +318,15 @@ Friend Class AU2x4203
             If My.Component.ApplicationManager.Application.Presentations.Count > 0 Then
 
                 '# Prepare Presentation
-                My.Component.InitComplete.CommonTasks(ActivePresentation:=My.Component.ApplicationManager.Application.ActivePresentation)
+                My.Component.InitComplete.CommonTasks(oPresentation:=My.Component.ApplicationManager.Application.ActivePresentation)
                 '# Prepare View
-                My.Component.InitComplete.ActiveSlide(ViewType:=Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, _
-                                                    SlideIndex:=3, _
-                                                    IsVisibleOnly:=True)
+                My.Component.InitComplete.ActiveSlide(iView:=Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, _
+                                                    iNumActiveSlide:=3, _
+                                                    bZoom:=True)
                 '# Prepare Shapes
-                My.Component.InitComplete.TagShapes(Presentation:=My.Component.ApplicationManager.Application.ActivePresentation, _
-                                                    SlideIndex:=3, _
-                                                    isHidden:=False)
+                My.Component.InitComplete.TagShapes(oPresentation:=My.Component.ApplicationManager.Application.ActivePresentation, _
+                                                    iNumSlide:=3, _
+                                                    bGroup:=False)
 
                 ' On sauvegarde la présentation
                 My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
@@ -672,7 +672,7 @@ Friend Class AU2x4203
                 ' Only a Failure state triggers the folder cleanup; any other non-Ok state is
                 ' returned with the files left as they are. If the cleanup fails, its state is
                 ' returned instead of the original one.
-                If (oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Failure) Then
+                If (oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None) Then
                     '
                     Dim oCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = _
                                             My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), _

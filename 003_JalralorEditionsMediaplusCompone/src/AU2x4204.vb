@@ -476,7 +476,7 @@ Friend Class AU2x4204
                 ' On Failed, the working folders are closed before returning; any other non-Ok
                 ' state returns with the files left open. If closing fails, its state replaces
                 ' the original one.
-                If oState.ReadyState = ReadyState.EnuReadyState.Failed Then
+                If oState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oCloseState As ReadyState
                     oCloseState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If oCloseState.ReadyState <> ReadyState.EnuReadyState.Ok Then

@@ -92,7 +92,7 @@ Friend Class AU2x4205
             ' The installation check runs before the template folder is emptied. If the
             ' application is missing, PreInit returns without touching the file system.
             oReadyState = pptComponentPreInit.isApplicationInstalled(Resources)
-            If oReadyState.ReadyState <> Application.ReadyState.Ok Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -100,7 +100,7 @@ Friend Class AU2x4205
             FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Resources))
 
             oReadyState = pptComponentPreInit.IsDialogBoxClosed(Resources)
-            If oReadyState.ReadyState <> Application.ReadyState.Ok Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -277,7 +277,7 @@ Friend Class AU2x4205
             ' Each check returns its state on the first failure. Only when all of them pass
             ' does the base PreTest run.
             oReadyState = pptComponentPreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> Application.ReadyState.Ok Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -286,25 +286,25 @@ Friend Class AU2x4205
 
             ' The presentation is looked up by the same full path that Init opened.
             oReadyState = pptComponentPreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> Application.ReadyState.Ok Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = pptComponentPreTest.IsPresentationActive(Resources, oPresentation)
-            If oReadyState.ReadyState <> Application.ReadyState.Ok Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = pptComponentPreTest.TagOk(Resources, oPresentation)
-            If oReadyState.ReadyState <> Application.ReadyState.Ok Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = pptComponentPreTest.SlidesOk(Resources, oPresentation, 5)
-            If oReadyState.ReadyState <> Application.ReadyState.Ok Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -365,7 +365,7 @@ Friend Class AU2x4205
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.Ok)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Appel de la fonction "CheckLayout"
@@ -373,7 +373,7 @@ Friend Class AU2x4205
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_G")
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.Ok)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' On teste si le premier niveau est aligné à gauche
@@ -384,7 +384,7 @@ Friend Class AU2x4205
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_H")
                     tool.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_H")
-                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.Ok)
+                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             Next
 
@@ -397,7 +397,7 @@ Friend Class AU2x4205
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.Ok)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Si le 8eme paragraphe de l'objet de contenu n'est pas aligné à droite
@@ -405,7 +405,7 @@ Friend Class AU2x4205
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.Ok)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Si le 9eme paragraphe de l'objet de contenu n'est pas aligné à droite
@@ -413,7 +413,7 @@ Friend Class AU2x4205
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.Ok)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Tant que les 7 premiers paragraphes de l'objet de contenu sont alignés à gauche
@@ -431,7 +431,7 @@ Friend Class AU2x4205
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_E")
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.Ok)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Full marks are given only when every check above has passed, in the order shape
@@ -460,7 +460,7 @@ Friend Class AU2x4205
         End Try
 
         tool.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.Ok)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 #End Region
@@ -481,11 +481,11 @@ Friend Class AU2x4205
             ' Only an Error state triggers closing every file in the folders. If that closing
             ' itself fails, its state is returned in place of the original one. Other non-Ok
             ' states are returned without cleanup.
-            If oReadyState.ReadyState <> Application.ReadyState.Ok Then
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.Error Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As AssignedUnit.ReadyState
                     oCloseReadyState = PptComponentTestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If oCloseReadyState.ReadyState <> Application.ReadyState.Ok Then
+                    If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         tool.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseReadyState
                     End If
@@ -501,7 +501,7 @@ Friend Class AU2x4205
             PptComponentTestComplete.CloseWorkingFile(Resources, 1)
 
             oReadyState = PptComponentTestComplete.CloseOtherFiles(Resources)
-            If oReadyState.ReadyState <> Application.ReadyState.Ok Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -511,7 +511,7 @@ Friend Class AU2x4205
             PptComponentTestComplete.RestoreParamApplication(pioUserParameters)
 
             oReadyState = PptComponentTestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If oReadyState.ReadyState <> Application.ReadyState.Ok Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

@@ -672,7 +672,7 @@ Friend Class AU2x4206
             'End if application IsNotInstalled
             If Type.GetTypeFromProgID("PowerPoint.Application.12") Is Nothing Then
                 Trace.TraceInformation("Application IsNotInstalled")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Warning)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndImmediateExit)
             End If
 
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
@@ -681,7 +681,7 @@ Friend Class AU2x4206
                 ' Only a Critical state closes the files in the working and template folders
                 ' before returning. If closing fails, its state is returned instead of the
                 ' original. Other non-Ok states return with files left as they are.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Critical Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

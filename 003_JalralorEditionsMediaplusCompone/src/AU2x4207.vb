@@ -76,7 +76,7 @@ Friend Class AU2x4207
             Dim ReadyState As AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Checked before the template folder is emptied, so nothing is deleted when the
             ' application is missing.
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.IsReady Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return (ReadyState)
             End If
@@ -85,7 +85,7 @@ Friend Class AU2x4207
 
             ' Verifier si il n'y a pas de boite de dialogue ouverte
             ReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.IsReady Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return (ReadyState)
             End If
@@ -254,7 +254,7 @@ Friend Class AU2x4207
         Try
             ' Taches communes avant le test
             Dim ReadyState As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.IsReady Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (ReadyState)
             End If
@@ -264,14 +264,14 @@ Friend Class AU2x4207
 
             ' Ouvrir la presentation à verifier
             ReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.IsReady Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (ReadyState)
             End If
 
             ' Tester si la presentation est active
             ReadyState = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.IsReady Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (ReadyState)
             End If
@@ -279,14 +279,14 @@ Friend Class AU2x4207
             ' Tester la presence du tag
             ReadyState = My.Component.PreTest.TagOk(Resources, oPresentation)
             ' Checked before the slide count, so a missing tag is reported first.
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.IsReady Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (ReadyState)
             End If
 
             ' Tester si on a bien 5 slides
             ReadyState = My.Component.PreTest.SlidesOk(Resources, oPresentation, 5)
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.IsReady Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return (ReadyState)
             End If
@@ -345,7 +345,7 @@ Friend Class AU2x4207
                 result.score = 0
                 result.message = Resources.GetStringValue("Html_Response_H")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_H")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok))
             End If
 
             ' Verifier les espaces avant et apres chaque paragraphe du premier sous-titre
@@ -363,7 +363,7 @@ Friend Class AU2x4207
                     result.score = 0
                     result.message = Resources.GetStringValue("Html_Response_M")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_M")
-                    Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady))
+                    Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok))
                 End If
             Next
 
@@ -375,7 +375,7 @@ Friend Class AU2x4207
                 result.score = 0
                 result.message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok))
             End If
 
             ' ShapeIndex is used only after LessShape was found false above.
@@ -386,7 +386,7 @@ Friend Class AU2x4207
                 result.score = 0
                 result.message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok))
             End If
 
             ' Vérifier si le texte du sous-titre rentre sur deux lignes
@@ -399,7 +399,7 @@ Friend Class AU2x4207
                 result.score = 0
                 result.message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok))
             End If
 
             l = TextFrame.TextRange.Paragraphs(9).Lines.Count
@@ -409,7 +409,7 @@ Friend Class AU2x4207
                 result.score = 0
                 result.message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok))
             End If
 
             ' Vérifier si le sous-titre est bien indenté
@@ -417,7 +417,7 @@ Friend Class AU2x4207
                 result.score = 0
                 result.message = Resources.GetStringValue("Html_Response_L")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_L")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok))
             End If
 
             ' Vérifier l'interligne et l'espace avant initiaux (paragraphe 9)
@@ -425,7 +425,7 @@ Friend Class AU2x4207
                 result.score = 0
                 result.message = Resources.GetStringValue("Html_Response_I")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_I")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok))
             End If
 
             ' Vérifier si l'espace avant le sous-titre a été supprimé
@@ -433,7 +433,7 @@ Friend Class AU2x4207
                 result.score = 0
                 result.message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok))
             End If
 
             ' Vérifier si l'espace après le sous-titre a été supprimé
@@ -441,7 +441,7 @@ Friend Class AU2x4207
                 result.score = 0
                 result.message = Resources.GetStringValue("Html_Response_F")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok))
             End If
 
             ' Vérifier si les deux espaces ont été supprimés
@@ -449,7 +449,7 @@ Friend Class AU2x4207
                 result.score = 0
                 result.message = Resources.GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok))
             End If
 
             ' Vérifier si l'espace avant le sous-titre a été agrandi
@@ -457,7 +457,7 @@ Friend Class AU2x4207
                 result.score = 0
                 result.message = Resources.GetStringValue("Html_Response_G")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok))
             End If
 
             ' Vérifier si l'espace avant de tous les paragraphes n'a pas été agrandi par erreur
@@ -465,7 +465,7 @@ Friend Class AU2x4207
                 result.score = 0
                 result.message = Resources.GetStringValue("Html_Response_J")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_J")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok))
             End If
 
             l = TextFrame.TextRange.Paragraphs(-1).Count
@@ -491,7 +491,7 @@ Friend Class AU2x4207
                 result.score = 0
                 result.message = Resources.GetStringValue("Html_Response_K")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_K")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok))
             End If
 
             ' Full score only when every check passed. Every other path returns 0, with no
@@ -519,7 +519,7 @@ Friend Class AU2x4207
             TextFrame = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady))
+        Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok))
 
     End Function
 
@@ -538,16 +538,16 @@ Friend Class AU2x4207
             Dim ReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
             ' Si les taches communes se sont mal passees
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.IsReady Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 ' Dans le cas où il existe des fichiers dans les dossiers jalralor et que la présentation est cachée
                 ' on ne fait rien, sinon c'est une erreur qui bloque l'application
-                If ReadyState.ReadyState = ReadyState.enuReadyState.PresentationHidden Then
+                If ReadyState.ReadyState = ReadyState.enuReadyState.None Then
                     'Fermer tous les fichiers du dossier jalralor et du dossier Template
                     ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' Once files are closed in the hidden-presentation case, the IsReady state
                     ' is what gets returned below. The restore and close steps that follow are
                     ' then skipped.
-                    If ReadyState.ReadyState <> ReadyState.enuReadyState.IsReady Then
+                    If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return (ReadyState)
                     End If
@@ -568,7 +568,7 @@ Friend Class AU2x4207
             ' Fermer tous les autres fichiers
             '---------------------------------
             ReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.IsReady Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return (ReadyState)
             End If
@@ -579,7 +579,7 @@ Friend Class AU2x4207
 
             'Fermer tous les fichiers du dossier jalralor et du dossier Template
             ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If ReadyState.ReadyState <> ReadyState.enuReadyState.IsReady Then
+            If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return (ReadyState)
             End If

@@ -155,7 +155,7 @@ End Enum
             'Définition des des FolderInfos
             loFolderInfos = New FolderInfos
             loFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            loFolderInfos.DestinationFolder = Me.Paths.WorkingFilePath(Resources)
+            loFolderInfos.DestinationFolder = Me.Paths(Resources)
 
             loFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             loFolderInfos.FileInfosList.Add(loFileInfos)
@@ -281,7 +281,7 @@ End Enum
             ' result is handed back and the test is not run.
             ApplicationManager.Activate()
 
-            loResult = My.Component.PreTest.GetPresentation( Resources, loPresentation, Path.GetFullPath(Path.Combine(Me.Paths.WorkingFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            loResult = My.Component.PreTest.GetPresentation( Resources, loPresentation, Path.GetFullPath(Path.Combine(Me.Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
             If loResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     FinTrace(Me.GetType().ToString(), "PreTest")
@@ -400,8 +400,8 @@ End Enum
                 ' On a Warning the files in the working and template folders are closed by
                 ' force. The Warning itself is returned only if that close succeeds. Otherwise
                 ' the close result replaces it.
-                If loResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Warning Then
-                    Dim lresultatfermetureforcee As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                If loResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
+                    Dim lresultatfermetureforcee As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
                     If lresultatfermetureforcee.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType().ToString(), "TestComplete")
@@ -431,7 +431,7 @@ End Enum
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' Vérifier que tous les documents sont fermés
-            loResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            loResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
             If loResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "TestComplete")

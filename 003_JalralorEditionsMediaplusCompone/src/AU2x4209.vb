@@ -205,7 +205,7 @@ Friend Class AU2x4209
             ' Returns before any folder or process is touched when the application is not
             ' installed.
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources) 'Verifie que l'application est installée
-            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -215,7 +215,7 @@ Friend Class AU2x4209
 
             'Verifie que la boite de dialogue est fermee
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -261,7 +261,7 @@ Friend Class AU2x4209
             'Copie du fichier source dans le répertoire working
             oFolderInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos()
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.Working(Resources)
+            oFolderInfos.DestinationFolder = Paths(Resources)
 
             ' Open below and PreTest both rebuild the working-copy path from
             ' File_DestinationName_1, so all three must stay on the same key.
@@ -386,7 +386,7 @@ Friend Class AU2x4209
             ' Each check below returns its state at the first non-Ready result. Later checks
             ' assume the earlier ones passed.
             oReadyState = My.Component.PreTest.CommonTasks(Resources)      'Verifie que l'application est installée et lance si besoin
-            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -394,27 +394,27 @@ Friend Class AU2x4209
 
             ' Fills oPresentation ByRef from the working-copy path, built with the same
             ' resource key as in Init.
-            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths.Working(Resources), CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ready Then
+            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'S'il n'y a pas de document en cours affichage du message
             oReadyState = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
-            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.TagOk(Resources, oPresentation)
-            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.SlidesOk(Resources, oPresentation, 5)
-            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -482,7 +482,7 @@ Friend Class AU2x4209
                 result.Score = 0
                 result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             'verifie que les niveaux d'indentation ont été modifiés
@@ -490,7 +490,7 @@ Friend Class AU2x4209
                 result.Score = 0
                 result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             'verifie que les puces sont affichées au niveau 2
@@ -499,7 +499,7 @@ Friend Class AU2x4209
                 result.Score = 0
                 result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             'verifie qu'il y a bien 9 puces dans la diapositive 3
@@ -509,7 +509,7 @@ Friend Class AU2x4209
                 result.Score = 0
                 result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             'verifie que les puces 6,7,8 sont au niveau 2
@@ -517,7 +517,7 @@ Friend Class AU2x4209
                 result.Score = 0
                 result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_F")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
             ' Paragraphs 5 to 7 of shape 2 are the graded ones. All three must be at level 2
             ' and must differ from the InitComplete baseline before their ranges are checked.
@@ -528,7 +528,7 @@ Friend Class AU2x4209
                 result.Score = 0
                 result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             If Math.Round(oTextFrame2.TextRange.Paragraphs(5).ParagraphFormat.LeftIndent, 3) < fLeftMsg Or Math.Round(oTextFrame2.TextRange.Paragraphs(5).ParagraphFormat.LeftIndent, 3) > fLeftMsg2 Or Math.Round(oTextFrame2.TextRange.Paragraphs(6).ParagraphFormat.LeftIndent, 3) < fLeftMsg Or Math.Round(oTextFrame2.TextRange.Paragraphs(6).ParagraphFormat.LeftIndent, 3) > fLeftMsg2 Or _
@@ -539,7 +539,7 @@ Friend Class AU2x4209
                 result.Score = 0
                 result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             If Math.Round(oTextFrame2.TextRange.Paragraphs(5).ParagraphFormat.FirstLineIndent, 5) < fFirstLineMsg2 Or Math.Round(oTextFrame2.TextRange.Paragraphs(5).ParagraphFormat.FirstLineIndent, 5) > fFirstLineMsg Or Math.Round(oTextFrame2.TextRange.Paragraphs(6).ParagraphFormat.FirstLineIndent, 5) < fFirstLineMsg2 Or Math.Round(oTextFrame2.TextRange.Paragraphs(6).ParagraphFormat.FirstLineIndent, 5) > fFirstLineMsg Or _
@@ -550,7 +550,7 @@ Friend Class AU2x4209
                 result.Score = 0
                 result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_G")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             'verifie que le retrait autre que des points 6,7,8 n'a pas été modifié
@@ -570,7 +570,7 @@ Friend Class AU2x4209
                 result.Score = 0
                 result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_H")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_H")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             ' Reached only when every rule above passed, so the score is either 0 or 100,
@@ -597,7 +597,7 @@ Friend Class AU2x4209
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok)
 
     End Function
 
@@ -607,14 +607,14 @@ Friend Class AU2x4209
         Try
             Dim oReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 ' On Halt, the working and template folders are still closed and emptied
                 ' before returning. Any other non-Ready state returns with no cleanup.
-                If oReadyState.ReadyState = ReadyState.enuReadyState.Halt Then
+                If oReadyState.ReadyState = ReadyState.enuReadyState.None Then
                     'Ferme et supprime les fichiers dans Working et TemplateFolder
                     Dim oReadyStateClose As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-                    oReadyStateClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Working(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If oReadyStateClose.ReadyState <> ReadyState.enuReadyState.Ready Then
+                    oReadyStateClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If oReadyStateClose.ReadyState <> ReadyState.enuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyStateClose
                     End If
@@ -629,7 +629,7 @@ Friend Class AU2x4209
 
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)                       'Fermer le fichier Working
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)             'Fermer les fichiers sauf le fichier Working
-            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -637,8 +637,8 @@ Friend Class AU2x4209
             ' The application settings saved in PreInit are restored only after the other
             ' files are closed, and before the work folders are emptied.
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)           'Restaurer les paramètres utilisateurs
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Working(Resources), Paths.FullTemplatePath(Resources), Resources)  'Ferme et supprime les fichiers dans Working et TemplateFolder
-            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ready Then
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)  'Ferme et supprime les fichiers dans Working et TemplateFolder
+            If oReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

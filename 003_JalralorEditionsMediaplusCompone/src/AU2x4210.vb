@@ -586,7 +586,7 @@ Friend Class AU2x4210
             ' On UserError the working folders are closed first. The closing state is returned
             ' only if it is not Ok. Otherwise the UserError state from CommonTasks is returned.
             If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                If TestComplete.ReadyState = ReadyState.EnuReadyState.UserError Then
+                If TestComplete.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim pioReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

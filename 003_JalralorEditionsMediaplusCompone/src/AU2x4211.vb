@@ -83,7 +83,7 @@ Friend Class AU2x4211
         Try
             p_FolderInfos = New Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos()
             p_FolderInfos.SourceFolder = Paths.SourceFilePath
-            p_FolderInfos.DestinationFolder = Paths.WorkingFilePath(Resources)
+            p_FolderInfos.DestinationFolder = Paths(Resources)
             p_FiChapter = New Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             p_FolderInfos.FileInfosList.Add(p_FiChapter)
             Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(p_FolderInfos)
@@ -178,7 +178,7 @@ Friend Class AU2x4211
             My.Component.ApplicationManager.Activate()
             ' The path is built from the same directory and File_DestinationName_1 as Init, so
             ' both refer to the working copy.
-            p_Result = My.Component.PreTest.GetPresentation(Resources, p_Presentation, IO.Path.GetFullPath(IO.Path.Combine(Paths.WorkingFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            p_Result = My.Component.PreTest.GetPresentation(Resources, p_Presentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If p_Result.ReadyState <> Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return p_Result
@@ -358,8 +358,8 @@ Friend Class AU2x4211
             Dim p_ReadyState As Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If p_ReadyState.ReadyState <> Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On ferme tous les fichiers si la popup d'information est animée
-                If p_ReadyState.ReadyState = Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NokAndAnimatedPopup Then
-                    Dim p_CloseReadyState As Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                If p_ReadyState.ReadyState = Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+                    Dim p_CloseReadyState As Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If p_CloseReadyState.ReadyState <> Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return p_CloseReadyState
@@ -382,7 +382,7 @@ Friend Class AU2x4211
             ' Application settings are restored only after the other files are closed and
             ' before the folders are cleared.
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
-            p_ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            p_ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             If p_ReadyState.ReadyState <> Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return p_ReadyState

@@ -88,7 +88,7 @@ Friend Class AU2x4212
             'ApplicationInstalled
             oReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
             ' Returning here skips the folder cleanup and the saving of application settings.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
@@ -99,7 +99,7 @@ Friend Class AU2x4212
 
             'Verification qu'il n'y a pas de boite de dialogues ouvertes
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
@@ -297,7 +297,7 @@ Friend Class AU2x4212
             oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             ' Each check returns its own non-Success state at once, and the checks after it
             ' are skipped.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -307,7 +307,7 @@ Friend Class AU2x4212
 
             'Récupération instance de Powerpoint et de Presentation
             oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -315,7 +315,7 @@ Friend Class AU2x4212
 
             'Vérification que la présentation est bien active
             oReadyState = My.Component.PreTest.IsPresentationActive(Me.Resources, oPresentation)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -323,7 +323,7 @@ Friend Class AU2x4212
 
             'Vérification qu'il y a un Tag dans la présentation
             oReadyState = My.Component.PreTest.TagOk(Me.Resources, oPresentation)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -331,7 +331,7 @@ Friend Class AU2x4212
 
             'Verification qu'il y a au moins 5 diapositives
             oReadyState = My.Component.PreTest.SlidesOk(Me.Resources, oPresentation, 5)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -396,7 +396,7 @@ Friend Class AU2x4212
 
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Contrôle si les zones JALRALOR1 et JALRALOR2 existent
@@ -411,7 +411,7 @@ Friend Class AU2x4212
 
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Verification qu'un des volets au moins est en mode Contours
@@ -431,7 +431,7 @@ Friend Class AU2x4212
 
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérification que les zones JALRALOR1 et JALRALOR2 contiennent du texte
@@ -444,7 +444,7 @@ Friend Class AU2x4212
 
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Verification qu'il n'y a pas un caractère de saut de ligne dans les paragraphes 
@@ -458,7 +458,7 @@ Friend Class AU2x4212
 
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérification que le paragraphe 4 est au niveau 3 (indentLevel=2)
@@ -470,7 +470,7 @@ Friend Class AU2x4212
 
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérification que les paragraphes 2 et 3 ont un indentLevel d'au moins 2
@@ -481,7 +481,7 @@ Friend Class AU2x4212
 
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérification que les paragraphes 1,2 et 3 ont changés de texte ou d'ordre
@@ -497,7 +497,7 @@ Friend Class AU2x4212
 
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_H")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             '1 - Modif d'un ou plusieurs paragraphes sauf le 4
@@ -512,7 +512,7 @@ Friend Class AU2x4212
 
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -543,7 +543,7 @@ Friend Class AU2x4212
 
         'Trace de la fin de la méthode
         Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -560,11 +560,11 @@ Friend Class AU2x4212
             ' Any non-Success state returns here, before settings are restored and files
             ' closed. On Retry, the files in both folders are closed first, and if that close
             ' fails, its state is returned instead.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Retry Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Fermeture de tous les fichiers dans les répertoires Template et Travail 
                     Dim oCloseState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If oCloseState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+                    If oCloseState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'Trace de la fin de la méthode
                         Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseState
@@ -586,7 +586,7 @@ Friend Class AU2x4212
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             ' Presentation settings are restored before the working file closes, and
             ' application settings only after the other files close.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
@@ -597,7 +597,7 @@ Friend Class AU2x4212
 
             'Fermeture de tous les fichiers dans les répertoires Template et Travail 
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la fin de la méthode
                 Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState

@@ -96,7 +96,7 @@ Friend Class AU2x4213
         Try
 
             Dim oReadyState As Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Set Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -106,7 +106,7 @@ Friend Class AU2x4213
             Base.Component.FileSystem.EmptyTheFolder(Me.Paths.FullTemplatePath(Resources))
 
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Set Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -295,7 +295,7 @@ Friend Class AU2x4213
 
             'Resource de l'UA pour appel de la methode CheckParamPresentation
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Set Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -307,21 +307,21 @@ Friend Class AU2x4213
             oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' GetPresentation looks for the file by the full destination path built the same
             ' way as in Init. A different path here would leave oPresentation unset.
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Set Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Verification de la presentation active
             oReadyState = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Set Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Test pour verifier si le tag enable est bien present
             oReadyState = My.Component.PreTest.TagOk(Resources, oPresentation)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Set Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -330,7 +330,7 @@ Friend Class AU2x4213
             oReadyState = My.Component.PreTest.SlidesOk(Resources, oPresentation, 5)
             ' The slide count is checked against 5 because Test indexes slides 1 to 5
             ' directly.
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Set Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -389,7 +389,7 @@ Friend Class AU2x4213
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_C")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Set)
+                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
                 ' Shape 1 must carry the JALRALOR1 tag and shape 2 the JALRALOR2 tag, as set
                 ' by TagShapes in InitComplete. If the learner deleted or replaced a
@@ -398,7 +398,7 @@ Friend Class AU2x4213
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_C")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Set)
+                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
                 ' Both tagged shapes must contain text. An empty title or an empty second
                 ' shape fails before any view is inspected.
@@ -406,7 +406,7 @@ Friend Class AU2x4213
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_C")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Set)
+                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             Next
 
@@ -435,7 +435,7 @@ Friend Class AU2x4213
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Set)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -449,7 +449,7 @@ Friend Class AU2x4213
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Set)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             Else
 
@@ -482,7 +482,7 @@ Friend Class AU2x4213
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Set)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -501,16 +501,16 @@ Friend Class AU2x4213
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' Any state other than Set stops the normal cleanup. Only Unset triggers the
             ' forced folder cleanup below.
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Set Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 'S'il y a un probleme de password dans le dossier working lors du closeallFile , on suppose on annule l'operation.
-                If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Unset Then
+                If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' When CommonTasks reports Unset, the working and template folders are
                     ' still cleaned. The original state is returned unless this cleanup itself
                     ' fails, in which case the cleanup's state is returned instead.
                     Dim oReadyState2 As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), resources)
-                    If oReadyState2.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Set Then
+                    If oReadyState2.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyState2
                     End If
@@ -539,7 +539,7 @@ Friend Class AU2x4213
             ' Presentation settings are restored and the working file is closed before this
             ' step. If other files cannot be closed, the phase stops here, and the application
             ' settings and folder cleanup below are skipped.
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Set Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -553,7 +553,7 @@ Friend Class AU2x4213
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), resources)
             ' The folders are emptied only after the application settings are restored. The
             ' application is quit only if this cleanup returns Set.
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Set Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

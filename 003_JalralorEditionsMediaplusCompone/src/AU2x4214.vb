@@ -76,12 +76,11 @@ Class AU2x4214
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
         Try
 
-            With My.Component.PreInit
 
                 Dim oReadyState As AssignedUnit.ReadyState
 
                 ' Vérification de installation du produit par l'éditeur
-                oReadyState = .isApplicationInstalled(Me.Resources)
+                oReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
                 ' Each check returns its non-Ok state at once, so later steps never run
                 ' against an application that is not ready.
                 If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
@@ -93,19 +92,18 @@ Class AU2x4214
                 Base.Component.FileSystem.EmptyTheFolder(Me.Paths.FullTemplatePath(Me.Resources))
 
                 ' S'il n'est pas possible de fermer toute instance de boîte de dialogue native
-                oReadyState = .IsDialogBoxClosed(Me.Resources)
+                oReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
                 If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                     Return oReadyState
                 End If
 
                 ' Mise en place des methodes partagées entre les unités de l'activité
-                .CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
+                My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
 
                 ' On sauvegarde les paramètres applicatifs
-                Me.pioUserParameters = .SaveParamApplication(Me.Resources)
+                Me.pioUserParameters = My.Component.PreInit.SaveParamApplication(Me.Resources)
 
-            End With
 
         Catch oAPEx As WindowsApplicationException
 
@@ -141,14 +139,14 @@ Class AU2x4214
 
             oFolderInfos = New Base.Component.FolderInfos
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.WorkingFolderPath(Resources)
+            oFolderInfos.DestinationFolder = Paths(Resources)
 
             ' Fichier 1
             oFileInfos = New Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
 
             ' Déplacement/copie du fichier
-            oCopiedFolder = Base.Component.FileSystem.FileCopy(oFolderInfos)
+            Base.Component.FileSystem.FileCopy(oFolderInfos)
 
             'On active l'application
             My.Component.ApplicationManager.Application.Activate()
@@ -202,22 +200,20 @@ Class AU2x4214
             If My.Component.ApplicationManager.Application.Presentations.Count > 0 Then
                 Dim oActivePresentation As Microsoft.Office.Interop.PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
                 ' Mise en place des methodes partagées entre les unités de l'activité
-                With My.Component.InitComplete
-                    .CommonTasks(oActivePresentation)
+                    My.Component.InitComplete.CommonTasks(oActivePresentation)
 
                     ' Leaves slide 2, the slide being graded, displayed in normal view at the
                     ' start.
-                    .ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 2, True)
+                    My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 2, True)
 
                     ' Show Thumbnails
                     My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("OutlineThumbnailsShowHide")
 
                     ' On place des tags sur toutes les shapes présentes sinon ajout de Placeholders (titre et sous-titre)
                     For iIndex = 1 To My.Component.ApplicationManager.Application.ActivePresentation.Slides.Count
-                        .TagShapes(My.Component.ApplicationManager.Application.ActivePresentation, iIndex, False)
+                        My.Component.InitComplete.TagShapes(My.Component.ApplicationManager.Application.ActivePresentation, iIndex, False)
                     Next
 
-                End With
                 ' Enregistrement du fichier
                 My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
             End If
@@ -248,12 +244,11 @@ Class AU2x4214
         Dim oActivePresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         Try
-            With My.Component.PreTest
 
                 Dim oReadyState As AssignedUnit.ReadyState
 
                 ' Mise en place des methodes partagées entre les unités de l'activité
-                oReadyState = .CommonTasks(Me.Resources)
+                oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
                 If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return oReadyState
@@ -263,34 +258,33 @@ Class AU2x4214
                 My.Component.ApplicationManager.Activate()
 
                 ' S'il n'est pas possible de récupèrer la ou les présentation(s)
-                oReadyState = .GetPresentation(Me.Resources, oActivePresentation, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.WorkingFolderPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+                oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oActivePresentation, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
                 If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return oReadyState
                 End If
 
                 ' Si la présentation n'est pas active
-                oReadyState = .IsPresentationActive(Me.Resources, oActivePresentation)
+                oReadyState = My.Component.PreTest.IsPresentationActive(Me.Resources, oActivePresentation)
                 If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return oReadyState
                 End If
 
                 ' Vérifie la présence du TAG sur les Placeholders
-                oReadyState = .TagOk(Me.Resources, oActivePresentation)
+                oReadyState = My.Component.PreTest.TagOk(Me.Resources, oActivePresentation)
                 If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return oReadyState
                 End If
 
                 ' S'il n'est pas possible de trouver tous les shapes
-                oReadyState = .SlidesOk(Me.Resources, oActivePresentation, 5)
+                oReadyState = My.Component.PreTest.SlidesOk(Me.Resources, oActivePresentation, 5)
                 If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return oReadyState
                 End If
 
-            End With
 
         Catch oAPEx As WindowsApplicationException
 
@@ -511,14 +505,13 @@ Class AU2x4214
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
-            With My.Component.TestComplete
                 Dim oReadyState As AssignedUnit.ReadyState
 
-                oReadyState = .CommonTasks(Me.Resources)
+                oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
                 If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                     ' Si erreur applicative il y a 
-                    If oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.UnknownError Then
-                        Dim oReadyState2 As AssignedUnit.ReadyState = .CloseAllFilesInJalralorFolders(Me.Paths.WorkingFolderPath(Me.Resources), _
+                    If oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.None Then
+                        Dim oReadyState2 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), _
                                                                                                  Me.Paths.FullTemplatePath(Me.Resources), _
                                                                                                  Me.Resources)
                         If oReadyState2.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
@@ -533,32 +526,31 @@ Class AU2x4214
                 End If
 
                 ' On restaure les paramètres utilisateurs de la présentation active
-                .RestoreParamPresentation(Me.pioUserParameters)
+                My.Component.TestComplete.RestoreParamPresentation(Me.pioUserParameters)
 
                 ' On ferme tous les fichiers
-                .CloseWorkingFile(Me.Resources, 1) ' Fermeture du fichier travaillé, en conservant les éventuels modifications via l'UI
+                My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1) ' Fermeture du fichier travaillé, en conservant les éventuels modifications via l'UI
 
                 ' Fermeture des autres fichiers
-                oReadyState = .CloseOtherFiles(Me.Resources) ' Fermeture des autres fichiers non travaillés ouverts en lecture seule
+                oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources) ' Fermeture des autres fichiers non travaillés ouverts en lecture seule
                 If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                     Return oReadyState
                 End If
 
                 ' On restore les parametres utilisateurs Clean
-                .RestoreParamApplication(Me.pioUserParameters)
+                My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
                 ' S'il n'est pas possible de contrôler, fermer tous les fichiers présents dans les répertoires Jalralor
-                oReadyState = .CloseAllFilesInJalralorFolders(Me.Paths.WorkingFolderPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                 If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                     Return oReadyState
                 End If
 
                 ' Quitte l'applicaiton Clean si la présentatno a été ouvert en HIDDEN 
-                .QuitAppForHiddenPresentation()
+                My.Component.TestComplete.QuitAppForHiddenPresentation()
 
-            End With
 
         Catch oAPEx As WindowsApplicationException
 

@@ -145,7 +145,7 @@ Friend Class AU2x4215
             'On copie le document dans le bon répertoire si cela est nécessaire (éviter les conflits 2 documents avec le même nom dans des répertoires différents)
             oFolderInfosCopy = New FolderInfos
             oFolderInfosCopy.SourceFolder = Paths.SourceFilePath
-            oFolderInfosCopy.DestinationFolder = Paths.WorkingFilePath(Resources)
+            oFolderInfosCopy.DestinationFolder = Paths(Resources)
 
             ' The copy is saved under the destination name from resources. Test and
             ' CheckWordDocument look for that same name.
@@ -383,9 +383,9 @@ Friend Class AU2x4215
 
                 ' Only a Stop state purges the working and template folders before returning.
                 ' Any other non-Ok state returns without that cleanup.
-                If oReadyStateTemp.ReadyState = ReadyState.EnuReadyState.Stop Then
+                If oReadyStateTemp.ReadyState = ReadyState.EnuReadyState.None Then
                     'purge les fichiers dans le working dir et dans le template dir
-                    oReadyStateTemp = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    oReadyStateTemp = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' If the purge fails, its state is returned in place of Stop.
                     If oReadyStateTemp.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
@@ -425,7 +425,7 @@ Friend Class AU2x4215
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'purge les fichiers dans le working dir et dans le template dir
-            oReadyStateTemp = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReadyStateTemp = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             If oReadyStateTemp.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return oReadyStateTemp

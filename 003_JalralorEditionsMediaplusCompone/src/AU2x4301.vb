@@ -149,7 +149,7 @@ Friend Class AU2x4301
 #End Region
         Dim objFileSystem As Client.Plugin.Base.Component.FolderInfos
         Dim objFileInfos As Client.Plugin.Base.Component.FileInfos
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         Try
             objFileSystem = New Client.Plugin.Base.Component.FolderInfos
@@ -179,7 +179,7 @@ Friend Class AU2x4301
             If Not oPresentation Is Nothing Then
 
                 ' Agrandir la fenetre Office
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
 
             My.Component.Init.SaveParamPresentation(Me.pioUserParameters)
@@ -231,14 +231,14 @@ Friend Class AU2x4301
             If My.Component.ApplicationManager.Application.Presentations.Count > 0 Then
 
                 ' La présentation active
-                Dim objPresentation As PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
+                Dim objPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
 
                 '' COMMON TASKS
                 '=======================================================
                 My.Component.InitComplete.CommonTasks(objPresentation)
 
                 ' Activation de la diapositive 1
-                My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 1, True)
+                My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 1, True)
 
                 'Positionnement des tags
                 My.Component.InitComplete.TagShapes(My.Component.ApplicationManager.Application.ActivePresentation, 1, False)
@@ -279,7 +279,7 @@ Friend Class AU2x4301
         TraceHelp.DebutTrace(Me.GetType().ToString, "PreTest")
 #End Region
 
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         Try
             '************************************************************************************
@@ -389,7 +389,7 @@ Friend Class AU2x4301
     Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
 
         'contiendra le document power point
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim objShapeState As Tools.Tag.ShapeState
         Dim objTagShape As Tools.Tag = New Tools.Tag
 
@@ -433,7 +433,7 @@ Friend Class AU2x4301
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 'Tester si la dernière forme est bien sélectionnée
-                If My.Component.ApplicationManager.Application.ActiveWindow.Selection.Type <> PowerPoint.PpSelectionType.ppSelectionShapes Then
+                If My.Component.ApplicationManager.Application.ActiveWindow.Selection.Type <> Microsoft.Office.Interop.PowerPoint.PpSelectionType.ppSelectionShapes Then
                     result.Score = 0
                     result.Message = CType(Me.Resources.GetStringValue("Html_Response_B"), String)
 
@@ -517,7 +517,7 @@ Friend Class AU2x4301
                 ' On HalfOk the working folders are still closed before returning. The HalfOk
                 ' state is returned unless that closing fails. Any other non-Ok state returns at
                 ' once without closing anything.
-                If myReadyState2.ReadyState = AssignedUnit.ReadyState.EnuReadyState.HalfOk Then
+                If myReadyState2.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     myReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If myReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 

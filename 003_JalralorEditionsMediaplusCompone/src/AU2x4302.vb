@@ -146,7 +146,7 @@ Friend Class AU2x4302
             Dim YodReadyStatePreInit As Client.Plugin.Base.AssignedUnit.ReadyState
 
             YodReadyStatePreInit = My.Component.PreInit.isApplicationInstalled(Resources)
-            If YodReadyStatePreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If YodReadyStatePreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Quitte la fonction si l'application PowerPoint n'est pas installer
                 FinTrace(Me.GetType().ToString(), "PreInit")
                 Return YodReadyStatePreInit
@@ -157,7 +157,7 @@ Friend Class AU2x4302
             Client.Plugin.Base.Component.FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Resources))
 
             YodReadyStatePreInit = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If YodReadyStatePreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If YodReadyStatePreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Quitte la fonction si une bote de dialogue est ouverte
                 FinTrace(Me.GetType().ToString(), "PreInit")
                 Return YodReadyStatePreInit
@@ -357,7 +357,7 @@ Friend Class AU2x4302
             ' The common tasks run first, and each later check is skipped as soon as one
             ' reports anything but Complete.
             Dim YodReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If YodReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If YodReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Quitte la fonction si une bote de dialogue est ouverte
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return YodReadyState
@@ -370,25 +370,25 @@ Friend Class AU2x4302
             YodReadyState = My.Component.PreTest.GetPresentation(Resources, _
                                                               YodPresentation, _
                                                               GetFullPath(Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If YodReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If YodReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return YodReadyState
             End If
 
             YodReadyState = My.Component.PreTest.IsPresentationActive(Resources, YodPresentation)
-            If YodReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If YodReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return YodReadyState
             End If
 
             YodReadyState = My.Component.PreTest.TagOk(Resources, YodPresentation)
-            If YodReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If YodReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return YodReadyState
             End If
 
             YodReadyState = My.Component.PreTest.SlidesOk(Resources, YodPresentation, 4)
-            If YodReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If YodReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType().ToString(), "PreTest")
                 Return YodReadyState
             End If
@@ -483,14 +483,14 @@ Friend Class AU2x4302
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If MyActiveShapeState.ShapeLevel > 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_Z")
                 FinTrace(Me.GetType().ToString, "Test", "Html_Response_Z")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Width and Height are converted to Single, rounded to three decimals and then
@@ -504,21 +504,21 @@ Friend Class AU2x4302
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If Math.Round(CSng(ptpPresentation.Slides.Item(1).Shapes.Item(nI).Left), 3) <> dTriangleLeft Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If Math.Round(CSng(ptpPresentation.Slides.Item(1).Shapes.Item(nI).Top), 3) <> dTriangleTop Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -543,7 +543,7 @@ Friend Class AU2x4302
         'Fin de l'appel de la classe
         FinTrace(Me.GetType().ToString, "Test", "Ok")
         'Inhibe la mthode parent
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 #End Region
 
     End Function
@@ -567,15 +567,15 @@ Friend Class AU2x4302
             ' When the common tasks do not finish with a Cancel state, every file in the
             ' working and template folders is closed first. If that close does not complete,
             ' its own state is returned; otherwise the original state is.
-            If MyReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete Then
-                If MyReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Cancel Then
+            If MyReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If MyReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Ferme tous les fichiers dans les rpertoires de travail
                     Dim YodReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), _
                                                                                Paths.FullTemplatePath(Resources), _
                                                                                Resources)
 
                     'Test si tous les fichiers sont ferms
-                    If YodReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete Then
+                    If YodReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'Quitte la fonction si tous les fichiers ne sont pas ferms
                         FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return YodReadyState
@@ -593,7 +593,7 @@ Friend Class AU2x4302
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             MyReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If MyReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If MyReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Quitte la fonction si une boite de dialogue est ouverte
                 FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return MyReadyState
@@ -606,7 +606,7 @@ Friend Class AU2x4302
             MyReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), _
                                                                             Paths.FullTemplatePath(Resources), _
                                                                             Resources)
-            If MyReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete Then
+            If MyReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Quitte la fonction si une bote de dialogue est ouverte
                 FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return MyReadyState

@@ -66,7 +66,7 @@ Friend Class AU2x4304
 
             ' The template folder is emptied only after the application is confirmed installed. An
             ' early return leaves it untouched.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -75,7 +75,7 @@ Friend Class AU2x4304
             FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Resources))
 
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -213,7 +213,7 @@ Friend Class AU2x4304
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' Each check stops the phase at the first state that is not Completed and returns that
             ' state unchanged.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -222,24 +222,24 @@ Friend Class AU2x4304
             ' The presentation is looked up by the same folder and destination file name that Init
             ' copied to, so both resource keys must stay in step.
             oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.TagOk(Resources, oPresentation)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             oReadyState = My.Component.PreTest.SlidesOk(Resources, oPresentation, 4)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -295,7 +295,7 @@ Friend Class AU2x4304
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Completed)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' A group passes the count test above because it counts as one shape. It must be
@@ -305,7 +305,7 @@ Friend Class AU2x4304
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New ReadyState(ReadyState.EnuReadyState.Completed)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Zero new shapes reaches this point only because neither test above can fire without
@@ -314,14 +314,14 @@ Friend Class AU2x4304
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Completed)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             If NewShape.OrganigrammShape Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New ReadyState(ReadyState.EnuReadyState.Completed)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' This also catches a single new shape that is not an AutoShape at all, such as a
@@ -330,7 +330,7 @@ Friend Class AU2x4304
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.Completed)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' The point is all or nothing: every failing branch gives a score of 0, and each one
@@ -354,7 +354,7 @@ Friend Class AU2x4304
             NewShape = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Completed)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
     ''' <summary>
     ''' La méthode TestComplete fait les vérifications des shapes créés par l'élève puis restaure les paramètres de l'application
@@ -368,11 +368,11 @@ Friend Class AU2x4304
 
         Try
             Dim oReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' En cas d'erreur non bloquante, on effectue un Test Complete pour garder les propriétés en l'état initial
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.NonBlockingError Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
-                    If oCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+                    If oCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseReadyState
                     End If
@@ -384,14 +384,14 @@ Friend Class AU2x4304
             My.Component.TestComplete.RestoreParamPresentation(Me.pioUserParameters)
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
             My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

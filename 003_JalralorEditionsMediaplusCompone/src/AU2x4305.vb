@@ -138,7 +138,7 @@ Friend Class AU2x4305
         Try
             lofoFoldersInfos = New Client.Plugin.Base.Component.FolderInfos
             lofoFoldersInfos.SourceFolder = Paths.SourceFilePath
-            lofoFoldersInfos.DestinationFolder = Paths.WorkingFilePath(Resources)
+            lofoFoldersInfos.DestinationFolder = Paths(Resources)
             ' File_DestinationName_1 also names the file opened below and the file looked up
             ' in PreTest, so all three stay in step through this one key.
             lofiFileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
@@ -265,7 +265,7 @@ Friend Class AU2x4305
             My.Component.ApplicationManager.Activate()
 
             'Vérifie que le fichier de travail est ouvert
-            lrsResult = My.Component.PreTest.GetPresentation(Resources, lopoPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths.WorkingFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            lrsResult = My.Component.PreTest.GetPresentation(Resources, lopoPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If Not lrsResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Ajout Trace
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
@@ -457,8 +457,8 @@ Friend Class AU2x4305
                 ' working and template folders. If that attempt is not Ok, its result replaces
                 ' the warning; otherwise the warning is returned. On any non-Ok result the
                 ' restore and close steps below are skipped.
-                If lrsResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Warning Then
-                    Dim lrsResult1 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                If lrsResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
+                    Dim lrsResult1 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If Not lrsResult1.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return lrsResult1
@@ -488,7 +488,7 @@ Friend Class AU2x4305
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             ' Files still open in the working and template folders are closed after the
             ' application settings have been restored.
-            lrsResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            lrsResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             If Not lrsResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return lrsResult

@@ -74,7 +74,7 @@ Public Overrides Function PreInit() As ReadyState
         ' Any state other than Valid returns before the template folder is emptied, so nothing
         ' is deleted when this check fails.
         ppReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
             Return ppReadyState
         End If
@@ -83,7 +83,7 @@ Public Overrides Function PreInit() As ReadyState
 
         'on verifie que si la boite de dialogue de PowerPoint est ouverte, on l'annule
         ppReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
             Return ppReadyState
         End If
@@ -275,7 +275,7 @@ Public Overrides Function PreTest() As ReadyState
         ' Each check returns its non-Valid state at once. Every later check can therefore
         ' assume the earlier ones passed.
         ppReadyState = My.Component.PreTest.CommonTasks(Resources)
-        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ppReadyState
         End If
@@ -285,28 +285,28 @@ Public Overrides Function PreTest() As ReadyState
         'vérifier que le fichier est toujours ouvert
         ppReadyState = My.Component.PreTest.GetPresentation(Resources, Presentation, System.IO.Path.GetFullPath(System.IO.Path.Combine( _
             Paths(Resources), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ppReadyState
         End If
 
         'vérifier que la présentation est active
         ppReadyState = My.Component.PreTest.IsPresentationActive(Resources, Presentation)
-        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ppReadyState
         End If
 
 
         ppReadyState = My.Component.PreTest.TagOk(Resources, Presentation)
-        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ppReadyState
         End If
 
         ' The number 4 is passed to SlidesOk as it stands.
         ppReadyState = My.Component.PreTest.SlidesOk(Resources, Presentation, 4)
-        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ppReadyState
         End If
@@ -366,7 +366,7 @@ Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Clien
             result.Score = 0
             result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
             TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-            Return New ReadyState(ReadyState.EnuReadyState.Valid)
+            Return New ReadyState(ReadyState.EnuReadyState.Ok)
         End If
 
         ' Any ShapeLevel above zero scores 0. Only level 0 goes on to the size checks.
@@ -374,7 +374,7 @@ Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Clien
             result.Score = 0
             result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_Z")
             TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_Z")
-            Return New ReadyState(ReadyState.EnuReadyState.Valid)
+            Return New ReadyState(ReadyState.EnuReadyState.Ok)
         End If
 
         ' Both resource values are compared with Width and Height, which PowerPoint gives in
@@ -396,7 +396,7 @@ Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Clien
             result.Score = 0
             result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
             TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-            Return New ReadyState(ReadyState.EnuReadyState.Valid)
+            Return New ReadyState(ReadyState.EnuReadyState.Ok)
         End If
 
         ' Height is checked only after width passes. A shape that is wrong on both sides
@@ -405,7 +405,7 @@ Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Clien
             result.Score = 0
             result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
             TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-            Return New ReadyState(ReadyState.EnuReadyState.Valid)
+            Return New ReadyState(ReadyState.EnuReadyState.Ok)
         End If
 
         'si on arrive jusqu'ici, c'est que la reponse est bonne
@@ -436,7 +436,7 @@ Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Clien
 
     'Signaler, par un log, la sortie du programmeur dans la fonction Test().
     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-    Return New ReadyState(ReadyState.EnuReadyState.Valid)
+    Return New ReadyState(ReadyState.EnuReadyState.Ok)
 End Function
 
 Public Overrides Function TestComplete() As ReadyState
@@ -448,18 +448,18 @@ Public Overrides Function TestComplete() As ReadyState
         Dim ppReadyState As ReadyState
 
         ppReadyState = My.Component.TestComplete.CommonTasks(Resources)
-        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
             ' Only ForceEnd closes the files in both folders before returning. Any other
             ' non-Valid state returns without closing them. When that close succeeds, the
             ' ForceEnd state itself is returned.
-            If ppReadyState.ReadyState = ReadyState.EnuReadyState.ForceEnd Then
+            If ppReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                 Dim ppCloseReadyState As ReadyState
                 ppCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), _
                                                                              Paths.FullTemplatePath(Resources), _
                                                                              Resources)
 
-                If ppCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+                If ppCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                     'on sort de la fonction
                     TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                     Return ppCloseReadyState
@@ -480,7 +480,7 @@ Public Overrides Function TestComplete() As ReadyState
         'effectuer les tâches finales de la phase TestComplete comme par exemple :
         'tâches communes
         ppReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Return ppReadyState
         End If
@@ -493,7 +493,7 @@ Public Overrides Function TestComplete() As ReadyState
         ppReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), _
                                                                          Paths.FullTemplatePath(Resources), _
                                                                          Resources)
-        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+        If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
             'on sort de la fonction
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Return ppReadyState

@@ -170,7 +170,7 @@ Friend Class AU2x4307
             'Copy the files according the setting SourceFiles section of resource file
             oFolderInfos = New Client.Plugin.Base.Component.FolderInfos()
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Me.Paths.WorkingFilePath(Me.Resources)
+            oFolderInfos.DestinationFolder = Me.Paths(Me.Resources)
 
             'Copy the file from template folder to working folder
             oFileInfos = New Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), _
@@ -338,7 +338,7 @@ Friend Class AU2x4307
             My.Component.ApplicationManager.Activate()
             ' This path must stay identical to the one Init opened, WorkingFilePath plus
             ' File_DestinationName_1, or the presentation is not found.
-            oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.WorkingFilePath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -560,8 +560,8 @@ Friend Class AU2x4307
             ' returned only if the cleanup itself fails, otherwise the original state is.
             ' Either way, the restore steps below are skipped.
             If oReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
-                If oReadyState.ReadyState = ReadyState.enuReadyState.NotOK Then
-                    Dim oReadyState2 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                If oReadyState.ReadyState = ReadyState.enuReadyState.None Then
+                    Dim oReadyState2 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If oReadyState2.ReadyState <> ReadyState.enuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyState2
@@ -587,7 +587,7 @@ Friend Class AU2x4307
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'Final tests
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             If oReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState

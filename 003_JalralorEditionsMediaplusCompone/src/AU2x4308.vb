@@ -64,7 +64,7 @@ Friend Class AU2x4308
 
         Try
             InitResult = My.Component.PreInit.isApplicationInstalled(Resources)
-            If InitResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If InitResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return InitResult
             End If
@@ -74,7 +74,7 @@ Friend Class AU2x4308
             Client.Plugin.Base.Component.FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Resources))
 
             InitResult = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If InitResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If InitResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return InitResult
             End If
@@ -118,7 +118,7 @@ Friend Class AU2x4308
             'Constitution de InfosDossiers
             InfosDossiers = New Client.Plugin.Base.Component.FolderInfos
             InfosDossiers.SourceFolder = Paths.SourceFilePath
-            InfosDossiers.DestinationFolder = Paths.ExoPath(Resources)
+            InfosDossiers.DestinationFolder = Paths(Resources)
 
             'Constitution de InfosFichier
             InfosFichier = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
@@ -231,7 +231,7 @@ Friend Class AU2x4308
         Try
 
             TestPreResult = My.Component.PreTest.CommonTasks(Resources)
-            If TestPreResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If TestPreResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return TestPreResult
             End If
@@ -239,28 +239,28 @@ Friend Class AU2x4308
             My.Component.ApplicationManager.Activate()
 
             ' The path must match the one opened in Init.
-            TestPreResult = My.Component.PreTest.GetPresentation(Resources, pioPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths.ExoPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            TestPreResult = My.Component.PreTest.GetPresentation(Resources, pioPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
-            If TestPreResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If TestPreResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return TestPreResult
             End If
 
             TestPreResult = My.Component.PreTest.IsPresentationActive(Resources, pioPresentation)
 
-            If TestPreResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If TestPreResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return TestPreResult
             End If
 
             TestPreResult = My.Component.PreTest.TagOk(Resources, pioPresentation)
-            If TestPreResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If TestPreResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return TestPreResult
             End If
 
             TestPreResult = My.Component.PreTest.SlidesOk(Resources, pioPresentation, 4)
-            If TestPreResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If TestPreResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return TestPreResult
             End If
@@ -317,7 +317,7 @@ Friend Class AU2x4308
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Any positive ShapeLevel scores 0 with message Z, before the shape itself is
@@ -326,7 +326,7 @@ Friend Class AU2x4308
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_Z")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_Z")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The order of the checks decides the message shown: shape type D, fill type B,
@@ -335,7 +335,7 @@ Friend Class AU2x4308
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Keep this before the gradient checks, so the gradient properties are read only
@@ -344,7 +344,7 @@ Friend Class AU2x4308
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' This check and the preset check below both give message C. The learner sees the
@@ -353,14 +353,14 @@ Friend Class AU2x4308
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If ActivePresentation.Slides(1).Shapes(ShapeIndex).Fill.PresetGradientType <> Microsoft.Office.Core.MsoPresetGradientType.msoGradientDaybreak Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Reached only when all checks above have passed.
@@ -384,7 +384,7 @@ Friend Class AU2x4308
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -399,14 +399,14 @@ Friend Class AU2x4308
 
             ' Any non-success state from CommonTasks ends the phase without restoring the
             ' user's settings.
-            If TestCompleteResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If TestCompleteResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On a warning, files in the exercise and template folders are closed. The
                 ' warning is returned unless that closing itself fails, in which case its
                 ' result is returned instead.
-                If TestCompleteResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                If TestCompleteResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim TestCompleteResultCloseFile As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-                    TestCompleteResultCloseFile = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.ExoPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If TestCompleteResultCloseFile.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+                    TestCompleteResultCloseFile = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If TestCompleteResultCloseFile.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return TestCompleteResultCloseFile
                     End If
@@ -421,7 +421,7 @@ Friend Class AU2x4308
 
             TestCompleteResult = My.Component.TestComplete.CloseOtherFiles(Resources)
 
-            If TestCompleteResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If TestCompleteResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 ' Returning here skips RestoreParamApplication, so the application settings
                 ' stay as the exercise left them.
@@ -433,8 +433,8 @@ Friend Class AU2x4308
             ' before the folders are cleared of open files.
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            TestCompleteResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.ExoPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If TestCompleteResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            TestCompleteResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If TestCompleteResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return TestCompleteResult
             End If

@@ -130,7 +130,7 @@ Friend Class AU2x4309
             'Copy files
             oFolders = New Client.Plugin.Base.Component.FolderInfos
             oFolders.SourceFolder = Paths.SourceFilePath
-            oFolders.DestinationFolder = Paths.FilePath(Resources)
+            oFolders.DestinationFolder = Paths(Resources)
 
             ' The same File_DestinationName_1 key builds the path opened below and the path
             ' PreTest looks up, so both must name the same file.
@@ -244,7 +244,7 @@ Friend Class AU2x4309
             My.Component.ApplicationManager.Activate()
 
             '    ReadyState controlé dans la fonction GetPresentation
-            ouiReadyState = My.Component.PreTest.GetPresentation(Resources, ioPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            ouiReadyState = My.Component.PreTest.GetPresentation(Resources, ioPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
             If ouiReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
@@ -465,14 +465,14 @@ Friend Class AU2x4309
             ' user settings not restored.
             If ouiReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-                If ouiReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.CorrectError Then
+                If ouiReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' --------------------------------------------------------------------
                     '              Fermer tous les fichiers
                     ' --------------------------------------------------------------------
                     ' Stop les tâches récurrentes (affichage boite de dialogue) et que le client ne désire pas les corrigées
                     ' lors de la lecture du livre. Donc, il faut fermer toutes les applications Powerpoint actives.
-                    Dim ouiCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim ouiCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
                     If ouiCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
@@ -518,7 +518,7 @@ Friend Class AU2x4309
             ' --------------------------------------------------------------------
             '              Fermer tous les fichiers
             ' --------------------------------------------------------------------
-            ouiReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            ouiReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
             ' A failure here returns before QuitAppForHiddenPresentation runs.
             If ouiReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

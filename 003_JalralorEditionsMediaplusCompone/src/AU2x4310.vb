@@ -13,7 +13,7 @@ Imports [Of] = Microsoft.Office.Core
 ''' ReadyState from its checks at once, skipping the rest of that phase and the base call.
 ''' </summary>
 Friend Class AU2x4310
-    Inherits Manager
+    Inherits V1.AssignedUnit.Manager
 
 #Region "Enumerations"
 
@@ -408,7 +408,7 @@ Friend Class AU2x4310
                 ' On Reboot, files in both folders are closed first because PowerPoint may
                 ' hold one locked. If that close fails, its state is returned instead of
                 ' Reboot.
-                If loResult.ReadyState = ReadyState.EnuReadyState.Reboot Then
+                If loResult.ReadyState = ReadyState.EnuReadyState.None Then
                     ' Close all file in jalralor folder because one of them locked by ppt
                     Dim loResult2 As ReadyState
                     loResult2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)

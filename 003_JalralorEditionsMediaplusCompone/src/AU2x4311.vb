@@ -91,7 +91,7 @@ Friend Class AU2x4311
             roReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
             ' Each early return closes the trace and hands back the non-ready state unchanged,
             ' without calling the base PreInit.
-            If roReadyState.ReadyState <> EnuReadyState.eReady Then
+            If roReadyState.ReadyState <> EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return roReadyState
             End If
@@ -101,7 +101,7 @@ Friend Class AU2x4311
 
             ' Vérifie que la boite de dialogue du logiciel est bien fermée
             roReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If roReadyState.ReadyState <> EnuReadyState.eReady Then
+            If roReadyState.ReadyState <> EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return roReadyState
             End If
@@ -146,7 +146,7 @@ Friend Class AU2x4311
 
             ' Copie des fichiers vers le poste client
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Me.Paths.ClientFilePath(Me.Resources)
+            oFolderInfos.DestinationFolder = Me.Paths(Me.Resources)
             ' File_DestinationName_1 names the copy here, the file opened below, and the path
             ' checked in PreTest. All three must resolve to the same file.
             oFileInfos = New FileInfos(CType(Me.Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Me.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
@@ -160,7 +160,7 @@ Friend Class AU2x4311
             oPresentation = CType(ApplicationManager.Application.Presentations.Open(Path.GetFullPath(Path.Combine(oFolderInfos.DestinationFolder, CType(Me.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))), MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue), Microsoft.Office.Interop.PowerPoint.Presentation)
 
             ' Restaure la fenêtre PowerPoint
-            If Not oPresentation Is Nothing Then CType(ApplicationManager.Application, PowerPoint._Application).ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+            If Not oPresentation Is Nothing Then CType(ApplicationManager.Application, Microsoft.Office.Interop.PowerPoint._Application).ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
 
             ' Sauvegarde des paramètres de l'application
             Call My.Component.Init.SaveParamPresentation(Me.pioUserParameters)
@@ -214,13 +214,13 @@ Friend Class AU2x4311
                 Call My.Component.InitComplete.CommonTasks(oPresentation)
 
                 ' Affiche la diapositive au premier plan
-                Call My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, ciNumeroSlide, True)
+                Call My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, ciNumeroSlide, True)
 
                 ' Balisage des objets
                 Call My.Component.InitComplete.TagShapes(ApplicationManager.Application.ActivePresentation, ciNumeroSlide, False)
 
                 ' Sauvegarde de la présentation
-                CType(ApplicationManager.Application, PowerPoint._Application).CommandBars.ExecuteMso("FileSave")
+                CType(ApplicationManager.Application, Microsoft.Office.Interop.PowerPoint._Application).CommandBars.ExecuteMso("FileSave")
 
             End If
 
@@ -257,7 +257,7 @@ Friend Class AU2x4311
             ' The checks run in a fixed order: common tasks, file, active presentation, tags,
             ' slides. The first state that is not ready is returned and the later checks are
             ' skipped.
-            If roPreTestReadyState.ReadyState <> EnuReadyState.eReady Then
+            If roPreTestReadyState.ReadyState <> EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roPreTestReadyState
             End If
@@ -266,29 +266,29 @@ Friend Class AU2x4311
             Call ApplicationManager.Activate()
 
             ' Vérification du fichier
-            roPreTestReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, Path.GetFullPath(Path.Combine(CType(Me.Paths, Component.Paths).ClientFilePath(Me.Resources), CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If roPreTestReadyState.ReadyState <> EnuReadyState.eReady Then
+            roPreTestReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, Path.GetFullPath(Path.Combine(CType(Me.Paths, Component.Paths)(Me.Resources), CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            If roPreTestReadyState.ReadyState <> EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roPreTestReadyState
             End If
 
             ' Vérifie que la présentation est bien active
             roPreTestReadyState = My.Component.PreTest.IsPresentationActive(Me.Resources, oPresentation)
-            If roPreTestReadyState.ReadyState <> EnuReadyState.eReady Then
+            If roPreTestReadyState.ReadyState <> EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roPreTestReadyState
             End If
 
             ' Vérification du balisage
             roPreTestReadyState = My.Component.PreTest.TagOk(Me.Resources, oPresentation)
-            If roPreTestReadyState.ReadyState <> EnuReadyState.eReady Then
+            If roPreTestReadyState.ReadyState <> EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roPreTestReadyState
             End If
 
             ' Vérification des diapositives
             roPreTestReadyState = My.Component.PreTest.SlidesOk(Me.Resources, oPresentation, 4)
-            If roPreTestReadyState.ReadyState <> EnuReadyState.eReady Then
+            If roPreTestReadyState.ReadyState <> EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return roPreTestReadyState
             End If
@@ -342,7 +342,7 @@ Friend Class AU2x4311
                 result.Score = 0
                 result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
                 Call TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(EnuReadyState.eReady)
+                Return New AssignedUnit.ReadyState(EnuReadyState.Ok)
             End If
 
             ' Vérifie si on a un groupshape
@@ -350,7 +350,7 @@ Friend Class AU2x4311
                 result.Score = 0
                 result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_D")
                 Call TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(EnuReadyState.eReady)
+                Return New AssignedUnit.ReadyState(EnuReadyState.Ok)
             End If
 
             ' CountNewShape is 0 or 1 here. A single counted shape that is not an unstyled
@@ -359,7 +359,7 @@ Friend Class AU2x4311
                 result.Score = 0
                 result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
                 Call TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(EnuReadyState.eReady)
+                Return New AssignedUnit.ReadyState(EnuReadyState.Ok)
             End If
 
             ' Compares against the text exactly as stored, carriage returns included, so text
@@ -368,7 +368,7 @@ Friend Class AU2x4311
                 result.Score = 0
                 result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_E")
                 Call TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_E")
-                Return New AssignedUnit.ReadyState(EnuReadyState.eReady)
+                Return New AssignedUnit.ReadyState(EnuReadyState.Ok)
             End If
 
 
@@ -378,7 +378,7 @@ Friend Class AU2x4311
                 result.Score = 0
                 result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_F")
                 Call TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_F")
-                Return New AssignedUnit.ReadyState(EnuReadyState.eReady)
+                Return New AssignedUnit.ReadyState(EnuReadyState.Ok)
             End If
 
             ' The effect test runs last, so the learner sees text problems before a missing
@@ -387,7 +387,7 @@ Friend Class AU2x4311
                 result.Score = 0
                 result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
                 Call TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(EnuReadyState.eReady)
+                Return New AssignedUnit.ReadyState(EnuReadyState.Ok)
             End If
 
             ' Full score only when every earlier check has passed. Every failure above scores
@@ -411,7 +411,7 @@ Friend Class AU2x4311
         End Try
 
         Call TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        Return New AssignedUnit.ReadyState(EnuReadyState.eReady)
+        Return New AssignedUnit.ReadyState(EnuReadyState.Ok)
     End Function
 
 
@@ -431,12 +431,12 @@ Friend Class AU2x4311
             ' Traitements réguliers
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             ' When CommonTasks is not ready, the normal restore sequence is skipped entirely.
-            If oReadyState.ReadyState <> EnuReadyState.eReady Then
+            If oReadyState.ReadyState <> EnuReadyState.Ok Then
 
                 ' Ferme tous les documents ouvert à l'initialisation
-                If oReadyState.ReadyState = EnuReadyState.eWaiting Then
-                    roReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.ClientFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If roReadyState.ReadyState <> EnuReadyState.eReady Then
+                If oReadyState.ReadyState = EnuReadyState.None Then
+                    roReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    If roReadyState.ReadyState <> EnuReadyState.Ok Then
                         Call TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return roReadyState
                     End If
@@ -454,7 +454,7 @@ Friend Class AU2x4311
 
             ' Ferme toutes les autres présentations
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oReadyState.ReadyState <> EnuReadyState.eReady Then
+            If oReadyState.ReadyState <> EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -463,8 +463,8 @@ Friend Class AU2x4311
             Call My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
             ' Ferme tous les documents ouvert à l'initialisation
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.ClientFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If oReadyState.ReadyState <> EnuReadyState.eReady Then
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            If oReadyState.ReadyState <> EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -495,7 +495,7 @@ Friend Class AU2x4311
         Dim iIndex As Integer
         Dim oResult As New NewShape
         Dim oTag As New Tag
-        Dim oWordArt As PowerPoint.TextEffectFormat = Nothing
+        Dim oWordArt As Microsoft.Office.Interop.PowerPoint.TextEffectFormat = Nothing
 
         Call TraceHelp.DebutTrace(Me.GetType().ToString(), "NewShapeOK")
 
@@ -508,24 +508,24 @@ Friend Class AU2x4311
 
 
             ' Recherches les différents objets dans la présentations
-            For iIndex = 1 To CType(oPresentation, PowerPoint._Presentation).Slides(1).Shapes.Count
+            For iIndex = 1 To CType(oPresentation, Microsoft.Office.Interop.PowerPoint._Presentation).Slides(1).Shapes.Count
 
                 ' Vérifie si les objets sont balisés, si oui incrémente le compteur d'objets
-                If oTag.CheckTag(CType(oPresentation, PowerPoint._Presentation).Slides(1).Shapes(iIndex), "") Then
+                If oTag.CheckTag(CType(oPresentation, Microsoft.Office.Interop.PowerPoint._Presentation).Slides(1).Shapes(iIndex), "") Then
 
                     ' A group is recorded but still counted, so a lone group gives count 1 and
                     ' is caught by the GroupShape check in Test.
-                    If CType(oPresentation, PowerPoint._Presentation).Slides(1).Shapes(iIndex).Type = MsoShapeType.msoGroup Then
+                    If CType(oPresentation, Microsoft.Office.Interop.PowerPoint._Presentation).Slides(1).Shapes(iIndex).Type = MsoShapeType.msoGroup Then
                         oResult.GroupShape = True
                     End If
 
                     oResult.CountNewShape += 1
 
                     ' Vérifie que l'on a un WordArt et on teste les propriétés
-                    If CType(oPresentation, PowerPoint._Presentation).Slides(1).Shapes(iIndex).Type = MsoShapeType.msoAutoShape Then
-                        If CType(oPresentation, PowerPoint._Presentation).Slides(1).Shapes(iIndex).ShapeStyle = MsoShapeStyleIndex.msoShapeStyleNotAPreset Then
+                    If CType(oPresentation, Microsoft.Office.Interop.PowerPoint._Presentation).Slides(1).Shapes(iIndex).Type = MsoShapeType.msoAutoShape Then
+                        If CType(oPresentation, Microsoft.Office.Interop.PowerPoint._Presentation).Slides(1).Shapes(iIndex).ShapeStyle = MsoShapeStyleIndex.msoShapeStyleNotAPreset Then
                             Try
-                                oWordArt = CType(oPresentation, PowerPoint._Presentation).Slides(1).Shapes(iIndex).TextEffect
+                                oWordArt = CType(oPresentation, Microsoft.Office.Interop.PowerPoint._Presentation).Slides(1).Shapes(iIndex).TextEffect
                             Catch ex As Exception
                                 oResult.WordArtExist = False
                             End Try

@@ -79,7 +79,7 @@ Friend Class AU2x4312
             ' A non-Success state returns before the temp folder is emptied, processes are
             ' handled or settings are saved, so nothing is changed when the application is not
             ' ready.
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success _
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok _
                 Then TraceHelp.FinTrace(Me.GetType.ToString, "PreInit") : Return ReadyState
 
             ' On vide le dossier temp contenant les fichiers temporaires
@@ -87,7 +87,7 @@ Friend Class AU2x4312
 
             ' On vérifie qu'aucune dialogue box est ouverte
             ReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success _
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok _
                 Then TraceHelp.FinTrace(Me.GetType.ToString, "PreInit") : Return ReadyState
 
             ' Tueur de processus
@@ -236,26 +236,26 @@ Friend Class AU2x4312
             ' Each check returns its own non-Success state at once. Later checks therefore run
             ' only after earlier ones passed, for example TagOk and SlidesOk only once a
             ' presentation was found and is active.
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return ReadyState
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return ReadyState
 
             My.Component.ApplicationManager.Activate()
 
             ' Recupere l'objet presentation
             ReadyState = My.Component.PreTest.GetPresentation(Resources, pPresentation, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return ReadyState
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return ReadyState
 
             ' Vérifie que la presentation est active
             ReadyState = My.Component.PreTest.IsPresentationActive(Resources, pPresentation)
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return ReadyState
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return ReadyState
 
             ' Vérifie le tag de la présentation active
             ReadyState = My.Component.PreTest.TagOk(Resources, pPresentation)
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return ReadyState
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return ReadyState
 
             ' Vérifie le nombre de diapos
             ReadyState = My.Component.PreTest.SlidesOk(Resources, pPresentation, 4)
             ' SlidesOk receives 4 as the expected number of slides.
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return ReadyState
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return ReadyState
 
         Catch e As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -306,7 +306,7 @@ Friend Class AU2x4312
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Vérifie que le texte de la forme a été modifée
@@ -315,7 +315,7 @@ Friend Class AU2x4312
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Vérifie l'effet de texte appliqué à la forme
@@ -324,7 +324,7 @@ Friend Class AU2x4312
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Si c'est ok : 
@@ -351,7 +351,7 @@ Friend Class AU2x4312
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -365,15 +365,15 @@ Friend Class AU2x4312
             Dim ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             ' Only a Failure state closes the files in the Jalralor folders before returning.
             ' Any other non-Success state returns without closing anything.
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-                If ReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Failure Then
+                If ReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' Fermeture de tous les fichiers (Et sauvegarde des données utilisateurs)
                     Dim returnState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' If closing fails, its state is returned instead of the Failure from
                     ' CommonTasks.
-                    If returnState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success _
+                    If returnState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok _
                         Then TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return returnState
                 End If
 
@@ -392,7 +392,7 @@ Friend Class AU2x4312
             ' The presentation parameters are restored before the working file closes. The
             ' application parameters are restored only after CloseOtherFiles succeeds, so
             ' returning here leaves them unrestored.
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success _
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok _
                 Then TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return ReadyState
 
             ' Restituer les parametres de l'application
@@ -402,7 +402,7 @@ Friend Class AU2x4312
             ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' The sweep of the Jalralor folders runs after the settings are restored. A
             ' non-Success state here returns before QuitAppForHiddenPresentation runs.
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success _
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok _
                 Then TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return ReadyState
 
             ' Si une presentation cachée est ouverte on quite l'appli

@@ -14,7 +14,7 @@ Imports PPT = Microsoft.Office.Interop.PowerPoint
 ''' TestComplete, so one instance has to run all of these phases.
 ''' </summary>
 Friend Class AU2x4313
-	Inherits Manager
+	Inherits V1.AssignedUnit.Manager
 
 
 #Region "Déclaration des variables"
@@ -531,7 +531,7 @@ Friend Class AU2x4313
 				' With MessageOnly, the files in the Jalralor folders are still closed before
 				' the message is returned. If that close fails, its state is returned instead.
 				' Any other non-Ok state returns with nothing closed.
-				If oReadyState.ReadyState = EnuReadyState.MessageOnly Then
+				If oReadyState.ReadyState = EnuReadyState.None Then
 					Dim oCloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
 					If oCloseState.ReadyState <> EnuReadyState.Ok Then
 						TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

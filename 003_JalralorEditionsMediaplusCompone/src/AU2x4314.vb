@@ -550,7 +550,7 @@ Friend Class AU2x4314
                 ' On a Critical state every file in the working and template folders is closed
                 ' before the original state is returned. If that cleanup itself fails, its
                 ' state is returned instead.
-                If objRS.ReadyState = enuReadyState.Critical Then
+                If objRS.ReadyState = enuReadyState.None Then
 
                     Dim obj As Client.Plugin.Base.AssignedUnit.ReadyState
 

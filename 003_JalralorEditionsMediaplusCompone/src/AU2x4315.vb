@@ -368,7 +368,7 @@ Friend Class AU2x4315
                 ' On a non-blocking error the working and template folders are still closed.
                 ' The original state is returned only if that close succeeds; otherwise the
                 ' close state replaces it.
-                If iocState.ReadyState = ReadyState.EnuReadyState.ErrorNotBlocking Then
+                If iocState.ReadyState = ReadyState.EnuReadyState.None Then
                     iocState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If iocState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")

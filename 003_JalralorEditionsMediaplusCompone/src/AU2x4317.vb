@@ -395,7 +395,7 @@ Friend Class AU2x4317
                 ' Only a No state triggers closing the files in the working folders, and No is
                 ' then returned unless that closing fails. Any other non-Ok state is returned
                 ' without closing anything.
-                If lcoReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.No Then
+                If lcoReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     lcoReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If Not lcoReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")

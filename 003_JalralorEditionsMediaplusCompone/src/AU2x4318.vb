@@ -48,25 +48,23 @@ Partial Friend Class AU2x4318
     Public Overrides Function PreInit() As AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
         Try
-            With My.Component
                 'Vérifier qu'au moins un Powerpoint est installé
-                Dim objReadyState As AssignedUnit.ReadyState = .PreInit.isApplicationInstalled(Resources)
-                If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                Dim objReadyState As AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
+                If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                     Return objReadyState
                 End If
                 'Vider le répertoire de travail
                 PluginComponent.FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Resources))
                 'Verifier que la boite de dialogue Powerpoint n'est pas ouverte (Modale)
-                objReadyState = .PreInit.IsDialogBoxClosed(Resources)
-                If (objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+                objReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
+                If (objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                     Return objReadyState
                 End If
-                .PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
+                My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
                 'sauvegarde des parametres proprement dit
-                pioUserParameters = .PreInit.SaveParamApplication(Resources)
-            End With
+                pioUserParameters = My.Component.PreInit.SaveParamApplication(Resources)
         Catch wex As Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
             Throw
@@ -99,24 +97,22 @@ Partial Friend Class AU2x4318
             Dir.FileInfosList.Add(f)
             PluginComponent.FileSystem.FileCopy(Dir)
             'Ouverture de la présentation PPT avec l'application
-            With My.Component
                 My.Component.ApplicationManager.Application.Activate()
                 ' The arguments are ReadOnly false, Untitled false and WithWindow true. The
                 ' learner edits the copy in a visible window.
-                presUsed = .ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(IO.Path.Combine(Dir.DestinationFolder, CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))), MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue)
+                presUsed = My.Component.ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(IO.Path.Combine(Dir.DestinationFolder, CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))), MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue)
 
                 ' The window is maximized only when a presentation was returned.
                 If Not (presUsed Is Nothing) Then
-                    .ApplicationManager.Application.ActiveWindow.WindowState = PpWindowState.ppWindowMaximized
+                    My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PpWindowState.ppWindowMaximized
                 End If
 
                 ' Must follow the Open call, because the settings are read from the presentation
                 ' just opened.
-                .Init.SaveParamPresentation(pioUserParameters)
+                My.Component.Init.SaveParamPresentation(pioUserParameters)
 
-                .Init.FinalTasks(Resources, Paths, pioUserParameters)
+                My.Component.Init.FinalTasks(Resources, Paths, pioUserParameters)
 
-            End With
         Catch wex As Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "Init")
             Throw

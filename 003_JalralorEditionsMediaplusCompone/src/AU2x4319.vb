@@ -57,7 +57,7 @@ Friend Class AU2x4319
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
         Try
             oReturnReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If oReturnReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oReturnReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReturnReadyState
             End If
@@ -67,7 +67,7 @@ Friend Class AU2x4319
             Handler.Component.FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Me.Resources))
 
             oReturnReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If oReturnReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oReturnReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReturnReadyState
             End If
@@ -195,7 +195,7 @@ Friend Class AU2x4319
 
         Try
             Dim oReadyState As Handler.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -205,18 +205,18 @@ Friend Class AU2x4319
             'ouverture de la présentation
             oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.Item(Me.Resources), CType(Resources, Handler.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
 
-            If oReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             oReadyState = My.Component.PreTest.IsPresentationActive(Me.Resources, oPresentation)
-            If oReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.TagOk(Me.Resources, oPresentation)
-            If oReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -224,7 +224,7 @@ Friend Class AU2x4319
             ' Each check returns the first state that is not Yes, so later checks run only
             ' when earlier ones pass.
             oReadyState = My.Component.PreTest.SlidesOk(Me.Resources, oPresentation, 4)
-            If oReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -359,7 +359,7 @@ Friend Class AU2x4319
                 result.Score = 0
                 result.Message = CType(Resources, Handler.V1.ResourceManager).GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Handler.AssignedUnit.ReadyState(Handler.AssignedUnit.ReadyState.EnuReadyState.Yes)
+                Return New Handler.AssignedUnit.ReadyState(Handler.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Shapes is a COM collection and is indexed from 1.
@@ -371,7 +371,7 @@ Friend Class AU2x4319
                     result.Score = 0
                     result.Message = CType(Resources, Handler.V1.ResourceManager).GetStringValue("Html_Response_C")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                    Return New Handler.AssignedUnit.ReadyState(Handler.AssignedUnit.ReadyState.EnuReadyState.Yes)
+                    Return New Handler.AssignedUnit.ReadyState(Handler.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             Next
             '------- Check XML file ---------
@@ -383,17 +383,17 @@ Friend Class AU2x4319
                 result.Score = 0
                 result.Message = CType(Resources, Handler.V1.ResourceManager).GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Handler.AssignedUnit.ReadyState(Handler.AssignedUnit.ReadyState.EnuReadyState.Yes)
+                Return New Handler.AssignedUnit.ReadyState(Handler.AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf iCount > 1 Then
                 result.Score = 0
                 result.Message = CType(Resources, Handler.V1.ResourceManager).GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Handler.AssignedUnit.ReadyState(Handler.AssignedUnit.ReadyState.EnuReadyState.Yes)
+                Return New Handler.AssignedUnit.ReadyState(Handler.AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf bPicture = False Then
                 result.Score = 0
                 result.Message = CType(Resources, Handler.V1.ResourceManager).GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Handler.AssignedUnit.ReadyState(Handler.AssignedUnit.ReadyState.EnuReadyState.Yes)
+                Return New Handler.AssignedUnit.ReadyState(Handler.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -413,7 +413,7 @@ Friend Class AU2x4319
             oPresentation = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Handler.AssignedUnit.ReadyState(Handler.AssignedUnit.ReadyState.EnuReadyState.Yes)
+        Return New Handler.AssignedUnit.ReadyState(Handler.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     '------------------------------------------------------------------------
@@ -423,13 +423,13 @@ Friend Class AU2x4319
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             Dim OReturnReadyState As Handler.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If OReturnReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If OReturnReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a No state triggers closing the files in the working and template
                 ' folders before returning. Any other state that is not Yes is returned
                 ' unchanged.
-                If OReturnReadyState.ReadyState = Handler.AssignedUnit.ReadyState.EnuReadyState.No Then
+                If OReturnReadyState.ReadyState = Handler.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As Handler.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If oCloseReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+                    If oCloseReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseReadyState
                     End If
@@ -444,7 +444,7 @@ Friend Class AU2x4319
             My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 
             OReturnReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If OReturnReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If OReturnReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return OReturnReadyState
             End If
@@ -454,7 +454,7 @@ Friend Class AU2x4319
             ' Closing every file left in the working and template folders happens before the
             ' application is quit.
             OReturnReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If OReturnReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If OReturnReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return OReturnReadyState
             End If

@@ -464,7 +464,7 @@ Friend Class AU2x4320
                 ' A Warning triggers one attempt to close the files in the working folders. If
                 ' that attempt is not OK, its state is returned; otherwise the original
                 ' warning is returned.
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oMessageId As Client.Plugin.Base.AssignedUnit.ReadyState
                     oMessageId = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' On teste si c'est une avertissement du type 'FilesNotClosed' (récupérer par CloseAllFilesInJalralorFolders).

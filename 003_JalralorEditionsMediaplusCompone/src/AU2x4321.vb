@@ -402,7 +402,7 @@ Friend Class AU2x4321
                 ' Only an Error state triggers the sweep of the working folders. If that sweep
                 ' also fails, its state is returned instead of the original one. Any other
                 ' non-Ok state returns without closing anything.
-                If objReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Error Then
+                If objReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim objReadyState2 As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If Not objReadyState2.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

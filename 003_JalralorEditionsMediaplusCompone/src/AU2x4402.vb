@@ -79,7 +79,7 @@ Class AU2x4402
 
             'Vérification que l'application est installé 
             Dim oResult As ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oResult
             End If
@@ -89,7 +89,7 @@ Class AU2x4402
 
             '' Vérifie qu'aucune fenêtre de dialogue n'est ouverte
             oResult = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oResult
             End If
@@ -156,7 +156,7 @@ Class AU2x4402
             ' Travail sur les dossiers 
             oFolderInfos = New FolderInfos
             oFolderInfos.SourceFolder = Paths.SourceFilePath()
-            oFolderInfos.DestinationFolder = Paths.FullPath(Resources)
+            oFolderInfos.DestinationFolder = Paths(Resources)
             ' The destination name from File_DestinationName_1 is reused when opening the file
             ' here and when PreTest finds the presentation, so all three must stay the same key.
             oFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
@@ -291,7 +291,7 @@ Class AU2x4402
         Try
             ' Tâches de Pretest commune 
             Dim oResult As ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -300,31 +300,31 @@ Class AU2x4402
             My.Component.ApplicationManager.Activate()
 
             '   Récupérer la présentation 
-            oResult = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oResult = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' GetPresentation must find a presentation before the active, tag and slide checks,
             ' because each of them reads oPresentation.
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
 
             '   Est-ce la  présentation active ?
             oResult = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
 
             '   Tag OK ?
             oResult = My.Component.PreTest.TagOk(Resources, oPresentation)
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
 
             '   Slide OK ?
             oResult = My.Component.PreTest.SlidesOk(Resources, oPresentation, 5)
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -398,7 +398,7 @@ Class AU2x4402
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Graphique avec le tag Identité ''
@@ -408,7 +408,7 @@ Class AU2x4402
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Seul graphique sélectionner
@@ -419,7 +419,7 @@ Class AU2x4402
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 Try
                     ' Only a single selected shape is compared by its "Identite" tag to
@@ -429,7 +429,7 @@ Class AU2x4402
                             result.Score = 0
                             result.Message = Resources.GetStringValue("Html_Response_B")
                             TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                            Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                            Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                         End If
                     End If
                 Catch ex As ArgumentOutOfRangeException
@@ -438,7 +438,7 @@ Class AU2x4402
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_B")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End Try
             End If
 
@@ -476,7 +476,7 @@ Class AU2x4402
 
         ' Ready means the test ran; pass or fail is carried by result.Score, and the failure
         ' branches above also return Ready.
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region
@@ -502,14 +502,14 @@ Class AU2x4402
 
             ' Tâche de Testcomplete commune 
             Dim oResult As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 ' Certaine mises à jour peuvent revenir comme non disponible
-                If oResult.ReadyState = ReadyState.EnuReadyState.UpdateNotAvalaible Then
+                If oResult.ReadyState = ReadyState.EnuReadyState.None Then
                     ' When the update is not available, files in both folders are still closed. A
                     ' failure to close is returned in place of the original result, and the
                     ' original result is returned otherwise.
-                    Dim oResultClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If Not oResultClose.ReadyState = ReadyState.EnuReadyState.Ready Then
+                    Dim oResultClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If Not oResultClose.ReadyState = ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oResultClose
                     End If
@@ -526,7 +526,7 @@ Class AU2x4402
 
             'Fermer les documents restants 
             oResult = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oResult
             End If
@@ -536,8 +536,8 @@ Class AU2x4402
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'Fermer les fichiers contenus dans contenu et jalralorTemplate 
-            oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ready Then
+            oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oResult
             End If

@@ -80,7 +80,7 @@ Friend Class AU2x4403
 			osrReady = My.Component.PreInit.isApplicationInstalled(Resources)
 			' Any state other than Ready is returned as is. MyBase.PreInit is then never
 			' called and the later steps are skipped.
-			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 				Return osrReady
 			End If
@@ -92,7 +92,7 @@ Friend Class AU2x4403
 			' Vérifie si toutes les boites de dialogues ont été fermées par l'étudiant.
 			' (Avec rafraichissement du temps affecté.)
 			osrReady = My.Component.PreInit.IsDialogBoxClosed(Resources)
-			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 				Return osrReady
 			End If
@@ -136,7 +136,7 @@ Friend Class AU2x4403
 		Try
 			ofdInfos = New Client.Plugin.Base.Component.FolderInfos
 			ofdInfos.SourceFolder = Paths.SourceFilePath
-			ofdInfos.DestinationFolder = Paths.WorkingFilePath(Resources)
+			ofdInfos.DestinationFolder = Paths(Resources)
 
 			ofiInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
 			ofdInfos.FileInfosList.Add(ofiInfos)
@@ -244,7 +244,7 @@ Friend Class AU2x4403
 
 			' Réalise les tâches communes.
 			osrReady = My.Component.PreTest.CommonTasks(Resources)
-			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return osrReady
 			End If
@@ -253,29 +253,29 @@ Friend Class AU2x4403
 			My.Component.ApplicationManager.Activate()
 
 			' Vérifie si la présentation existe et la déplace dans le répertoire de travail.
-			osrReady = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.WorkingFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			osrReady = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return osrReady
 			End If
 
 			' Vérifie si la présentation est active
 			osrReady = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
-			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return osrReady
 			End If
 
 			' Vérifie si tous les tags ont bien été insérés par l'étudiant.
 			osrReady = My.Component.PreTest.TagOk(Resources, oPresentation)
-			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return osrReady
 			End If
 
 			' Vérifie si toutes les diapositives se trouvent dans la présentation.
 			osrReady = My.Component.PreTest.SlidesOk(Resources, oPresentation, 5)
-			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return osrReady
 			End If
@@ -331,7 +331,7 @@ Friend Class AU2x4403
 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
 
-				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 			' Vérifie si l'utilisateur a placer un tag dans le graphique.
@@ -341,7 +341,7 @@ Friend Class AU2x4403
 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
 
-				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 			' Analyse le fichier XML du template pour vérifier le type de graphique
@@ -355,7 +355,7 @@ Friend Class AU2x4403
 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
 
-				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 			' Analyse le fichier XML du template pour vérifier le sous type de graphique
@@ -365,7 +365,7 @@ Friend Class AU2x4403
 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
 
-				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 			' Vérifie le nombre de série de données. 
@@ -377,7 +377,7 @@ Friend Class AU2x4403
 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
 
-				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 			' Tag analysé avec succés
@@ -409,7 +409,7 @@ Friend Class AU2x4403
 
 		Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-		Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+		Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 	End Function
 
 	Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -420,11 +420,11 @@ Friend Class AU2x4403
 
 			' Réalise les tâches communes.
 			osrReady = My.Component.TestComplete.CommonTasks(Resources)
-			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' Ferme tous les fichiers situés dans les répertoires JALRALOR.
-				If osrReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Error Then
-					Dim osrCloseReady As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
-					If osrCloseReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+				If osrReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+					Dim osrCloseReady As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+					If osrCloseReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 						Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 						Return osrCloseReady
 					End If
@@ -442,7 +442,7 @@ Friend Class AU2x4403
 
 			' Ferme tous les fichiers situés dans les répertoires JALRALOR.
 			osrReady = My.Component.TestComplete.CloseOtherFiles(Resources)
-			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 				Return osrReady
 			End If
@@ -452,8 +452,8 @@ Friend Class AU2x4403
 
 			' A final sweep of the working and template folders runs before the application
 			' may quit for a hidden presentation.
-			osrReady = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
-			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			osrReady = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 				Return osrReady
 			End If
@@ -497,7 +497,7 @@ Friend Class AU2x4403
 		Dim xpNodeIter As XPathNodeIterator = Nothing
 		Dim xpNodeIter2 As XPathNodeIterator = Nothing
 		Dim xmlReader As Xml.XmlReader
-		Dim strPptTempFilePath As String = Paths.WorkingFilePath(Resources) & "\PowerPoint.xml"
+		Dim strPptTempFilePath As String = Paths(Resources) & "\PowerPoint.xml"
 		Dim oReturnInfo As New GraphInformation
 
 		Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "GetGraphInformation")

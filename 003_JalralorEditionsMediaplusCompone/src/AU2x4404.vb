@@ -57,7 +57,7 @@ Class AU2x4404
      'Vérifie que l'application est installée
      Dim oReady As Client.Plugin.Base.AssignedUnit.ReadyState
      oReady = My.Component.PreInit.isApplicationInstalled(Resources)
-     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
        VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
        Return oReady
      End If
@@ -67,7 +67,7 @@ Class AU2x4404
 
      ' Vérifie que la boîte de dialogue est fermée
      oReady = My.Component.PreInit.IsDialogBoxClosed(Resources)
-     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
        VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
        Return oReady
      End If
@@ -126,7 +126,7 @@ Class AU2x4404
      'Copie du fichier (réponse) 
      oFolderInfos = New Client.Plugin.Base.Component.FolderInfos()
      oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-     oFolderInfos.DestinationFolder = Me.Paths.FullWorkingPath(Resources)
+     oFolderInfos.DestinationFolder = Me.Paths(Resources)
 
      oFileInfos = New Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
      oFolderInfos.FileInfosList.Add(oFileInfos)
@@ -256,7 +256,7 @@ Class AU2x4404
    Try
      'Tâches communes 
      Dim oReady As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
        VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
        Return oReady
      End If
@@ -264,26 +264,26 @@ Class AU2x4404
      My.Component.ApplicationManager.Activate()
 
      'Verification des différentes parties
-     oReady = My.Component.PreTest.GetPresentation(Resources, oPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths.FullWorkingPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+     oReady = My.Component.PreTest.GetPresentation(Resources, oPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
        VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
        Return oReady
      End If
 
      oReady = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
-     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
        VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
        Return oReady
      End If
 
      oReady = My.Component.PreTest.TagOk(Resources, oPresentation)
-     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
        VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
        Return oReady
      End If
 
      oReady = My.Component.PreTest.SlidesOk(Resources, oPresentation, 5)
-     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
        VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
        Return oReady
      End If
@@ -344,11 +344,11 @@ Class AU2x4404
        result.Message = Resources.GetStringValue("Html_Response_A")
        VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
        Return New Client.Plugin.Base.AssignedUnit.ReadyState( _
-                Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
      End If
 
      ' Vérifier le tag 
-     Dim oTagInfos As Tools.Tag.TagInfos
+     Dim oTagInfos As Tools.Tag.ShapeState
      ' Slide 4 must match the slide tagged in InitComplete, otherwise a correct chart is never
      ' found and scores 0.
      oTagInfos = oTags.CheckPresentationShape(oActivePresentation, 4, Resources.GetStringValue("Var_TagName"), True)
@@ -356,7 +356,7 @@ Class AU2x4404
        result.Score = 0
        result.Message = Resources.GetStringValue("Html_Response_A")
        VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-       Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+       Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
      End If
 
      'Analyse du fichier XML 
@@ -364,7 +364,7 @@ Class AU2x4404
        result.Score = 0
        result.Message = Resources.GetStringValue("Html_Response_B")
        VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-       Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+       Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
      End If
      result.Score = 100
      result.Message = Resources.HtmlWellDone
@@ -385,7 +385,7 @@ Class AU2x4404
      oGraphResults = Nothing
    End Try
    VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-   Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+   Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
  End Function
 
@@ -419,13 +419,13 @@ Class AU2x4404
    Try
      'Effectue des tâches communes
      Dim oReady As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
        ' An Information state still closes the files in the unit folders, but the Information
        ' state is what gets returned if that closing succeeds.
-       If oReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Information Then
+       If oReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
          'Fermer tous les fichiers dans les dossiers de l’unité
-         Dim otmpReady As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullWorkingPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-         If otmpReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+         Dim otmpReady As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+         If otmpReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
            VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
            Return otmpReady
          End If
@@ -442,7 +442,7 @@ Class AU2x4404
      My.Component.TestComplete.CloseWorkingFile(Resources, 1)
      '# Fermer tous les fichiers de la session en cours 
      oReady = My.Component.TestComplete.CloseOtherFiles(Resources)
-     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
        VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
        Return oReady
      End If
@@ -451,8 +451,8 @@ Class AU2x4404
      '# Restaurer les paramètres de l’application 
      My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
      '# Fermer tous les fichiers dans les dossiers de l’unité 
-     oReady = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullWorkingPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+     oReady = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+     If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
        VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
        Return oReady
      End If
@@ -495,7 +495,7 @@ Class AU2x4404
    Dim oChartNodes As XPathNodeIterator = Nothing
    Dim sTitle, oCatAxis, oValueAxis, oSerAxis As XPathNavigator
    ' The XML copy is written into the working folder next to the exercise file.
-   Dim sXmlFileName As String = Paths.FullWorkingPath(Resources) & "\" & "PowerPoint.xml"
+   Dim sXmlFileName As String = Paths(Resources) & "\" & "PowerPoint.xml"
    VBTools.TraceHelp.DebutTrace(Me.GetType.ToString, "GetGraphInformation")
    Try
      ' The flat XML format puts every package part inline as pkg:part/pkg:xmlData, which is what

@@ -133,7 +133,7 @@ Friend Class AU2x4405
 
             oSourceFolder = New Client.Plugin.Base.Component.FolderInfos
             oSourceFolder.SourceFolder = Paths.SourceFilePath
-            oSourceFolder.DestinationFolder = Paths.WorkingFilePath(Resources)
+            oSourceFolder.DestinationFolder = Paths(Resources)
             oFileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oSourceFolder.FileInfosList.Add(oFileInfos)
 
@@ -239,7 +239,7 @@ Friend Class AU2x4405
 
             My.Component.ApplicationManager.Activate()
 
-            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, Path.GetFullPath(Path.Combine(Paths.WorkingFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -290,7 +290,7 @@ Friend Class AU2x4405
         Dim oXPathNav As XPath.XPathNavigator = Nothing
         Dim oXPathIter As XPath.XPathNodeIterator = Nothing
         Dim oXPathIter2 As XPath.XPathNavigator = Nothing
-        Dim sPPTXfile As String = Paths.WorkingFilePath(Resources) & "\PowerPoint.xml"
+        Dim sPPTXfile As String = Paths(Resources) & "\PowerPoint.xml"
 
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "CheckGraphStyle")
 
@@ -450,9 +450,9 @@ Friend Class AU2x4405
                 ' After a Warning, the close below replaces the state. A failed close is
                 ' returned, but a successful one returns Ok without running the restore steps
                 ' further down.
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
-                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
                     If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -482,7 +482,7 @@ Friend Class AU2x4405
 
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

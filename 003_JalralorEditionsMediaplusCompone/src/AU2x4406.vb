@@ -48,7 +48,7 @@ Friend Class AU2x4406
             ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Any state other than Ready ends the phase early, and the base PreInit is then not
             ' called.
-            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ReadyState
             End If
@@ -57,7 +57,7 @@ Friend Class AU2x4406
             FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Resources))
 
             ReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ReadyState
             End If
@@ -97,7 +97,7 @@ Friend Class AU2x4406
             'Création d'un tableau avec les fichiers / répertoires à copier
             oFolderInfosList = New FolderInfos
             oFolderInfosList.SourceFolder = Paths.SourceFilePath
-            oFolderInfosList.DestinationFolder = Paths.WorkingFolderPath(Resources)
+            oFolderInfosList.DestinationFolder = Paths(Resources)
 
             ' The destination name key must match the one PreTest uses to rebuild the working file
             ' path.
@@ -188,7 +188,7 @@ Friend Class AU2x4406
             Dim ReadyState As AssignedUnit.ReadyState
 
             ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -196,26 +196,26 @@ Friend Class AU2x4406
             ApplicationManager.Activate()
 
             ' Same path as the file copied and opened in Init.
-            ReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, Path.GetFullPath(Path.Combine(Paths.WorkingFolderPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            ReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
-            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreTest.TagOk(Resources, oPresentation)
-            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreTest.SlidesOk(Resources, oPresentation, 5)
-            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -262,15 +262,15 @@ Friend Class AU2x4406
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' Every grading outcome returns Ready. A failed exercise is expressed by Score and
                 ' Message, not by the state.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérifie la présence du tag
-            If (Not oTag.CheckPresentationShape(oPresentation, 4, Resources.GetStringValue("Var_TagName"), True).ShapeFound()) Then
+            If (Not oTag.CheckPresentationShape(oPresentation, 4, Resources.GetStringValue("Var_TagName"), True).ShapeFound) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérifie l'existance du modèle de graph
@@ -278,7 +278,7 @@ Friend Class AU2x4406
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Reached only when all three checks pass, so the score is either 0 or 100.
@@ -300,7 +300,7 @@ Friend Class AU2x4406
             iGraphsCount = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -311,13 +311,13 @@ Friend Class AU2x4406
             Dim ReadyState As AssignedUnit.ReadyState
 
             ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' On NotReady, files in the working and template folders are closed first. If that
                 ' succeeds, the original NotReady state is still returned. Other non-Ready states
                 ' return without closing anything.
-                If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotReady Then
-                    ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFolderPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+                If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
+                    ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ReadyState
                     End If
@@ -333,15 +333,15 @@ Friend Class AU2x4406
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             ReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyState
             End If
 
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFolderPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyState
             End If

@@ -65,7 +65,7 @@ Friend Class AU2x4407
             Dim objReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' An early return here skips the template cleanup, the common tasks and the parameter
             ' save.
-            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return objReadyState
             End If
@@ -75,7 +75,7 @@ Friend Class AU2x4407
 
             'Vérification que l'utilisateur a fermé la boite de dialogue
             objReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return objReadyState
             End If
@@ -227,7 +227,7 @@ Friend Class AU2x4407
             ' The checks run as a chain. The first state that is not Yes is returned as is, and
             ' the later checks and the base PreTest are skipped.
             Dim objReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return objReadyState
             End If
@@ -237,27 +237,27 @@ Friend Class AU2x4407
             ' The later checks receive objPresentation as it stands after this call. The path must
             ' match the file opened in Init.
             objReadyState = My.Component.PreTest.GetPresentation(Resources, objPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return objReadyState
             End If
 
             'Vérifier que la présentation est bien active
             objReadyState = My.Component.PreTest.IsPresentationActive(Resources, objPresentation)
-            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return objReadyState
             End If
 
             'Vérifier la présence de la balise de début
             objReadyState = My.Component.PreTest.TagOk(Resources, objPresentation)
-            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return objReadyState
             End If
             'Vérifier l'affichage d'au moins 5 slides
             objReadyState = My.Component.PreTest.SlidesOk(Resources, objPresentation, 5)
-            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return objReadyState
             End If
@@ -325,7 +325,7 @@ Friend Class AU2x4407
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -350,7 +350,7 @@ Friend Class AU2x4407
         ' The trace label tells the two outcomes apart: "Ok" for a score of 100, "Html_Response_A"
         ' for a score of 0.
         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -367,11 +367,11 @@ Friend Class AU2x4407
             ' that is not Yes is returned with nothing closed. In both cases the user's settings
             ' are not restored.
             Dim objReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
-                If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.No Then
+            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' If the close fails, its state is returned in place of the No.
                     Dim objReadyStateClose As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If Not objReadyStateClose.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+                    If Not objReadyStateClose.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return objReadyStateClose
                     End If
@@ -384,7 +384,7 @@ Friend Class AU2x4407
             My.Component.TestComplete.RestoreParamPresentation(pioUserParameters)
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             objReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return objReadyState
             End If
@@ -395,7 +395,7 @@ Friend Class AU2x4407
             objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' A failure here returns before QuitAppForHiddenPresentation, so the application is
             ' left running.
-            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return objReadyState
             End If

@@ -2,7 +2,7 @@
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
-Imports Interop = Microsoft.Office.Interop
+Imports Microsoft.Office
 Imports Microsoft.Office.Core
 #End Region
 
@@ -329,7 +329,7 @@ Friend Class AU2x4408
 			If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
 				' Files are closed only on Ko. Any other non-Ok state, such as an open dialog,
 				' leaves the exercise files open for the user.
-				If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ko Then
+				If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.None Then
 					Dim objCloseState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
 					' If closing fails, that close state is returned instead of the original
 					' one.

@@ -147,7 +147,7 @@ Friend Class AU2x4409
             ' copie des fichiers sources du fichier de test
             pioFolderInfos = New FolderInfos
             pioFolderInfos.SourceFolder = Paths.SourceFilePath
-            pioFolderInfos.DestinationFolder = Paths.FullWorkingFolder(Resources)
+            pioFolderInfos.DestinationFolder = Paths(Resources)
 
             ' The copied file is renamed to File_DestinationName_1, and PreTest and
             ' CloseWorkingFile later look for that name.
@@ -263,7 +263,7 @@ Friend Class AU2x4409
             My.Component.ApplicationManager.Activate()
 
             ' Si le fichier est fermé l'ouvrir
-            PreTest = My.Component.PreTest.GetPresentation(Resources, pioPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullWorkingFolder(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            PreTest = My.Component.PreTest.GetPresentation(Resources, pioPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
             If PreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -426,9 +426,9 @@ Friend Class AU2x4409
             If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 ' La visibilité de la fenêtre pourrait avoir été modifiée
-                If TestComplete.ReadyState = ReadyState.EnuReadyState.Ko Then
+                If TestComplete.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim pioReadyState As ReadyState
-                    pioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullWorkingFolder(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
+                    pioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
                     If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return pioReadyState
@@ -454,7 +454,7 @@ Friend Class AU2x4409
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' Fermeture des fichiers ouverts dans les répertoires de travail et de modèles
-            TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullWorkingFolder(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
+            TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
             If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Exit Function

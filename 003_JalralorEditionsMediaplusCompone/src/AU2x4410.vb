@@ -90,7 +90,7 @@ Friend Class AU2x4410
 
             'Vérifie que l’application est bien installée
             ReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return ReadyState
             End If
@@ -100,7 +100,7 @@ Friend Class AU2x4410
 
             'Vérifie que tous les classeurs sont fermés sauf la boite de dialogue
             ReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return ReadyState
             End If
@@ -147,7 +147,7 @@ Friend Class AU2x4410
             'Copy file from source to destination directory
             FilesSourceInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos()
             FilesSourceInfos.SourceFolder = Me.Paths.SourceFilePath
-            FilesSourceInfos.DestinationFolder = Me.Paths.WorkingFilePath(Me.Resources)
+            FilesSourceInfos.DestinationFolder = Me.Paths(Me.Resources)
 
             FilesSourceInfos1 = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             FilesSourceInfos.FileInfosList.Add(FilesSourceInfos1)
@@ -245,7 +245,7 @@ Friend Class AU2x4410
             'Common tasks
             Dim ReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
             ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return ReadyState
             End If
@@ -254,29 +254,29 @@ Friend Class AU2x4410
             My.Component.ApplicationManager.Activate()
 
             'Open presentation from working directory
-            ReadyState = My.Component.PreTest.GetPresentation(Me.Resources, ObjPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.WorkingFilePath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            ReadyState = My.Component.PreTest.GetPresentation(Me.Resources, ObjPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return ReadyState
             End If
 
             'Test s’il y a une présentation active
             ReadyState = My.Component.PreTest.IsPresentationActive(Me.Resources, ObjPresentation)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return ReadyState
             End If
 
             'Test TagOk
             ReadyState = My.Component.PreTest.TagOk(Me.Resources, ObjPresentation)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return ReadyState
             End If
 
             ' Test Nombre de Slides
             ReadyState = My.Component.PreTest.SlidesOk(Me.Resources, ObjPresentation, 5)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return ReadyState
             End If
@@ -334,7 +334,7 @@ Friend Class AU2x4410
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
 
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.eReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Check if tag exist in shape objects in slide
@@ -345,7 +345,7 @@ Friend Class AU2x4410
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
 
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.eReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Récupère dans la présentation l’objet tableau
@@ -357,12 +357,12 @@ Friend Class AU2x4410
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_C")
                     TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.eReady)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 Case AnalyseGraphState.NotCorrectBiseauEffect
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_D")
                     TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_D")
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.eReady)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End Select
 
             ' Every cell must be anchored in the middle. The first cell that is not ends the
@@ -373,7 +373,7 @@ Friend Class AU2x4410
                         result.Score = 0
                         result.Message = Resources.GetStringValue("Html_Response_A")
                         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.eReady)
+                        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
                 Next cell
             Next oRow
@@ -397,7 +397,7 @@ Friend Class AU2x4410
             ObjTable = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.eReady)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -414,13 +414,13 @@ Friend Class AU2x4410
             'common tasks
             Dim ReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
             ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.eReady Then
-                If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.eNotReady Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim ReadyState1 As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
                     ' verify if all the jalralor files are closed, in the Source and FullTemplate folders
-                    ReadyState1 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If ReadyState1.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.eReady Then
+                    ReadyState1 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    If ReadyState1.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return ReadyState1
                     End If
@@ -437,7 +437,7 @@ Friend Class AU2x4410
 
             ' Close all opened Documents
             ReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return ReadyState
             End If
@@ -446,8 +446,8 @@ Friend Class AU2x4410
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' verify if all the jalralor files are closed, in the Source and FullTemplate folders
-            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.eReady Then
+            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return ReadyState
             End If
@@ -492,7 +492,7 @@ Friend Class AU2x4410
 
         ' The XML copy is written into the working folder under a fixed name, next to the
         ' exercise file.
-        strXMLfile = Me.Paths.WorkingFilePath(Resources) + "\PowerPoint.xml"
+        strXMLfile = Me.Paths(Resources) + "\PowerPoint.xml"
         nsmgr = Nothing
         xpathNavigator = Nothing
         xpathNodeIterator = Nothing

@@ -69,7 +69,7 @@ Friend Class AU2x4411
 	        ' Each check returns its non-Ready result at once, so the template folder is emptied
 	        ' only once the application is found installed, and the application settings are saved
 	        ' only after the dialog check passes.
-	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 	            TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 	            Return oResult
 	        End If
@@ -79,7 +79,7 @@ Friend Class AU2x4411
 
 	        'Vérification de la fermeture de la boite de dialogue
 	        oResult = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 	            TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 	            Return oResult
 	        End If
@@ -124,7 +124,7 @@ Friend Class AU2x4411
 	        'On copie les fichiers dans le dossier de travail
 	        oInitFolderInfos = New FolderInfos
 	        oInitFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-	        oInitFolderInfos.DestinationFolder = Me.Paths.FullWorkingPath(Me.Resources)
+	        oInitFolderInfos.DestinationFolder = Me.Paths(Me.Resources)
 
 	        ' File_DestinationName_1 is also used to open the file below and to locate it in
 	        ' PreTest, so all three must name the same file.
@@ -221,7 +221,7 @@ Friend Class AU2x4411
 	        Dim oResult As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
 	        ' The checks run in this order and stop at the first non-Ready result, so SlidesOk
 	        ' runs only on a presentation that passed the tag check.
-	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 	            TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 	            Return oResult
 	        End If
@@ -230,22 +230,22 @@ Friend Class AU2x4411
 	        My.Component.ApplicationManager.Activate()
 
 	        ' Ouvrir la présentation si elle est fermée
-	        oResult = My.Component.PreTest.GetPresentation(Me.Resources, oPowerpointPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullWorkingPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+	        oResult = My.Component.PreTest.GetPresentation(Me.Resources, oPowerpointPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 	            TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 	            Return oResult
 	        End If
 
 	        ' Activer la présentation
 	        oResult = My.Component.PreTest.IsPresentationActive(Me.Resources, oPowerpointPresentation)
-	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 	            TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 	            Return oResult
 	        End If
 
 	        ' Gestion des tags
 	        oResult = My.Component.PreTest.TagOk(Me.Resources, oPowerpointPresentation)
-	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 	            TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 	            Return oResult
 	        End If
@@ -253,7 +253,7 @@ Friend Class AU2x4411
 	        ' Vérifier le nombre de diapositives
 	        oResult = My.Component.PreTest.SlidesOk(Me.Resources, oPowerpointPresentation, 5)
 	        ' The value 5 is passed to SlidesOk; Test later reads Slides(2) directly.
-	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 	            TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 	            Return oResult
 	        End If
@@ -336,7 +336,7 @@ Friend Class AU2x4411
 	            result.Message = Me.Resources.GetStringValue("Html_Response_A")
 	            'Trace de sortie des erreurs
 	            TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-	            Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+	            Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 	        End If
 
 	        ' Rechercher le tableau tagué
@@ -348,7 +348,7 @@ Friend Class AU2x4411
 	            result.Message = Me.Resources.GetStringValue("Html_Response_A")
 	            'Trace de sortie des erreurs
 	            TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-	            Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+	            Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 	        Else
 	            oTable = oPowerpointPresentation.Slides(2).Shapes(oShapeState.ShapeIndex).Table
 	        End If
@@ -359,7 +359,7 @@ Friend Class AU2x4411
 	            result.Message = Me.Resources.GetStringValue("Html_Response_B")
 	            'Trace de sortie des erreurs
 	            TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-	            Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+	            Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 	        End If
 
 	        ' Test 2 -  les lignes 2 à 4 ont la hauteur demandée 
@@ -372,7 +372,7 @@ Friend Class AU2x4411
 	                result.Message = Me.Resources.GetStringValue("Html_Response_C")
 	                'Trace de sortie des erreurs
 	                TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-	                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+	                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 	            End If
 	        Next
 	        ' La première ligne a la hauteur demandée 
@@ -381,7 +381,7 @@ Friend Class AU2x4411
 	            result.Message = Me.Resources.GetStringValue("Html_Response_D")
 	            'Trace de sortie des erreurs
 	            TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-	            Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+	            Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 	        End If
 
 	        ' Test 3 -  les colonnes 2 et 3 ont la largeur demandée 
@@ -393,7 +393,7 @@ Friend Class AU2x4411
 	                result.Message = Me.Resources.GetStringValue("Html_Response_E")
 	                'Trace de sortie des erreurs
 	                TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-	                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+	                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 	            End If
 	        Next
 	        ' La première colonne a la largeur demandée 
@@ -402,7 +402,7 @@ Friend Class AU2x4411
 	            result.Message = Me.Resources.GetStringValue("Html_Response_F")
 	            'Trace de sortie des erreurs
 	            TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-	            Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+	            Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 	        End If
 
 	        ' Le travail est correct
@@ -429,7 +429,7 @@ Friend Class AU2x4411
 	    End Try
 	    TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 	    ' Early returns inside the Try skip this line but still run the Finally.
-	    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+	    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 	End Function
 
 	''' <summary>
@@ -442,14 +442,14 @@ Friend Class AU2x4411
 	        'Code qui s'exécutera avant de sortir de l'unité assignée
 
 	        Dim oResult As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 	            ' With ErrorWithoutCancel, files in the working and template folders are closed
 	            ' before the original result is returned; if that closing fails, its own result is
 	            ' returned instead. Other non-Ready states return without closing anything.
-	            If oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ErrorWithoutCancel Then
+	            If oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 	                ' Il faut fermer tous les fichiers qui se trouvent dans les répertoires gérés par jalralor (qu'on est sur d'avoir créés)
-	                oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullWorkingPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-	                If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+	                oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+	                If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 	                    TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 	                    Return oResult
 	                End If
@@ -466,15 +466,15 @@ Friend Class AU2x4411
 	        ' Presentation settings are restored before the working file is closed, and
 	        ' application settings only after the other files are closed.
 	        oResult = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 	            TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 	            Return oResult
 	        End If
 	        My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
 	        ' Suppression des fichiers inutiles
-	        oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullWorkingPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+	        oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 	            TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 	            Return oResult
 	        End If

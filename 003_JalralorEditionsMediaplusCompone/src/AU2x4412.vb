@@ -470,7 +470,7 @@ Friend Class AU2x4412
             If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On Aborted, the files are closed first. A failed close is returned instead of
                 ' the Aborted state.
-                If pioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Aborted Then
+                If pioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim pioCloseReadyState As AssignedUnit.ReadyState
                     pioCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If pioCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

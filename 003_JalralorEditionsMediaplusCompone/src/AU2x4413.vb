@@ -16,7 +16,7 @@ Imports System.Xml.Xpath
 #End Region
 
 Friend Class AU2x4413
-   Inherits Manager
+   Inherits V1.AssignedUnit.Manager
 
 #Region " Variables "
 
@@ -83,7 +83,7 @@ Friend Class AU2x4413
 
          ' Vérification de la version
          ' Check of the version
-         Dim oReadyState As ReadyState = Powerpoint.My.Component.PreInit.isApplicationInstalled(Me.Resources)
+         Dim oReadyState As ReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
          ' Returns before the template folder is emptied, so nothing is deleted when this check
          ' fails.
          If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
@@ -97,7 +97,7 @@ Friend Class AU2x4413
 
          ' Si une fenêtre de dialogue est ouverte, on renvoie faux
          ' If a dialog window is open, false is returned
-         oReadyState = Powerpoint.My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
+         oReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
          ' This check runs before CommonTasks, so an open dialog stops PreInit before the
          ' application is closed or the user parameters are saved.
          If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
@@ -108,11 +108,11 @@ Friend Class AU2x4413
 
          ' Fermeture de l'application
          ' Closing the application
-         Powerpoint.My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
+         My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
 
          ' Sauvegarde des parametres utilisateurs
          ' Backup of the user's parameters
-         Me.pioUserParameters = Powerpoint.My.Component.PreInit.SaveParamApplication(Me.Resources)
+         Me.pioUserParameters = My.Component.PreInit.SaveParamApplication(Me.Resources)
 
       Catch ex As WindowsApplicationException
          ' A WindowsApplicationException is rethrown as it is, so the number it already carries is
@@ -176,25 +176,25 @@ Friend Class AU2x4413
 
             ' Activation de l'application
             ' Activating the application
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.ApplicationManager.Application.Activate()
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.ApplicationManager.Application.Activate()
 
             ' Ouverture du fichier template
             ' Opening the template w ord document
-            oPresentation = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.ApplicationManager.Application.Presentations.Open( _
+            oPresentation = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.ApplicationManager.Application.Presentations.Open( _
             System.IO.Path.GetFullPath(System.IO.Path.Combine(oCopyFolderInfos.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))))
 
             ' The window is maximized only when Open returned a presentation.
             If Not oPresentation Is Nothing Then
-               Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PpWindowState.ppWindowMaximized
+               Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PpWindowState.ppWindowMaximized
             End If
 
             ' Sauvegarde des paramètres de la presentation
             ' Backup of the presentation parameters
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.Init.SaveParamPresentation(Me.pioUserParameters)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.Init.SaveParamPresentation(Me.pioUserParameters)
 
             ' Tâches à la fin de la phase d'initialisation
             ' Final tasks
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.Init.FinalTasks(Me.Resources, Me.Paths, Me.pioUserParameters)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.Init.FinalTasks(Me.Resources, Me.Paths, Me.pioUserParameters)
 
          Catch exWnd As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "Init")
@@ -232,24 +232,24 @@ Friend Class AU2x4413
          ' With no presentation open, nothing is shown, tagged or saved, and the base result is
          ' still returned. Otherwise the save comes after tagging, so the tags are stored in the
          ' file.
-         If Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.ApplicationManager.Application.Presentations.Count > 0 Then
-            Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.ApplicationManager.Application.ActivePresentation
+         If Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.ApplicationManager.Application.Presentations.Count > 0 Then
+            Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.ApplicationManager.Application.ActivePresentation
 
             ' Actions communes
             ' Common tasks
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.InitComplete.CommonTasks(oPresentation)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.InitComplete.CommonTasks(oPresentation)
 
             ' Affichage de la troisième page
             ' Showing the third page
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.InitComplete.ActiveSlide(PpViewType.ppViewNormal, 3, True)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.InitComplete.ActiveSlide(PpViewType.ppViewNormal, 3, True)
 
             ' Création de la balise
             ' Tagging of shapes
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.InitComplete.TagShapes(Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.ApplicationManager.Application.ActivePresentation, 3, False)
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.InitComplete.TagShapes(Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.ApplicationManager.Application.ActivePresentation, 3, False)
 
             ' Sauvegarde du document
             ' Saving the document
-            Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
+            Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
 
          End If
 
@@ -283,7 +283,7 @@ Friend Class AU2x4413
 
             ' Actions communes
             ' Common tasks
-            Dim oReadyState As ReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.PreTest.CommonTasks(Me.Resources)
+            Dim oReadyState As ReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.PreTest.CommonTasks(Me.Resources)
             ' Each check returns its own non-Ok state at once, so a later check runs only when
             ' every earlier one has passed.
             If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
@@ -293,18 +293,18 @@ Friend Class AU2x4413
 
             ' Activation de l'application
             ' Activating the application
-            Powerpoint.My.Component.ApplicationManager.Activate()
+            My.Component.ApplicationManager.Activate()
 
             ' Getting the presentation
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, _
-            System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.WorkingFolder(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, _
+            System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                Return oReadyState
             End If
 
             ' Is the presentation active?
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.PreTest.IsPresentationActive(Me.Resources, oPresentation)
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.PreTest.IsPresentationActive(Me.Resources, oPresentation)
             If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                Return oReadyState
@@ -312,7 +312,7 @@ Friend Class AU2x4413
 
             ' Vérification de la balise
             ' Is there the tag?
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.PreTest.TagOk(Me.Resources, oPresentation)
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.PreTest.TagOk(Me.Resources, oPresentation)
             If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                Return oReadyState
@@ -321,7 +321,7 @@ Friend Class AU2x4413
             ' La diapositive balisée a-t-elle été modifiée?
             ' Is the slide with the tag the one expected?
 
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.PreTest.SlidesOk(Me.Resources, oPresentation, 5)
+            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.PreTest.SlidesOk(Me.Resources, oPresentation, 5)
             If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                Return oReadyState
@@ -367,7 +367,7 @@ Friend Class AU2x4413
 
       ' The active presentation is read before the Try, so an error here propagates without the
       ' Test_Error code.
-      oPresentation = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.My.Component.ApplicationManager.Application.ActivePresentation
+      oPresentation = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.ApplicationManager.Application.ActivePresentation
       Try
          Try
             ' Test si il n'y a qu’une seule zone SmartArt insérée dans la diapositive de titre 
@@ -457,12 +457,12 @@ Friend Class AU2x4413
 
          ' Actions communes de fermeture
          ' Common tasks during closure
-         Dim oReadyState = Powerpoint.My.Component.TestComplete.CommonTasks(Me.Resources)
+         Dim oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
          If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
             ' After a blocking error, the files in the working and template folders are closed as
             ' well. If that also fails, its state is returned in place of the original one.
-            If oReadyState.ReadyState = ReadyState.EnuReadyState.BlockingError Then
-               Dim oResult = Powerpoint.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFolder(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
+               Dim oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                If (oResult.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                   TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                   Return oResult
@@ -474,15 +474,15 @@ Friend Class AU2x4413
 
          ' Restauration des paramètres de la présentation
          ' Restoring the presentation parameters
-         Powerpoint.My.Component.TestComplete.RestoreParamPresentation(Me.pioUserParameters)
+         My.Component.TestComplete.RestoreParamPresentation(Me.pioUserParameters)
 
          ' Fermeture du fichier contenant la correction
          ' Closing the file containing the correction
-         Powerpoint.My.Component.TestComplete.CloseWorkingFile(Me.Resources, CommonFileIndex.WorkingFileIndex1)
+         My.Component.TestComplete.CloseWorkingFile(Me.Resources, CommonFileIndex.WorkingFileIndex1)
 
          ' Fermeture des fichiers créés pendant le Pretest
          ' Closing the files created during PreTest
-         oReadyState = Powerpoint.My.Component.TestComplete.CloseOtherFiles(Me.Resources)
+         oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
          ' Reached after the presentation parameters were restored and the working file closed.
          ' The application parameters are restored only after this check, so a failure here
          ' returns without restoring them.
@@ -493,12 +493,12 @@ Friend Class AU2x4413
 
          ' Restauration des paramètres de l'application
          ' Restoring the application parameters
-         Powerpoint.My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
+         My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
 
          ' Fermeture de tous les fichiers générés par l'UA dans les dossiers TEMPLATE et WORKING 
          ' Closing all the files generated by the AU in TEMPLATE and WORKING folders
-         oReadyState = Powerpoint.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFolder(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+         oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
          ' A failure here returns before QuitAppForHiddenPresentation runs.
          If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -508,7 +508,7 @@ Friend Class AU2x4413
 
          ' Fermeture de l'application si elle est invisible
          ' Closing the application if it isn't visible
-         Powerpoint.My.Component.TestComplete.QuitAppForHiddenPresentation()
+         My.Component.TestComplete.QuitAppForHiddenPresentation()
 
       Catch exWnd As WindowsApplicationException
          TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -539,7 +539,7 @@ Friend Class AU2x4413
       Dim oNav As XPath.XPathNavigator = Nothing 'Permet la navigation dans le fichier XML
       Dim oNodeIter As XPath.XPathNodeIterator = Nothing 'Permet de stocker la liste de noeud
       ' The XML copy has a fixed name in the working folder, so every run writes to the same path.
-      Dim oPathFile As String = Me.Paths.WorkingFolder(Me.Resources) & "\PowerPoint.xml"
+      Dim oPathFile As String = Me.Paths(Me.Resources) & "\PowerPoint.xml"
       Dim sSmartArtFileName As String = ""
       Dim sPredefinedLayoutName As String = ""
       Dim sPredefinedLayoutType As String = ""

@@ -1,3 +1,4 @@
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
@@ -66,7 +67,7 @@ Friend Class AU2x4414
 
     Public Overrides Function PreInit() As AssignedUnit.ReadyState
 
-        Trace.TraceInformation(TraceHelp.DebutTrace(Me.GetType().ToString, "PreInit"))
+        TraceHelp.DebutTrace(Me.GetType().ToString, "PreInit")
 
         Try
 
@@ -76,22 +77,22 @@ Friend Class AU2x4414
             ' non-Complete state returns before anything on disk changes.
             oResultPreInit = My.Component.PreInit.isApplicationInstalled(Resources)
 
-            If oResultPreInit.ReadyState <> ReadyState.EnuReadyState.Complete Then
+            If oResultPreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "PreInit"))
+                TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
 
                 Return oResultPreInit
 
             End If
 
             'Vide le dossier
-            Component.FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Resources))
+            FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Resources))
 
             oResultPreInit = My.Component.PreInit.IsDialogBoxClosed(Resources)
 
-            If oResultPreInit.ReadyState <> ReadyState.EnuReadyState.Complete Then
+            If oResultPreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "PreInit"))
+                TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
 
                 Return oResultPreInit
 
@@ -105,7 +106,7 @@ Friend Class AU2x4414
 
         Catch ex2 As WindowsApplicationException
 
-            Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "PreInit"))
+            TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
 
             Throw
 
@@ -116,13 +117,13 @@ Friend Class AU2x4414
 
             Trace.TraceError("Error : " & oExc_.ToString)
 
-            Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "PreInit"))
+            TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
 
             Throw oExc_
 
         End Try
 
-        Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "PreInit"))
+        TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
 
         Return MyBase.PreInit
 
@@ -130,27 +131,27 @@ Friend Class AU2x4414
 
     Public Overrides Function Init() As AssignedUnit.ReadyState
 
-        Trace.TraceInformation(TraceHelp.DebutTrace(Me.GetType().ToString, "Init"))
+        TraceHelp.DebutTrace(Me.GetType().ToString, "Init")
 
         Try
 
-            Dim oFolderInfos As Component.FolderInfos
-            Dim oFiles As Component.FileInfos
-            Dim oDestPresentation As PowerPoint.Presentation = Nothing
+            Dim oFolderInfos As FolderInfos
+            Dim oFiles As FileInfos
+            Dim oDestPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
-            oFolderInfos = New Component.FolderInfos
+            oFolderInfos = New FolderInfos
 
             'Création des méta données nécessaires pour la copie de fichier
             oFolderInfos.SourceFolder = Paths.SourceFilePath
             oFolderInfos.DestinationFolder = Paths(Resources)
             ' The copy is renamed to File_DestinationName_1. Open below and PreTest build
             ' their paths from the same folder and name, so the three must agree.
-            oFiles = New Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
+            oFiles = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFiles)
 
 
             'Copie du fichier
-            Component.FileSystem.FileCopy(oFolderInfos)
+            FileSystem.FileCopy(oFolderInfos)
 
             'Active l'application
             My.Component.ApplicationManager.Application.Activate()
@@ -162,7 +163,7 @@ Friend Class AU2x4414
                                                                                                  MsoTriState.msoTrue)
 
             'Affiche la fenêtre de présentation s'il y a une présentation
-            If Not oDestPresentation Is Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+            If Not oDestPresentation Is Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
 
             'Sauvegarde les paramètres de la presentation
             My.Component.Init.SaveParamPresentation( _
@@ -177,7 +178,7 @@ Friend Class AU2x4414
 
         Catch ex2 As WindowsApplicationException
 
-            Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "Init"))
+            TraceHelp.FinTrace(Me.GetType().ToString, "Init")
 
             Throw
 
@@ -188,7 +189,7 @@ Friend Class AU2x4414
 
             Trace.TraceError("Error : " & oExc_.ToString)
 
-            Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "Init"))
+            TraceHelp.FinTrace(Me.GetType().ToString, "Init")
 
             Throw oExc_
 
@@ -196,7 +197,7 @@ Friend Class AU2x4414
 
         End Try
 
-        Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "Init"))
+        TraceHelp.FinTrace(Me.GetType().ToString, "Init")
 
         Return MyBase.Init
 
@@ -212,12 +213,12 @@ Friend Class AU2x4414
             ' is left to report it.
             If My.Component.ApplicationManager.Application.Presentations.Count > 0 Then
 
-                Dim oPresentation As PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
+                Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
 
                 My.Component.InitComplete.CommonTasks(oPresentation)
 
                 'Active la diapositive
-                My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 3, True)
+                My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 3, True)
 
                 'Tagge l'objet de la diapositive
                 My.Component.InitComplete.TagShapes(My.Component.ApplicationManager.Application.ActivePresentation, 3, False)
@@ -254,9 +255,9 @@ Friend Class AU2x4414
 
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
 
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
-        Trace.TraceInformation(TraceHelp.DebutTrace(Me.GetType().ToString, "PreTest"))
+        TraceHelp.DebutTrace(Me.GetType().ToString, "PreTest")
 
         Try
 
@@ -265,9 +266,9 @@ Friend Class AU2x4414
             'Effectue les tests
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
 
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Complete Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "PreTest"))
+                TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
                 Return oReadyState
 
@@ -280,9 +281,9 @@ Friend Class AU2x4414
                                          oPresentation, _
                                          IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Complete Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "PreTest"))
+                TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
                 Return oReadyState
 
@@ -292,9 +293,9 @@ Friend Class AU2x4414
             oReadyState = My.Component.PreTest.IsPresentationActive(Resources, _
                                                   oPresentation)
 
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Complete Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "PreTest"))
+                TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
                 Return oReadyState
 
@@ -304,9 +305,9 @@ Friend Class AU2x4414
             oReadyState = My.Component.PreTest.TagOk(Resources, _
                                    oPresentation)
 
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Complete Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "PreTest"))
+                TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
                 Return oReadyState
 
@@ -317,9 +318,9 @@ Friend Class AU2x4414
                                       oPresentation, _
                                       3)
 
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Complete Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "PreTest"))
+                TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
                 Return oReadyState
 
@@ -327,7 +328,7 @@ Friend Class AU2x4414
 
         Catch ex2 As WindowsApplicationException
 
-            Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "PreTest"))
+            TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
             Throw
 
@@ -338,7 +339,7 @@ Friend Class AU2x4414
 
             Trace.TraceError("Error : " & oExc_.ToString)
 
-            Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "PreTest"))
+            TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
             Throw oExc_
 
@@ -348,7 +349,7 @@ Friend Class AU2x4414
 
         End Try
 
-        Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "PreTest"))
+        TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
 
         Return MyBase.PreTest
 
@@ -356,7 +357,7 @@ Friend Class AU2x4414
 
     Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
 
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim oShapeSmarArt As Tag.ShapeState = New Tag.ShapeState
 
         TraceHelp.DebutTrace(Me.GetType().ToString, "Test")
@@ -378,7 +379,7 @@ Friend Class AU2x4414
 
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
 
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Complete)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -390,7 +391,7 @@ Friend Class AU2x4414
 
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
 
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Complete)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -404,7 +405,7 @@ Friend Class AU2x4414
 
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
 
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Complete)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -415,7 +416,7 @@ Friend Class AU2x4414
 
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_D")
 
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Complete)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -449,32 +450,32 @@ Friend Class AU2x4414
 
         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
 
-        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Complete)
+        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
 
-        Trace.TraceInformation(TraceHelp.DebutTrace(Me.GetType().ToString, "TestComplete"))
+        TraceHelp.DebutTrace(Me.GetType().ToString, "TestComplete")
 
         Try
 
             Dim oReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Complete Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 ' Only IncompleteWithError leads to closing the files in the working folders
                 ' before returning. Any other non-Complete state returns as it is.
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.IncompleteWithError Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
 
                     'S'il reste un document JalralorWord ouvert on doit le fermer sans enregistrer
                     oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), _
                                                 Paths.FullTemplatePath(Resources), _
                                                 Resources)
 
-                    If oReadyState.ReadyState <> ReadyState.EnuReadyState.Complete Then
+                    If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                        Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete"))
+                        TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
 
                         Return oReadyState
 
@@ -482,7 +483,7 @@ Friend Class AU2x4414
 
                 End If
 
-                Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete"))
+                TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
 
                 Return oReadyState
 
@@ -497,9 +498,9 @@ Friend Class AU2x4414
 
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
 
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Complete Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete"))
+                TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
 
                 Return oReadyState
 
@@ -511,9 +512,9 @@ Friend Class AU2x4414
                                                 Paths.FullTemplatePath(Resources), _
                                                 Resources)
 
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Complete Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete"))
+                TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
 
                 Return oReadyState
 
@@ -524,7 +525,7 @@ Friend Class AU2x4414
 
         Catch ex2 As WindowsApplicationException
 
-            Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete"))
+            TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
 
             Throw
 
@@ -535,13 +536,13 @@ Friend Class AU2x4414
 
             Trace.TraceError("Error : " & oExc_.ToString)
 
-            Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete"))
+            TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
 
             Throw oExc_
 
         End Try
 
-        Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete"))
+        TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
 
         Return MyBase.TestComplete
 
@@ -551,10 +552,10 @@ Friend Class AU2x4414
 
 #Region "Private Methods"
 
-    Private Function IsDiagramInitial(ByVal oPresentation As PowerPoint.Presentation, _
+    Private Function IsDiagramInitial(ByVal oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation, _
                                        ByRef oShapeSmarArt As Tag.ShapeState) As Boolean
 
-        Dim oSlide As PowerPoint.Slide = Nothing
+        Dim oSlide As Microsoft.Office.Interop.PowerPoint.Slide = Nothing
         Dim oTag As Tag = New Tag
         Dim iCount As Integer = 0
 
@@ -638,7 +639,7 @@ Friend Class AU2x4414
 
     End Function
 
-    Private Function IsOrganigram(ByVal oPresentation As PowerPoint.Presentation) As Boolean
+    Private Function IsOrganigram(ByVal oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation) As Boolean
 
         Dim bIsHierarchyOk As Boolean
         Dim bIsOrganigramOk As Boolean
@@ -650,7 +651,7 @@ Friend Class AU2x4414
         Dim oXNavCursor As XPathNavigator = Nothing
         Dim oXReader As XmlReader = Nothing
 
-        Dim csPathXmlFile As String = Paths.FullTemplatePath(Resources) & "\PowerPoint.xml"
+        Dim csPathXmlFile As String = Paths.FullTemplatePath(Resources) & "\Microsoft.Office.Interop.PowerPoint.xml"
         Dim sDiagramId As String = ""
         Dim sDiagramCat As String = ""
 
@@ -661,12 +662,12 @@ Friend Class AU2x4414
         bIsHierarchyOk = False
         bIsOrganigramOk = False
 
-        Trace.TraceInformation(TraceHelp.DebutTrace(Me.GetType().ToString, "IsOrganigram"))
+        TraceHelp.DebutTrace(Me.GetType().ToString, "IsOrganigram")
 
         Try
             ' The copy goes to the template folder that PreInit empties. The open presentation
             ' itself is not saved by this step.
-            oPresentation.SaveCopyAs(csPathXmlFile, PowerPoint.PpSaveAsFileType.ppSaveAsOpenXMLPresentation)
+            oPresentation.SaveCopyAs(csPathXmlFile, Microsoft.Office.Interop.PowerPoint.PpSaveAsFileType.ppSaveAsOpenXMLPresentation)
             oDom.Load(csPathXmlFile)
 
             oNsmgr = New XmlNamespaceManager(oDom.NameTable)
@@ -742,7 +743,7 @@ Friend Class AU2x4414
             bIsHierarchyOk = sDiagramCat = "hierarchy"
             bIsOrganigramOk = sDiagramId = "orgChart1"
 
-            Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "IsOrganigram", "bHierarchyOk And bOrganigramOk"))
+            TraceHelp.FinTrace(Me.GetType().ToString, "IsOrganigram", "bHierarchyOk And bOrganigramOk")
 
 
             ' Both are required: category hierarchy alone is not enough, the layout id must be
@@ -751,8 +752,8 @@ Friend Class AU2x4414
 
         Catch ex2 As WindowsApplicationException
 
-            Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "IsOrganigram"))
-            Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "IsOrganigram"))
+            TraceHelp.FinTrace(Me.GetType().ToString, "IsOrganigram")
+            TraceHelp.FinTrace(Me.GetType().ToString, "IsOrganigram")
 
             Throw
 
@@ -763,7 +764,7 @@ Friend Class AU2x4414
 
             Trace.TraceError("Error : " & oExc_.ToString)
 
-            Trace.TraceInformation(TraceHelp.FinTrace(Me.GetType().ToString, "IsOrganigram"))
+            TraceHelp.FinTrace(Me.GetType().ToString, "IsOrganigram")
 
             Throw oExc_
 

@@ -45,7 +45,7 @@ Friend Class AU2x4415
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' When the application is missing, nothing is emptied or saved, and the non-ready
             ' state goes back to the caller.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -55,7 +55,7 @@ Friend Class AU2x4415
             '*******************************************************************
             'Vérifie si la boite de dialogue est fermée
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -111,16 +111,14 @@ Friend Class AU2x4415
             Client.Plugin.Base.Component.FileSystem.FileCopy(oFolderInfos)
             '*******************************************************************
             'Activate Application
-            With My.Component.ApplicationManager
-                .Application.Activate()
+                My.Component.ApplicationManager.Application.Activate()
                 ' The file opens read-write, not untitled and in a window, so that
                 ' InitComplete can save it in place.
-                oPresentation = .Application.Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(oFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue)
+                oPresentation = My.Component.ApplicationManager.Application.Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(oFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue)
                 ' The window is maximised only when the open returned a presentation.
                 If Not oPresentation Is Nothing Then
-                    .Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
+                    My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
                 End If
-            End With
             '*******************************************************************
             'Sauvegarde les paramètres 
             My.Component.Init.SaveParamPresentation(pioUserParameters)
@@ -159,21 +157,19 @@ Friend Class AU2x4415
         Try
             '*******************************************************************
             'Sauvegarde du fichier dans son état initial 
-            With My.Component.ApplicationManager
                 ' With no presentation open, nothing is tagged or saved and the base result is
                 ' returned.
-                If .Application.Presentations.Count > 0 Then
+                If My.Component.ApplicationManager.Application.Presentations.Count > 0 Then
 
-                    My.Component.InitComplete.CommonTasks(.Application.ActivePresentation)
+                    My.Component.InitComplete.CommonTasks(My.Component.ApplicationManager.Application.ActivePresentation)
                     ' Slide 3 is shown and its shapes tagged before the save, so the tags are
                     ' stored in the initial file that PreTest checks.
                     My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 3, True)
                     My.Component.InitComplete.TagShapes(My.Component.ApplicationManager.Application.ActivePresentation, 3, False)
 
                     ' Save the presentation
-                    .Application.CommandBars.ExecuteMso("FileSave")
+                    My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
                 End If
-            End With
         Catch ex As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw
@@ -200,7 +196,7 @@ Friend Class AU2x4415
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
             ' Vérification des tâches prédéfinies à réaliser.
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -210,28 +206,28 @@ Friend Class AU2x4415
             '*******************************************************************
             'Vérification du chargement de l'objet 
             oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             '*******************************************************************
             'Vérification que la présentation est bien active
             oReadyState = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             '*******************************************************************
             'Vérification que le tag est bien place
             oReadyState = My.Component.PreTest.TagOk(Resources, oPresentation)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             '*******************************************************************
             'Vérification du nombre de slides
             oReadyState = My.Component.PreTest.SlidesOk(Resources, oPresentation, 5)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -279,7 +275,7 @@ Friend Class AU2x4415
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' A wrong answer is still a finished test, so the state returned is Prêt with
                 ' a score of 0.
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' StyleSmartArtOk is reached only after exactly one SmartArt has been found on
@@ -291,7 +287,7 @@ Friend Class AU2x4415
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If Not oStyleSmartArt.ColorOk Then
@@ -299,7 +295,7 @@ Friend Class AU2x4415
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If Not oStyleSmartArt.StyleOk Then
@@ -307,7 +303,7 @@ Friend Class AU2x4415
                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -329,7 +325,7 @@ Friend Class AU2x4415
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -344,12 +340,12 @@ Friend Class AU2x4415
         Try
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' A NonPrêt state first closes every file in the lesson folders. A failure to
                 ' close is returned in its place.
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NonPrêt Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If oCloseState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt Then
+                    If oCloseState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseState
                     End If
@@ -370,7 +366,7 @@ Friend Class AU2x4415
             'Vérifie si d'autres présentations sont ouvertent
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
 
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -382,7 +378,7 @@ Friend Class AU2x4415
             'Vérification que les présentations sont fermées 
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Prêt Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

@@ -418,7 +418,7 @@ Friend Class AU2x4416
             ' When CommonTasks is not OK, InvalidForForm is returned as it is. Any other state
             ' first has the working folders closed, and a failure there is returned instead.
             If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
-                If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.InvalidForForm Then
+                If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction Then
                     TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.SourceFilePath, Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")

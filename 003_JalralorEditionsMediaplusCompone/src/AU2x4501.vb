@@ -160,7 +160,7 @@ Friend Class AU2x4501
             ' Files go from the exercise source folder to the learner's working folder.
             ' PreTest later looks for the copy in that same working folder.
             ObjFolders.SourceFolder = Paths.SourceFilePath
-            ObjFolders.DestinationFolder = Paths.WorkingDirectory(Resources)
+            ObjFolders.DestinationFolder = Paths(Resources)
 
             ' The copy is renamed to File_DestinationName_1. Init opens that name and PreTest
             ' searches for it, so all three uses must read the same resource key.
@@ -288,7 +288,7 @@ Friend Class AU2x4501
 
             'Récupération de la présentation
             Dim ret_isPresentationExist = My.Component.PreTest.GetPresentation(Resources, objPresentation, _
-            Path.GetFullPath(Path.Combine(Paths.WorkingDirectory(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If ret_isPresentationExist.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ret_isPresentationExist
@@ -482,9 +482,9 @@ Friend Class AU2x4501
                 ' without saving before the state is returned. A failure to close takes
                 ' priority and is returned instead. Any other non-Ok state returns at once,
                 ' with no file closed and no setting restored.
-                If ret_CommonTask.ReadyState = AssignedUnit.ReadyState.EnuReadyState.RaasWithError Then
+                If ret_CommonTask.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Ferme tous les fichiers ouverts tout en n'enregistrant pas de document potentiellement modifié.
-                    Dim ret_CloseAllFiles = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingDirectory(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim ret_CloseAllFiles = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If ret_CloseAllFiles.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ret_CloseAllFiles
@@ -513,7 +513,7 @@ Friend Class AU2x4501
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'Ferme tous les fichiers ouverts
-            Dim ret_CloseOk = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingDirectory(Resources), Paths.FullTemplatePath(Resources), Resources)
+            Dim ret_CloseOk = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' Application settings were restored only after the presentations were closed,
             ' mirroring PreInit, which saved them before anything was opened.
             If ret_CloseOk.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -116,7 +116,7 @@ Friend Class AU2x4502
             'creation des dossiers
             FolderPairs = New FolderInfos()
             FolderPairs.SourceFolder = Paths.SourceFilePath
-            FolderPairs.DestinationFolder = Paths.FullPath(Resources)
+            FolderPairs.DestinationFolder = Paths(Resources)
             ' The key File_DestinationName_1 is also used to open the file below and to locate
             ' it in PreTest. All three must read the same key, or PreTest looks for a
             ' different file.
@@ -230,7 +230,7 @@ Friend Class AU2x4502
             'Activer le logiciel
             My.Component.ApplicationManager.Activate()
             'ouvrir la presentation exemple
-            Readystate = My.Component.PreTest.GetPresentation(Resources, Input, IO.Path.GetFullPath(IO.Path.Combine(Paths.FullPath(Resources), (CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1")))))
+            Readystate = My.Component.PreTest.GetPresentation(Resources, Input, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), (CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1")))))
             If Not Readystate.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return Readystate
@@ -398,9 +398,9 @@ Friend Class AU2x4502
             ' files are closed. Only Broke also closes the files in the user folders, and if
             ' that close fails, its state is returned instead.
             If Not ReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
-                If ReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Broke Then
+                If ReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.None Then
                     'Fermeture de tous les fichiers dans le dossier utilisateur
-                    Dim CloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim CloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If Not CloseState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return CloseState
@@ -422,7 +422,7 @@ Friend Class AU2x4502
             'restorer les parametres de l'application
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             'Fermeture de tous les fichiers dans le dossier utilisateur
-            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             If Not ReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return ReadyState

@@ -1,3 +1,4 @@
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
@@ -115,7 +116,7 @@ Friend Class AU2x4503
             ' Predefinition des variables de copie
             oFolderInfos = New Client.Plugin.Base.Component.FolderInfos
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.FullWorkingPath(Resources)
+            oFolderInfos.DestinationFolder = Paths(Resources)
             oFilesInfos = New Client.Plugin.Base.Component.FileInfos(CType(Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFilesInfos)
 
@@ -217,7 +218,7 @@ Friend Class AU2x4503
 
             ' Creation et recuperation de l'objet oPres 
             My.Component.ApplicationManager.Activate()
-            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPres, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullWorkingPath(Resources), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPres, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace([GetType]().ToString, "PreTest")
                 Return oReadyState
@@ -370,9 +371,9 @@ Friend Class AU2x4503
                 ' template folders. If that cleanup itself fails, its state is returned;
                 ' otherwise the original warning is still returned and the restore steps below
                 ' do not run.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyState2 As Client.Plugin.Base.AssignedUnit.ReadyState
-                    oReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullWorkingPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    oReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oReadyState2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace([GetType]().ToString, "TestComplete")
                         Return oReadyState2
@@ -397,7 +398,7 @@ Friend Class AU2x4503
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' Suppression des fichiers Jalralor
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullWorkingPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace([GetType]().ToString, "TestComplete")
                 Return oReadyState

@@ -126,7 +126,7 @@ Friend Class AU2x4504
             '---------------------------------------------------------
             Dim prs As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Returning here leaves the template folder untouched.
-            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '---------------------------------------------------------
                 ' Trace
                 '---------------------------------------------------------
@@ -150,7 +150,7 @@ Friend Class AU2x4504
             prs = My.Component.PreInit.IsDialogBoxClosed(Resources)
             ' When this check fails, the template folder has already been emptied, and the
             ' user settings are not yet saved.
-            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '---------------------------------------------------------
                 ' Trace
                 '---------------------------------------------------------
@@ -253,7 +253,7 @@ Friend Class AU2x4504
             '- source
             prsSourceFolder.SourceFolder = Paths.SourceFilePath
             '- destination
-            prsSourceFolder.DestinationFolder = Paths.DestinationFilePath(Resources)
+            prsSourceFolder.DestinationFolder = Paths(Resources)
 
             '---------------------------------------------------------
             ' Initialise l'objet FileInfos nécessaire pour la copie/coller
@@ -497,7 +497,7 @@ Friend Class AU2x4504
             '----------------------------------------------------
             Dim prs As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' Common-task state checked before anything in PowerPoint is touched.
-            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Sort : Erreur Bloquant
                 '----------------------------------------------------
                 ' Trace
@@ -518,11 +518,11 @@ Friend Class AU2x4504
             '---------------------------------------------------------
             ' On récupère la présentation à travailler
             '---------------------------------------------------------
-            prs = My.Component.PreTest.GetPresentation(Resources, prsPresentation, Path.GetFullPath(Path.Combine(Paths.DestinationFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            prs = My.Component.PreTest.GetPresentation(Resources, prsPresentation, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' The path is built exactly as in Init: destination folder plus
             ' File_DestinationName_1, made absolute with GetFullPath. Both places must change
             ' together.
-            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '----------------------------------------------------
                 ' Trace
                 ' Constante propre à la classe.
@@ -538,7 +538,7 @@ Friend Class AU2x4504
             prs = My.Component.PreTest.IsPresentationActive(Resources, prsPresentation)
             ' The presentation found by path must also be the active one before its tag and
             ' slides are checked.
-            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '----------------------------------------------------
                 ' Trace
                 ' Constante propre à la classe.
@@ -553,7 +553,7 @@ Friend Class AU2x4504
             '----------------------------------------------------
             prs = My.Component.PreTest.TagOk(Resources, prsPresentation)
             ' The tag check runs only on a presentation already found and active.
-            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '----------------------------------------------------
                 ' Trace
                 ' Constante propre à la classe.
@@ -569,7 +569,7 @@ Friend Class AU2x4504
             prs = My.Component.PreTest.SlidesOk(Resources, prsPresentation, 5)
             ' 5 is the expected slide count of the practice file; if that file changes, this
             ' value must change with it.
-            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '----------------------------------------------------
                 ' Trace
                 ' Constante propre à la classe.
@@ -678,7 +678,7 @@ Friend Class AU2x4504
                 ' Constante propre à la classe.
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' Returns before the well-done message can be set.
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             Else
 
@@ -739,7 +739,7 @@ Friend Class AU2x4504
                     ' Constante propre à la classe.
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                     ' Returns before the score can be raised to 100.
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
                 End If
 
@@ -790,7 +790,7 @@ Friend Class AU2x4504
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
         ' Test returns its own Ready state and does not call the base Test.
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -816,17 +816,17 @@ Friend Class AU2x4504
             '---------------------------------------------------------
             Dim prs As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' Any state other than Ready stops teardown here, before settings are restored.
-            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' Only the Cautious state gets cleanup: files in the destination and template
                 ' folders are closed before returning. If that close fails, its own state is
                 ' returned in place of Cautious. Any other non-Ready state returns with
                 ' nothing closed and no user settings restored.
-                If prs.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Cautious Then
+                If prs.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Si Hors procedure on veut la fermer tous les Fichiers
-                    Dim prsARCloseAllFilesInJalralorFolders As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationFilePath(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
+                    Dim prsARCloseAllFilesInJalralorFolders As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
                     ' Cleanup failure is reported in place of the Cautious state.
-                    If prsARCloseAllFilesInJalralorFolders.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If prsARCloseAllFilesInJalralorFolders.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         '---------------------------------------------------------
                         ' Trace
                         ' Constante propre à la classe.
@@ -865,7 +865,7 @@ Friend Class AU2x4504
             prs = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' If other presentations cannot be closed, this returns before the user's
             ' application settings are restored and before the folders are cleaned.
-            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '---------------------------------------------------------
                 ' Trace
                 ' Constante propre à la classe.
@@ -883,10 +883,10 @@ Friend Class AU2x4504
             '---------------------------------------------------------
             ' Supprime tous les fichiers se trouvant dans le dossier Jalralor
             '---------------------------------------------------------
-            prs = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationFilePath(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
+            prs = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
             ' The same folder cleanup the Cautious path uses; a failure here returns before
             ' QuitAppForHiddenPresentation runs.
-            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '---------------------------------------------------------
                 ' Trace
                 ' Constante propre à la classe.

@@ -138,7 +138,7 @@ Friend Class AU2x4505
             'b. affecter valeur a la propriete SourceFolder
             pioFolderInfos.SourceFolder = Me.Paths.SourceFilePath
             'c. affecter valeur a la propriete DestinationFolder
-            pioFolderInfos.DestinationFolder = Paths.WorkingPath(Resources)
+            pioFolderInfos.DestinationFolder = Paths(Resources)
             'creation de l'objet fileinfos
             pioFileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             'ajout de l'objet file info a la collection FileInfosList
@@ -262,7 +262,7 @@ Friend Class AU2x4505
             ' that Init opened.
             ApplicationManager.Activate()
             'recuperation de la presentation en cours
-            isPreTestDone = ComPreTest.GetPresentation(Resources, pioPresent, IO.Path.GetFullPath(IO.Path.Combine(Paths.WorkingPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            isPreTestDone = ComPreTest.GetPresentation(Resources, pioPresent, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If isPreTestDone.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return isPreTestDone
@@ -461,11 +461,11 @@ Friend Class AU2x4505
             ' returned as it came.
             If isReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
             Else
-                If isReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Warning Then
+                If isReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.None Then
                     ' On Warning the Jalralor folders are closed, and this call's state
                     ' replaces the Warning. If it is Ok, the method returns Ok without
                     ' restoring settings or quitting PowerPoint.
-                    isReady = ComTestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    isReady = ComTestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If isReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return isReady
@@ -492,7 +492,7 @@ Friend Class AU2x4505
             'restauration des paramétres utilisateurs
             ComTestComplete.RestoreParamApplication(pioUserParameters)
             'fermeture de toutes les presentations ouverte dans les repertoires jalralor
-            isReady = ComTestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            isReady = ComTestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' A failure here returns before QuitAppForHiddenPresentation, so PowerPoint stays
             ' running.
             If isReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then

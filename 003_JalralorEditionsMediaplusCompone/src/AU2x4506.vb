@@ -25,7 +25,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 
 ''' <summary>Represente l'exercice afin de modifier le masque des diapositives</summary>
 Friend Class AU2x4506
-    Inherits Manager
+    Inherits V1.AssignedUnit.Manager
 
 #Region "constants"
     ''' <summary>Listes des codes d'érreur</summary>
@@ -95,7 +95,7 @@ Friend Class AU2x4506
         Try
 
             Dim erPreInit As Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If erPreInit.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If erPreInit.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Puis.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return erPreInit
             End If
@@ -103,7 +103,7 @@ Friend Class AU2x4506
             Base.Component.FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Resources))
 
             erPreInit = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If erPreInit.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If erPreInit.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Puis.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return erPreInit
             End If
@@ -248,7 +248,7 @@ Friend Class AU2x4506
             ' Each check returns the first state that is not Ready, and later checks are
             ' skipped. The order decides which message the learner sees.
             erPreTest = My.Component.PreTest.CommonTasks(Resources)
-            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Puis.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return erPreTest
             End If
@@ -256,19 +256,19 @@ Friend Class AU2x4506
             RAppManager.Activate()
 
             erPreTest = My.Component.PreTest.GetPresentation(Resources, oFilePresentation, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Puis.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return erPreTest
             End If
 
             erPreTest = My.Component.PreTest.IsPresentationActive(Resources, oFilePresentation)
-            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Puis.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return erPreTest
             End If
 
             erPreTest = My.Component.PreTest.TagOk(Resources, oFilePresentation)
-            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Puis.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return erPreTest
             End If
@@ -276,13 +276,13 @@ Friend Class AU2x4506
             ' The working file must have 5 slides and 2 designs, and Test later reads
             ' Designs(2).
             erPreTest = My.Component.PreTest.SlidesOk(Resources, oFilePresentation, 5)
-            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Puis.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return erPreTest
             End If
 
             erPreTest = My.Component.PreTest.NumberDesignsOk(Resources, oFilePresentation, 2)
-            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Puis.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return erPreTest
             End If
@@ -291,13 +291,13 @@ Friend Class AU2x4506
             ' iShapecount comes from InitComplete, so InitComplete must have run on this
             ' instance first.
             erPreTest = My.Component.PreTest.TagShapesDesignsOk(Resources, oFilePresentation, iShapecount)
-            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Puis.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return erPreTest
             End If
 
             erPreTest = My.Component.PreTest.TagDesignsLayoutSMOk(Resources, oFilePresentation)
-            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Puis.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return erPreTest
             End If
@@ -368,7 +368,7 @@ Friend Class AU2x4506
                         result.Score = 0
                         result.Message = Resources.GetStringValue("Html_Response_B")
                         Puis.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
                     Else
 
@@ -380,7 +380,7 @@ Friend Class AU2x4506
                             result.Score = 0
                             result.Message = Resources.GetStringValue("Html_Response_D")
                             Puis.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                            Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                            Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
                         Else
 
@@ -390,7 +390,7 @@ Friend Class AU2x4506
                                 result.Score = 0
                                 result.Message = Resources.GetStringValue("Html_Response_C")
                                 Puis.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
                             Else
 
@@ -402,7 +402,7 @@ Friend Class AU2x4506
                                     result.Score = 0
                                     result.Message = Resources.GetStringValue("Html_Response_E")
                                     Puis.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
                                 Else
 
@@ -418,7 +418,7 @@ Friend Class AU2x4506
                                             result.Score = 0
                                             result.Message = Resources.GetStringValue("Html_Response_F")
                                             Puis.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                                            Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                                            Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
                                         End If
 
@@ -428,7 +428,7 @@ Friend Class AU2x4506
                                         result.Score = 0
                                         result.Message = Resources.GetStringValue("Html_Response_F")
                                         Puis.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                                        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                                        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
                                     End Try
 
@@ -450,7 +450,7 @@ Friend Class AU2x4506
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_A")
                     Puis.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
                 End If
 
@@ -459,7 +459,7 @@ Friend Class AU2x4506
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Puis.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -481,7 +481,7 @@ Friend Class AU2x4506
 
         Puis.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Base.AssignedUnit.ReadyState
@@ -494,10 +494,10 @@ Friend Class AU2x4506
             ' An Error state is returned right away. Any other state that is not Ready first
             ' tries to close files in the exercise folders, and a failure there replaces the
             ' state that is returned.
-            If erTestComplete.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
-                If erTestComplete.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Error Then
+            If erTestComplete.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If erTestComplete.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction Then
                     erTestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If erTestComplete.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If erTestComplete.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Puis.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return erTestComplete
                     End If
@@ -513,7 +513,7 @@ Friend Class AU2x4506
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             erTestComplete = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If erTestComplete.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If erTestComplete.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Puis.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return erTestComplete
             End If
@@ -521,7 +521,7 @@ Friend Class AU2x4506
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             erTestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If erTestComplete.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If erTestComplete.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Puis.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return erTestComplete
             End If

@@ -327,7 +327,7 @@ Friend Class AU2x4510
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Encours)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             Dim X As Integer
@@ -367,7 +367,7 @@ Friend Class AU2x4510
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Encours)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Test N°3 : dernière condition
@@ -375,7 +375,7 @@ Friend Class AU2x4510
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Encours)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Si tout est correct
@@ -400,7 +400,7 @@ Friend Class AU2x4510
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         ' Every outcome of Test returns Encours, so only Score and Message tell a pass from a
         ' fail.
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Encours)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -440,7 +440,7 @@ Friend Class AU2x4510
             ' Restorer paramétres spécifiques utilisateur 
             My.Component.TestComplete.RestoreParamPresentation(pioUserParameters)
 
-            My.Component.TestComplete.CloseWorkingFile(Resources)
+            My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             ' fermer tous les autres fichiers 
             rStatus = My.Component.TestComplete.CloseOtherFiles(Resources)

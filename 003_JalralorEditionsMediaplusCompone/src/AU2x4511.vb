@@ -134,7 +134,7 @@ Friend Class AU2x4511
             oFolderInfos = New Client.Plugin.Base.Component.FolderInfos
             'Traitement des fichiers
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Me.Paths.WorkingFilePath(Me.Resources)
+            oFolderInfos.DestinationFolder = Me.Paths(Me.Resources)
             oFileInfos = New Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
             oFileInfos = New Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_2"), Me.Resources.GetStringValue("File_DestinationName_2"))
@@ -254,7 +254,7 @@ Friend Class AU2x4511
             My.Component.ApplicationManager.Activate()
 
             'Affectation du document de travail à la variable
-            reponse = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.WorkingFilePath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            reponse = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If reponse.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return reponse
@@ -394,11 +394,11 @@ Friend Class AU2x4511
             Dim reponse As Client.Plugin.Base.AssignedUnit.ReadyState
             reponse = My.Component.TestComplete.CommonTasks(Me.Resources)
             If reponse.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If reponse.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Failed Then
+                If reponse.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' On Failed, the files in the working and template folders are closed
                     ' anyway. If that cleanup also fails, its own response replaces the
                     ' original one.
-                    Dim reponse1 As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    Dim reponse1 As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If reponse1.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return reponse1
@@ -423,7 +423,7 @@ Friend Class AU2x4511
             ' Application settings are restored only after CloseOtherFiles returned Ok. An
             ' earlier non-Ok return leaves them unrestored.
             My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
-            reponse = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            reponse = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             If reponse.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return reponse

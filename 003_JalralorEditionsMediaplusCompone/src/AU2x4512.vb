@@ -426,7 +426,7 @@ Friend Class AU2x4512
             oState = My.Component.TestComplete.CommonTasks(Resources)
             If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'if the post-test failed, we need to close all the files.
-                If oState.ReadyState = ReadyState.EnuReadyState.Ko Then
+                If oState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oCloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oCloseState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -378,7 +378,7 @@ Friend Class AU2x4513
                 ' On a Critical state, all files in the working folder are closed before
                 ' returning. If that closing fails too, its state is returned instead of the
                 ' original one.
-                If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Critical Then
+                If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Fermeture de tous les fichiers (On force la levée de l'annuler possible)
                     Dim ioCloseState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullTemplatePath(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
                     If ioCloseState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

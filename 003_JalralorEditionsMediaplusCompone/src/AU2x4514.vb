@@ -195,7 +195,7 @@ Friend Class AU2x4514
         Dim oFileInfo As FileInfos
         Dim oFilesListToLock As FolderInfos
         Dim oTempListOfFilesLocked As FolderInfos
-        Dim Presentation As PowerPoint.Presentation = Nothing
+        Dim Presentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         'Debut
         TraceHelp.DebutTrace(Me.GetType().ToString, "Init")
@@ -206,7 +206,7 @@ Friend Class AU2x4514
             'Copie du fichier *.pps contenant l'unité
             oFilesListToLock = New FolderInfos
             oFilesListToLock.SourceFolder = Paths.SourceFilePath
-            oFilesListToLock.DestinationFolder = Paths.Path(Resources)
+            oFilesListToLock.DestinationFolder = Paths(Resources)
 
             ' The destination name must match the one used to open the file here and to locate
             ' it again in PreTest.
@@ -227,7 +227,7 @@ Friend Class AU2x4514
             If Presentation IsNot Nothing Then
                 ' Maximizes only when Open returned a presentation, and acts on whichever
                 ' window is active at that moment.
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
 
             '3EME ETAPE : INITIALISATION ET NETTOYAGE
@@ -291,7 +291,7 @@ Friend Class AU2x4514
                 My.Component.InitComplete.CommonTasks(My.Component.ApplicationManager.Application.ActivePresentation)
 
                 '*Affiche uniquement la première diapositive en mode normal
-                My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 1, True)
+                My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 1, True)
 
                 '*Identification des shapes
                 My.Component.InitComplete.TagShapes(My.Component.ApplicationManager.Application.ActivePresentation, 1, False)
@@ -333,7 +333,7 @@ Friend Class AU2x4514
     ''' </remarks>
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
 
-        Dim PresentationAInspecter As PowerPoint.Presentation = Nothing
+        Dim PresentationAInspecter As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         'Debut
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
@@ -355,7 +355,7 @@ Friend Class AU2x4514
 
             '3EME ETAPE
             '*Récupération des références nécessaires au déroulement du test
-            oReadyStat = My.Component.PreTest.GetPresentation(Resources, PresentationAInspecter, Path.GetFullPath(Path.Combine(Paths.Path(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyStat = My.Component.PreTest.GetPresentation(Resources, PresentationAInspecter, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' PresentationAInspecter is filled by reference here, and the next three checks
             ' depend on it. Each failing check returns its own state before the later checks
             ' run.
@@ -437,7 +437,7 @@ Friend Class AU2x4514
         ' TitleIndex keeps this value unless the title shape is found.
         Const cShapeIndexNotFound As Integer = 0
 
-        Dim PresentationAVerifier As PowerPoint.Presentation = Nothing
+        Dim PresentationAVerifier As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim Tag As Tag = New Tag()
         Dim ResultShape As Tag.ShapeState = New Tag.ShapeState()
 
@@ -596,11 +596,11 @@ Friend Class AU2x4514
                 ' exactly. And does not short-circuit, so SoundEffect is read even when an
                 ' earlier condition already fails.
                 If Not ((.EntryEffect = 3074) And _
-                   (.TextLevelEffect = PowerPoint.PpTextLevelEffect.ppAnimateByAllLevels) And _
+                   (.TextLevelEffect = Microsoft.Office.Interop.PowerPoint.PpTextLevelEffect.ppAnimateByAllLevels) And _
                    (.AnimateTextInReverse = MsoTriState.msoFalse) And _
-                   (.TextUnitEffect = PowerPoint.PpTextUnitEffect.ppAnimateByParagraph) And _
-                   (.SoundEffect.Type = PowerPoint.PpSoundEffectType.ppSoundNone) And _
-                   (.AfterEffect = PowerPoint.PpAfterEffect.ppAfterEffectNothing)) Then
+                   (.TextUnitEffect = Microsoft.Office.Interop.PowerPoint.PpTextUnitEffect.ppAnimateByParagraph) And _
+                   (.SoundEffect.Type = Microsoft.Office.Interop.PowerPoint.PpSoundEffectType.ppSoundNone) And _
+                   (.AfterEffect = Microsoft.Office.Interop.PowerPoint.PpAfterEffect.ppAfterEffectNothing)) Then
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_G")
                     TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_G")
@@ -749,8 +749,8 @@ Friend Class AU2x4514
             ' the working and template folders first.
             If oReadyStat.ReadyState <> ReadyState.enuReadyState.Ok Then
                 'S'il y a eu une erreur pendant l'unité affectée, ferme les fichiers et désactive les forcecloses
-                If oReadyStat.ReadyState = ReadyState.enuReadyState.Error Then
-                    Dim oCloseReadyStat As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
+                If oReadyStat.ReadyState = ReadyState.enuReadyState.None Then
+                    Dim oCloseReadyStat As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oCloseReadyStat.ReadyState <> ReadyState.enuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
 
@@ -791,7 +791,7 @@ Friend Class AU2x4514
 
             '6EME ETAPE
             '*Ferme tous les fichiers ouverts dans les dossiers working et templates de Editions JALRALOR (notamment l'Editor si ouvert)
-            oReadyStat = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReadyStat = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' A failure here returns before the application is quit.
             If oReadyStat.ReadyState <> ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")

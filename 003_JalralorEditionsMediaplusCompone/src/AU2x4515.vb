@@ -60,7 +60,7 @@ Friend Class AU2x4515
             Dim pReadyState As ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Each check stops the phase at the first non-Ready state and hands that state back
             ' unchanged.
-            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return pReadyState
             End If
@@ -70,7 +70,7 @@ Friend Class AU2x4515
 
             'Check si la boite de dialogue est fermee
             pReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return pReadyState
             End If
@@ -215,7 +215,7 @@ Friend Class AU2x4515
         Try
             'Common tasks 
             Dim pReadyState As ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pReadyState
             End If
@@ -225,28 +225,28 @@ Friend Class AU2x4515
             'Check si la presentation active correspond à la presentation du point
             ' et la récupérer dans la variable objPresentation
             pReadyState = My.Component.PreTest.GetPresentation(Resources, objPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pReadyState
             End If
 
             'Check    : Die Quelldatei muss aktiv sein.
             pReadyState = My.Component.PreTest.IsPresentationActive(Resources, objPresentation)
-            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pReadyState
             End If
 
             'Check si les formes ont bien le tag Identite de travail
             pReadyState = My.Component.PreTest.TagOk(Resources, objPresentation)
-            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pReadyState
             End If
 
             ' Test  : Die Datei muss 7 Diapositive beinhalten. 
             pReadyState = My.Component.PreTest.SlidesOk(Resources, objPresentation, 7)
-            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pReadyState
             End If
@@ -309,7 +309,7 @@ Friend Class AU2x4515
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_K")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_K")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' ----------------------------------------------   ---------------------------------------------------------
@@ -320,7 +320,7 @@ Friend Class AU2x4515
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Used later as an index into slide 1's Shapes, so the tag lookup and the text checks
             ' must stay on the same slide.
@@ -332,7 +332,7 @@ Friend Class AU2x4515
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_F")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             nSubtitleNumber = objShapeState.ShapeIndex
 
@@ -342,7 +342,7 @@ Friend Class AU2x4515
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_H")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_H")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Check niveau des objet
@@ -350,7 +350,7 @@ Friend Class AU2x4515
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_Z")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_Z")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Check si aniamtions sont creees
@@ -358,7 +358,7 @@ Friend Class AU2x4515
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Test si le titre et le sous-titre contiennent du texte
@@ -366,13 +366,13 @@ Friend Class AU2x4515
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             If objPresentation.Slides(1).Shapes(nSubtitleNumber).TextFrame.TextRange.Text = "" Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_F")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Verifier l'enchainement des animations
@@ -380,7 +380,7 @@ Friend Class AU2x4515
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Verification du starting des animations 
@@ -391,7 +391,7 @@ Friend Class AU2x4515
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_I")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_I")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Verification du retard sur les objets 
@@ -399,7 +399,7 @@ Friend Class AU2x4515
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_J")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_J")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Position de l'animation d'entrée du sous-titre
@@ -407,7 +407,7 @@ Friend Class AU2x4515
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Or does not short-circuit, so all four items are read. This is only possible because
@@ -422,7 +422,7 @@ Friend Class AU2x4515
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Full marks only when every check above has passed.
             result.Score = 100
@@ -443,7 +443,7 @@ Friend Class AU2x4515
         End Try
 
         Call TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -456,14 +456,14 @@ Friend Class AU2x4515
 
         Try
             Dim pReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If Not pReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not pReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only NotReady closes the files in the working folders first, and other non-Ready
                 ' states return without closing. If that close fails, its state replaces the
                 ' original one.
-                If pReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+                If pReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Fermer tout les fichiers qui sont dans les dossiers de travail
                     Dim pCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If pCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If pCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return pCloseReadyState
                     End If
@@ -480,7 +480,7 @@ Friend Class AU2x4515
 
             'Fermer les autres présentations ouvertes non utilisées pour le point
             pReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return pReadyState
             End If
@@ -490,7 +490,7 @@ Friend Class AU2x4515
 
             'Fermer tout les fichiers qui sont dans les dossiers de travail
             pReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return pReadyState
             End If

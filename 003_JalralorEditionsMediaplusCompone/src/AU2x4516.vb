@@ -66,7 +66,7 @@ Friend Class AU2x4516
             ' Checked first so the template folder is only emptied when the application is
             ' installed.
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return oReadyState
             End If
@@ -75,7 +75,7 @@ Friend Class AU2x4516
             Client.Plugin.Base.Component.FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Resources))
 
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return oReadyState
             End If
@@ -221,7 +221,7 @@ Friend Class AU2x4516
             ' Checks stop at the first non-success state, so their order decides which state
             ' the caller sees.
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -229,26 +229,26 @@ Friend Class AU2x4516
             My.Component.ApplicationManager.Activate()
 
             oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.TagOk(Resources, oPresentation)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Vérification des différents éléments de la présentation
             oReadyState = My.Component.PreTest.SlidesOk(Resources, oPresentation, 7)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -301,14 +301,14 @@ Friend Class AU2x4516
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_I")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_I")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If oPresentation.Slides(2).SlideShowTransition.Hidden = Microsoft.Office.Core.MsoTriState.msoTrue Then
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_F")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_F")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Vérification des Areas
@@ -318,7 +318,7 @@ Friend Class AU2x4516
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_D")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Parcourt des paragraphes: il doit n'y en avoir que 4
@@ -328,7 +328,7 @@ Friend Class AU2x4516
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Test des animations
@@ -360,7 +360,7 @@ Friend Class AU2x4516
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'types d'animations
@@ -368,14 +368,14 @@ Friend Class AU2x4516
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If oPresentation.Slides(2).Shapes(iNumBody).AnimationSettings.TextLevelEffect > Microsoft.Office.Interop.PowerPoint.PpTextLevelEffect.ppAnimateBySecondLevel Then
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_E")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Any nonzero automatic advance time on the body fails with H.
@@ -383,7 +383,7 @@ Friend Class AU2x4516
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_H")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_H")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'cache à la dernière animation
@@ -393,7 +393,7 @@ Friend Class AU2x4516
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_G")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_G")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Reached only when every check above passed.
@@ -414,7 +414,7 @@ Friend Class AU2x4516
         End Try
 
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -493,15 +493,15 @@ Friend Class AU2x4516
             Dim oReadyState As ReadyState
 
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Only a Failure still triggers closing the files in the folders. Any other
                 ' non-success state returns without cleanup.
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.Failure Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oRS As ReadyState
                     ' If the cleanup itself fails, its state is returned in place of the
                     ' original Failure.
                     oRS = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If oRS.ReadyState <> ReadyState.EnuReadyState.Succes Then
+                    If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return oRS
                     End If
@@ -517,7 +517,7 @@ Friend Class AU2x4516
 
             ' Fermeture des autres présentations
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -527,7 +527,7 @@ Friend Class AU2x4516
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Succes Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If

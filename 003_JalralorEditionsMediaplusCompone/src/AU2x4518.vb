@@ -339,7 +339,7 @@ Friend Class AU2x4518
                 ' Only a Failed state closes the files in the working and template folders
                 ' before returning. Any other state that is not Ok is returned with those
                 ' files left open.
-                If My.Component.TestComplete.CommonTasks(Resources).ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Failed Then
+                If My.Component.TestComplete.CommonTasks(Resources).ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     If My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources).ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodInfo.GetCurrentMethod().Name)

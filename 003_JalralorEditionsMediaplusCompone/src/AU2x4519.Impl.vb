@@ -16,7 +16,7 @@ Imports Microsoft.Office.Core
 Imports MP = Microsoft.Office.Interop.PowerPoint
 
 Partial Friend Class AU2x4519
-    Inherits Manager
+    Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
 
 #Region " Variables "
     ''' <summary>
@@ -122,7 +122,7 @@ Partial Friend Class AU2x4519
 
             FoldersInfos = New FolderInfos
             FoldersInfos.SourceFolder = Paths.SourceFilePath
-            FoldersInfos.DestinationFolder = Paths.Path(Resources)
+            FoldersInfos.DestinationFolder = Paths(Resources)
 
             ' Only one file is copied. The same destination name is used to open it below and to
             ' find it again in PreTest.
@@ -240,7 +240,7 @@ Partial Friend Class AU2x4519
             ApplicationManager.Activate()
 
             'Activer la présentation si elle n'est pas deja active
-            ret = My.Component.PreTest.getPresentation(Resources, oppres, Path.GetFullPath(Path.Combine(Paths.Path(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            ret = My.Component.PreTest.getPresentation(Resources, oppres, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If Not ret.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ret
@@ -423,9 +423,9 @@ Partial Friend Class AU2x4519
             If Not ret.ReadyState = ReadyState.EnuReadyState.Ok Then
                 ' Only the failed state triggers the extra close. If that close also fails, its
                 ' state is returned instead of the original one.
-                If ret.ReadyState = ReadyState.EnuReadyState.failed Then
+                If ret.ReadyState = ReadyState.EnuReadyState.None Then
                     'Fermer les fichiers de travail s'ils sont ouverts
-                    Dim retClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim retClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If Not retClose.ReadyState = ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return retClose
@@ -454,7 +454,7 @@ Partial Friend Class AU2x4519
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'Fermeture des fichier dans Temp et dans le template
-            ret = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
+            ret = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' The application is quit for a hidden presentation only after every close step has
             ' returned Ok.
             If Not ret.ReadyState = ReadyState.EnuReadyState.Ok Then

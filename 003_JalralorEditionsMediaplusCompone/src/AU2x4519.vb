@@ -5,7 +5,7 @@ Option Infer Off
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.AssignedUnit
 
 Partial Friend Class AU2x4519
-    Inherits Manager
+    Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
 
 #Region " Public Enumeration "
 

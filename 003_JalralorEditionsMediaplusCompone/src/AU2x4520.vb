@@ -335,7 +335,7 @@ Friend Class AU2x4520
         Try
             Dim oReadyState As ReadyState = My_Component_V2007.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.Warning Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oReadyStateClose As ReadyState = My_Component_V2007.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oReadyStateClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")

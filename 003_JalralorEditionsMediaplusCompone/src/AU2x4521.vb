@@ -119,7 +119,7 @@ Friend Class AU2x4521
             iocFolderInfos.SourceFolder = Paths.SourceFilePath()
             ' The copy target and the folder later opened, looked up and closed are all derived
             ' from DestDir(Resources).
-            iocFolderInfos.DestinationFolder = Paths.DestDir(Resources)
+            iocFolderInfos.DestinationFolder = Paths(Resources)
 
             '---------------------------------------------------------------------------------
             'Création des objets FileInfos : Gestion des fichiers à copier
@@ -252,7 +252,7 @@ Friend Class AU2x4521
 
             My.Component.ApplicationManager.Activate()
             ' on recherche la présentation grâce au nom stocké dans la ressource 'File_DestinationName_1'
-            iocReadyState = My.Component.PreTest.GetPresentation(Resources, iocPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths.DestDir(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            iocReadyState = My.Component.PreTest.GetPresentation(Resources, iocPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If iocReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iocReadyState
@@ -392,11 +392,11 @@ Friend Class AU2x4521
                 ' On Ko, the practice files are closed before returning. Other non-Ok states
                 ' return without closing anything. If closing fails, its state is returned instead
                 ' of Ko.
-                If iocReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ko Then
+                If iocReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' fermeture d'une éventuelle instance du TP de JALRALOR
                     ' dans 'KillTPs'/Dossiers JALRALOR
-                    Dim iocCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestDir(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim iocCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' The close result replaces the Ko only when it is itself not Ok.
                     If iocCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -430,7 +430,7 @@ Friend Class AU2x4521
 
             ' fermeture d'une éventuelle instance du TP de JALRALOR
             ' dans 'KillTPs'/Dossiers JALRALOR
-            iocReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestDir(Resources), Paths.FullTemplatePath(Resources), Resources)
+            iocReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' A failure here returns before QuitAppForHiddenPresentation, so the application is
             ' not quit on this path.
             If iocReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

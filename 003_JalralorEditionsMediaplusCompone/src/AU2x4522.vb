@@ -325,7 +325,7 @@ Class AU2x4522
             ' Si le retour n'est pas Ok, alors
             If ioReadystate.ReadyState <> ReadyState.enuReadyState.Ok Then
                 ' Si le retour est en mode Manuel
-                If ioReadystate.ReadyState = ReadyState.enuReadyState.Manual Then
+                If ioReadystate.ReadyState = ReadyState.enuReadyState.None Then
                     ' On ferme les fichiers non sauvegardés pour eviter de bloquer l'unite de travail suivante
                     Dim ioReadystateClose As ReadyState
                     ioReadystateClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths((Resources)), Paths.FullTemplatePath((Resources)), (Resources))

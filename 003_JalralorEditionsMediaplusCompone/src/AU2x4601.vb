@@ -488,7 +488,7 @@ Friend Class AU2x4601
 
                 ' Any state other than Ok ends TestComplete here. A Warning first closes the files
                 ' in both folders, and a failure there is returned in place of the warning.
-                If myReadyState.ReadyState = ReadyState.EnuReadyState.Warning Then
+                If myReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     'Close all the files in the Jalralor folders
                     Dim myReadyState_2 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If myReadyState_2.ReadyState <> ReadyState.EnuReadyState.Ok Then

@@ -15,7 +15,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 #End Region
 
 Friend Class AU2x4603
-    Inherits Manager
+    Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
 
 #Region "Enumerations"
     ''' <summary>
@@ -333,7 +333,7 @@ Friend Class AU2x4603
                 ' On NeedRecovery the exercise files are closed first. If that close fails, its
                 ' own state is returned instead. If it succeeds, the original NeedRecovery state
                 ' is still returned, so the steps below are skipped either way.
-                If structRS.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NeedRecovery Then
+                If structRS.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     structRSClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If structRSClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'trace Fin

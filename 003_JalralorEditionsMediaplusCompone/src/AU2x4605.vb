@@ -93,7 +93,7 @@ Friend Class AU2x4605 : Inherits Base.V1.AssignedUnit.Manager
             My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
 
             ' Sauver les paramètres
-            pioUserParameters = My.Component.PreInit.SaveParamApplication(Me.Resources.ApplicationProcessName)
+            pioUserParameters = My.Component.PreInit.SaveParamApplication(Me.Resources)
 
         Catch objException As WindowsApplicationException
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -136,7 +136,7 @@ Friend Class AU2x4605 : Inherits Base.V1.AssignedUnit.Manager
             ' Copy des fichiers sources et Ouverture du fichier de travail.
             otCopy = New AutobaseComponent.FolderInfos
             otCopy.SourceFolder = Me.Paths.SourceFilePath
-            otCopy.DestinationFolder = Me.Paths.FullApplicationPath(Me.Resources)
+            otCopy.DestinationFolder = Me.Paths(Me.Resources)
 
             ' "File_DestinationName_1" names the copied file and is read again when opening
             ' it. Both reads must use the same key, or Open targets a file that was not
@@ -343,9 +343,9 @@ Friend Class AU2x4605 : Inherits Base.V1.AssignedUnit.Manager
                 ' A successful close of the files does not change the outcome. The original
                 ' AskUserToClose state is still returned, so the restore steps below are
                 ' skipped in this call.
-                If objReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.AskUserToClose Then
+                If objReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim objResult As Base.AssignedUnit.ReadyState
-                    objResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullApplicationPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    objResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If objResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return objResult
@@ -359,7 +359,7 @@ Friend Class AU2x4605 : Inherits Base.V1.AssignedUnit.Manager
             My.Component.TestComplete.RestoreParamPresentation(pioUserParameters)
 
             ' Fermer les fichiers ouverts
-            objReadyState = My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
+            My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
             objReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             If objReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -370,7 +370,7 @@ Friend Class AU2x4605 : Inherits Base.V1.AssignedUnit.Manager
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' On rappelle l'application finale pour une dernière passe... (cas auquel l'utilisateur laisse un fichier ouvert)
-            objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullApplicationPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             If objReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objReadyState

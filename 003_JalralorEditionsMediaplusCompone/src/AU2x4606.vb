@@ -1,3 +1,4 @@
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.Tools.TraceHelp
 #Region " Imports "
 Imports App = Microsoft.Office.Interop.PowerPoint.Application
 Imports PowerPointComponent = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint
@@ -154,7 +155,7 @@ Class AU2x4606
         Try
             myFolderInfos = New FolderInfos
             myFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            myFolderInfos.DestinationFolder = Me.Paths.DestinationFilePath(Me.Resources)
+            myFolderInfos.DestinationFolder = Me.Paths(Me.Resources)
 
             '3 - copie le fichier d'origine sous un nom différent (figé pour la durée des tests) dans le répertoire de travail
             myFileInfos = New FileInfos(CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
@@ -304,7 +305,7 @@ Class AU2x4606
 
         Try
             '2- Vérifie l'ouverture de la présentation
-            myPresentationPath = IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.DestinationFilePath(Me.Resources), CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_2")))
+            myPresentationPath = IO.Path.GetFullPath(IO.Path.Combine(Me.Paths(Me.Resources), CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_2")))
             myPresentationName = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_2")
 
             ' A wrong answer is not a failure. Every failed check sets score 0 and still
@@ -399,9 +400,9 @@ Class AU2x4606
             If Not currentReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On Restart, the files in the work and template folders are closed first. If
                 ' that fails, its state is returned instead of Restart.
-                If currentReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Restart Then
+                If currentReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Action de Restart redimencionnée
-                    Dim restart As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    Dim restart As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If Not restart.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return restart
@@ -433,7 +434,7 @@ Class AU2x4606
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             '- Fermeture de tous les fichiers présents dans les dossiers JALRALOR : Dossier travail et template
-            currentReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            currentReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             ' A non-Ok state here returns after both sets of parameters were already restored,
             ' and the application is then not quit.
             If Not currentReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -122,7 +122,7 @@ Friend Class AU2x4607
             'Init - Files
             fdFolders = New Client.Plugin.Base.Component.FolderInfos
             fdFolders.SourceFolder = Paths.SourceFilePath
-            fdFolders.DestinationFolder = Paths.GetDestinationPath(Resources)
+            fdFolders.DestinationFolder = Paths(Resources)
             ' The same File_DestinationName_1 key is used to open the copy below and to find it
             ' again in PreTest. All three must refer to the same file name.
             fiFiles = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
@@ -249,7 +249,7 @@ Friend Class AU2x4607
             My.Component.ApplicationManager.Activate()
             ' The path is built exactly as in Init, so it points to the copy that was opened
             ' there.
-            oReturn = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.GetDestinationPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oReturn = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If oReturn.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'TraceHelp - 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
@@ -390,9 +390,9 @@ Friend Class AU2x4607
                 ' Cleanup of the working folders is attempted only for a KO state. If that cleanup
                 ' fails, its own state is returned in place of the KO. Any other non-Ok state is
                 ' returned with no cleanup.
-                If oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.KO Then
+                If oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim rTest As Client.Plugin.Base.AssignedUnit.ReadyState
-                    rTest = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.GetDestinationPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    rTest = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If rTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'TraceHelp - 
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
@@ -424,7 +424,7 @@ Friend Class AU2x4607
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'TestComplete - Close all presentations on jalralor folders
-            oReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.GetDestinationPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             If oReturn.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'TraceHelp - 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")

@@ -85,7 +85,7 @@ Friend Class AU2x4608
             Dim oReadyState As Base.AssignedUnit.ReadyState
 
             oReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -93,7 +93,7 @@ Friend Class AU2x4608
             ' before the dialog-box check.
             Base.Component.FileSystem.EmptyTheFolder(Me.Paths.FullTemplatePath(Resources))
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -221,7 +221,7 @@ Friend Class AU2x4608
             Dim oReadyState As Base.AssignedUnit.ReadyState
 
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -229,25 +229,25 @@ Friend Class AU2x4608
             ' The application is activated before the presentation is looked up by path.
             My.Component.ApplicationManager.Activate()
             oReadyState = My.Component.PreTest.GetPresentation(Resources, pioPresentation, IO.Path.GetFullPath(System.IO.Path.Combine(Paths.Item(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsPresentationActive(Resources, pioPresentation)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             oReadyState = My.Component.PreTest.TagOk(Resources, pioPresentation)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             ' 4 is the slide number checked. It must stay equal to the slide used in
             ' InitComplete and Test.
             oReadyState = My.Component.PreTest.SlidesOk(Resources, pioPresentation, 4)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -298,7 +298,7 @@ Friend Class AU2x4608
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             'Teste si toutes les shapes de la slide ont leur tag ''Identite''
             For imShape = 1 To pioSlide.Shapes.Count
@@ -321,7 +321,7 @@ Friend Class AU2x4608
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Verification champs Note
@@ -334,7 +334,7 @@ Friend Class AU2x4608
                         result.Score = 0
                         result.Message = Me.Resources.GetStringValue("Html_Response_A")
                         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
                 End If
             End If
@@ -344,17 +344,17 @@ Friend Class AU2x4608
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf pioSlide.Comments.Count > 1 Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf pioSlide.Comments.Item(1).Text = "" Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_F")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Scores are only ever 0 or 100. There is no partial credit.
@@ -377,7 +377,7 @@ Friend Class AU2x4608
             pioState = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Base.AssignedUnit.ReadyState
@@ -387,12 +387,12 @@ Friend Class AU2x4608
             Dim oReadyState As Base.AssignedUnit.ReadyState
 
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a Canceled state closes the files in the working and template folders
                 ' before returning. Any other non-success state is returned as it is.
-                If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Canceled Then
+                If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyState1 As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If oReadyState1.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+                    If oReadyState1.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyState1
                     End If
@@ -407,7 +407,7 @@ Friend Class AU2x4608
 
             ' Close all other files and folders:
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -416,7 +416,7 @@ Friend Class AU2x4608
 
             ' Close all the files in the application folders
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

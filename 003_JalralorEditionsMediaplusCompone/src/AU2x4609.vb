@@ -122,7 +122,7 @@ Friend Class AU2x4609
 
             poioFileCopyInfos = New FolderInfos
             poioFileCopyInfos.SourceFolder = Me.Paths.SourceFilePath
-            poioFileCopyInfos.DestinationFolder = Me.Paths.WorkingFilePath(Me.Resources)
+            poioFileCopyInfos.DestinationFolder = Me.Paths(Me.Resources)
             ' File_DestinationName_1 also builds the path opened below and the path checked in
             ' PreTest. All three must use the same key, or PreTest looks for a file that was
             ' never copied.
@@ -228,7 +228,7 @@ Friend Class AU2x4609
             'Activate APPLICATION
             My.Component.ApplicationManager.Activate()
             'GET PRESENTATION
-            rs = My.Component.PreTest.GetPresentation(Me.Resources, poPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.WorkingFilePath(Me.Resources), CType(Me.Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            rs = My.Component.PreTest.GetPresentation(Me.Resources, poPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Me.Resources), CType(Me.Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
             ' The path is built the same way as in Init, from the working folder and
             ' File_DestinationName_1.
             If Not rs.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
@@ -337,8 +337,8 @@ Friend Class AU2x4609
             ' other non-OK state is returned unchanged. If that close itself fails, its state
             ' is returned instead of rs.
             If Not rs.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
-                If rs.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.KO Then
-                    rsCloseAll = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilePath(CType(Me.Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), Me.Paths.FullTemplatePath(CType(Me.Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), CType(Me.Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
+                If rs.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+                    rsCloseAll = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(CType(Me.Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), Me.Paths.FullTemplatePath(CType(Me.Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), CType(Me.Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
                     If Not rsCloseAll.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                         ' Write debug trace
                         AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -365,7 +365,7 @@ Friend Class AU2x4609
             'RESTORE PARAMS APPLICATION
             My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
             'CLOSE ALL JALRALOR FILES
-            rs = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilePath(CType(Me.Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), Me.Paths.FullTemplatePath(CType(Me.Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), CType(Me.Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
+            rs = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(CType(Me.Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), Me.Paths.FullTemplatePath(CType(Me.Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager)), CType(Me.Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
             ' A failure here returns without quitting the application.
             If Not rs.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                 ' Write debug trace

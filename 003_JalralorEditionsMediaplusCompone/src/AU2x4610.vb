@@ -1,3 +1,4 @@
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.Tools.TraceHelp
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
@@ -85,7 +86,7 @@ Class AU2x4610
         Dim roFolderInfos As FolderInfos
         Dim roFileInfos As FileInfos
         Dim roRootFolderInfos As FolderInfos
-        Dim loNewPresentation As PowerPoint.Presentation = Nothing
+        Dim loNewPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         DebutTrace(Me.GetType.ToString, "Init")
 
@@ -112,7 +113,7 @@ Class AU2x4610
                         Microsoft.Office.Core.MsoTriState.msoTrue)
 
             If Not loNewPresentation Is Nothing Then
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
 
 
@@ -178,7 +179,7 @@ Class AU2x4610
     End Function
 
     Public Overrides Function PreTest() As ReadyState
-        Dim roPresentation As PowerPoint.Presentation = Nothing
+        Dim roPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         DebutTrace(Me.GetType.ToString, "PreTest")
         Try
@@ -285,7 +286,7 @@ Class AU2x4610
                 ' On CallHandler, the files in the working and template folders are closed
                 ' first. If that fails, its state is returned instead of the one from
                 ' CommonTasks.
-                If roReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.CallHandler Then
+                If roReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim roCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If Not roCloseReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, "TestComplete")

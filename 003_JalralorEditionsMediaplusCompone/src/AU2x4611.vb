@@ -16,7 +16,7 @@ Imports PPT = Microsoft.Office.Interop.PowerPoint
 #End Region
 
 Friend Class AU2x4611
-    Inherits Manager
+    Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
 
 #Region "Declarations"
 
@@ -312,7 +312,7 @@ Friend Class AU2x4611
                 ' Only a KO state closes the exercise files before returning. Any other non-OK
                 ' state is returned with files left open. If closing fails, its state is
                 ' returned instead of KO.
-                If ioReadyState.ReadyState = ReadyState.EnuReadyState.KO Then
+                If ioReadyState.ReadyState = ReadyState.EnuReadyState.None Then
 
                     ' The same folders are passed here as in the normal path below, so the KO
                     ' path closes the same set of files.

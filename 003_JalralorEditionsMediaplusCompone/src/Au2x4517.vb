@@ -12,7 +12,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedU
 ''' </summary>
 Class AU2x4517
 
-    Inherits Manager
+    Inherits V1.AssignedUnit.Manager
 
     ''' <summary>
     ''' One code per step and helper, so the number on a wrapped error tells which method
@@ -75,7 +75,7 @@ Class AU2x4517
             PreInit = My.Component.PreInit.isApplicationInstalled(Resources)
 
             'Si PowerPoint est installé 
-            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' The non-Ready state is returned as is, and nothing below runs: the template
                 ' folder is not emptied and the user parameters are not saved.
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -89,7 +89,7 @@ Class AU2x4517
             PreInit = My.Component.PreInit.IsDialogBoxClosed(Resources)
 
             'Si toutes les boites de dialogues ouvertes par le logiciel sont fermées 
-            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Exit Function
             End If
@@ -273,7 +273,7 @@ Class AU2x4517
             ' state is returned to the caller as is.
             PreTest = My.Component.PreTest.CommonTasks(Resources)
 
-            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
@@ -285,28 +285,28 @@ Class AU2x4517
             ' on that object.
             PreTest = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
 
-            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
 
             PreTest = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
 
-            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
 
             PreTest = My.Component.PreTest.TagOk(Resources, oPresentation)
 
-            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
 
             PreTest = My.Component.PreTest.SlidesOk(Resources, oPresentation, 7)
 
-            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Exit Function
             End If
@@ -372,7 +372,7 @@ Class AU2x4517
                 result.Score = 0
                 result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_I")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_I")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Extraction (si existe ) du ShapeState du Titre
@@ -384,7 +384,7 @@ Class AU2x4517
                 result.Score = 0
                 result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             'Récupération de l'index du titre
             iTitleShape = oShapeState.ShapeIndex
@@ -397,7 +397,7 @@ Class AU2x4517
                 result.Score = 0
                 result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_F")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             'Récupération de l'index du sous-titre
             iSubtitleShape = oShapeState.ShapeIndex
@@ -409,7 +409,7 @@ Class AU2x4517
                 result.Score = 0
                 result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_H")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_H")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             'Erreur si l'étudiant a créé un groupe
             If oShapeState.ShapeLevel > 0 Then
@@ -418,7 +418,7 @@ Class AU2x4517
                 result.Score = 0
                 result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_Z")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_Z")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Erreur si le nombre d'animation n'est pas de 4
@@ -429,7 +429,7 @@ Class AU2x4517
                 result.Score = 0
                 result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Si le titre du document est vide
@@ -439,14 +439,14 @@ Class AU2x4517
                 result.Score = 0
                 result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             'Si le sous-titre du document est vide
             If oPresentation.Slides(1).Shapes(iSubtitleShape).TextFrame.TextRange.Text = "" Then
                 result.Score = 0
                 result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_F")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Contrôle si les deux effets sont présents et si il y a un déclenchement automatique pour les deux
@@ -458,7 +458,7 @@ Class AU2x4517
                 result.Score = 0
                 result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Controle si les trois objets Texte sont présents et si il y a un déclenchement automatique pour les trois
@@ -470,7 +470,7 @@ Class AU2x4517
                 result.Score = 0
                 result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             'Si le délai de chevauchement n'est pas le bon
             If iTimeTitle <> 0 Or iTimeBrusk <> 0.5 Or iTimeWave <> 1 Or iTimeButton <> 0 Then
@@ -480,7 +480,7 @@ Class AU2x4517
                 result.Score = 0
                 result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Si tout est OK on valide
@@ -515,7 +515,7 @@ Class AU2x4517
 
         ' Test reports Ready on every graded outcome; pass or fail is carried only by
         ' result.Score and result.Message.
-        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -530,17 +530,17 @@ Class AU2x4517
 
             TestComplete = My.Component.TestComplete.CommonTasks(Resources)
 
-            If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 'Traitement spécifique de restauration/fermeture en cas d'erreur
-                If TestComplete.ReadyState = ReadyState.EnuReadyState.Failure Then
+                If TestComplete.ReadyState = ReadyState.EnuReadyState.None Then
                     'Vérification que seul le fichier créé inialement dans Jalralor AU est ouvert dans Powerpoint
 
                     Dim oReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' On Failure, files left open in the exercise folders are closed first; if
                     ' that cleanup is not Ready its state is returned instead of the original
                     ' failure.
-                    If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyState
                     End If
@@ -560,7 +560,7 @@ Class AU2x4517
             TestComplete = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' If closing the other files is not Ready, the application settings are left
             ' unrestored and the folder cleanup does not run.
-            If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return TestComplete
             End If
@@ -568,7 +568,7 @@ Class AU2x4517
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return TestComplete
             End If

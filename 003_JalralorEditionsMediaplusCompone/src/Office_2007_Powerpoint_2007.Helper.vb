@@ -36,11 +36,9 @@ Partial Class AU2x4318
         TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
         Try
             If My.Component.ApplicationManager.Application.Presentations.Count > 0 Then
-                With My.Component
-                    .InitComplete.CommonTasks(My.Component.ApplicationManager.Application.ActivePresentation)
-                    .InitComplete.ActiveSlide(PpViewType.ppViewNormal, 1, True)
-                    .InitComplete.TagShapes(My.Component.ApplicationManager.Application.ActivePresentation, 1, False)
-                End With
+                    My.Component.InitComplete.CommonTasks(My.Component.ApplicationManager.Application.ActivePresentation)
+                    My.Component.InitComplete.ActiveSlide(PpViewType.ppViewNormal, 1, True)
+                    My.Component.InitComplete.TagShapes(My.Component.ApplicationManager.Application.ActivePresentation, 1, False)
                 With My.Component.ApplicationManager.Application
                     ' Saves the presentation right after tagging so the tagged state is what the
                     ' learner starts from.
@@ -68,13 +66,11 @@ Partial Class AU2x4318
         Dim myPresentationTest As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Try
-            With My.Component
-                Dim objReadyState As AssignedUnit.ReadyState = .PreTest.CommonTasks(Resources)
-                If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                Dim objReadyState As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
+                If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 End If
                 Return objReadyState
-            End With
         Catch wex As Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Throw
@@ -112,7 +108,7 @@ Partial Class AU2x4318
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Also fills shGroup with the last matching group. When the count is exactly 1, that
@@ -123,12 +119,12 @@ Partial Class AU2x4318
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf iCount > 1 Then
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Reached only when exactly one group was found, so shGroup is set. A group holding
@@ -137,14 +133,14 @@ Partial Class AU2x4318
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If Not (CubesinGroup(shGroup)) Then
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Ungrouping yields the direct members as a separate range. Their count is checked a
@@ -154,7 +150,7 @@ Partial Class AU2x4318
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Rebuilds the group so the learner's slide is left grouped as it was found.
             shpRngGroup.Regroup()
@@ -182,7 +178,7 @@ Partial Class AU2x4318
 
         ' Reached only when every check passed.
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -194,14 +190,13 @@ Partial Class AU2x4318
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
-            With My.Component
-                Dim objReadyState As AssignedUnit.ReadyState = .TestComplete.CommonTasks(Resources)
-                If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                Dim objReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
+                If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     ' On NotReady, files in the working folders are still closed. A failure there
                     ' is reported in place of the original state.
-                    If objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotReady Then
-                        Dim objCloseState As AssignedUnit.ReadyState = .TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                        If objCloseState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
+                        Dim objCloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                        If objCloseState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                             Return objCloseState
                         End If
@@ -211,21 +206,20 @@ Partial Class AU2x4318
                 End If
                 ' Must come before CloseWorkingFile, because these settings belong to the
                 ' presentation being closed.
-                .TestComplete.RestoreParamPresentation(pioUserParameters)
-                .TestComplete.CloseWorkingFile(Resources, 1)
-                objReadyState = .TestComplete.CloseOtherFiles(Resources)
-                If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                My.Component.TestComplete.RestoreParamPresentation(pioUserParameters)
+                My.Component.TestComplete.CloseWorkingFile(Resources, 1)
+                objReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
+                If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                     Return objReadyState
                 End If
-                .TestComplete.RestoreParamApplication(pioUserParameters)
-                objReadyState = .TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
+                objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                     Return objReadyState
                 End If
-                .TestComplete.QuitAppForHiddenPresentation()
-            End With
+                My.Component.TestComplete.QuitAppForHiddenPresentation()
         Catch wex As Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Throw

@@ -60,7 +60,7 @@ Class _AUModel
             Dim _ReadyState As AssignedUnit.ReadyState
 
             _ReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return _ReadyState
+            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return _ReadyState
 
             My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
 
@@ -208,7 +208,7 @@ Class _AUModel
             _ReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' Each check returns its own non-Ready state at once, so later checks and the base
             ' PreTest run only once the earlier ones pass.
-            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return _ReadyState
+            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return _ReadyState
 
             'Activation de l'application
             ApplicationManager.Activate()
@@ -217,19 +217,19 @@ Class _AUModel
             _ReadyState = My.Component.PreTest.GetPresentation(Resources, presentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' The path is built the same way as the file opened in Init, which lets the open
             ' exercise file be matched here.
-            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return _ReadyState
+            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return _ReadyState
 
             'On appelle toujours ça quand on est à ce niveau là
             _ReadyState = My.Component.PreTest.IsPresentationActive(Resources, presentation)
-            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return _ReadyState
+            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return _ReadyState
 
             ' The tag and slide checks run only after the presentation has been found and is
             ' active.
             _ReadyState = My.Component.PreTest.TagOk(Resources, presentation)
-            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return _ReadyState
+            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return _ReadyState
 
             _ReadyState = My.Component.PreTest.SlidesOk(Resources, presentation, 3)
-            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return _ReadyState
+            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return _ReadyState
 
         Catch ex As WindowsApplicationException
             Throw
@@ -281,7 +281,7 @@ Class _AUModel
             Trace.WriteLine("FIN function " & Me.GetType.ToString & ".Test")
         End Try
 
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -295,7 +295,7 @@ Class _AUModel
             Dim _ReadyState As AssignedUnit.ReadyState
             _ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' A non-Ready state here skips every restore and close step below.
-            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return _ReadyState
+            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return _ReadyState
 
             ' This runs before CloseWorkingFile, while the working presentation is still open.
             My.Component.TestComplete.RestoreParamPresentation(pioUserParameters)
@@ -306,7 +306,7 @@ Class _AUModel
             _ReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' A non-Ready return here skips RestoreParamApplication, so the application
             ' settings saved in PreInit stay unrestored until this step succeeds.
-            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return _ReadyState
+            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return _ReadyState
 
             'Restore parameters of PowerPoint application
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
@@ -314,7 +314,7 @@ Class _AUModel
             ' This is the last step. It uses the same template path that PreInit emptied,
             ' together with the working folder.
             _ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return _ReadyState
+            If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return _ReadyState
 
         Catch ex As WindowsApplicationException
             Throw

@@ -349,7 +349,7 @@ Friend Class AU2x4303
                 ' there wins; otherwise the original Continue state is returned. On any non-Ok
                 ' state the settings saved in pioUserParameters are not restored by this
                 ' method.
-                If (objReadyState.ReadyState = ReadyState.EnuReadyState.Continue) Then
+                If (objReadyState.ReadyState = ReadyState.EnuReadyState.None) Then
                     Dim objReadyStateFolders As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If (objReadyStateFolders.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                         Call TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

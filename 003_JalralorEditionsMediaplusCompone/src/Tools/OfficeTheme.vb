@@ -46,14 +46,14 @@ Namespace Tools
                     End If
                 Next indice
 
-            Catch ex As Common.Exceptions.WindowsApplicationException
+            Catch ex As Editions.Common.Exceptions.WindowsApplicationException
                 ' Already wrapped errors pass through unchanged, so they keep their own error
                 ' number.
                 Throw
             Catch ex As Exception
                 ' Any other failure, such as from the Office object calls, is wrapped with this
                 ' class's error number.
-                Throw New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de la fonction isMedianTheme de la classe Tools", ex) With {.ErrorNumber = CType(enuExceptionNumber.OfficeTheme_isUrbainTheme_Error, Integer)}
+                Throw New Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de la fonction isMedianTheme de la classe Tools", ex) With {.ErrorNumber = CType(enuExceptionNumber.OfficeTheme_isUrbainTheme_Error, Integer)}
             End Try
 
             'Les couleurs sont bien de Média+

@@ -50,6 +50,7 @@ Namespace Global.Microsoft.Office.Core
         msoThemeAccent6 = 10
         msoThemeHyperlink = 11
         msoThemeFollowedHyperlink = 12
+        msoThemeColorFollowedHyperlink = 12
     End Enum
 
     Public Enum MsoFontLanguageIndex

@@ -228,7 +228,7 @@ Namespace My.Component
                     End If
                 Next oPresentation
                 Trace.TraceInformation("Retour : OK")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
             Catch ex As WindowsApplicationException
                 'Si l'exception est de type WindowsApplicationException, on la relance telle quelle
@@ -339,7 +339,7 @@ Namespace My.Component
                 End If
 
                 Trace.TraceInformation("Retour : OK")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             Catch ex As WindowsApplicationException
                 'Si l'exception est de type WindowsApplicationException, on la relance telle quelle
                 '*********************************************************************************
@@ -431,7 +431,7 @@ Namespace My.Component
                     Return New ReadyState(ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, mbcContent)
                 End If
                 Trace.TraceInformation("Retour : OK")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
             Catch ex As WindowsApplicationException
                 'Si l'exception est de type WindowsApplicationException, on la relance telle quelle

@@ -1,7 +1,7 @@
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits
 Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.Component
 Partial Public Class Paths
-        Inherits Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.Component.Paths_Office
+        Inherits Client.Plugin.Base.V1.Component.Paths
 
 #Region "Public Methods"
 

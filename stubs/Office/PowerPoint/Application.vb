@@ -1,0 +1,387 @@
+' Stand-in for the PowerPoint 2007 interop assembly (Microsoft.Office.Interop.PowerPoint): the program, its
+' windows, views, panes, selection, ribbon commands and slide shows. Creating an Application starts a
+' process named like the program; Quit ends it.
+Imports Microsoft.Office.Core
+
+Namespace Global.Microsoft.Office.Interop.PowerPoint
+
+    Public Class _Application
+        ''' <summary>The name the program's process runs under.</summary>
+        Public Const ProcessName As String = "POWERPNT"
+
+        Friend ReadOnly WindowList As New List(Of DocumentWindow)
+        Friend ReadOnly ShowList As New List(Of SlideShowWindow)
+        Private pioProcess As Process
+
+        Public ReadOnly Property Presentations As New Presentations(Me)
+        Public ReadOnly Property CommandBars As New PowerPointCommandBars(Me)
+        Public Property Visible As MsoTriState = MsoTriState.msoTrue
+        Public Property WindowState As PpWindowState = PpWindowState.ppWindowNormal
+        Public Property Caption As String = "Microsoft PowerPoint"
+
+        Public Sub New()
+            OfficeStandIn.Installation.Ensure()
+            pioProcess = OfficeStandIn.Installation.StartProcess(ProcessName)
+        End Sub
+
+        Public ReadOnly Property Windows As DocumentWindows
+            Get
+                Return New DocumentWindows(WindowList)
+            End Get
+        End Property
+
+        Public ReadOnly Property SlideShowWindows As SlideShowWindows
+            Get
+                ShowList.RemoveAll(Function(w) w.View.State = PpSlideShowState.ppSlideShowDone)
+                Return New SlideShowWindows(ShowList)
+            End Get
+        End Property
+
+        ''' <summary>The window on top; fails when no presentation has a window, as PowerPoint does.</summary>
+        Public ReadOnly Property ActiveWindow As DocumentWindow
+            Get
+                If WindowList.Count = 0 Then Throw New System.Runtime.InteropServices.COMException("No window is open.")
+                Return WindowList(0)
+            End Get
+        End Property
+
+        Public ReadOnly Property ActivePresentation As Presentation
+            Get
+                Return ActiveWindow.Presentation
+            End Get
+        End Property
+
+        Public Sub Activate()
+            If Visible = MsoTriState.msoFalse Then Visible = MsoTriState.msoTrue
+        End Sub
+
+        Public Sub Quit()
+            For Each oPresentation As Presentation In Presentations
+                oPresentation.Close()
+            Next
+            If pioProcess IsNot Nothing AndAlso Not pioProcess.HasExited Then
+                pioProcess.Kill()
+                pioProcess.WaitForExit()
+            End If
+        End Sub
+
+        Friend Sub BringToFront(ByVal window As DocumentWindow)
+            WindowList.Remove(window)
+            WindowList.Insert(0, window)
+        End Sub
+    End Class
+
+    Public Class Application
+        Inherits _Application
+    End Class
+
+    ''' <summary>The ribbon commands this stand-in gives an effect; others are toggles (pressed or not).</summary>
+    Public Class PowerPointCommandBars
+        Inherits CommandBars
+
+        Private ReadOnly pioApplication As _Application
+
+        Friend Sub New(ByVal application As _Application)
+            pioApplication = application
+        End Sub
+
+        Public Overrides Sub ExecuteMso(ByVal idMso As String)
+            Select Case idMso
+                Case "FileSave"
+                    pioApplication.ActivePresentation.Save()
+                Case "ViewNormalViewPowerPoint"
+                    pioApplication.ActiveWindow.ViewType = PpViewType.ppViewNormal
+                Case "ViewSlideSorterView"
+                    pioApplication.ActiveWindow.ViewType = PpViewType.ppViewSlideSorter
+                Case Else
+                    MyBase.ExecuteMso(idMso)
+            End Select
+        End Sub
+    End Class
+
+    Public Class DocumentWindows
+        Inherits PpCollection(Of DocumentWindow)
+
+        Friend Sub New(ByVal list As List(Of DocumentWindow))
+            MyBase.New(list)
+        End Sub
+    End Class
+
+    Public Class DocumentWindow
+        Friend ReadOnly App As _Application
+        Private pioViewType As PpViewType = PpViewType.ppViewNormal
+
+        Public ReadOnly Property Presentation As Presentation
+        Public Property WindowState As PpWindowState = PpWindowState.ppWindowNormal
+        Public Property SplitVertical As Integer = 20
+        Public Property SplitHorizontal As Integer = 80
+        Public ReadOnly Property View As New View(Me)
+        Public ReadOnly Property Selection As New Selection(Me)
+        Friend ReadOnly PaneList As New List(Of Pane)
+        Friend ActivePaneIndex As Integer = 2
+
+        Friend Sub New(ByVal application As _Application, ByVal presentation As Presentation)
+            App = application
+            Me.Presentation = presentation
+            PaneList.Add(New Pane(Me, PpViewType.ppViewOutline))
+            PaneList.Add(New Pane(Me, PpViewType.ppViewSlide))
+            PaneList.Add(New Pane(Me, PpViewType.ppViewNotesPage))
+        End Sub
+
+        Public ReadOnly Property Caption As String
+            Get
+                Return Presentation.Name
+            End Get
+        End Property
+
+        ''' <summary>The view of the window; in normal view it has three panes (outline/thumbnails, slide, notes).</summary>
+        Public Property ViewType As PpViewType
+            Get
+                If pioViewType = PpViewType.ppViewNormal Then Return ActivePane.ViewType
+                Return pioViewType
+            End Get
+            Set(ByVal value As PpViewType)
+                Select Case value
+                    Case PpViewType.ppViewNormal
+                        pioViewType = value
+                        ActivePaneIndex = 2
+                    Case PpViewType.ppViewSlide, PpViewType.ppViewOutline, PpViewType.ppViewThumbnails, PpViewType.ppViewNotesPage
+                        If pioViewType = PpViewType.ppViewNormal AndAlso value <> PpViewType.ppViewNotesPage Then
+                            If value = PpViewType.ppViewSlide Then
+                                ActivePaneIndex = 2
+                            Else
+                                PaneList(0).ViewType = value
+                                ActivePaneIndex = 1
+                            End If
+                        Else
+                            pioViewType = value
+                        End If
+                    Case Else
+                        pioViewType = value
+                End Select
+            End Set
+        End Property
+
+        Public ReadOnly Property Panes As Panes
+            Get
+                Return New Panes(If(pioViewType = PpViewType.ppViewNormal, PaneList, New List(Of Pane) From {New Pane(Me, pioViewType)}))
+            End Get
+        End Property
+
+        Public ReadOnly Property ActivePane As Pane
+            Get
+                If pioViewType <> PpViewType.ppViewNormal Then Return New Pane(Me, pioViewType)
+                Return PaneList(ActivePaneIndex - 1)
+            End Get
+        End Property
+
+        Public Sub Activate()
+            App.BringToFront(Me)
+        End Sub
+
+        Public Sub Close()
+            App.WindowList.Remove(Me)
+        End Sub
+    End Class
+
+    Public Class Panes
+        Inherits PpCollection(Of Pane)
+
+        Friend Sub New(ByVal list As List(Of Pane))
+            MyBase.New(list)
+        End Sub
+    End Class
+
+    Public Class Pane
+        Private ReadOnly pioWindow As DocumentWindow
+        Public Property ViewType As PpViewType
+
+        Friend Sub New(ByVal window As DocumentWindow, ByVal viewType As PpViewType)
+            pioWindow = window
+            Me.ViewType = viewType
+        End Sub
+
+        Public Sub Activate()
+            Dim i As Integer = pioWindow.PaneList.IndexOf(Me)
+            If i >= 0 Then pioWindow.ActivePaneIndex = i + 1
+        End Sub
+    End Class
+
+    Public Class PrintOptions
+        Public Property OutputType As PpPrintOutputType = PpPrintOutputType.ppPrintOutputSlides
+        Public Property RangeType As PpPrintRangeType = PpPrintRangeType.ppPrintAll
+    End Class
+
+    Public Class View
+        Private ReadOnly pioWindow As DocumentWindow
+        Friend SlideIndex As Integer = 1
+        Public Property Zoom As Integer = 66
+        Public Property ZoomToFit As MsoTriState = MsoTriState.msoTrue
+        Public ReadOnly Property PrintOptions As New PrintOptions
+
+        Friend Sub New(ByVal window As DocumentWindow)
+            pioWindow = window
+        End Sub
+
+        Public Sub GotoSlide(ByVal Index As Integer)
+            SlideIndex = Index
+            pioWindow.Selection.SelectSlides(New List(Of Slide) From {pioWindow.Presentation.Slides(Index)})
+        End Sub
+
+        ''' <summary>The slide shown (the first selected one, or the one gone to).</summary>
+        Public ReadOnly Property Slide As Slide
+            Get
+                Dim oSlides As List(Of Slide) = pioWindow.Presentation.Slides.Items
+                If oSlides.Count = 0 Then Return Nothing
+                Return oSlides(Math.Min(Math.Max(SlideIndex, 1), oSlides.Count) - 1)
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>What is selected in a window: slides, shapes or text.</summary>
+    Public Class Selection
+        Private ReadOnly pioWindow As DocumentWindow
+        Private pioSlides As New List(Of Slide)
+        Private pioShapes As New List(Of Shape)
+        Private pioText As TextRange
+
+        Friend Sub New(ByVal window As DocumentWindow)
+            pioWindow = window
+        End Sub
+
+        Public ReadOnly Property Type As PpSelectionType
+            Get
+                If pioText IsNot Nothing Then Return PpSelectionType.ppSelectionText
+                If pioShapes.Count > 0 Then Return PpSelectionType.ppSelectionShapes
+                If pioSlides.Count > 0 Then Return PpSelectionType.ppSelectionSlides
+                Return PpSelectionType.ppSelectionNone
+            End Get
+        End Property
+
+        Public ReadOnly Property SlideRange As SlideRange
+            Get
+                If pioSlides.Count = 0 Then Throw New System.Runtime.InteropServices.COMException("Nothing selected.")
+                Return New SlideRange(pioSlides.ToList())
+            End Get
+        End Property
+
+        Public ReadOnly Property ShapeRange As ShapeRange
+            Get
+                If pioShapes.Count = 0 Then Throw New System.Runtime.InteropServices.COMException("No shape selected.")
+                Return New ShapeRange(pioShapes.ToList())
+            End Get
+        End Property
+
+        Public ReadOnly Property TextRange As TextRange
+            Get
+                If pioText Is Nothing Then Throw New System.Runtime.InteropServices.COMException("No text selected.")
+                Return pioText
+            End Get
+        End Property
+
+        Public Sub Unselect()
+            pioShapes.Clear()
+            pioText = Nothing
+        End Sub
+
+        Friend Sub SelectSlides(ByVal slides As List(Of Slide))
+            Unselect()
+            pioSlides = slides
+            If slides.Count > 0 Then pioWindow.View.SlideIndex = slides(0).SlideIndex
+        End Sub
+
+        Friend Sub SelectShapes(ByVal shapes As List(Of Shape), ByVal replace As Boolean)
+            pioText = Nothing
+            If replace Then pioShapes.Clear()
+            pioShapes.AddRange(shapes.Where(Function(s) Not pioShapes.Contains(s)))
+        End Sub
+
+        Friend Sub SelectText(ByVal range As TextRange)
+            pioText = range
+        End Sub
+    End Class
+
+    Public Class SlideShowView
+        Friend Window As SlideShowWindow
+        Friend Position As Integer = 1
+        Public Property State As PpSlideShowState = PpSlideShowState.ppSlideShowRunning
+
+        Public ReadOnly Property Slide As Slide
+            Get
+                Return Window.Presentation.Slides(Position)
+            End Get
+        End Property
+
+        Public Sub GotoSlide(ByVal Index As Integer)
+            Position = Index
+        End Sub
+
+        Public Sub [Next]()
+            If Position < Window.Presentation.Slides.Count Then Position += 1 Else State = PpSlideShowState.ppSlideShowDone
+        End Sub
+
+        Public Sub [Exit]()
+            State = PpSlideShowState.ppSlideShowDone
+        End Sub
+    End Class
+
+    Public Class SlideShowWindow
+        Public ReadOnly Property Presentation As Presentation
+        Public ReadOnly Property View As New SlideShowView
+
+        Friend Sub New(ByVal presentation As Presentation)
+            Me.Presentation = presentation
+            View.Window = Me
+        End Sub
+    End Class
+
+    Public Class SlideShowWindows
+        Inherits PpCollection(Of SlideShowWindow)
+
+        Friend Sub New(ByVal list As List(Of SlideShowWindow))
+            MyBase.New(list)
+        End Sub
+    End Class
+
+    Public Class NamedSlideShow
+        Public Property Name As String
+        Public Property SlideIDs As Object
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return CType(SlideIDs, Array).Length
+            End Get
+        End Property
+    End Class
+
+    Public Class NamedSlideShows
+        Inherits PpCollection(Of NamedSlideShow)
+
+        Public Function Add(ByVal Name As String, ByVal safeArrayOfSlideIDs As Object) As NamedSlideShow
+            Dim oShow As New NamedSlideShow With {.Name = Name, .SlideIDs = safeArrayOfSlideIDs}
+            Items.Add(oShow)
+            Return oShow
+        End Function
+    End Class
+
+    Public Class SlideShowSettings
+        Friend Presentation As Presentation
+        Public ReadOnly Property NamedSlideShows As New NamedSlideShows
+        Public Property ShowWithAnimation As MsoTriState = MsoTriState.msoTrue
+        Public Property RangeType As PpSlideShowRangeType = PpSlideShowRangeType.ppShowAll
+        Public Property AdvanceMode As PpSlideShowAdvanceMode = PpSlideShowAdvanceMode.ppSlideShowUseSlideTimings
+        Public Property StartingSlide As Integer = 1
+        Public Property EndingSlide As Integer = 1
+        Public Property LoopUntilStopped As MsoTriState = MsoTriState.msoFalse
+        Public ReadOnly Property PointerColor As New ColorFormat
+
+        ''' <summary>Starts the show: a slide-show window of the presentation at its starting slide.</summary>
+        Public Function Run() As SlideShowWindow
+            Dim oWindow As New SlideShowWindow(Presentation)
+            oWindow.View.Position = If(RangeType = PpSlideShowRangeType.ppShowSlideRange, StartingSlide, 1)
+            Presentation.App.ShowList.Add(oWindow)
+            Return oWindow
+        End Function
+    End Class
+
+End Namespace

@@ -1,0 +1,272 @@
+' Stand-in for the PowerPoint 2007 interop assembly (Microsoft.Office.Interop.PowerPoint): how a
+' presentation is written to a file and read back. The stand-in's own file is a small XML document
+' (<presentation>); saved as ppSaveAsXMLPresentation it is a flat package (pkg:package) of PresentationML
+' parts, as PowerPoint writes that format.
+Imports Microsoft.Office.Core
+
+Namespace Global.Microsoft.Office.Interop.PowerPoint
+
+    Friend NotInheritable Class Persist
+
+        Private Sub New()
+        End Sub
+
+        Friend Shared Sub Save(ByVal presentation As Presentation, ByVal fileName As String, ByVal format As PpSaveAsFileType)
+            If format = PpSaveAsFileType.ppSaveAsXMLPresentation Then
+                FlatPackage.Write(presentation).Save(fileName)
+            Else
+                Write(presentation).Save(fileName)
+            End If
+        End Sub
+
+        Friend Shared Sub Load(ByVal presentation As Presentation, ByVal fileName As String)
+            Dim oRoot As XElement
+            Try
+                oRoot = XElement.Load(fileName)
+            Catch ex As Xml.XmlException
+                Throw New System.Runtime.InteropServices.COMException("PowerPoint cannot read " & fileName, ex)
+            End Try
+            If oRoot.Name.LocalName <> "presentation" Then Throw New System.Runtime.InteropServices.COMException("PowerPoint cannot read " & fileName)
+            Read(presentation, oRoot)
+        End Sub
+
+        Private Shared Function Write(ByVal p As Presentation) As XElement
+            Return New XElement("presentation",
+                New XAttribute("templateName", p.TemplateName),
+                New XAttribute("final", p.Final),
+                New XAttribute("snapToGrid", CInt(p.SnapToGrid)),
+                New XAttribute("slideSize", CInt(p.PageSetup.SlideSize)),
+                WriteTags(p.Tags),
+                p.Designs.Items.Select(Function(d) New XElement("design", New XAttribute("name", d.Name),
+                    New XAttribute("background", d.SlideMaster.Background.Fill.ForeColor.RGB),
+                    New XElement("master", WriteShapes(d.SlideMaster.Shapes)),
+                    d.SlideMaster.CustomLayouts.Items.Select(Function(l) New XElement("layout", New XAttribute("name", l.Name), WriteShapes(l.Shapes))))),
+                p.Slides.Items.Select(Function(s) New XElement("slide",
+                    New XAttribute("layout", CInt(s.Layout)),
+                    New XAttribute("customLayout", If(s.CustomLayout Is Nothing, 0, s.CustomLayout.Index)),
+                    New XAttribute("design", s.Design.Index),
+                    New XAttribute("name", If(s.Name, "")),
+                    WriteTags(s.Tags),
+                    New XElement("notes", WriteShapes(s.NotesSlide.Shapes)),
+                    s.Comments.Items.Select(Function(c) New XElement("comment", New XAttribute("author", If(c.Author, "")), c.Text)),
+                    WriteShapes(s.Shapes))))
+        End Function
+
+        Private Shared Function WriteTags(ByVal tags As Tags) As IEnumerable(Of XElement)
+            Return tags.Values.Select(Function(t) New XElement("tag", New XAttribute("name", t.Key), New XAttribute("value", t.Value)))
+        End Function
+
+        Private Shared Function WriteShapes(ByVal shapes As IEnumerable) As IEnumerable(Of XElement)
+            Return shapes.Cast(Of Shape)().Select(Function(s) WriteShape(s))
+        End Function
+
+        Private Shared Function WriteShape(ByVal s As Shape) As XElement
+            Return New XElement("shape",
+                New XAttribute("name", If(s.Name, "")),
+                New XAttribute("type", CInt(s.Type)),
+                New XAttribute("autoShape", CInt(s.AutoShapeType)),
+                New XAttribute("placeholder", CInt(s.PlaceholderFormat.Type)),
+                New XAttribute("left", s.Left), New XAttribute("top", s.Top),
+                New XAttribute("width", s.Width), New XAttribute("height", s.Height),
+                New XAttribute("rotation", s.Rotation),
+                New XAttribute("fill", s.Fill.ForeColor.RGB),
+                New XAttribute("progId", s.OLEFormat.ProgID),
+                If(s.TableData Is Nothing, Nothing, New XElement("table", New XAttribute("rows", s.TableData.RowList.Count), New XAttribute("columns", s.TableData.ColumnList.Count))),
+                WriteTags(s.Tags),
+                WriteText(s.TextFrame.Store),
+                s.Members.Select(Function(m) WriteShape(m)))
+        End Function
+
+        Private Shared Function WriteText(ByVal store As TextStore) As XElement
+            If store.Chars.Count = 0 Then Return Nothing
+            Dim oText As New XElement("text")
+            Dim oRuns = store.Units("p", 0, store.Chars.Count)
+            For i As Integer = 0 To oRuns.Count - 1
+                Dim oPara As ParaFormat = store.Paras(Math.Min(i, store.Paras.Count - 1))
+                Dim oElement As New XElement("p", New XAttribute("level", oPara.IndentLevel), New XAttribute("align", CInt(oPara.Alignment)))
+                Dim iStart As Integer = oRuns(i)(0)
+                Dim iEnd As Integer = iStart + oRuns(i)(1)
+                If iEnd > iStart AndAlso store.Chars(iEnd - 1) = vbCr Then iEnd -= 1
+                Dim j As Integer = iStart
+                While j < iEnd
+                    Dim oFormat As CharFormat = store.Formats(j)
+                    Dim k As Integer = j
+                    While k < iEnd AndAlso SameFormat(store.Formats(k), oFormat)
+                        k += 1
+                    End While
+                    oElement.Add(New XElement("r", New XAttribute("font", oFormat.Name), New XAttribute("size", oFormat.Size),
+                                              New XAttribute("b", oFormat.Bold), New XAttribute("i", oFormat.Italic), New XAttribute("u", oFormat.Underline),
+                                              New String(store.Chars.GetRange(j, k - j).ToArray())))
+                    j = k
+                End While
+                oText.Add(oElement)
+            Next
+            Return oText
+        End Function
+
+        Private Shared Function SameFormat(ByVal a As CharFormat, ByVal b As CharFormat) As Boolean
+            Return a.Name = b.Name AndAlso a.Size = b.Size AndAlso a.Bold = b.Bold AndAlso a.Italic = b.Italic AndAlso a.Underline = b.Underline
+        End Function
+
+        Private Shared Sub Read(ByVal p As Presentation, ByVal root As XElement)
+            p.TemplateName = CStr(root.Attribute("templateName"))
+            p.Final = CBool(If(root.Attribute("final")?.Value, "False"))
+            p.SnapToGrid = CType(CInt(If(root.Attribute("snapToGrid")?.Value, "-1")), MsoTriState)
+            p.PageSetup.SlideSize = CType(CInt(If(root.Attribute("slideSize")?.Value, "1")), PpSlideSizeType)
+            ReadTags(p.Tags, root)
+            For Each oDesign As XElement In root.Elements("design")
+                Dim d As Design = p.Designs.Add(CStr(oDesign.Attribute("name")))
+                d.SlideMaster.Background.Fill.ForeColor.RGB = CInt(If(oDesign.Attribute("background")?.Value, "0"))
+                If oDesign.Element("master") IsNot Nothing Then
+                    d.SlideMaster.Shapes.Items.Clear()
+                    ReadShapes(d.SlideMaster.Shapes, oDesign.Element("master"))
+                End If
+                If oDesign.Elements("layout").Any() Then
+                    d.SlideMaster.CustomLayouts.Items.Clear()
+                    For Each oLayout As XElement In oDesign.Elements("layout")
+                        Dim l As CustomLayout = d.SlideMaster.CustomLayouts.Add(CStr(oLayout.Attribute("name")))
+                        l.Shapes.Items.Clear()
+                        ReadShapes(l.Shapes, oLayout)
+                    Next
+                End If
+            Next
+            If p.Designs.Count = 0 Then p.Designs.Add("Office Theme")
+            For Each oSlide As XElement In root.Elements("slide")
+                Dim iDesign As Integer = Math.Min(Math.Max(CInt(If(oSlide.Attribute("design")?.Value, "1")), 1), p.Designs.Count)
+                Dim oLayouts As CustomLayouts = p.Designs(iDesign).SlideMaster.CustomLayouts
+                Dim iLayout As Integer = Math.Min(Math.Max(CInt(If(oSlide.Attribute("customLayout")?.Value, "2")), 1), oLayouts.Count)
+                Dim s As Slide = p.Slides.AddSlide(p.Slides.Count + 1, oLayouts(iLayout))
+                s.Layout = CType(CInt(If(oSlide.Attribute("layout")?.Value, "16")), PpSlideLayout)
+                s.Name = If(oSlide.Attribute("name")?.Value, "")
+                If s.Name = "" Then s.Name = "Slide" & s.SlideID
+                ReadTags(s.Tags, oSlide)
+                s.Shapes.Items.Clear()
+                ReadShapes(s.Shapes, oSlide)
+                If oSlide.Element("notes") IsNot Nothing Then
+                    s.NotesSlide.Shapes.Items.Clear()
+                    ReadShapes(s.NotesSlide.Shapes, oSlide.Element("notes"))
+                End If
+                For Each oComment As XElement In oSlide.Elements("comment")
+                    s.Comments.Add(0, 0, CStr(oComment.Attribute("author")), "", oComment.Value)
+                Next
+            Next
+        End Sub
+
+        Private Shared Sub ReadTags(ByVal tags As Tags, ByVal element As XElement)
+            For Each oTag As XElement In element.Elements("tag")
+                tags.Add(CStr(oTag.Attribute("name")), CStr(oTag.Attribute("value")))
+            Next
+        End Sub
+
+        Private Shared Sub ReadShapes(ByVal shapes As Shapes, ByVal element As XElement)
+            For Each oShape As XElement In element.Elements("shape")
+                shapes.Append(ReadShape(shapes, oShape), "Shape")
+            Next
+        End Sub
+
+        Private Shared Function Number(ByVal element As XElement, ByVal name As String, ByVal fallback As Single) As Single
+            Dim oAttribute As XAttribute = element.Attribute(name)
+            Return If(oAttribute Is Nothing, fallback, Single.Parse(oAttribute.Value, Globalization.CultureInfo.InvariantCulture))
+        End Function
+
+        Private Shared Function ReadShape(ByVal shapes As Shapes, ByVal e As XElement) As Shape
+            Dim s As New Shape(shapes) With {
+                .Name = CStr(e.Attribute("name")),
+                .Type = CType(CInt(Number(e, "type", 1)), MsoShapeType),
+                .AutoShapeType = CType(CInt(Number(e, "autoShape", 1)), MsoAutoShapeType),
+                .Left = Number(e, "left", 0), .Top = Number(e, "top", 0),
+                .Width = Number(e, "width", 100), .Height = Number(e, "height", 100),
+                .Rotation = Number(e, "rotation", 0)}
+            s.PlaceholderFormat.Type = CType(CInt(Number(e, "placeholder", 7)), PpPlaceholderType)
+            s.Fill.ForeColor.RGB = CInt(Number(e, "fill", 0))
+            s.OLEFormat.ProgID = If(e.Attribute("progId")?.Value, "")
+            Dim oTable As XElement = e.Element("table")
+            If oTable IsNot Nothing Then s.TableData = New Table(CInt(oTable.Attribute("rows")), CInt(oTable.Attribute("columns")), s.Width, s.Height)
+            ReadTags(s.Tags, e)
+            Dim oText As XElement = e.Element("text")
+            If oText IsNot Nothing Then
+                Dim oStore As TextStore = s.TextFrame.Store
+                Dim bFirst As Boolean = True
+                For Each oPara As XElement In oText.Elements("p")
+                    If Not bFirst Then oStore.Replace(oStore.Chars.Count, 0, vbCr)
+                    bFirst = False
+                    Dim oFormat As ParaFormat = oStore.Paras.Last()
+                    oFormat.IndentLevel = CInt(Number(oPara, "level", 1))
+                    oFormat.Alignment = CType(CInt(Number(oPara, "align", 1)), PpParagraphAlignment)
+                    For Each oRun As XElement In oPara.Elements("r")
+                        Dim iStart As Integer = oStore.Chars.Count
+                        oStore.Replace(iStart, 0, oRun.Value)
+                        For i As Integer = iStart To oStore.Chars.Count - 1
+                            With oStore.Formats(i)
+                                .Name = If(oRun.Attribute("font")?.Value, .Name)
+                                .Size = Number(oRun, "size", .Size)
+                                .Bold = CBool(If(oRun.Attribute("b")?.Value, "False"))
+                                .Italic = CBool(If(oRun.Attribute("i")?.Value, "False"))
+                                .Underline = CBool(If(oRun.Attribute("u")?.Value, "False"))
+                            End With
+                        Next
+                    Next
+                    If Not oPara.Elements("r").Any() AndAlso oPara.Value <> "" Then oStore.Replace(oStore.Chars.Count, 0, oPara.Value)
+                Next
+            End If
+            For Each oMember As XElement In e.Elements("shape")
+                Dim m As Shape = ReadShape(shapes, oMember)
+                m.GroupParent = s
+                s.Members.Add(m)
+            Next
+            Return s
+        End Function
+
+    End Class
+
+    ''' <summary>The flat XML package PowerPoint writes for ppSaveAsXMLPresentation: one pkg:part per
+    ''' PresentationML part, with the slides' shapes, texts and tags.</summary>
+    Friend NotInheritable Class FlatPackage
+
+        Private Shared ReadOnly Pkg As XNamespace = "http://schemas.microsoft.com/office/2006/xmlPackage"
+        Private Shared ReadOnly P As XNamespace = "http://schemas.openxmlformats.org/presentationml/2006/main"
+        Private Shared ReadOnly A As XNamespace = "http://schemas.openxmlformats.org/drawingml/2006/main"
+        Private Shared ReadOnly R As XNamespace = "http://schemas.openxmlformats.org/officeDocument/2006/relationships"
+
+        Private Sub New()
+        End Sub
+
+        Private Shared Function Part(ByVal name As String, ByVal content As XElement) As XElement
+            Return New XElement(Pkg + "part", New XAttribute(Pkg + "name", name),
+                                New XAttribute(Pkg + "contentType", "application/xml"),
+                                New XElement(Pkg + "xmlData", content))
+        End Function
+
+        Friend Shared Function Write(ByVal presentation As Presentation) As XDocument
+            Dim oPackage As New XElement(Pkg + "package", New XAttribute(XNamespace.Xmlns + "pkg", Pkg.NamespaceName))
+            oPackage.Add(Part("/ppt/presentation.xml", New XElement(P + "presentation",
+                New XAttribute(XNamespace.Xmlns + "p", P.NamespaceName), New XAttribute(XNamespace.Xmlns + "a", A.NamespaceName), New XAttribute(XNamespace.Xmlns + "r", R.NamespaceName),
+                New XElement(P + "sldIdLst", presentation.Slides.Items.Select(Function(s) New XElement(P + "sldId", New XAttribute("id", s.SlideID), New XAttribute(R + "id", "rId" & s.SlideIndex)))),
+                New XElement(P + "sldSz", New XAttribute("cx", CLng(presentation.PageSetup.SlideWidth * 12700)), New XAttribute("cy", CLng(presentation.PageSetup.SlideHeight * 12700))))))
+            For Each oSlide As Slide In presentation.Slides
+                oPackage.Add(Part("/ppt/slides/slide" & oSlide.SlideIndex & ".xml", New XElement(P + "sld",
+                    New XAttribute(XNamespace.Xmlns + "p", P.NamespaceName), New XAttribute(XNamespace.Xmlns + "a", A.NamespaceName), New XAttribute(XNamespace.Xmlns + "r", R.NamespaceName),
+                    New XElement(P + "cSld", New XElement(P + "spTree", oSlide.Shapes.Items.Select(Function(s) Shape(s)))))))
+            Next
+            Return New XDocument(New XProcessingInstruction("mso-application", "progid=""PowerPoint.Show"""), oPackage)
+        End Function
+
+        Private Shared Function Shape(ByVal s As Shape) As XElement
+            Dim oNv As New XElement(P + "cNvPr", New XAttribute("id", s.Id), New XAttribute("name", If(s.Name, "")))
+            Dim oOff As New XElement(A + "xfrm", New XElement(A + "off", New XAttribute("x", CLng(s.Left * 12700)), New XAttribute("y", CLng(s.Top * 12700))),
+                                     New XElement(A + "ext", New XAttribute("cx", CLng(s.Width * 12700)), New XAttribute("cy", CLng(s.Height * 12700))))
+            Select Case s.Type
+                Case MsoShapeType.msoGroup
+                    Return New XElement(P + "grpSp", New XElement(P + "nvGrpSpPr", oNv), New XElement(P + "grpSpPr", oOff), s.Members.Select(Function(m) Shape(m)))
+                Case MsoShapeType.msoPicture
+                    Return New XElement(P + "pic", New XElement(P + "nvPicPr", oNv), New XElement(P + "spPr", oOff))
+                Case MsoShapeType.msoTable, MsoShapeType.msoChart, MsoShapeType.msoSmartArt, MsoShapeType.msoEmbeddedOLEObject, MsoShapeType.msoLinkedOLEObject
+                    Return New XElement(P + "graphicFrame", New XElement(P + "nvGraphicFramePr", oNv), New XElement(P + "xfrm", oOff.Elements()))
+            End Select
+            Return New XElement(P + "sp", New XElement(P + "nvSpPr", oNv), New XElement(P + "spPr", oOff),
+                New XElement(P + "txBody", s.TextFrame.TextRange.Text.Split(vbCr.ToCharArray()).Select(Function(para) New XElement(A + "p", New XElement(A + "r", New XElement(A + "t", para))))))
+        End Function
+
+    End Class
+
+End Namespace

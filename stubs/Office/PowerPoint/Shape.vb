@@ -1,0 +1,556 @@
+' Stand-in for the PowerPoint 2007 interop assembly (Microsoft.Office.Interop.PowerPoint): shapes, shape
+' ranges and groups, and what a shape carries (fill, line, 3-D, animation, actions, picture, table...).
+Imports Microsoft.Office.Core
+
+Namespace Global.Microsoft.Office.Interop.PowerPoint
+
+    Public Class Shapes
+        Inherits PpCollection(Of Shape)
+
+        Friend ReadOnly Owner As Slide
+        Private pioNextId As Integer = 2
+
+        Friend Sub New(ByVal slide As Slide)
+            Owner = slide
+        End Sub
+
+        Default Public Overrides ReadOnly Property Item(ByVal Index As Object) As Shape
+            Get
+                If TypeOf Index Is String Then
+                    Dim oShape As Shape = Items.Find(Function(s) s.Name = CStr(Index))
+                    If oShape Is Nothing Then Throw New System.Runtime.InteropServices.COMException("No shape named " & CStr(Index))
+                    Return oShape
+                End If
+                Return MyBase.Item(Index)
+            End Get
+        End Property
+
+        Friend Function Append(ByVal shape As Shape, ByVal baseName As String) As Shape
+            shape.Parent = Me
+            shape.Id = pioNextId
+            If String.IsNullOrEmpty(shape.Name) Then shape.Name = baseName & " " & pioNextId
+            pioNextId += 1
+            Items.Add(shape)
+            If Owner IsNot Nothing AndAlso Owner.Owner IsNot Nothing Then Owner.Owner.Saved = MsoTriState.msoFalse
+            Return shape
+        End Function
+
+        Friend Function AddPlaceholderShape(ByVal name As String, ByVal type As PpPlaceholderType) As Shape
+            Dim oShape As New Shape(Me) With {.Name = name, .Type = MsoShapeType.msoPlaceholder}
+            oShape.PlaceholderFormat.Type = type
+            Return Append(oShape, name)
+        End Function
+
+        Public Function AddShape(ByVal Type As MsoAutoShapeType, ByVal Left As Single, ByVal Top As Single, ByVal Width As Single, ByVal Height As Single) As Shape
+            Dim oShape As New Shape(Me) With {.Type = MsoShapeType.msoAutoShape, .AutoShapeType = Type, .Left = Left, .Top = Top, .Width = Width, .Height = Height}
+            Return Append(oShape, Type.ToString().Replace("msoShape", ""))
+        End Function
+
+        Public Function AddTextbox(ByVal Orientation As MsoTextOrientation, ByVal Left As Single, ByVal Top As Single, ByVal Width As Single, ByVal Height As Single) As Shape
+            Dim oShape As New Shape(Me) With {.Type = MsoShapeType.msoTextBox, .Left = Left, .Top = Top, .Width = Width, .Height = Height}
+            Return Append(oShape, "TextBox")
+        End Function
+
+        Public Function AddPicture(ByVal FileName As String, ByVal LinkToFile As MsoTriState, ByVal SaveWithDocument As MsoTriState, ByVal Left As Single, ByVal Top As Single, Optional ByVal Width As Single = 100, Optional ByVal Height As Single = 100) As Shape
+            If Not IO.File.Exists(FileName) Then Throw New System.Runtime.InteropServices.COMException("Picture not found: " & FileName)
+            Dim oShape As New Shape(Me) With {.Type = If(LinkToFile = MsoTriState.msoFalse, MsoShapeType.msoPicture, MsoShapeType.msoLinkedPicture), .Left = Left, .Top = Top, .Width = Width, .Height = Height}
+            Return Append(oShape, "Picture")
+        End Function
+
+        Public Function AddTable(ByVal NumRows As Integer, ByVal NumColumns As Integer, Optional ByVal Left As Single = 0, Optional ByVal Top As Single = 0, Optional ByVal Width As Single = 600, Optional ByVal Height As Single = 200) As Shape
+            Dim oShape As New Shape(Me) With {.Type = MsoShapeType.msoTable, .Left = Left, .Top = Top, .Width = Width, .Height = Height}
+            oShape.TableData = New Table(NumRows, NumColumns, Width, Height)
+            Return Append(oShape, "Table")
+        End Function
+
+        Public Function AddTextEffect(ByVal PresetTextEffect As MsoPresetTextEffect, ByVal Text As String, ByVal FontName As String, ByVal FontSize As Single, ByVal FontBold As MsoTriState, ByVal FontItalic As MsoTriState, ByVal Left As Single, ByVal Top As Single) As Shape
+            Dim oShape As New Shape(Me) With {.Type = MsoShapeType.msoTextEffect, .Left = Left, .Top = Top, .Width = 300, .Height = 60}
+            oShape.TextEffect.PresetTextEffect = PresetTextEffect
+            oShape.TextFrame.TextRange.Text = Text
+            Return Append(oShape, "WordArt")
+        End Function
+
+        Public Function AddOLEObject(Optional ByVal Left As Single = 0, Optional ByVal Top As Single = 0, Optional ByVal Width As Single = 100, Optional ByVal Height As Single = 100, Optional ByVal ClassName As String = "", Optional ByVal FileName As String = "", Optional ByVal DisplayAsIcon As MsoTriState = MsoTriState.msoFalse, Optional ByVal IconFileName As String = "", Optional ByVal IconIndex As Integer = 0, Optional ByVal IconLabel As String = "", Optional ByVal Link As MsoTriState = MsoTriState.msoFalse) As Shape
+            Dim oShape As New Shape(Me) With {.Type = If(Link = MsoTriState.msoFalse, MsoShapeType.msoEmbeddedOLEObject, MsoShapeType.msoLinkedOLEObject), .Left = Left, .Top = Top, .Width = Width, .Height = Height}
+            oShape.OLEFormat.ProgID = ClassName
+            Return Append(oShape, "Object")
+        End Function
+
+        Public Function AddMediaObject(ByVal FileName As String, Optional ByVal Left As Single = 0, Optional ByVal Top As Single = 0, Optional ByVal Width As Single = 32, Optional ByVal Height As Single = 32) As Shape
+            If Not IO.File.Exists(FileName) Then Throw New System.Runtime.InteropServices.COMException("Media not found: " & FileName)
+            Dim oShape As New Shape(Me) With {.Type = MsoShapeType.msoMedia, .MediaType = PpMediaType.ppMediaTypeSound, .Left = Left, .Top = Top, .Width = Width, .Height = Height}
+            oShape.SoundFormat.SourceFullName = IO.Path.GetFullPath(FileName)
+            Return Append(oShape, "Media")
+        End Function
+
+        ''' <summary>A shape of another kind (chart, SmartArt, group...) as the ribbon inserts it.</summary>
+        Public Function AddOfType(ByVal Type As MsoShapeType, Optional ByVal Name As String = "") As Shape
+            Dim oShape As New Shape(Me) With {.Type = Type, .Name = Name, .Width = 400, .Height = 300}
+            Return Append(oShape, Type.ToString().Replace("mso", ""))
+        End Function
+
+        Public Function Range(Optional ByVal Index As Object = Nothing) As ShapeRange
+            If Index Is Nothing Then Return New ShapeRange(Items.ToList())
+            If TypeOf Index Is Array Then Return New ShapeRange((From o As Object In CType(Index, Array) Select Item(o)).ToList())
+            Return New ShapeRange(New List(Of Shape) From {Item(Index)})
+        End Function
+
+        Public ReadOnly Property Title As Shape
+            Get
+                Return Items.Find(Function(s) s.Type = MsoShapeType.msoPlaceholder AndAlso s.PlaceholderFormat.Type = PpPlaceholderType.ppPlaceholderTitle)
+            End Get
+        End Property
+
+        Public ReadOnly Property HasTitle As MsoTriState
+            Get
+                Return If(Title Is Nothing, MsoTriState.msoFalse, MsoTriState.msoTrue)
+            End Get
+        End Property
+    End Class
+
+    Public Class _Shape
+        Friend Parent As Shapes
+        Friend GroupParent As Shape
+        Friend TableData As Table
+        Friend ReadOnly Members As New List(Of Shape)
+
+        Public Property Name As String
+        Public Property Id As Integer
+        Public Property Type As MsoShapeType = MsoShapeType.msoAutoShape
+        Public Property AutoShapeType As MsoAutoShapeType = MsoAutoShapeType.msoShapeRectangle
+        Public Property Left As Single
+        Public Property Top As Single
+        Public Property Width As Single = 100
+        Public Property Height As Single = 100
+        Public Property Rotation As Single
+        Public Property Visible As MsoTriState = MsoTriState.msoTrue
+        Public Property MediaType As PpMediaType = PpMediaType.ppMediaTypeOther
+        Public Property HasChart As MsoTriState = MsoTriState.msoFalse
+        Public Property HasSmartArt As MsoTriState = MsoTriState.msoFalse
+        Public ReadOnly Property Tags As New Tags
+        Public ReadOnly Property TextFrame As New TextFrame
+        Public ReadOnly Property Fill As New FillFormat
+        Public ReadOnly Property Line As New LineFormat
+        Public ReadOnly Property ThreeD As New ThreeDFormat
+        Public ReadOnly Property AnimationSettings As New AnimationSettings
+        Public ReadOnly Property ActionSettings As New ActionSettings
+        Public ReadOnly Property PictureFormat As New PictureFormat
+        Public ReadOnly Property PlaceholderFormat As New PlaceholderFormat
+        Public ReadOnly Property Adjustments As New Adjustments
+        Public ReadOnly Property TextEffect As New TextEffectFormat With {.Frame = TextFrame}
+        Public Property ShapeStyle As MsoShapeStyleIndex = MsoShapeStyleIndex.msoShapeStylePreset1
+        Public ReadOnly Property OLEFormat As New OLEFormat
+        Public ReadOnly Property SoundFormat As New SoundFormat
+
+        Friend Sub New(ByVal parent As Shapes)
+            Me.Parent = parent
+        End Sub
+
+        Public ReadOnly Property TextFrame2 As TextFrame2
+            Get
+                Return New TextFrame2 With {.Frame = TextFrame}
+            End Get
+        End Property
+
+        Public ReadOnly Property HasTextFrame As MsoTriState
+            Get
+                Select Case Type
+                    Case MsoShapeType.msoPicture, MsoShapeType.msoGroup, MsoShapeType.msoTable, MsoShapeType.msoMedia, MsoShapeType.msoEmbeddedOLEObject, MsoShapeType.msoLinkedOLEObject, MsoShapeType.msoChart, MsoShapeType.msoSmartArt
+                        Return MsoTriState.msoFalse
+                End Select
+                Return MsoTriState.msoTrue
+            End Get
+        End Property
+
+        Public ReadOnly Property HasTable As MsoTriState
+            Get
+                Return If(TableData Is Nothing, MsoTriState.msoFalse, MsoTriState.msoTrue)
+            End Get
+        End Property
+
+        Public ReadOnly Property Table As Table
+            Get
+                If TableData Is Nothing Then Throw New System.Runtime.InteropServices.COMException("This shape has no table.")
+                Return TableData
+            End Get
+        End Property
+
+        Public ReadOnly Property GroupItems As GroupShapes
+            Get
+                If Type <> MsoShapeType.msoGroup Then Throw New System.Runtime.InteropServices.COMException("This shape is not a group.")
+                Return New GroupShapes(Members)
+            End Get
+        End Property
+
+        Public ReadOnly Property ZOrderPosition As Integer
+            Get
+                Return Parent.Items.IndexOf(CType(Me, Shape)) + 1
+            End Get
+        End Property
+
+        ''' <summary>Selects the shape in the active window (adding to the selection when Replace is msoFalse).</summary>
+        Public Sub [Select](Optional ByVal Replace As MsoTriState = MsoTriState.msoTrue)
+            Parent.Owner.Owner.App.ActiveWindow.Selection.SelectShapes(New List(Of Shape) From {CType(Me, Shape)}, Replace <> MsoTriState.msoFalse)
+        End Sub
+
+        Public Sub Delete()
+            Parent.Items.Remove(CType(Me, Shape))
+        End Sub
+
+        Public Sub ZOrder(ByVal ZOrderCmd As MsoZOrderCmd)
+            Parent.Items.Remove(CType(Me, Shape))
+            If ZOrderCmd = MsoZOrderCmd.msoBringToFront Then Parent.Items.Add(CType(Me, Shape)) Else Parent.Items.Insert(0, CType(Me, Shape))
+        End Sub
+
+        ''' <summary>Breaks a group: its members go back on the slide, in place of the group.</summary>
+        Public Function Ungroup() As ShapeRange
+            If Type <> MsoShapeType.msoGroup Then Throw New System.Runtime.InteropServices.COMException("This shape is not a group.")
+            Dim i As Integer = Parent.Items.IndexOf(CType(Me, Shape))
+            Parent.Items.RemoveAt(i)
+            For Each oMember As Shape In Members
+                oMember.GroupParent = Nothing
+                oMember.Parent = Parent
+            Next
+            Parent.Items.InsertRange(i, Members)
+            Dim oRange As New ShapeRange(Members.ToList())
+            oRange.FormerGroup = CType(Me, Shape)
+            Return oRange
+        End Function
+    End Class
+
+    Public Class Shape
+        Inherits _Shape
+
+        Friend Sub New(ByVal parent As Shapes)
+            MyBase.New(parent)
+        End Sub
+    End Class
+
+    Public Class GroupShapes
+        Inherits PpCollection(Of Shape)
+
+        Friend Sub New(ByVal list As List(Of Shape))
+            MyBase.New(list)
+        End Sub
+    End Class
+
+    Public Class ShapeRange
+        Inherits PpCollection(Of Shape)
+
+        Friend FormerGroup As Shape
+
+        Friend Sub New(ByVal list As List(Of Shape))
+            MyBase.New(list)
+        End Sub
+
+        Public ReadOnly Property Fill As FillFormat
+            Get
+                Return Items(0).Fill
+            End Get
+        End Property
+
+        Public ReadOnly Property Tags As Tags
+            Get
+                Return Items(0).Tags
+            End Get
+        End Property
+
+        Public ReadOnly Property Type As MsoShapeType
+            Get
+                Return Items(0).Type
+            End Get
+        End Property
+
+        Public ReadOnly Property Name As String
+            Get
+                Return Items(0).Name
+            End Get
+        End Property
+
+        Public Sub [Select](Optional ByVal Replace As MsoTriState = MsoTriState.msoTrue)
+            Items(0).Parent.Owner.Owner.App.ActiveWindow.Selection.SelectShapes(Items.ToList(), Replace <> MsoTriState.msoFalse)
+        End Sub
+
+        ''' <summary>Aligns the shapes on one another (msoFalse) or on the slide (msoTrue).</summary>
+        Public Sub Align(ByVal AlignCmd As MsoAlignCmd, ByVal RelativeTo As MsoTriState)
+            Dim sLeft As Single = If(RelativeTo = MsoTriState.msoFalse, Items.Min(Function(s) s.Left), 0)
+            Dim sRight As Single = If(RelativeTo = MsoTriState.msoFalse, Items.Max(Function(s) s.Left + s.Width), Items(0).Parent.Owner.Owner.PageSetup.SlideWidth)
+            Dim sUpper As Single = If(RelativeTo = MsoTriState.msoFalse, Items.Min(Function(s) s.Top), 0)
+            Dim sLower As Single = If(RelativeTo = MsoTriState.msoFalse, Items.Max(Function(s) s.Top + s.Height), Items(0).Parent.Owner.Owner.PageSetup.SlideHeight)
+            For Each oShape As Shape In Items
+                Select Case AlignCmd
+                    Case MsoAlignCmd.msoAlignLefts : oShape.Left = sLeft
+                    Case MsoAlignCmd.msoAlignRights : oShape.Left = sRight - oShape.Width
+                    Case MsoAlignCmd.msoAlignCenters : oShape.Left = (sLeft + sRight - oShape.Width) / 2
+                    Case MsoAlignCmd.msoAlignTops : oShape.Top = sUpper
+                    Case MsoAlignCmd.msoAlignBottoms : oShape.Top = sLower - oShape.Height
+                    Case MsoAlignCmd.msoAlignMiddles : oShape.Top = (sUpper + sLower - oShape.Height) / 2
+                End Select
+            Next
+        End Sub
+
+        ''' <summary>Makes the shapes one group on their slide, in place of the first of them.</summary>
+        Public Function [Group]() As Shape
+            Dim oShapes As Shapes = Items(0).Parent
+            Dim oGroup As Shape = If(FormerGroup, New Shape(oShapes) With {.Type = MsoShapeType.msoGroup})
+            Dim i As Integer = Items.Min(Function(s) oShapes.Items.IndexOf(s))
+            oGroup.Members.Clear()
+            For Each oShape As Shape In Items
+                oShapes.Items.Remove(oShape)
+                oShape.GroupParent = oGroup
+                oGroup.Members.Add(oShape)
+            Next
+            oGroup.Left = Items.Min(Function(s) s.Left)
+            oGroup.Top = Items.Min(Function(s) s.Top)
+            oGroup.Width = Items.Max(Function(s) s.Left + s.Width) - oGroup.Left
+            oGroup.Height = Items.Max(Function(s) s.Top + s.Height) - oGroup.Top
+            If FormerGroup Is Nothing Then
+                oShapes.Append(oGroup, "Group")
+                oShapes.Items.Remove(oGroup)
+            End If
+            oGroup.Parent = oShapes
+            oShapes.Items.Insert(i, oGroup)
+            Return oGroup
+        End Function
+
+        ''' <summary>Groups the shapes again as the group they were ungrouped from.</summary>
+        Public Function Regroup() As Shape
+            Return [Group]()
+        End Function
+    End Class
+
+    Public Class FillFormat
+        Public Property Type As MsoFillType = MsoFillType.msoFillSolid
+        Public Property Visible As MsoTriState = MsoTriState.msoTrue
+        Public Property Transparency As Single
+        Public Property GradientColorType As MsoGradientColorType = MsoGradientColorType.msoGradientMixed
+        Public Property PresetGradientType As MsoPresetGradientType = MsoPresetGradientType.msoPresetGradientMixed
+        Public Property TextureTile As MsoTriState = MsoTriState.msoFalse
+        Public ReadOnly Property ForeColor As New ColorFormat
+        Public ReadOnly Property BackColor As New ColorFormat
+
+        Public Sub Solid()
+            Type = MsoFillType.msoFillSolid
+        End Sub
+
+        Public Sub PresetGradient(ByVal Style As MsoGradientStyle, ByVal [Variant] As Integer, ByVal PresetGradientType As MsoPresetGradientType)
+            Type = MsoFillType.msoFillGradient
+            GradientColorType = MsoGradientColorType.msoGradientPresetColors
+            Me.PresetGradientType = PresetGradientType
+        End Sub
+
+        Public Sub UserPicture(ByVal PictureFile As String)
+            If Not IO.File.Exists(PictureFile) Then Throw New System.Runtime.InteropServices.COMException("Picture not found: " & PictureFile)
+            Type = MsoFillType.msoFillPicture
+        End Sub
+
+        Public Sub PresetTextured(ByVal PresetTexture As Integer)
+            Type = MsoFillType.msoFillTextured
+            TextureTile = MsoTriState.msoTrue
+        End Sub
+    End Class
+
+    Public Class LineFormat
+        Public Property Visible As MsoTriState = MsoTriState.msoTrue
+        Public Property Weight As Single = 0.75
+        Public Property Transparency As Single
+        Public Property DashStyle As MsoLineDashStyle = MsoLineDashStyle.msoLineSolid
+        Public ReadOnly Property ForeColor As New ColorFormat
+    End Class
+
+    Public Class ThreeDFormat
+        Public Property PresetLighting As MsoLightRigType = MsoLightRigType.msoLightRigMixed
+        Public Property PresetCamera As MsoPresetCamera = MsoPresetCamera.msoPresetCameraMixed
+        Public Property RotationX As Single
+        Public Property RotationY As Single
+        Public Property RotationZ As Single
+
+        Public Sub SetPresetCamera(ByVal PresetCamera As MsoPresetCamera)
+            Me.PresetCamera = PresetCamera
+        End Sub
+    End Class
+
+    Public Class PlaySettings
+        Public Property PlayOnEntry As MsoTriState = MsoTriState.msoFalse
+        Public Property HideWhileNotPlaying As MsoTriState = MsoTriState.msoFalse
+    End Class
+
+    Public Class AnimationSettings
+        Public Property Animate As MsoTriState = MsoTriState.msoFalse
+        Public Property EntryEffect As PpEntryEffect = PpEntryEffect.ppEffectNone
+        Public Property TextLevelEffect As PpTextLevelEffect = PpTextLevelEffect.ppAnimateLevelNone
+        Public Property TextUnitEffect As PpTextUnitEffect = PpTextUnitEffect.ppAnimateByParagraph
+        Public Property AnimateTextInReverse As MsoTriState = MsoTriState.msoFalse
+        Public Property AfterEffect As PpAfterEffect = PpAfterEffect.ppAfterEffectNothing
+        Public Property AdvanceTime As Single
+        Public ReadOnly Property SoundEffect As New SoundEffect
+        Public ReadOnly Property PlaySettings As New PlaySettings
+    End Class
+
+    Public Class ActionSetting
+        Public Property Action As PpActionType = PpActionType.ppActionNone
+        Public ReadOnly Property SoundEffect As New SoundEffect
+        Public ReadOnly Property Hyperlink As New Hyperlink
+    End Class
+
+    Public Class ActionSettings
+        Private ReadOnly pioSettings As New Dictionary(Of PpMouseActivation, ActionSetting)
+
+        Default Public ReadOnly Property Item(ByVal Index As PpMouseActivation) As ActionSetting
+            Get
+                If Not pioSettings.ContainsKey(Index) Then pioSettings(Index) = New ActionSetting
+                Return pioSettings(Index)
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return 2
+            End Get
+        End Property
+    End Class
+
+    Public Class PictureFormat
+        Public Property TransparentBackground As MsoTriState = MsoTriState.msoFalse
+        Public Property TransparencyColor As Integer
+        Public Property CropTop As Single
+        Public Property CropBottom As Single
+        Public Property CropLeft As Single
+        Public Property CropRight As Single
+    End Class
+
+    Public Class PlaceholderFormat
+        Public Property Type As PpPlaceholderType = PpPlaceholderType.ppPlaceholderObject
+        Public Property ContainedType As MsoShapeType = MsoShapeType.msoAutoShape
+    End Class
+
+    Public Class Adjustments
+        Private ReadOnly pioValues As New Dictionary(Of Integer, Single)
+
+        Default Public Property Item(ByVal Index As Integer) As Single
+            Get
+                Return If(pioValues.ContainsKey(Index), pioValues(Index), 0.5F)
+            End Get
+            Set(ByVal value As Single)
+                pioValues(Index) = value
+            End Set
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return Math.Max(1, pioValues.Count)
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>The WordArt view of a shape: its preset and its text (the shape's own text).</summary>
+    Public Class TextEffectFormat
+        Friend Frame As TextFrame
+        Public Property PresetTextEffect As MsoPresetTextEffect = MsoPresetTextEffect.msoTextEffectMixed
+
+        Public Property Text As String
+            Get
+                Return Frame.TextRange.Text
+            End Get
+            Set(ByVal value As String)
+                Frame.TextRange.Text = value
+            End Set
+        End Property
+    End Class
+
+    Public Class OLEFormat
+        Public Property ProgID As String = ""
+    End Class
+
+    Public Class SoundFormat
+        Public Property SourceFullName As String = ""
+    End Class
+
+    Public Class TableStyle
+        Public Property Name As String = "Medium Style 2 - Accent 1"
+        Public Property Id As String = "{5C22544A-7EE6-4342-B048-85BDC9FD1C3A}"
+    End Class
+
+    Public Class Cell
+        Public ReadOnly Property Shape As New Shape(Nothing)
+    End Class
+
+    Public Class CellRange
+        Inherits PpCollection(Of Cell)
+
+        Friend Sub New(ByVal list As List(Of Cell))
+            MyBase.New(list)
+        End Sub
+    End Class
+
+    Public Class Row
+        Public Property Height As Single
+        Friend ReadOnly CellList As New List(Of Cell)
+
+        Public ReadOnly Property Cells As CellRange
+            Get
+                Return New CellRange(CellList)
+            End Get
+        End Property
+    End Class
+
+    Public Class Column
+        Public Property Width As Single
+    End Class
+
+    Public Class Rows
+        Inherits PpCollection(Of Row)
+
+        Friend Sub New(ByVal list As List(Of Row))
+            MyBase.New(list)
+        End Sub
+    End Class
+
+    Public Class Columns
+        Inherits PpCollection(Of Column)
+
+        Friend Sub New(ByVal list As List(Of Column))
+            MyBase.New(list)
+        End Sub
+    End Class
+
+    Public Class Table
+        Friend ReadOnly RowList As New List(Of Row)
+        Friend ReadOnly ColumnList As New List(Of Column)
+        Public ReadOnly Property Style As New TableStyle
+
+        Friend Sub New(ByVal rows As Integer, ByVal columns As Integer, ByVal width As Single, ByVal height As Single)
+            For r As Integer = 1 To rows
+                Dim oRow As New Row With {.Height = height / rows}
+                For c As Integer = 1 To columns
+                    oRow.CellList.Add(New Cell)
+                Next
+                RowList.Add(oRow)
+            Next
+            For c As Integer = 1 To columns
+                ColumnList.Add(New Column With {.Width = width / columns})
+            Next
+        End Sub
+
+        Public ReadOnly Property Rows As Rows
+            Get
+                Return New Rows(RowList)
+            End Get
+        End Property
+
+        Public ReadOnly Property Columns As Columns
+            Get
+                Return New Columns(ColumnList)
+            End Get
+        End Property
+
+        Public Function Cell(ByVal Row As Integer, ByVal Column As Integer) As Cell
+            Return RowList(Row - 1).CellList(Column - 1)
+        End Function
+
+        Public Sub ApplyStyle(ByVal StyleID As String, Optional ByVal SaveFormatting As Boolean = False)
+            Style.Id = StyleID
+        End Sub
+    End Class
+
+End Namespace
