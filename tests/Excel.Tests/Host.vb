@@ -27,6 +27,13 @@ Public Module Host
         Return CType(Book.Sheets(index), Worksheet)
     End Function
 
+    ''' <summary>The folder the learner works in (Paths(Resources)).</summary>
+    Public ReadOnly Property ExerciseFolder As String
+        Get
+            Return Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "JalralorExercises")
+        End Get
+    End Property
+
     ''' <summary>Runs the unit's six phases; learner is the work done before PreTest.</summary>
     Public Function RunUnit(ByVal unit As String, Optional ByVal learner As Action = Nothing) As UnitRun
         OfficeStandIn.Installation.Ensure()

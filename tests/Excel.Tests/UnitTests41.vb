@@ -13,4 +13,84 @@ Public Class UnitTests41
         Assert.Equal(0, Score(RunUnit("AU4x4101", Sub() Sheet().Shapes.Item("Check Box 2").ControlFormat.Value = Constants.xlOn)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4102_HidesTheClipboardPane()
+        Assert.Equal(100, Score(RunUnit("AU4x4102", Sub() App.CommandBars("Clipboard").Visible = False)))
+        Assert.Equal(0, Score(RunUnit("AU4x4102")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4103_SavesTheNewWorkbookInTheExerciseFolder()
+        Assert.Equal(100, Score(RunUnit("AU4x4103", Sub()
+                                                       Sheet(1).Range("D11").AddComment("Jalralor exercise")
+                                                       Sheet(2).Range("D11").AddComment("Jalralor exercise")
+                                                       Book.SaveAs(Path.Combine(ExerciseFolder, "Exercise4103.xlsx"))
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4103")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4104_GoesToTheLastCellOfTheSecondSheet()
+        Assert.Equal(100, Score(RunUnit("AU4x4104", Sub()
+                                                       Sheet(2).Activate()
+                                                       Sheet(2).Range("IV65536").Activate()
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4104")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4106_TypesTheTotalLabel()
+        Assert.Equal(100, Score(RunUnit("AU4x4106", Sub() Sheet().Range("A13").Value = "Total")))
+        Assert.Equal(0, Score(RunUnit("AU4x4106")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4107_ClearsTheFormatsOfA2AndKeepsTheName()
+        Assert.Equal(100, Score(RunUnit("AU4x4107", Sub() Sheet().Range("A2").Clear())))
+        Assert.Equal(0, Score(RunUnit("AU4x4107")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4108_NotesStylesAndColoursA2()
+        Assert.Equal(100, Score(RunUnit("AU4x4108", Sub()
+                                                       With Sheet().Range("A2")
+                                                           .AddComment("Check the total")
+                                                           .Style = "Good"
+                                                           .Value = "Total"
+                                                           .Interior.Color = 13561798
+                                                       End With
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4108")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4109_SavesTheWorkbookAgain()
+        Assert.Equal(100, Score(RunUnit("AU4x4109", Sub()
+                                                       Threading.Thread.Sleep(20)
+                                                       Book.Save()
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4109")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4110_SubtractsByFormula()
+        Assert.Equal(100, Score(RunUnit("AU4x4110", Sub() Sheet().Range("D5").Formula = "=B5-C5")))
+        Assert.Equal(0, Score(RunUnit("AU4x4110", Sub() Sheet().Range("D5").Value = 750)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4111_AddsTheCellsOneByOne()
+        Assert.Equal(100, Score(RunUnit("AU4x4111", Sub() Sheet().Range("B11").Formula = "=B5+B6+B7+B8+B9+B10")))
+        Assert.Equal(0, Score(RunUnit("AU4x4111", Sub() Sheet().Range("B11").Formula = "=B5+B6+B7+B8+B9")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4112_MultipliesAndFormatsAsCurrency()
+        Assert.Equal(100, Score(RunUnit("AU4x4112", Sub()
+                                                       Sheet().Range("E5").Formula = "=C5*D5"
+                                                       Sheet().Range("E5").Style = "Currency"
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4112", Sub() Sheet().Range("E5").Formula = "=C5*D5")))
+    End Sub
+
 End Class

@@ -25,9 +25,12 @@ Namespace Global.Microsoft.Office.Interop.Excel
             pioCustomLists.Add(New String() {"Sun", "Mon", "Tue", "Wed", "Thu", "Fri", "Sat"})
             pioCustomLists.Add(New String() {"Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sep", "Oct", "Nov", "Dec"})
             SetP("DefaultFilePath", Environment.GetFolderPath(Environment.SpecialFolder.Personal))
-            For Each sBar As String In New String() {"Worksheet Menu Bar", "Standard", "Formatting", "Clipboard", "Task Pane"}
-                Bars.Add(New CommandBar With {.Name = sBar, .Visible = sBar <> "Clipboard"})
+            For Each sBar As String In New String() {"Worksheet Menu Bar", "Standard", "Formatting", "Clipboard", "Task Pane", "Watch Window", "Signatures", "Stop Recording", "Reviewing"}
+                Bars.Add(New CommandBar With {.Name = sBar, .Visible = sBar = "Worksheet Menu Bar" OrElse sBar = "Standard" OrElse sBar = "Formatting"})
             Next
+            ' Show All Comments (1964) shows or hides every comment; Stop Recording ends the macro recorder.
+            Bars.Item("Reviewing").Controls.Add(New CommandBarControl With {.Id = 1964, .Caption = "Show All &Comments", .Action = Sub() DisplayCommentIndicator = If(DisplayCommentIndicator = XlCommentDisplayMode.xlCommentAndIndicator, XlCommentDisplayMode.xlCommentIndicatorOnly, XlCommentDisplayMode.xlCommentAndIndicator)})
+            Bars.Item("Stop Recording").Controls.Add(New CommandBarControl With {.Id = 2186, .Caption = "Stop Recording", .Action = Sub() SetP("Recording", False)})
             ' The menu bar's File menu (control 18) is disabled while a cell is being edited.
             Bars.Item("Worksheet Menu Bar").Controls.Add(New CommandBarControl With {.Id = 18, .Caption = "&File"})
         End Sub
@@ -591,8 +594,12 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Sub
 
         Public Sub Save()
-            If pisFullName Is Nothing Then Throw New System.Runtime.InteropServices.COMException("A new workbook needs SaveAs.")
-            SaveAs(pisFullName)
+            ' A workbook never saved goes to the default folder under its own name.
+            If pisFullName Is Nothing Then
+                SaveAs(System.IO.Path.Combine(pioApplication.DefaultFilePath, Name & ".xlsx"))
+            Else
+                SaveAs(pisFullName)
+            End If
         End Sub
 
         ''' <summary>Writes the workbook file; AccessMode xlShared (2) shares the workbook.</summary>

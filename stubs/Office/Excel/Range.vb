@@ -25,7 +25,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             {"Font.Underline", CInt(XlUnderlineStyle.xlUnderlineStyleNone)}, {"Font.Strikethrough", False}, {"Font.Subscript", False},
             {"Font.Superscript", False}, {"Font.Color", 0.0}, {"Font.ColorIndex", 1}, {"Interior.Color", 16777215.0},
             {"Interior.ColorIndex", CInt(XlColorIndex.xlColorIndexNone)}, {"Interior.Pattern", CInt(Constants.xlNone)},
-            {"Interior.PatternColorIndex", CInt(XlColorIndex.xlColorIndexAutomatic)}, {"Interior.TintAndShade", 0.0}, {"Interior.ThemeColor", 0},
+            {"Interior.PatternColorIndex", CInt(XlColorIndex.xlColorIndexNone)}, {"Interior.TintAndShade", 0.0}, {"Interior.ThemeColor", 0},
             {"HorizontalAlignment", CInt(Constants.xlGeneral)}, {"VerticalAlignment", CInt(Constants.xlBottom)}, {"Orientation", CInt(Constants.xlHorizontal)},
             {"WrapText", False}, {"Locked", True}, {"FormulaHidden", False}, {"Style", "Normal"}, {"MergeCells", False}, {"HasArray", False}}
 

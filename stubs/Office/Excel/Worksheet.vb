@@ -133,6 +133,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property Range(ByVal Cell1 As Object, Optional ByVal Cell2 As Object = Nothing) As Range
             Get
+                If TypeOf Cell2 Is System.Reflection.Missing Then Cell2 = Nothing
                 Dim oFirst As Range = If(TypeOf Cell1 Is Range, CType(Cell1, Range), New Range(CType(Me, Worksheet), CStr(Cell1)))
                 If Cell2 Is Nothing Then Return oFirst
                 Dim oLast As Range = If(TypeOf Cell2 Is Range, CType(Cell2, Range), New Range(CType(Me, Worksheet), CStr(Cell2)))
