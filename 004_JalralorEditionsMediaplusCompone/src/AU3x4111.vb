@@ -218,7 +218,7 @@ Friend Class AU3x4111
             ' call is returned instead of the Warning.
             If piApiReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If piApiReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
-                    piApiReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.SourceFilePath, Paths.FullTemplatePath(Resources), Resources)
+                    piApiReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If piApiReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, SZ_PRG_NAME)
                         Return piApiReadyState
@@ -247,7 +247,7 @@ Friend Class AU3x4111
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' ---- Ferme tous les fichiers WORD ouverts dans les répertoires Jalralor
-            piApiReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.SourceFilePath, Paths.FullTemplatePath(Resources), Resources)
+            piApiReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' The sweep runs last, after both sets of settings have been restored.
             If piApiReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, SZ_PRG_NAME)

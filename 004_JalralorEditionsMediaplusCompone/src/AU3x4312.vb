@@ -305,7 +305,7 @@ Friend Class AU3x4312
 
                 If readyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'If Test succed, don't do Test comlete, otherwise failed in preTest
-                    readyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.SourceFilePath, Paths.FullTemplatePath(Resources), Resources)
+                    readyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return readyState
@@ -334,7 +334,7 @@ Friend Class AU3x4312
             ' files have been closed.
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            readyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.SourceFilePath, Paths.FullTemplatePath(Resources), Resources)
+            readyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return readyState

@@ -335,7 +335,7 @@ Friend Class AU3x4907
             '============================================================
             ' 012 - Récupération document + vérification si document actif
             '============================================================
-            rs = My.Component.PreTest.GetDocument(Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullTemplatePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            rs = My.Component.PreTest.GetDocument(Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return rs
@@ -519,7 +519,7 @@ Friend Class AU3x4907
             ' these paths no user parameters are restored.
             If (rs.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 If (rs.ReadyState = ReadyState.EnuReadyState.None) Then
-                    Dim rs1 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.SourceFilePath, Paths.FullTemplatePath(Resources), Resources)
+                    Dim rs1 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If (rs1.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return rs1
@@ -551,7 +551,7 @@ Friend Class AU3x4907
             '=================================
             ' 03 - Fermeture de tous les fichiers
             '=================================
-            rs = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.SourceFilePath, Paths.FullTemplatePath(Resources), Resources)
+            rs = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
             ' MyBase.TestComplete is reached only when every close and restore step has
             ' succeeded.

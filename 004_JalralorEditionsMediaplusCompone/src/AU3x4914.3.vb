@@ -24,7 +24,7 @@ Partial Friend Class AU3x4914
             ' closed; a failure there is returned instead of the Initialized state.
             If (result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 If (result.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None) Then
-                    Dim rdyt As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.SourceFilePath, Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    Dim rdyt As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If (rdyt.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
 
@@ -58,7 +58,7 @@ Partial Friend Class AU3x4914
 
             ' This is the same folder cleanup as in the Initialized branch, now run on the normal
             ' path once everything else is restored.
-            result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.SourceFilePath, Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
 
             If (result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")

@@ -4,9 +4,9 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.T
 Imports MsWord = Microsoft.Office.Interop.Word
 
 ''' <summary>
-''' The rest of Au3x4607: the unit's own PreTest check.
+''' The rest of AU3x4607: the unit's own PreTest check.
 ''' </summary>
-Partial Friend Class Au3x4607
+Partial Friend Class AU3x4607
 
     ''' <summary>PreTest: the document still holds the picture to format.</summary>
     Private Function isPreTest607Ok(ByVal oDocument As MsWord.Document) As ReadyState

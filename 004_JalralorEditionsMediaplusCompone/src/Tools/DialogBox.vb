@@ -29,8 +29,8 @@ Namespace Tools
     ''' <returns>If the function succeeds, the return value is a window handle. If no window exists with the specified relationship to the specified window, the return value is NULL.
     ''' To get extended error information, call GetLastError.</returns>
     ''' <remarks></remarks>
-    <DllImport("user32.dll", EntryPoint:="GetWindow", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Private Shared Function GetWindow(ByVal hWnd As IntPtr, ByVal wCmd As Integer) As IntPtr
+      Return WordStandIn.Desktop.GetWindow(hWnd, wCmd)
     End Function
 
     ''' <summary>
@@ -43,8 +43,8 @@ Namespace Tools
     ''' If the window has no title bar or text, if the title bar is empty, or if the window or control handle is invalid, the return value is zero. To get extended error information, call GetLastError.
     ''' This function cannot retrieve the text of an edit control in another application.</returns>
     ''' <remarks>GetWindowText</remarks>
-    <DllImport("user32.dll", EntryPoint:="GetWindowText", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Private Shared Function GetWindowText(ByVal hwnd As IntPtr, ByVal lpString As System.Text.StringBuilder, ByVal cch As Int32) As Int32
+      Return WordStandIn.Desktop.GetWindowText(hwnd, lpString, cch)
     End Function
 
     ''' <summary>
@@ -55,8 +55,8 @@ Namespace Tools
     ''' <returns>If the function succeeds, the return value is the length, in characters, of the text.Under certain conditions, this value may actually be greater than the length of the text.
     '''For more information, see the following Remarks section. </returns>
     ''' <remarks>GetWindowTextLength</remarks>
-    <DllImport("user32.dll", EntryPoint:="GetWindowTextLength", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Private Shared Function GetWindowTextLength(ByVal hwnd As IntPtr) As Int32
+      Return WordStandIn.Desktop.GetWindowTextLength(hwnd)
     End Function
 
     ''' <summary>
@@ -68,8 +68,8 @@ Namespace Tools
     ''' <returns>If the function succeeds, the return value is the requested value. 
     ''' If the function fails, the return value is zero. To get extended error information, call GetLastError.</returns>
     ''' <remarks></remarks>
-    <DllImport("user32.dll", EntryPoint:="GetWindowLong", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Private Shared Function GetWindowLong(ByVal hWnd As IntPtr, ByVal nIndex As Integer) As Integer
+      Return WordStandIn.Desktop.GetWindowLong(hWnd, nIndex)
     End Function
 
     ''' <summary>
@@ -79,8 +79,8 @@ Namespace Tools
     ''' <returns>If the specified window, its parent window, its parent's parent window, and so forth, have the WS_VISIBLE style, the return value is nonzero. 
     ''' Otherwise, the return value is zero. Because the return value specifies whether the window has the WS_VISIBLE style, it may be nonzero even if the window is totally obscured by other windows.</returns>
     ''' <remarks></remarks>
-    <DllImport("user32.dll", EntryPoint:="IsWindowVisible", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Private Shared Function IsWindowVisible(ByVal hwnd As IntPtr) As Boolean
+      Return WordStandIn.Desktop.IsWindowVisible(hwnd)
     End Function
 
     ''' <summary>
@@ -91,8 +91,8 @@ Namespace Tools
     ''' If the window is an owned window, the return value is a handle to the owner window.If the function succeeds, the return value is the handle to the parent or owner window. 
     ''' If the window has no parent or owner, the return value is NULL. To get extended error information, call GetLastError.</returns>
     ''' <remarks></remarks>
-    <DllImport("user32.dll", EntryPoint:="GetParent", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Private Shared Function GetParent(ByVal hWnd As Int32) As IntPtr
+      Return WordStandIn.Desktop.GetParent(hWnd)
     End Function
 
     ''' <summary>
@@ -104,9 +104,9 @@ Namespace Tools
     ''' <param name="Msg">Specifies the message to be sent.</param>
     ''' <returns>The return value specifies the result of the message processing; it depends on the message sent.</returns>
     ''' <remarks></remarks>
-    <DllImport("user32.dll", EntryPoint:="SendMessage", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Private Shared Function SendMessage(ByVal hWnd As IntPtr, _
                                       ByVal Msg As Int32) As Int32
+      Return WordStandIn.Desktop.SendMessage(hWnd, Msg)
     End Function
 
     ''' <summary>
@@ -117,8 +117,8 @@ Namespace Tools
     ''' <param name="hWnd">Handle to the window that should be activated and brought to the foreground.</param>
     ''' <returns>If the window was brought to the foreground, the return value is true.</returns>
     ''' <remarks></remarks>
-    <DllImport("user32.dll", EntryPoint:="SetForegroundWindow", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Private Shared Function SetForegroundWindow(ByVal hWnd As IntPtr) As Boolean
+      Return WordStandIn.Desktop.SetForegroundWindow(hWnd)
     End Function
 
 #End Region

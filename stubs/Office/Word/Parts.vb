@@ -835,15 +835,22 @@ End Class
 
 Public Class Shapes
     Inherits ItemList(Of Shape)
-    Private ReadOnly pioList As List(Of Shape)
+    Private ReadOnly pioDocument As _Document
+    Private ReadOnly pioOwnList As List(Of Shape)
 
     Friend Sub New(ByVal document As _Document)
-        pioList = document.Data.ShapeList
+        pioDocument = document
     End Sub
 
     Friend Sub New(ByVal list As List(Of Shape))
-        pioList = list
+        pioOwnList = list
     End Sub
+
+    Private ReadOnly Property pioList As List(Of Shape)
+        Get
+            Return If(pioOwnList, pioDocument.Data.ShapeList)
+        End Get
+    End Property
 
     Friend Overrides Function Items() As IList(Of Shape)
         Return pioList

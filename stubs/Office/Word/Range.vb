@@ -706,12 +706,14 @@ Public Class Selection
     End Sub
 
     Public Function HomeKey(Optional ByRef Unit As Object = Nothing, Optional ByRef Extend As Object = Nothing) As Integer
+        If TypeOf Unit Is System.Reflection.Missing Then Unit = Nothing
         Dim iStart As Integer = If(Unit IsNot Nothing AndAlso CInt(Unit) = WdUnits.wdStory, 0, Document.Data.Body.ParagraphStart(Document.Data.Body.ParagraphIndex(pioStart)))
         SetRange(iStart, iStart)
         Return 0
     End Function
 
     Public Function EndKey(Optional ByRef Unit As Object = Nothing, Optional ByRef Extend As Object = Nothing) As Integer
+        If TypeOf Unit Is System.Reflection.Missing Then Unit = Nothing
         Dim oBody As Story = Document.Data.Body
         Dim iEnd As Integer = If(Unit IsNot Nothing AndAlso CInt(Unit) = WdUnits.wdStory, oBody.Text.Length - 1, oBody.ParagraphEnd(oBody.ParagraphIndex(pioEnd)) - 1)
         SetRange(Math.Max(0, iEnd), Math.Max(0, iEnd))
@@ -720,6 +722,9 @@ Public Class Selection
 
     ''' <summary>Moves to a bookmark (by Name), a page or a line (by Count).</summary>
     Public Function [GoTo](Optional ByRef What As Object = Nothing, Optional ByRef Which As Object = Nothing, Optional ByRef Count As Object = Nothing, Optional ByRef Name As Object = Nothing) As Range
+        If TypeOf What Is System.Reflection.Missing Then What = Nothing
+        If TypeOf Count Is System.Reflection.Missing Then Count = Nothing
+        If TypeOf Name Is System.Reflection.Missing Then Name = Nothing
         Dim oBody As Story = Document.Data.Body
         Select Case CType(If(What, WdGoToItem.wdGoToPage), WdGoToItem)
             Case WdGoToItem.wdGoToBookmark

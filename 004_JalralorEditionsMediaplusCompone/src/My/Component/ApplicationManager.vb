@@ -275,7 +275,7 @@ Namespace My.Component
             Trace.Indent()
             Try
                 If o IsNot Nothing Then
-                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(pioApplication)
+                    If System.Runtime.InteropServices.Marshal.IsComObject(pioApplication) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(pioApplication)
                 End If
             Catch ex As Exception
                 Dim wioEx As New WindowsApplicationException("Une erreur est survenue durant le déchargement d'un objet Interop", ex)

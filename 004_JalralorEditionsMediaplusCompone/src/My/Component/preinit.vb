@@ -24,7 +24,7 @@ Friend NotInheritable Class PreInit
 
 #Region "Déclaration Api"
 
-    Private Declare Auto Function ShowWindow Lib "user32.dll" (ByVal hwnd As IntPtr, ByVal nCmdShow As enuWindowShowStyle) As Boolean
+    Private Shared ReadOnly ShowWindow As Func(Of IntPtr, enuWindowShowStyle, Boolean) = Function(hwnd, nCmdShow) WordStandIn.Desktop.ShowWindow(hwnd, nCmdShow)
     ''' <summary>
     ''' Values are the Win32 SW_HIDE, SW_SHOWNORMAL, SW_SHOWMINIMIZED and SW_SHOWMAXIMIZED codes.
     ''' They must stay unchanged because they are passed straight to ShowWindow.
@@ -218,7 +218,7 @@ Friend NotInheritable Class PreInit
         Try
 
             'Vérifie qu'une version de Word est installée sur le poste client
-            If System.Type.GetTypeFromProgID("Word.Application.12") Is Nothing Then
+            If System.Type.GetType("Microsoft.Office.Interop.Word.Application, Microsoft.Office.Interop.Word") Is Nothing Then
                 msgboxConstent = New PluginTools.Forms.MessageBoxContent
                 With msgboxConstent
                     .Message = resources.GetStringValue("General_Message_G")
