@@ -37,7 +37,12 @@ Public Module Host
     ''' <summary>Runs the unit's six phases; learner is the work done before PreTest.</summary>
     Public Function RunUnit(ByVal unit As String, Optional ByVal learner As Action = Nothing) As UnitRun
         OfficeStandIn.Installation.Ensure()
-        Return HostRunner.Run(GetType(Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.Manager).Assembly, unit, learner, Console.Out)
+        Dim oOutput As New StringWriter
+        Dim oRun As UnitRun = HostRunner.Run(GetType(Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.Manager).Assembly, unit, learner, oOutput)
+        ' EXCEL_TESTS_LOG names a file that gets what the runner printed, to see why a grade differs.
+        Dim sLog As String = Environment.GetEnvironmentVariable("EXCEL_TESTS_LOG")
+        If Not String.IsNullOrEmpty(sLog) Then File.AppendAllText(sLog, "== " & unit & Environment.NewLine & oOutput.ToString())
+        Return oRun
     End Function
 
     ''' <summary>The score of a run that went through Test with every phase Ok.</summary>

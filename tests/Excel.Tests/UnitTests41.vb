@@ -93,4 +93,20 @@ Public Class UnitTests41
         Assert.Equal(0, Score(RunUnit("AU4x4112", Sub() Sheet().Range("E5").Formula = "=C5*D5")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4113_CopiesTheFormulasDown()
+        Assert.Equal(100, Score(RunUnit("AU4x4113", Sub() Sheet().Range("D5:E5").Copy(Sheet().Range("D6:E10")))))
+        Assert.Equal(0, Score(RunUnit("AU4x4113", Sub() Sheet().Range("D6:E10").Value = 1)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4114_FormatsTheAmountsWithThousands()
+        Assert.Equal(100, Score(RunUnit("AU4x4114", Sub()
+                                                       For Each sArea As String In New String() {"B5:B11", "C5:C10", "D5:D10"}
+                                                           Sheet().Range(sArea).NumberFormat = "#,##0"
+                                                       Next
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4114")))
+    End Sub
+
 End Class

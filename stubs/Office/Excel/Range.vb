@@ -553,20 +553,31 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Sheet.Changed()
         End Sub
 
-        ''' <summary>Copies values, formulas and formats to the destination (formulas keep their text).</summary>
+        ''' <summary>Copies values, formulas and formats to the destination, repeated over a larger destination;
+        ''' relative references of formulas move with the cells, as a paste does.</summary>
         Public Sub Copy(Optional ByVal Destination As Object = Nothing)
             Dim oDest As Range = CType(Destination, Range)
-            For Each p In CellPositions().ToList()
-                Dim oCell = Sheet.GetCell(p.Item1, p.Item2, False)
-                Dim oNew = oDest.Sheet.GetCell(oDest.Row + p.Item1 - Row, oDest.Column + p.Item2 - Column, True)
-                For Each kv In oNew.Props.ToList()
-                    If kv.Key <> "Ref" Then oNew.Props.Remove(kv.Key)
-                Next
-                If oCell IsNot Nothing Then
-                    For Each kv In oCell.Props
-                        If kv.Key <> "Ref" Then oNew.Props(kv.Key) = kv.Value
+            Dim a = First, d = oDest.Areas1(0)
+            Dim iHeight As Integer = a.Row2 - a.Row1 + 1, iWidth As Integer = a.Col2 - a.Col1 + 1
+            Dim iRows As Integer = Math.Max(1, (d.Row2 - d.Row1 + 1) \ iHeight), iCols As Integer = Math.Max(1, (d.Col2 - d.Col1 + 1) \ iWidth)
+            Dim tSource = CellPositions().Select(Function(p) Tuple.Create(p, Sheet.GetCell(p.Item1, p.Item2, False))).ToList()
+            For ir As Integer = 0 To iRows - 1
+                For ic As Integer = 0 To iCols - 1
+                    For Each oSource In tSource
+                        Dim r As Integer = d.Row1 + ir * iHeight + oSource.Item1.Item1 - a.Row1, c As Integer = d.Col1 + ic * iWidth + oSource.Item1.Item2 - a.Col1
+                        Dim oNew = oDest.Sheet.GetCell(r, c, True)
+                        For Each kv In oNew.Props.ToList()
+                            If kv.Key <> "Ref" Then oNew.Props.Remove(kv.Key)
+                        Next
+                        If oSource.Item2 IsNot Nothing Then
+                            For Each kv In oSource.Item2.Props
+                                If kv.Key <> "Ref" Then oNew.Props(kv.Key) = kv.Value
+                            Next
+                            Dim sFormula As String = CStr(oSource.Item2.GetP("Formula"))
+                            If sFormula IsNot Nothing Then oNew.Props("Formula") = RangeAddress.FromR1C1(RangeAddress.ToR1C1(sFormula, oSource.Item1.Item1, oSource.Item1.Item2), r, c)
+                        End If
                     Next
-                End If
+                Next
             Next
             oDest.Sheet.Changed()
         End Sub
