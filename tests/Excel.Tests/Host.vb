@@ -23,6 +23,11 @@ Public Module Host
         End Get
     End Property
 
+    ''' <summary>A file the learner uses (a theme, a text file…), shipped with the tests.</summary>
+    Public Function TestFile(ByVal name As String) As String
+        Return Path.Combine(Path.GetDirectoryName(GetType(Host).Assembly.Location), "TestData", name)
+    End Function
+
     Public Function Sheet(Optional ByVal index As Object = 1) As Worksheet
         Return CType(Book.Sheets(index), Worksheet)
     End Function

@@ -109,4 +109,31 @@ Public Class UnitTests41
         Assert.Equal(0, Score(RunUnit("AU4x4114")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4115_AppliesTheMedianTheme()
+        Assert.Equal(100, Score(RunUnit("AU4x4115", Sub() Book.ApplyTheme(TestFile("Median.thmx")))))
+        Assert.Equal(0, Score(RunUnit("AU4x4115")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4116_MakesTheTitleBoldItalicRed()
+        Assert.Equal(100, Score(RunUnit("AU4x4116", Sub()
+                                                       With Sheet().Range("A1").Font
+                                                           .Bold = True
+                                                           .Italic = True
+                                                           .Color = 255
+                                                       End With
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4116", Sub() Sheet().Range("A1").Font.Bold = True)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4117_ChangesTheTitleFont()
+        Assert.Equal(100, Score(RunUnit("AU4x4117", Sub()
+                                                       Sheet().Range("A1").Font.Name = "Arial"
+                                                       Sheet().Range("A1").Font.Size = 14
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4117")))
+    End Sub
+
 End Class

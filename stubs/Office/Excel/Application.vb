@@ -495,10 +495,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public ReadOnly Property Theme As OfficeTheme
             Get
                 Dim oTheme As New OfficeTheme
-                Dim sColors As String = CStr(GetP("Theme.Colors", "1F497D,EEECE1,4F81BD,C0504D,9BBB59,8064A2,4BACC6,F79646,0000FF,800080,000000,FFFFFF"))
-                Dim tColors As String() = sColors.Split(","c)
+                ' Colours as the theme's RGB values (red + green*256 + blue*65536); the default is Office's theme.
+                Dim tColors As String() = CStr(GetP("Theme.Colors", "8210719,14809582,12419407,5066944,5880731,10642560,13020235,4626167,16711680,8388736,0,16777215")).Split(","c)
                 For i As Integer = 0 To tColors.Length - 1
-                    oTheme.ThemeColorScheme.Colors(CType(i + 1, MsoThemeColorSchemeIndex)).RGB = Convert.ToInt32(tColors(i), 16)
+                    oTheme.ThemeColorScheme.Colors(CType(i + 1, MsoThemeColorSchemeIndex)).RGB = CInt(tColors(i))
                 Next
                 Dim tMajor As String() = CStr(GetP("Theme.MajorFonts", "Cambria,,")).Split(","c)
                 Dim tMinor As String() = CStr(GetP("Theme.MinorFonts", "Calibri,,")).Split(","c)
@@ -510,7 +510,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        ''' <summary>Applies a theme file of the stand-in (an XML Theme element with Colors, MajorFonts, MinorFonts).</summary>
+        ''' <summary>Applies a theme file of the stand-in (an XML Theme element: Colors the twelve RGB values, MajorFonts and MinorFonts three font names, comma-separated).</summary>
         Public Sub ApplyTheme(ByVal Filename As String)
             Dim e As XElement = XElement.Load(Filename)
             For Each sKey As String In New String() {"Colors", "MajorFonts", "MinorFonts"}

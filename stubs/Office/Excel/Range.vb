@@ -106,6 +106,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Friend Overrides Function GetP(ByVal key As String, Optional ByVal def As Object = Nothing) As Object
             Dim oDefault As Object = def
             If oDefault Is Nothing Then Defaults.TryGetValue(key, oDefault)
+            ' Cells are in the body font of the workbook's theme until set.
+            If def Is Nothing AndAlso String.Equals(key, "Font.Name", StringComparison.OrdinalIgnoreCase) AndAlso Sheet.Book IsNot Nothing Then oDefault = CStr(Sheet.Book.GetP("Theme.MinorFonts", "Calibri,,")).Split(","c)(0)
             Dim oResult As Object = Nothing
             Dim bFirst As Boolean = True
             Dim lFound As Long = 0
