@@ -136,4 +136,22 @@ Public Class UnitTests41
         Assert.Equal(0, Score(RunUnit("AU4x4117")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4118_CentresTheHeadings()
+        Assert.Equal(100, Score(RunUnit("AU4x4118", Sub() Sheet().Range("B4:E4").HorizontalAlignment = Constants.xlCenter)))
+        Assert.Equal(0, Score(RunUnit("AU4x4118", Sub() Sheet().Range("A4:F4").HorizontalAlignment = Constants.xlCenter)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4119_FillsTheTitleRowWithAccentOne()
+        Assert.Equal(100, Score(RunUnit("AU4x4119", Sub() Sheet().Range("A1:F1").Interior.ThemeColor = XlThemeColor.xlThemeColorAccent1)))
+        Assert.Equal(0, Score(RunUnit("AU4x4119", Sub() Sheet().Range("A1:G1").Interior.ThemeColor = XlThemeColor.xlThemeColorAccent1)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4120_FramesTheTitleRowInRed()
+        Assert.Equal(100, Score(RunUnit("AU4x4120", Sub() Sheet().Range("A1:F1").BorderAround(XlLineStyle.xlContinuous, XlBorderWeight.xlMedium, Color:=255))))
+        Assert.Equal(0, Score(RunUnit("AU4x4120", Sub() Sheet().Range("A1:F1").Borders.LineStyle = XlLineStyle.xlContinuous)))
+    End Sub
+
 End Class

@@ -74,6 +74,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Get
             Set(ByVal value As Object)
                 SetF("ThemeColor", CInt(value))
+                ' The colour is the theme's colour of that index (1 dark 1 … 5 accent 1 …).
+                Dim oBook As _Workbook = Target.Up(Of _Workbook)()
+                If oBook IsNot Nothing Then
+                    Dim dColor As Double = oBook.Theme.ThemeColorScheme.Colors(CType(CInt(value), Microsoft.Office.Core.MsoThemeColorSchemeIndex)).RGB
+                    SetF("Color", dColor)
+                    SetF("ColorIndex", Palette.IndexOf(dColor))
+                End If
                 Touched()
             End Set
         End Property
@@ -215,6 +222,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Get
             Set(ByVal value As Object)
                 SetF("LineStyle", CInt(value))
+                Mirror("LineStyle", CInt(value))
             End Set
         End Property
 
@@ -224,8 +232,37 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Get
             Set(ByVal value As Object)
                 SetF("Weight", CInt(value))
+                Mirror("Weight", CInt(value))
             End Set
         End Property
+
+        Friend Overrides Sub Touched()
+            Mirror("Color", GetF("Color"))
+            Mirror("ColorIndex", GetF("ColorIndex"))
+        End Sub
+
+        ''' <summary>Two neighbouring cells share an edge: a cell's right border is the left border of the cell on
+        ''' its right, its bottom border the top border of the cell below.</summary>
+        Private Sub Mirror(ByVal name As String, ByVal value As Object)
+            Dim oRange As Range = TryCast(Target, Range)
+            If oRange Is Nothing OrElse TypeOf value Is DBNull Then Return
+            Dim m = System.Text.RegularExpressions.Regex.Match(Prefix, "^Borders\.(\d+)\.$")
+            If Not m.Success Then Return
+            Dim iRow As Integer = 0, iCol As Integer = 0, iOther As Integer
+            Select Case CInt(m.Groups(1).Value)
+                Case XlBordersIndex.xlEdgeRight : iCol = 1 : iOther = XlBordersIndex.xlEdgeLeft
+                Case XlBordersIndex.xlEdgeLeft : iCol = -1 : iOther = XlBordersIndex.xlEdgeRight
+                Case XlBordersIndex.xlEdgeBottom : iRow = 1 : iOther = XlBordersIndex.xlEdgeTop
+                Case XlBordersIndex.xlEdgeTop : iRow = -1 : iOther = XlBordersIndex.xlEdgeBottom
+                Case Else : Return
+            End Select
+            Dim a = oRange.Areas1(0)
+            If a.Row1 + iRow < 1 OrElse a.Col1 + iCol < 1 OrElse a.Row2 + iRow > RangeAddress.MaxRows OrElse a.Col2 + iCol > RangeAddress.MaxColumns Then Return
+            Dim oNeighbour As New Range(oRange.Sheet, New RangeArea(a.Row1 + iRow, a.Col1 + iCol, a.Row2 + iRow, a.Col2 + iCol))
+            For Each p In oNeighbour.CellPositions()
+                oRange.Sheet.GetCell(p.Item1, p.Item2, True).SetP("Borders." & iOther & "." & name, value)
+            Next
+        End Sub
     End Class
 
     ''' <summary>The borders of a range; the edges of a range are the cells' own sides on that edge.</summary>

@@ -634,6 +634,21 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Get
         End Property
 
+        ''' <summary>A border around the range (its four edges).</summary>
+        Public Function BorderAround(Optional ByVal LineStyle As Object = Nothing, Optional ByVal Weight As XlBorderWeight = XlBorderWeight.xlThin, Optional ByVal ColorIndex As XlColorIndex = XlColorIndex.xlColorIndexAutomatic, Optional ByVal Color As Object = Nothing) As Object
+            For Each i As XlBordersIndex In New XlBordersIndex() {XlBordersIndex.xlEdgeLeft, XlBordersIndex.xlEdgeTop, XlBordersIndex.xlEdgeBottom, XlBordersIndex.xlEdgeRight}
+                Dim oBorder As Border = Borders(i)
+                oBorder.LineStyle = If(LineStyle, CObj(CInt(XlLineStyle.xlContinuous)))
+                oBorder.Weight = CInt(Weight)
+                If Color IsNot Nothing Then
+                    oBorder.Color = Color
+                ElseIf ColorIndex <> XlColorIndex.xlColorIndexAutomatic Then
+                    oBorder.ColorIndex = CInt(ColorIndex)
+                End If
+            Next
+            Return True
+        End Function
+
         Public ReadOnly Property Characters(Optional ByVal Start As Object = Nothing, Optional ByVal Length As Object = Nothing) As Characters
             Get
                 Return New Characters(Me, If(Start Is Nothing, 1, CInt(Start)), If(Length Is Nothing, -1, CInt(Length)))
