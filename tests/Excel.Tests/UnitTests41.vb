@@ -154,4 +154,16 @@ Public Class UnitTests41
         Assert.Equal(0, Score(RunUnit("AU4x4120", Sub() Sheet().Range("A1:F1").Borders.LineStyle = XlLineStyle.xlContinuous)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4121_TurnsThePageToLandscape()
+        Assert.Equal(100, Score(RunUnit("AU4x4121", Sub() Sheet().PageSetup.Orientation = XlPageOrientation.xlLandscape)))
+        Assert.Equal(0, Score(RunUnit("AU4x4121")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4122_PrintsTheWorkbook()
+        Assert.Equal(100, Score(RunUnit("AU4x4122", Sub() Book.PrintOut())))
+        Assert.Equal(0, Score(RunUnit("AU4x4122")))
+    End Sub
+
 End Class

@@ -83,8 +83,8 @@ Namespace Tools
 
                 ' BuiltinDocumentProperties is a late-bound COM object, so Item and Value are
                 ' reached by name through reflection.
-                objDateAppel = objGetType.InvokeMember("item", Reflection.BindingFlags.Default Or Reflection.BindingFlags.GetProperty, Nothing, oWorkbook.BuiltinDocumentProperties, New Object() {"Last Print Date"})
-                sDateAppel = objDateAppel.GetType.InvokeMember("value", Reflection.BindingFlags.GetProperty, Nothing, objDateAppel, New Object() {}).ToString
+                objDateAppel = objGetType.InvokeMember("item", Reflection.BindingFlags.Default Or Reflection.BindingFlags.GetProperty Or Reflection.BindingFlags.IgnoreCase Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance, Nothing, oWorkbook.BuiltinDocumentProperties, New Object() {"Last Print Date"})
+                sDateAppel = objDateAppel.GetType.InvokeMember("value", Reflection.BindingFlags.GetProperty Or Reflection.BindingFlags.IgnoreCase Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance, Nothing, objDateAppel, New Object() {}).ToString
 
             Catch
                 TraceHelp.FinTrace(Me.GetType.ToString, "isPrintViewActive", "False")

@@ -470,7 +470,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property BuiltinDocumentProperties As Object
             Get
-                Return New DocumentPropertyBag(Me, "Builtin.")
+                Return DocumentProperties("Builtin.")
             End Get
         End Property
 
@@ -479,6 +479,21 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Return New DocumentPropertyBag(Me, "Custom.")
             End Get
         End Property
+
+        ''' <summary>The workbook's document properties of one kind, as the Office library lists them.</summary>
+        Private Function DocumentProperties(ByVal prefix As String) As DocumentProperties
+            Dim oList As New DocumentProperties
+            For Each kv In Props.Where(Function(p) p.Key.StartsWith(prefix, StringComparison.OrdinalIgnoreCase))
+                oList.Add(New DocumentProperty With {.Name = kv.Key.Substring(prefix.Length), .Value = kv.Value})
+            Next
+            Return oList
+        End Function
+
+        ''' <summary>Prints the workbook (on the stand-in, no page comes out): the print date is recorded.</summary>
+        Public Function PrintOut(Optional ByVal From As Object = Nothing, Optional ByVal [To] As Object = Nothing, Optional ByVal Copies As Object = Nothing, Optional ByVal Preview As Object = Nothing) As Object
+            SetP("Builtin.Last Print Date", Date.Now)
+            Return Nothing
+        End Function
 
         Public ReadOnly Property Signatures As SignatureSet
             Get
