@@ -4,8 +4,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports MsWord = Microsoft.Office.Interop.Word
 Imports AppManager = Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.AssignedUnits.My.Component.ApplicationManager
 
-''' <summary>Runs units as the client does, in a home folder of the tests' own (the user's folder, the
-''' exercise folder and the file-backed registry all live under it), after Office's install keys are in place.</summary>
+''' <summary>Runs units as the client does, after Office's install keys are in place.</summary>
 Public Module Host
 
     Private ReadOnly pioLock As New Object
@@ -21,9 +20,6 @@ Public Module Host
     Public Sub Prepare()
         SyncLock pioLock
             If pioReady Then Return
-            Dim sHome As String = Path.Combine(Path.GetTempPath(), "word-tests-" & Process.GetCurrentProcess().Id)
-            Directory.CreateDirectory(sHome)
-            Environment.SetEnvironmentVariable("HOME", sHome)
             OfficeStandIn.Installation.Ensure()
             pioReady = True
         End SyncLock

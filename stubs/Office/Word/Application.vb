@@ -22,6 +22,10 @@ Public Class _Application
         CommandBars = New WordCommandBars(pioProcess.MainWindowHandle)
         pioDocuments = New Documents(Me)
         Options = New Options
+        Dim sProgram As String = IO.Path.Combine(IO.Path.GetTempPath(), "office-standin", "Office12")
+        IO.Directory.CreateDirectory(sProgram)
+        Options.DefaultFilePath(WdDefaultFilePath.wdProgramPath) = sProgram
+        _Document.InstallThemes(sProgram)
         Selection = New Selection(Me)
     End Sub
 

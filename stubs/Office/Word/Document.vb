@@ -86,6 +86,7 @@ Public Class _Document
         Data = state
         ActiveWindow = New Window(CType(Me, Document))
         DocumentTheme = New OfficeTheme
+        If state.ThemeColors.Count = 0 Then SetTheme(DocumentTheme, "Office")
         For Each oColor In state.ThemeColors
             DocumentTheme.ThemeColorScheme.Colors(CType(oColor.Key, MsoThemeColorSchemeIndex)).RGB = oColor.Value
         Next
@@ -279,6 +280,35 @@ Public Class _Document
             oFonts(CType(CInt(oFont.@index), MsoFontLanguageIndex)).Name = oFont.@name
         Next
         Touch()
+    End Sub
+
+    ''' <summary>The themes the stand-in Word ships: colours (dark 1 to followed hyperlink) and the major and minor fonts.</summary>
+    Private Shared ReadOnly BuiltInThemes As New Dictionary(Of String, Object())(StringComparer.OrdinalIgnoreCase) From {
+        {"Office", {New Integer() {0, 16777215, 8210719, 14806254, 12419407, 5066944, 5880731, 10642560, 13020235, 4626167, 16711680, 8388736}, "Cambria", "Calibri"}},
+        {"Opulent", {New Integer() {0, 16777215, 10108849, 15591412, 6831544, 12281516, 3566814, 3782393, 10776015, 4034042, 6741759, 12947668}, "Trebuchet MS", "Trebuchet MS"}},
+        {"Verve", {New Integer() {0, 16777215, 6697779, 15132390, 10040013, 16737894, 3381708, 13421619, 6750207, 16751001, 16777062, 6724044}, "Verdana", "Verdana"}}}
+
+    Friend Shared Sub SetTheme(ByVal theme As OfficeTheme, ByVal name As String)
+        Dim oTheme As Object() = BuiltInThemes(name)
+        Dim iColors As Integer() = CType(oTheme(0), Integer())
+        For i As Integer = 0 To 11
+            theme.ThemeColorScheme.Colors(CType(i + 1, MsoThemeColorSchemeIndex)).RGB = iColors(i)
+        Next
+        For i As Integer = 1 To 3
+            theme.ThemeFontScheme.MajorFont(CType(i, MsoFontLanguageIndex)).Name = If(i = 1, CStr(oTheme(1)), "")
+            theme.ThemeFontScheme.MinorFont(CType(i, MsoFontLanguageIndex)).Name = If(i = 1, CStr(oTheme(2)), "")
+        Next
+    End Sub
+
+    ''' <summary>Writes the built-in themes where Word keeps them: "Document Themes" beside its program folder.</summary>
+    Friend Shared Sub InstallThemes(ByVal programFolder As String)
+        Dim sFolder As String = IO.Path.Combine(IO.Path.GetDirectoryName(programFolder), "Document Themes")
+        IO.Directory.CreateDirectory(sFolder)
+        For Each sName As String In BuiltInThemes.Keys
+            Dim oTheme As New OfficeTheme
+            SetTheme(oTheme, sName)
+            WriteTheme(oTheme, IO.Path.Combine(sFolder, sName & ".thmx"))
+        Next
     End Sub
 
     ''' <summary>Writes a theme file of the document's colours and fonts.</summary>

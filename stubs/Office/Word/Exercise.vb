@@ -87,6 +87,7 @@ Friend NotInheritable Class Exercise
                     oDocument.Data.MergeType = CType(CInt(Attr(oElement, "type", "0")), WdMailMergeMainDocType)
             End Select
         Next
+        If root.Attribute("theme") IsNot Nothing Then _Document.SetTheme(oDocument.DocumentTheme, Attr(root, "theme"))
         If root.Attribute("template") IsNot Nothing Then oDocument.Data.Type = WdDocumentType.wdTypeTemplate
         oDocument.Data.TrackRevisions = Attr(root, "track") = "true"
         Return oDocument

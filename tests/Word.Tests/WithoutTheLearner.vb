@@ -1,0 +1,15 @@
+''' <summary>Without the learner's work, a unit's Test gives less than the full score (or its PreTest asks
+''' for the work first).</summary>
+<Collection("Word")>
+Public Class WithoutTheLearner
+
+    <Theory>
+    <InlineData("AU3x4102"), InlineData("AU3x4103"), InlineData("AU3x4105"), InlineData("AU3x4106"), InlineData("AU3x4109"),
+     InlineData("AU3x4110"), InlineData("AU3x4112"), InlineData("AU3x4117"), InlineData("AU3x4118"), InlineData("AU3x4119"),
+     InlineData("AU3x4120")>
+    Public Sub ScoresLess(ByVal unit As String)
+        Dim oRun = Run(unit)
+        Assert.True(oRun.Result Is Nothing OrElse oRun.Result.Score < 100, unit & " gave the full score for nothing")
+    End Sub
+
+End Class
