@@ -199,7 +199,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
         ''' <summary>A cell (or with Rows/Columns, a row or column) of the range, counted from its top-left.</summary>
         Default Public Property Item(ByVal RowIndex As Object, Optional ByVal ColumnIndex As Object = Nothing) As Object
             Get
-                If TypeOf RowIndex Is String AndAlso ColumnIndex Is Nothing Then Return New Range(Sheet, CStr(RowIndex))
+                If TypeOf RowIndex Is String AndAlso Mode = RangeMode.Columns AndAlso Not CStr(RowIndex).Contains(":") Then RowIndex = CStr(RowIndex) & ":" & CStr(RowIndex)
+                If TypeOf RowIndex Is String AndAlso ColumnIndex Is Nothing Then Return New Range(Sheet, CStr(RowIndex)) With {.Mode = Mode}
                 Dim i As Integer = CInt(RowIndex)
                 Select Case Mode
                     Case RangeMode.Rows

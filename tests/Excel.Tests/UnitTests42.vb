@@ -1,0 +1,19 @@
+' One test per unit of chapter 42 (display, columns, cells, sheets): the learner's work done through the
+' stand-in, then the unit's grade.
+Imports Microsoft.Office.Interop.Excel
+
+Public Class UnitTests42
+
+    <Fact>
+    Public Sub AU4x4201_ZoomsTheWindow()
+        Assert.Equal(100, Score(RunUnit("AU4x4201", Sub() App.ActiveWindow.Zoom = 150)))
+        Assert.Equal(0, Score(RunUnit("AU4x4201", Sub() App.ActiveWindow.Zoom = 120)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4202_WidensColumnG()
+        Assert.Equal(100, Score(RunUnit("AU4x4202", Sub() Sheet().Columns("G").ColumnWidth = 25)))
+        Assert.Equal(0, Score(RunUnit("AU4x4202")))
+    End Sub
+
+End Class
