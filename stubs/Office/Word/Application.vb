@@ -177,9 +177,10 @@ Public Class Dictionaries
         Return List(CInt(Index) - 1)
     End Function
 
-    ''' <summary>Adds the dictionary file (its folder and name) to the list.</summary>
+    ''' <summary>Adds the dictionary file (its folder and name) to the list; a new one starts empty.</summary>
     Public Function Add(ByVal FileName As String) As Dictionary
         Dim oDictionary As New Dictionary With {.Name = IO.Path.GetFileName(FileName), .Path = IO.Path.GetDirectoryName(IO.Path.GetFullPath(FileName))}
+        If Not IO.File.Exists(FileName) Then IO.File.WriteAllText(FileName, "")
         List.Add(oDictionary)
         Return oDictionary
     End Function

@@ -1,0 +1,38 @@
+Imports MsWord = Microsoft.Office.Interop.Word
+
+''' <summary>Units 3x43xx and 3x44xx: the learner's work done through Word, graded by the unit's Test.</summary>
+<Collection("Word")>
+Public Class UnitTests43
+
+    <Fact>
+    Public Sub AU3x4310_WordsAddedToANewDictionary()
+        AssertScore(Run("AU3x4310", Sub(w)
+                                        Dim sFile As String = Path.Combine(Path.GetTempPath(), "MyWords.dic")
+                                        If File.Exists(sFile) Then File.Delete(sFile)
+                                        w.CustomDictionaries.Add(sFile)
+                                        ' Word writes each word added from the spelling check on a line of the file.
+                                        File.AppendAllLines(sFile, {"alpha", "beta"})
+                                    End Sub), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4313_ResearchPaneShown()
+        AssertScore(Run("AU3x4313", Sub(w) w.TaskPanes(MsWord.WdTaskPanes.wdTaskPaneResearch).Visible = True), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4314_TitleSet()
+        AssertScore(Run("AU3x4314", Sub(w) w.ActiveDocument.BuiltInDocumentProperties(MsWord.WdBuiltInProperty.wdPropertyTitle).value = "My report"), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4403_StylePreviewsShown()
+        AssertScore(Run("AU3x4403", Sub(w) w.ShowStylePreviews = True), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4408_StyleInspectorShown()
+        AssertScore(Run("AU3x4408", Sub(w) w.TaskPanes(MsWord.WdTaskPanes.wdTaskPaneStyleInspector).Visible = True), 100)
+    End Sub
+
+End Class
