@@ -16,4 +16,16 @@ Public Class UnitTests42
         Assert.Equal(0, Score(RunUnit("AU4x4202")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4205_CopiesTheCodesUnderTheName()
+        Assert.Equal(100, Score(RunUnit("AU4x4205", Sub() Sheet().Range("B9:B10").Copy(Sheet().Range("G9")))))
+        Assert.Equal(0, Score(RunUnit("AU4x4205")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4207_MergesTheRegionCells()
+        Assert.Equal(100, Score(RunUnit("AU4x4207", Sub() Sheet().Range("A5:A10").Merge())))
+        Assert.Equal(0, Score(RunUnit("AU4x4207", Sub() Sheet().Range("A5:A9").Merge())))
+    End Sub
+
 End Class
