@@ -28,4 +28,25 @@ Public Class UnitTests42
         Assert.Equal(0, Score(RunUnit("AU4x4207", Sub() Sheet().Range("A5:A9").Merge())))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4208_TurnsTheMergedRegionText()
+        Assert.Equal(100, Score(RunUnit("AU4x4208", Sub() Sheet().Range("A5").Orientation = 90)))
+        Assert.Equal(0, Score(RunUnit("AU4x4208")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4211_FixesTheRateCellInTheFormula()
+        Assert.Equal(100, Score(RunUnit("AU4x4211", Sub() Sheet().Range("K5").Formula = "=J5*$I$12")))
+        Assert.Equal(0, Score(RunUnit("AU4x4211", Sub() Sheet().Range("K5").Formula = "=J5*I12")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4213_RenamesAndColoursTheFirstSheet()
+        Assert.Equal(100, Score(RunUnit("AU4x4213", Sub()
+                                                       Sheet().Name = "Sales"
+                                                       Sheet().Tab.ColorIndex = 3
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4213", Sub() Sheet().Name = "Sales")))
+    End Sub
+
 End Class
