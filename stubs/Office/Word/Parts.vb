@@ -111,7 +111,7 @@ Public Class Table
 
     Public ReadOnly Property Range As Range
         Get
-            Return New Range(Nothing, New Story(""), 0, 0) With {.Table = Me}
+            Return New Range(Nothing, New Story(""), 0, 0) With {.Table = Me, .CellGroup = RowList.SelectMany(Function(r) r.CellList).ToList()}
         End Get
     End Property
 
@@ -168,7 +168,7 @@ Public Class Row
 
     Public ReadOnly Property Range As Range
         Get
-            Return New Range(Nothing, New Story(""), 0, 0) With {.Table = Owner}
+            Return New Range(Nothing, New Story(""), 0, 0) With {.Table = Owner, .CellGroup = CellList}
         End Get
     End Property
 

@@ -49,6 +49,8 @@ Public Class Range
     ''' <summary>Set when the range is a table's or a cell's.</summary>
     Friend Table As Table
     Friend Cell As Cell
+    ''' <summary>Set when the range is a row's or a table's: the cells it spans.</summary>
+    Friend CellGroup As List(Of Cell)
 
     Friend Sub New(ByVal document As _Document, ByVal textStory As Story, ByVal start As Integer, ByVal [end] As Integer)
         Doc = document
@@ -194,6 +196,7 @@ Public Class Range
 
     ''' <summary>The formats of the paragraphs the range touches.</summary>
     Friend Function Formats() As List(Of ParagraphFormat)
+        If CellGroup IsNot Nothing Then Return CellGroup.SelectMany(Function(c) c.Text.Paras).ToList()
         Dim iFirst As Integer = Story.ParagraphIndex(pioStart)
         Dim iLast As Integer = Math.Max(iFirst, Story.ParagraphIndex(Math.Max(pioStart, pioEnd - 1)))
         Return Story.Paras.Skip(iFirst).Take(Math.Min(iLast, Story.Paras.Count - 1) - iFirst + 1).ToList()
@@ -208,6 +211,7 @@ Public Class Range
     Public ReadOnly Property Cells As Cells
         Get
             If Cell IsNot Nothing Then Return New Cells(New List(Of Cell) From {Cell})
+            If CellGroup IsNot Nothing Then Return New Cells(CellGroup)
             If Table Is Nothing Then Throw New COMException("The requested member of the collection does not exist.")
             Return New Cells(Table.RowList.SelectMany(Function(r) r.CellList).ToList())
         End Get
