@@ -49,4 +49,16 @@ Public Class UnitTests42
         Assert.Equal(0, Score(RunUnit("AU4x4213", Sub() Sheet().Name = "Sales")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4214_DeletesTheFebruarySheet()
+        Assert.Equal(100, Score(RunUnit("AU4x4214", Sub() Sheet("Feb").Delete())))
+        Assert.Equal(0, Score(RunUnit("AU4x4214", Sub() Sheet("Mar").Delete())))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4215_MovesTheSummaryBetweenTheRegions()
+        Assert.Equal(100, Score(RunUnit("AU4x4215", Sub() Sheet("Summary").Move(After:=Sheet("North")))))
+        Assert.Equal(0, Score(RunUnit("AU4x4215", Sub() Sheet("Summary").Move(After:=Sheet("South")))))
+    End Sub
+
 End Class
