@@ -397,6 +397,9 @@ Namespace Global.Microsoft.Office.Interop.Excel
                     oCell.SetP("Value", s)
                 ElseIf s.StartsWith("=") AndAlso s.Length > 1 Then
                     oCell.SetP("Formula", s)
+                    ' A formula that starts with a date function gets a date format, as typing it does.
+                    Dim m = System.Text.RegularExpressions.Regex.Match(s, "^=\s*(TODAY|NOW|DATE)\(", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    If m.Success AndAlso sFormat = "General" Then oCell.SetP("NumberFormat", If(m.Groups(1).Value.ToUpperInvariant() = "NOW", "m/d/yyyy h:mm", "m/d/yyyy"))
                 ElseIf Double.TryParse(s, NumberStyles.Float, CultureInfo.CurrentCulture, d) Then
                     oCell.SetP("Value", d)
                 Else
