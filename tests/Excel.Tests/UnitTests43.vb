@@ -19,4 +19,46 @@ Public Class UnitTests43
         Assert.Equal(0, Score(RunUnit("AU4x4307", Sub() Sheet().Range("C19").Formula = "=COUNT(C4:C18)")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4308_AllowsOnlyTheGradeLetters()
+        Assert.Equal(100, Score(RunUnit("AU4x4308", Sub()
+                                                       With Sheet().Range("M4:M18").Validation
+                                                           .Add(XlDVType.xlValidateList, Formula1:="a,b,c,d,e,f,g")
+                                                           .ErrorMessage = "Type a letter from a to g."
+                                                       End With
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4308", Sub() Sheet().Range("M4:M18").Validation.Add(XlDVType.xlValidateList, Formula1:="a,b,c,d,e,f,g"))))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4309_FreezesThePanesAfterColumnB()
+        Assert.Equal(100, Score(RunUnit("AU4x4309", Sub()
+                                                       With App.ActiveWindow
+                                                           .SplitColumn = 2
+                                                           .SplitRow = 0
+                                                           .FreezePanes = True
+                                                           .ScrollColumn = 11
+                                                       End With
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4309", Sub() App.ActiveWindow.ScrollColumn = 11)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4310_RepeatsColumnsAAndBOnEveryPage()
+        Assert.Equal(100, Score(RunUnit("AU4x4310", Sub() Sheet().PageSetup.PrintTitleColumns = "$A:$B")))
+        Assert.Equal(0, Score(RunUnit("AU4x4310", Sub() Sheet().PageSetup.PrintTitleRows = "$1:$1")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4311_HidesTheDraftRows()
+        Assert.Equal(100, Score(RunUnit("AU4x4311", Sub() Sheet().Rows("20:21").Hidden = True)))
+        Assert.Equal(0, Score(RunUnit("AU4x4311", Sub() Sheet().Rows("20:22").Hidden = True)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4312_SetsThePrintArea()
+        Assert.Equal(100, Score(RunUnit("AU4x4312", Sub() Sheet().PageSetup.PrintArea = "$A$1:$G$18")))
+        Assert.Equal(0, Score(RunUnit("AU4x4312", Sub() Sheet().PageSetup.PrintArea = "$A$1:$G$20")))
+    End Sub
+
 End Class
