@@ -61,4 +61,22 @@ Public Class UnitTests43
         Assert.Equal(0, Score(RunUnit("AU4x4312", Sub() Sheet().PageSetup.PrintArea = "$A$1:$G$20")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4313_BreaksThePageBeforeColumnM()
+        Assert.Equal(100, Score(RunUnit("AU4x4313", Sub()
+                                                       App.ActiveWindow.View = XlWindowView.xlPageBreakPreview
+                                                       Sheet().VPageBreaks.Add(Sheet().Range("M1"))
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4313", Sub() Sheet().VPageBreaks.Add(Sheet().Range("M1")))))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4314_PutsTheSheetNameAndPageNumberInTheMargins()
+        Assert.Equal(100, Score(RunUnit("AU4x4314", Sub()
+                                                       Sheet().PageSetup.CenterHeader = "&A"
+                                                       Sheet().PageSetup.CenterFooter = "&P"
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4314", Sub() Sheet().PageSetup.CenterHeader = "&A")))
+    End Sub
+
 End Class
