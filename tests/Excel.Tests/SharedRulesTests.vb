@@ -1,0 +1,116 @@
+' The rules every unit of the spreadsheet part rests on: the checks PreTest makes before grading, what
+' TestComplete puts back, and the component Manager's jobs (BeforeQuit, show/hide, layout, dispose).
+Imports Jalralor.Editions.Mediaplus.Client.Host
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms
+Imports Microsoft.Office.Interop.Excel
+Imports Microsoft.Win32
+
+Public Class SharedRulesTests
+
+    Private Shared ReadOnly Property Part As Reflection.Assembly
+        Get
+            Return GetType(Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.Manager).Assembly
+        End Get
+    End Property
+
+    ''' <summary>PreTest's state and message when the learner left the workbook as the action leaves it.</summary>
+    Private Shared Function PreTestOf(ByVal learner As Action) As ReadyState
+        Dim oRun As UnitRun = RunUnit("AU4x4108", learner)
+        Assert.Null(oRun.Result)
+        Return oRun.States("PreTest")
+    End Function
+
+    <Fact>
+    Public Sub PreTestWaitsWhileTheLearnerIsStillAtWork()
+        Dim oEditing As ReadyState = PreTestOf(Sub() App.SetEditMode(True))
+        Assert.Equal(ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, oEditing.ReadyState)
+        Assert.Equal("Message AL.", oEditing.MessageBoxContent.Message)
+        Dim oOtherBook As ReadyState = PreTestOf(Sub() App.Workbooks.Add())
+        Assert.Equal(ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, oOtherBook.ReadyState)
+        Assert.Equal("Message A.", oOtherBook.MessageBoxContent.Message)
+    End Sub
+
+    <Fact>
+    Public Sub PreTestStartsAgainWhenTheWorkbookWasSpoilt()
+        Dim tCases As New Dictionary(Of String, Action) From {
+            {"Message C.", Sub() Book.Close(False)},
+            {"Message D.", Sub() Book.Windows(1).Visible = False},
+            {"Message B.", Sub() Book.Sheets.Add()},
+            {"Message O.", Sub() Sheet(2).Name = "Other"}}
+        For Each kv In tCases
+            Dim oState As ReadyState = PreTestOf(kv.Value)
+            Assert.Equal(ReadyState.EnuReadyState.ShowDialogAndStartAgain, oState.ReadyState)
+            Assert.Equal(kv.Key, oState.MessageBoxContent.Message)
+        Next
+        Assert.Equal("Message D.", PreTestOf(Sub() Sheet(2).Range("D11").Comment.Delete()).MessageBoxContent.Message)
+    End Sub
+
+    <Fact>
+    Public Sub TestCompletePutsTheUserSettingsBackAndEmptiesTheExerciseFolder()
+        OfficeStandIn.Installation.Ensure()
+        Using oKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\12.0\Common\Toolbars", True)
+            oKey.SetValue("ScreenTipScheme", 2, RegistryValueKind.DWord)
+        End Using
+        Dim sUserFolder As String = Nothing, sDuringWork As String = Nothing, iTipsDuringWork As Integer = -1
+        Using oManager = HostRunner.LoadManager(Part)
+            Dim oRun As UnitRun = HostRunner.RunPhases(HostRunner.CreateUnit(oManager, "AU4x4106"),
+                                                       Sub()
+                                                           sDuringWork = App.DefaultFilePath
+                                                           iTipsDuringWork = CInt(Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\12.0\Common\Toolbars").GetValue("ScreenTipScheme"))
+                                                           Assert.Equal(XlCommentDisplayMode.xlNoIndicator, App.DisplayCommentIndicator)
+                                                       End Sub)
+            Assert.Equal(ReadyState.EnuReadyState.Ok, oRun.States("TestComplete").ReadyState)
+            Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.Personal), App.DefaultFilePath)
+            Assert.Equal(XlCommentDisplayMode.xlCommentIndicatorOnly, App.DisplayCommentIndicator)
+            Assert.Equal(0, App.Workbooks.Count)
+        End Using
+        Assert.Equal(ExerciseFolder, sDuringWork)
+        Assert.Equal(0, iTipsDuringWork)
+        Assert.Equal(2, CInt(Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\12.0\Common\Toolbars").GetValue("ScreenTipScheme")))
+        Assert.Empty(Directory.GetFiles(ExerciseFolder))
+    End Sub
+
+    <Fact>
+    Public Sub BeforeQuitRefusesWhileTheApplicationIsBusy()
+        Dim oBusy As MessageBoxContent = Nothing, oReady As MessageBoxContent = Nothing
+        Dim bBusy As Boolean = True, bReady As Boolean = False
+        Using oManager = HostRunner.LoadManager(Part)
+            HostRunner.RunPhases(HostRunner.CreateUnit(oManager, "AU4x4106"),
+                                 Sub()
+                                     App.SetEditMode(True)
+                                     bBusy = oManager.BeforeQuit(oBusy)
+                                     App.SetEditMode(False)
+                                     bReady = oManager.BeforeQuit(oReady)
+                                 End Sub)
+        End Using
+        Assert.False(bBusy)
+        Assert.Equal("Message AL.", oBusy.Message)
+        Assert.True(bReady)
+        Assert.Null(oReady)
+    End Sub
+
+    <Fact>
+    Public Sub TheManagerShowsHidesPausesAndClosesTheApplication()
+        Dim oApp As Application = Nothing
+        Dim tSeen As New List(Of Boolean)
+        Using oManager = HostRunner.LoadManager(Part)
+            HostRunner.RunPhases(HostRunner.CreateUnit(oManager, "AU4x4106"),
+                                 Sub()
+                                     oApp = App
+                                     oManager.HideApplication()
+                                     tSeen.Add(App.Visible)
+                                     oManager.ShowApplication()
+                                     tSeen.Add(App.Visible)
+                                     oManager.SuspendApplicationLayout()
+                                     tSeen.Add(App.ScreenUpdating)
+                                     oManager.ResumeApplicationLayout()
+                                     tSeen.Add(App.ScreenUpdating)
+                                 End Sub)
+        End Using
+        Assert.Equal(New Boolean() {False, True, False, True}, tSeen.ToArray())
+        Assert.Null(App)
+        Assert.Empty(Process.GetProcessesByName(Microsoft.Office.Interop.Excel._Application.ProcessName))
+    End Sub
+
+End Class
