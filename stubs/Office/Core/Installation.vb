@@ -25,6 +25,11 @@ Namespace Global.OfficeStandIn
             Using oToolbars As RegistryKey = Registry.CurrentUser.CreateSubKey(OfficeKey & "\Common\Toolbars")
                 If oToolbars.GetValue("ScreenTipScheme") Is Nothing Then oToolbars.SetValue("ScreenTipScheme", 1, RegistryValueKind.DWord)
             End Using
+            ' Word: its options key, and the settings it writes the first time it starts.
+            Registry.CurrentUser.CreateSubKey(OfficeKey & "\Word\Options").Close()
+            Using oWordData As RegistryKey = Registry.CurrentUser.CreateSubKey(OfficeKey & "\Word\Data")
+                If oWordData.GetValue("Settings") Is Nothing Then oWordData.SetValue("Settings", New Byte() {0}, RegistryValueKind.Binary)
+            End Using
         End Sub
 
         ''' <summary>Starts an idle process that the system names processName; the caller kills it on Quit.</summary>
