@@ -118,7 +118,6 @@ namespace Gestures
             // The handler uses CurrentVehicle with no null check, so the vehicle submenu is closed
             // as soon as the player is on foot.
             if (!Game.Player.Character.IsInVehicle() && carmenu.Visible == true) carmenu.Visible = !carmenu.Visible;
-            if (Game.Player.Character.IsInVehicle() && carmenu != null && carmenu.Visible == true) VehicleController();
             // The Vehicle entry is listed only while the player is in a vehicle. The Contains
             // checks keep it from being added twice or removed when absent.
             if (!Game.Player.Character.IsInVehicle() && mainMenu.MenuItems.Contains(Vehicle)) mainMenu.MenuItems.Remove(Vehicle);

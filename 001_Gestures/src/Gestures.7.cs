@@ -377,7 +377,7 @@ namespace Gestures
                     // The hash of the HATES_PLAYER relationship group. It is applied to g1, g2,
                     // g5, g6 and g7, but not to the escort crew g3 and g4.
                     int enemyhash = Function.Call<int>(Hash.GET_HASH_KEY, "HATES_PLAYER");
-                    GTA.Vehicle veh = GTA.World.CreateVehicle(VehicleHash.Insurgent, new GTA.Math.Vector3(convoyx, convoyy, Gestures.Globals.zpos), Gestures.Globals.heading);
+                    GTA.Vehicle veh = Convoy = GTA.World.CreateVehicle(VehicleHash.Insurgent, new GTA.Math.Vector3(convoyx, convoyy, Gestures.Globals.zpos), Gestures.Globals.heading);
                     g3 = GTA.World.CreatePed(new GTA.Model(1330042375), new GTA.Math.Vector3(convoyx, convoyy, Gestures.Globals.zpos));
                     g3.Heading = 312.3239F;
                     g3.Health = 150;

@@ -500,6 +500,7 @@ namespace Gestures
             modMenuPool.Add(heistsubmenu);
             heistsubmenu.AddItem(casinoaccess);
             heistsubmenu.AddItem(vaultaccess);
+            heistsubmenu.AddItem(casinosuits);
             begin = new UIMenuItem("Start Heist");
             heistsubmenu.AddItem(begin);
             begin.Description = "Begin the heist preperations and finale";
@@ -571,6 +572,24 @@ namespace Gestures
             humane = new UIMenuItem("Heist: Humane Labs Raid");
             jobmenu.AddItem(humane);
             humane.Description = "Get into Humane Labs, and get out with their files. After the EMP is triggered, half the team goes in with night vision, the other half holds off reinforcement in the attack chopper. Then the chopper team collects the ground team.";
+            aircraft = new UIMenuItem("Heist: Aircraft Carrier");
+            jobmenu.AddItem(aircraft);
+            aircraft.Description = "Steal the P99 Lazer from the Aircraft Carrier.";
+            tugboat = new UIMenuItem("Heist: Tug Boat");
+            jobmenu.AddItem(tugboat);
+            tugboat.Description = "Steal the drugs from the Tug boat.";
+            ganghideout = new UIMenuItem("Job: Gang Hideouts");
+            jobmenu.AddItem(ganghideout);
+            ganghideout.Description = "Take out the gang members at their hideout.";
+            gangmeetups = new UIMenuItem("Job: Gang Meetups");
+            jobmenu.AddItem(gangmeetups);
+            gangmeetups.Description = "Take out the gang members.";
+            retrieval = new UIMenuItem("Heist: Paleto Bay");
+            jobmenu.AddItem(retrieval);
+            retrieval.Description = "Get the equipment from Paleto Bay and deliver it to the van.";
+            Quick = new UIMenuItem("Random Job");
+            jobmenu.AddItem(Quick);
+            Quick.Description = "Take on one of the jobs at random.";
             heal = new UIMenuItem("Purchase Health - $2,500");
             mainMenu.AddItem(heal);
             heal.Description = "Purchase full health for $2,500.";
@@ -608,6 +627,8 @@ namespace Gestures
             night.Description = "Enabling night vision will give you better vision in the dark.";
             mainMenu.AddItem(thermal);
             thermal.Description = "Enabling thermal vision will help you with spotting enemies in the dark.";
+            mainMenu.AddItem(emp);
+            emp.Description = "Enabling the EMP will knock out the power around you.";
             // startheist is added without a description, unlike its siblings.
             startheist = new UIMenuItem("Jobs & Heists");
             mainMenu.AddItem(startheist);
@@ -619,6 +640,7 @@ namespace Gestures
             jobmenu.OnItemSelect += onMainMenuItemSelect;
             heistsubmenu.OnItemSelect += onMainMenuItemSelect;
             carmenu.OnItemSelect += onMainMenuItemSelect;   
+            VehicleController();
         }
 
 

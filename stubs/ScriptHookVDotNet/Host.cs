@@ -94,7 +94,11 @@ namespace ScriptHost
         {
             if (Error != null) return;
             _resume.Release();
-            _yielded.Wait();
+            // A script that keeps the frame for ten seconds without yielding is stopped, as a hung script.
+            if (_yielded.Wait(TimeSpan.FromSeconds(10))) return;
+            Error = new TimeoutException("script " + Script.GetType().Name + " did not yield the frame");
+            GameOutput.Line(Error.Message);
+            Abort();
         }
 
         internal void Abort() { try { _thread.Abort(); } catch (PlatformNotSupportedException) { } }

@@ -99,7 +99,9 @@ namespace GTA.Native
                 case (ulong)Hash.REQUEST_AMBIENT_AUDIO_BANK:
                 case (ulong)Hash.REQUEST_SCRIPT_AUDIO_BANK: return true;
                 case (ulong)Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS:
-                    return E<Entity>(a[0]).GetOffsetInWorldCoords(new Vector3(F(a[1]), F(a[2]), F(a[3])));
+                    // No such entity: the offset is taken from the world's origin.
+                    var off = new Vector3(F(a[1]), F(a[2]), F(a[3]));
+                    return a[0].Value is float ? off : E<Entity>(a[0])?.GetOffsetInWorldCoords(off) ?? off;
                 case (ulong)Hash.SET_PED_COMPONENT_VARIATION: E<Ped>(a[0]).Components[I(a[1])] = new[] { I(a[2]), I(a[3]), I(a[4]) }; return null;
                 case (ulong)Hash.GET_PED_DRAWABLE_VARIATION: return E<Ped>(a[0]).Component(I(a[1]))[0];
                 case GET_PED_TEXTURE_VARIATION: return E<Ped>(a[0]).Component(I(a[1]))[1];
@@ -115,6 +117,8 @@ namespace GTA.Native
                     var at = new Vector3(F(a[0]), F(a[1]), F(a[2]));
                     return World.All.OfType<Prop>().Where(o => o.Model.Hash == I(a[4]) && o.Position.DistanceTo(at) <= F(a[3]))
                         .OrderBy(o => o.Position.DistanceTo(at)).FirstOrDefault();
+                case (ulong)Hash.ATTACH_VEHICLE_TO_TRAILER: E<Entity>(a[1]).AttachedTo = E<Entity>(a[0]); return null;
+                case (ulong)Hash.ATTACH_ENTITY_TO_ENTITY: E<Entity>(a[0]).AttachedTo = E<Entity>(a[1]); return null;
                 case (ulong)Hash.GET_SOUND_ID: return ++_soundId;
                 case (ulong)Hash.IS_CUTSCENE_PLAYING: return false;
                 case (ulong)Hash.CREATE_SYNCHRONIZED_SCENE:

@@ -26,8 +26,9 @@ namespace GTA
     public struct Model
     {
         public int Hash { get; }
-        public Model(int hash) { Hash = hash; }
-        public Model(string name) : this(Game.GenerateHash(name)) { }
+        readonly string _name;
+        public Model(int hash) { Hash = hash; _name = null; }
+        public Model(string name) { Hash = Game.GenerateHash(name); _name = name; }
         public Model(VehicleHash hash) : this(unchecked((int)hash)) { }
         public Model(PedHash hash) : this(unchecked((int)hash)) { }
         public static implicit operator Model(int hash) => new Model(hash);
@@ -46,6 +47,7 @@ namespace GTA
         public Vector3 GetDimensions() => new Vector3(2, 5, 2);
         public override string ToString()
         {
+            if (_name != null) return _name;
             foreach (var t in new[] { typeof(PedHash), typeof(VehicleHash), typeof(WeaponHash) })
                 foreach (var v in Enum.GetValues(t)) if (Convert.ToInt64(v) == Hash || Convert.ToInt64(v) == (uint)Hash) return v.ToString();
             return Hash.ToString();
@@ -117,7 +119,9 @@ namespace GTA
         public int Handle { get; }
         public Model Model { get; }
         public int MaxHealth { get; }
-        public virtual Vector3 Position { get => _pos; set => _pos = value; }
+        /// <summary>The entity this one is attached to (a trailer to its truck, a prop to a hand); it moves with it.</summary>
+        internal Entity AttachedTo;
+        public virtual Vector3 Position { get => AttachedTo != null && AttachedTo.Exists() ? AttachedTo.Position : _pos; set => _pos = value; }
         public float Heading { get; set; }
         public int Health
         {
@@ -151,7 +155,7 @@ namespace GTA
             GameOutput.Line("deleted " + Describe());
         }
         public void MarkAsNoLongerNeeded() => IsPersistent = false;
-        public bool IsAttached() => false;
+        public bool IsAttached() => AttachedTo != null && AttachedTo.Exists();
         public Vector3 GetOffsetInWorldCoords(Vector3 offset)
         {
             double r = Heading * System.Math.PI / 180;
@@ -193,9 +197,14 @@ namespace GTA
         public bool IsOnFoot => !IsInVehicle();
         public bool IsSwimming => IsInWater;
         public bool IsInCover() => false;
+        /// <summary>The seat this ped sits in, while in a vehicle.</summary>
+        public VehicleSeat SeatIndex { get; internal set; }
         public void SetIntoVehicle(Vehicle v, VehicleSeat seat)
         {
-            InVehicle = v;
+            // Taking the driver's seat of a driven vehicle pulls its driver out.
+            var driver = seat == VehicleSeat.Driver ? v.Driver : null;
+            if (driver != null && driver != this) driver.InVehicle = null;
+            InVehicle = v; SeatIndex = seat;
             GameOutput.Line($"{Describe()} gets into {v.Describe()} ({seat})");
         }
         public void Kill() => Health = 0;
@@ -214,6 +223,8 @@ namespace GTA
         readonly HashSet<VehicleDoor> _open = new HashSet<VehicleDoor>();
         readonly HashSet<VehicleNeonLight> _neon = new HashSet<VehicleNeonLight>();
         public Ped CreatePedOnSeat(VehicleSeat seat, Model model) { var p = new Ped(model, Position); p.SetIntoVehicle(this, seat); return p; }
+        /// <summary>Who sits in the driver's seat, if anyone.</summary>
+        public Ped Driver => World.All.OfType<Ped>().FirstOrDefault(p => p.CurrentVehicle == this && p.SeatIndex == VehicleSeat.Driver);
         public bool IsDoorOpen(VehicleDoor door) => _open.Contains(door);
         public void OpenDoor(VehicleDoor door, bool loose, bool instantly) { if (_open.Add(door)) GameOutput.Line($"{Describe()}: {door} open"); }
         public void CloseDoor(VehicleDoor door, bool instantly) { if (_open.Remove(door)) GameOutput.Line($"{Describe()}: {door} closed"); }
@@ -325,7 +336,7 @@ namespace GTA
         // Getting in and out of a vehicle is done at once.
         public void LeaveVehicle() => Give("leave vehicle", () => _ped.InVehicle = null);
         public void LeaveVehicle(Vehicle v, bool closeDoor) => LeaveVehicle();
-        public void EnterVehicle(Vehicle v, VehicleSeat seat) => Give("enter " + v?.Describe(), () => { if (v != null && v.Exists()) _ped.InVehicle = v; });
+        public void EnterVehicle(Vehicle v, VehicleSeat seat) => Give("enter " + v?.Describe(), () => { if (v != null && v.Exists()) { _ped.InVehicle = v; _ped.SeatIndex = seat; } });
         public void EnterVehicle(Vehicle v, VehicleSeat seat, int timeout) => EnterVehicle(v, seat);
         public void PerformSequence(TaskSequence seq)
         {
