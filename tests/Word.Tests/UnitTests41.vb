@@ -48,7 +48,7 @@ Public Class UnitTests41
 
     <Fact>
     Public Sub AU3x4112_OpulentThemeApplied()
-        AssertScore(Run("AU3x4112", Sub(w) w.ActiveDocument.ApplyDocumentTheme(Path.Combine(Path.GetDirectoryName(w.Options.DefaultFilePath(MsWord.WdDefaultFilePath.wdProgramPath)), "Document Themes", "Opulent.thmx"))), 100)
+        AssertScore(Run("AU3x4112", Sub(w) w.ActiveDocument.ApplyDocumentTheme(w.Options.DefaultFilePath(MsWord.WdDefaultFilePath.wdProgramPath) & "\..\Document Themes\Opulent.thmx")), 100)
     End Sub
 
     <Fact>

@@ -22,10 +22,11 @@ Public Class _Application
         CommandBars = New WordCommandBars(pioProcess.MainWindowHandle)
         pioDocuments = New Documents(Me)
         Options = New Options
-        Dim sProgram As String = IO.Path.Combine(IO.Path.GetTempPath(), "office-standin", "Office12")
-        IO.Directory.CreateDirectory(sProgram)
-        Options.DefaultFilePath(WdDefaultFilePath.wdProgramPath) = sProgram
-        _Document.InstallThemes(sProgram)
+        ' Word gives its folders in Windows form (backslashes); the program folder is Office12 in the install folder.
+        Dim sInstall As String = IO.Path.Combine(IO.Path.GetTempPath(), "office-standin")
+        IO.Directory.CreateDirectory(IO.Path.Combine(sInstall, "Office12"))
+        Options.DefaultFilePath(WdDefaultFilePath.wdProgramPath) = sInstall & "\Office12"
+        _Document.InstallThemes(sInstall)
         Selection = New Selection(Me)
     End Sub
 

@@ -271,7 +271,10 @@ Public Class _Document
     ''' <summary>Applies a theme file: its colours and fonts (the stand-in's themes are plain XML).</summary>
     Public Sub ApplyDocumentTheme(ByVal FileName As String)
         If Not IO.File.Exists(FileName) Then Throw New COMException("The file could not be found: " & FileName)
-        Dim oTheme As XElement = XElement.Load(FileName)
+        Dim oTheme As XElement
+        Using oStream As IO.Stream = IO.File.OpenRead(FileName)
+            oTheme = XElement.Load(oStream)
+        End Using
         For Each oColor In oTheme.Elements("color")
             DocumentTheme.ThemeColorScheme.Colors(CType(CInt(oColor.@index), MsoThemeColorSchemeIndex)).RGB = CInt(oColor.@rgb)
         Next
@@ -300,9 +303,9 @@ Public Class _Document
         Next
     End Sub
 
-    ''' <summary>Writes the built-in themes where Word keeps them: "Document Themes" beside its program folder.</summary>
-    Friend Shared Sub InstallThemes(ByVal programFolder As String)
-        Dim sFolder As String = IO.Path.Combine(IO.Path.GetDirectoryName(programFolder), "Document Themes")
+    ''' <summary>Writes the built-in themes where Word keeps them: "Document Themes" in its install folder.</summary>
+    Friend Shared Sub InstallThemes(ByVal installFolder As String)
+        Dim sFolder As String = IO.Path.Combine(installFolder, "Document Themes")
         IO.Directory.CreateDirectory(sFolder)
         For Each sName As String In BuiltInThemes.Keys
             Dim oTheme As New OfficeTheme

@@ -83,6 +83,8 @@ Friend NotInheritable Class Exercise
                     Next
                 Case "buildingblock"
                     oDocument.Data.BuildingBlocks.Add(New BuildingBlock With {.Name = Attr(oElement, "name"), .CategoryName = Attr(oElement, "category", "General"), .Value = oElement.Value, .InsertOptions = CType(CInt(Attr(oElement, "insert", "0")), WdBuildingBlockInsertOptions)})
+                Case "toc"
+                    oDocument.TablesOfContents.Add(oDocument.Content)
                 Case "merge"
                     oDocument.Data.MergeType = CType(CInt(Attr(oElement, "type", "0")), WdMailMergeMainDocType)
             End Select
