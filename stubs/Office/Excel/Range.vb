@@ -494,7 +494,14 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Friend Shared Function IsDateFormat(ByVal format As String) As Boolean
             If format Is Nothing OrElse format = "General" OrElse format = "@" Then Return False
             Dim s As String = System.Text.RegularExpressions.Regex.Replace(format, "\[[^\]]*\]|""[^""]*""", "")
-            Return s.IndexOfAny("dDyY".ToCharArray()) >= 0 OrElse (s.IndexOfAny("hH".ToCharArray()) >= 0 AndAlso s.Contains(":"))
+            Return s.IndexOfAny("dDyY".ToCharArray()) >= 0
+        End Function
+
+        ''' <summary>A date or a time format (a time alone, "h:mm", gives its value as a number, not a Date).</summary>
+        Friend Shared Function IsDateTimeFormat(ByVal format As String) As Boolean
+            If format Is Nothing OrElse format = "General" OrElse format = "@" Then Return False
+            Dim s As String = System.Text.RegularExpressions.Regex.Replace(format, "\[[^\]]*\]|""[^""]*""", "")
+            Return IsDateFormat(format) OrElse (s.IndexOfAny("hH".ToCharArray()) >= 0 AndAlso s.Contains(":"))
         End Function
 
         Friend Shared Function FormatValue(ByVal v As Object, ByVal format As String) As String
@@ -505,7 +512,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Dim d As Double = CDbl(v)
             If format Is Nothing OrElse format = "General" OrElse format = "@" Then Return d.ToString("G10", CultureInfo.CurrentCulture)
             Dim sFormat As String = System.Text.RegularExpressions.Regex.Replace(format, "\[[^\]]*\]", "")
-            If IsDateFormat(format) Then
+            If IsDateTimeFormat(format) Then
                 ' Excel's m is a month except beside h or s, where it is minutes.
                 Dim sNet As String = System.Text.RegularExpressions.Regex.Replace(sFormat, "(?<![hH][:]?)m+(?![:]?s)", Function(m) m.Value.ToUpperInvariant())
                 sNet = sNet.Replace("yyyy", "yyyy").Replace("AM/PM", "tt")
