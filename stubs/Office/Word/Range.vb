@@ -99,7 +99,7 @@ Public Class Range
     ''' <summary>Replaces the range's text, moving what follows (bookmarks, fields, comments...) with it.</summary>
     Friend Sub Replace(ByVal value As String)
         Dim iDelta As Integer = value.Length - (pioEnd - pioStart)
-        Dim iParagraph As Integer = Story.ParagraphIndex(pioStart)
+        Dim iParagraph As Integer = Math.Min(Story.ParagraphIndex(pioStart), Story.Paras.Count - 1)
         Dim iRemoved As Integer = Story.Text.Substring(pioStart, pioEnd - pioStart).Count(Function(c) c = vbCr(0))
         Dim iAdded As Integer = value.Count(Function(c) c = vbCr(0))
         Story.Text = Story.Text.Substring(0, pioStart) & value & Story.Text.Substring(pioEnd)
@@ -132,8 +132,10 @@ Public Class Range
         If Doc IsNot Nothing Then Doc.Touch()
     End Sub
 
+    ''' <summary>Inserts after the range; at the end of a story, before its last paragraph mark, as Word does.</summary>
     Public Sub InsertAfter(ByVal Text As String)
-        Dim oEnd As New Range(Doc, Story, pioEnd, pioEnd)
+        Dim iAt As Integer = If(pioEnd = Story.Text.Length AndAlso Story.Text.EndsWith(vbCr), pioEnd - 1, pioEnd)
+        Dim oEnd As New Range(Doc, Story, iAt, iAt)
         oEnd.Replace(Text)
         pioEnd = oEnd.End
     End Sub
