@@ -22,4 +22,16 @@ Public Class UnitTests47
         Assert.Equal(0, Score(RunUnit("AU4x4707", Sub() Sheet(4).Range("B3").Value = 110)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4701_CodesTheCustomerByFormula()
+        Assert.Equal(100, Score(RunUnit("AU4x4701", Sub() Sheet(2).Range("A33").Formula = "=UPPER(LEFT(B33,2))&RIGHT(C33,2)")))
+        Assert.Equal(0, Score(RunUnit("AU4x4701", Sub() Sheet(2).Range("A33").Formula = "=LEFT(B33,2)&RIGHT(C33,2)")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4711_RoundsTheAmount()
+        Assert.Equal(100, Score(RunUnit("AU4x4711", Sub() Sheet().Range("D4").Formula = "=ROUND(B4*C4,2)")))
+        Assert.Equal(0, Score(RunUnit("AU4x4711", Sub() Sheet().Range("D4").Formula = "=ROUND(B4*C4,0)")))
+    End Sub
+
 End Class
