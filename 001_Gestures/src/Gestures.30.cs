@@ -62,42 +62,42 @@ namespace Gestures
                 {
                     if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.FrontLeftDoor) == false)
                         Game.Player.Character.CurrentVehicle.OpenDoor(VehicleDoor.FrontLeftDoor, true, false);
-                    if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.FrontLeftDoor) == true)
+                    else if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.FrontLeftDoor) == true)
                         Game.Player.Character.CurrentVehicle.CloseDoor(VehicleDoor.FrontLeftDoor, false);
                 }
                 if (doors.Index == 2)
                 {
                     if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.FrontRightDoor) == false)
                         Game.Player.Character.CurrentVehicle.OpenDoor(VehicleDoor.FrontRightDoor, true, false);
-                    if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.FrontRightDoor) == true)
+                    else if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.FrontRightDoor) == true)
                         Game.Player.Character.CurrentVehicle.CloseDoor(VehicleDoor.FrontRightDoor, false);
                 }
                 if (doors.Index == 3)
                 {
                     if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.BackLeftDoor) == false)
                         Game.Player.Character.CurrentVehicle.OpenDoor(VehicleDoor.BackLeftDoor, true, false);
-                    if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.BackLeftDoor) == true)
+                    else if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.BackLeftDoor) == true)
                         Game.Player.Character.CurrentVehicle.CloseDoor(VehicleDoor.BackLeftDoor, false);
                 }
                 if (doors.Index == 4)
                 {
                     if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.BackRightDoor) == false)
                         Game.Player.Character.CurrentVehicle.OpenDoor(VehicleDoor.BackRightDoor, true, false);
-                    if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.BackRightDoor) == true)
+                    else if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.BackRightDoor) == true)
                         Game.Player.Character.CurrentVehicle.CloseDoor(VehicleDoor.BackRightDoor, false);
                 }
                 if (doors.Index == 5)
                 {
                     if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.Trunk) == false)
                         Game.Player.Character.CurrentVehicle.OpenDoor(VehicleDoor.Trunk, true, false);
-                    if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.Trunk) == true)
+                    else if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.Trunk) == true)
                         Game.Player.Character.CurrentVehicle.CloseDoor(VehicleDoor.Trunk, false);
                 }
                 if (doors.Index == 6)
                 {
                     if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.Hood) == false)
                         Game.Player.Character.CurrentVehicle.OpenDoor(VehicleDoor.Hood, true, false);
-                    if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.Hood) == true)
+                    else if (Game.Player.Character.CurrentVehicle.IsDoorOpen(VehicleDoor.Hood) == true)
                         Game.Player.Character.CurrentVehicle.CloseDoor(VehicleDoor.Hood, false);
                 }
                 if (doors.Index == 7)

@@ -64,10 +64,10 @@ namespace Gestures
         Blip cblip;
         /// <summary>
         /// Field initializers run once, when the script object is constructed. This distance check
-        /// and the death flag below reflect that moment only, unless other code reassigns them.
+        /// reflects that moment only, unless other code reassigns it; the death flag is read live.
         /// </summary>
         bool droplocation = Game.Player.Character.Position.DistanceTo(new Vector3(969f, -1471f, 30f)) < 20f;
-        bool died = Game.Player.IsDead;
+        bool died => Game.Player.IsDead;
 
         bool nightenabled;
         bool empenabled;

@@ -57,18 +57,122 @@ namespace Gestures.Tests
             {
                 g.Me.Weapons.Give(WeaponHash.StickyBomb, 5, false, true);
                 g.Menu("Jobs & Heists", "Heist: Stockade");
-                bool over = g.RunUntil(() => g.JobOver, () =>
-                {
-                    g.Autopilot();
-                    if ((g.LastSubtitle ?? "").Contains("Blow the"))
-                        foreach (var v in g.R.Entities.OfType<Vehicle>().Where(v => v.Model == VehicleHash.Stockade && v.Position.DistanceTo(g.Me.Position) < 30))
-                            foreach (var d in new[] { VehicleDoor.BackLeftDoor, VehicleDoor.BackRightDoor, VehicleDoor.Trunk }) v.OpenDoor(d, false, true);
-                }, 6000);
+                bool over = g.RunUntil(() => g.JobOver, () => StockadeDrive(g), 6000);
                 Dump(g);
                 Assert.True(over);
                 Assert.True(g.Player.Money > Game.StartMoney);
                 Assert.True(g.Shown("deposited"));
             }
+        }
+
+        /// <summary>Distract Cops: the player stays in the zone with a wanted level until the five-minute timer runs out.</summary>
+        [Fact]
+        public void DistractPaysAfterTheTimerWhileWanted()
+        {
+            using (var g = new Game())
+            {
+                g.Menu("Jobs & Heists", "Lester: Distract Cops");
+                bool over = g.RunUntil(() => g.JobOver, () =>
+                {
+                    g.Autopilot(loseCops: false);
+                    if (g.Player.WantedLevel < 1) g.Player.WantedLevel = 2;
+                }, 8000);
+                Dump(g);
+                Assert.True(over);
+                Assert.Equal(Game.StartMoney + 10000, g.Player.Money);
+                Assert.True(g.Shown("TIME LEFT: 0:"));
+            }
+        }
+
+        /// <summary>Diamond Casino: each approach and vault choice of the setup menu, through to the take paid.</summary>
+        [Theory]
+        [InlineData(0, 0)]
+        [InlineData(1, 1)]
+        [InlineData(2, 2)]
+        [InlineData(3, 0)]
+        public void CasinoHeistPaysTheTake(int approach, int vault)
+        {
+            using (var g = new Game())
+            {
+                g.Menu("Jobs & Heists", "Heist: Diamond Casino & Resort");
+                for (int i = 0; i < approach; i++) g.Press("FrontendRight");
+                g.Press("FrontendDown");
+                for (int i = 0; i < vault; i++) g.Press("FrontendRight");
+                g.Pick("Start Heist");
+                bool over = g.RunUntil(() => g.JobOver, () => g.Autopilot(), 6000);
+                Dump(g);
+                Assert.True(over);
+                Assert.True(g.Player.Money > Game.StartMoney);
+                Assert.True(g.Shown("Lester deposited"));
+                Assert.False(g.R.Blackout);
+                Assert.Empty(g.R.Blips);
+            }
+        }
+
+        /// <summary>Paleto Bay: getaway van, suits, weapons, crew, bank; it ends with the crowd held and the crew gone, and pays nothing.</summary>
+        [Fact]
+        public void PaletoBayEndsAtTheBank()
+        {
+            using (var g = new Game())
+            {
+                var hideout = new GTA.Math.Vector3(2055, 3178, 44);
+                g.Spots["Enter the ~y~bank."] = new GTA.Math.Vector3(-114, 6459, 31);
+                g.Spots["Deliver the ~g~weapons ~w~to the ~y~van."] = hideout;
+                g.Spots["Deliver the ~g~equipment ~w~to ~y~the van."] = hideout;
+                g.Menu("Jobs & Heists", "Heist: Paleto Bay");
+                bool crewGone() => !g.R.Entities.OfType<Ped>().Any(p => p.Model == PedHash.Michael || p.Model == PedHash.Trevor);
+                bool over = g.RunUntil(() => g.Shown("Control the ~y~crowd.") && crewGone(), () => g.Autopilot(), 6000);
+                Dump(g);
+                Assert.True(over);
+                Assert.True(g.Shown("Looks like we're all ready to begin the heist."));
+                Assert.Equal(Game.StartMoney, g.Player.Money);
+            }
+        }
+
+        /// <summary>The random job runs one of the jobs it draws from, to its end.</summary>
+        [Fact]
+        public void RandomJobRunsOneJobToItsEnd()
+        {
+            using (var g = new Game())
+            {
+                g.Me.Weapons.Give(WeaponHash.StickyBomb, 5, false, true);
+                g.Menu("Jobs & Heists", "Random Job");
+                bool over = g.RunUntil(() => g.JobOver, () => StockadeDrive(g), 6000);
+                Dump(g);
+                Assert.True(over);
+                Assert.True(g.Player.Money > Game.StartMoney);
+            }
+        }
+
+        /// <summary>A job the player dies in ends: its blips go, nothing is paid, and the jobs can be started again.</summary>
+        [Theory]
+        [InlineData("Heist: Tug Boat")]
+        [InlineData("Gerald: Last Play")]
+        [InlineData("Lamar: It's A G Thing")]
+        [InlineData("Heist: Humane Labs Raid")]
+        public void JobEndsWhenThePlayerDies(string job)
+        {
+            using (var g = new Game())
+            {
+                g.Menu("Jobs & Heists", job);
+                Assert.True(g.RunUntil(() => g.R.Blips.Any(), null, 300));
+                g.Me.Kill();
+                bool ended = g.RunUntil(() => !g.R.Blips.Any(), null, 600);
+                g.RunUntil(() => false, null, 50);
+                Dump(g);
+                Assert.True(ended);
+                Assert.Equal(Game.StartMoney, g.Player.Money);
+                g.Menu("Jobs & Heists");
+                Assert.True(g.Shown("menu opened: Jobs"));
+            }
+        }
+
+        static void StockadeDrive(Game g)
+        {
+            g.Autopilot();
+            if ((g.LastSubtitle ?? "").Contains("Blow the"))
+                foreach (var v in g.R.Entities.OfType<Vehicle>().Where(v => v.Model == VehicleHash.Stockade && v.Position.DistanceTo(g.Me.Position) < 30))
+                    foreach (var d in new[] { VehicleDoor.BackLeftDoor, VehicleDoor.BackRightDoor, VehicleDoor.Trunk }) v.OpenDoor(d, false, true);
         }
 
         void Dump(Game g)
