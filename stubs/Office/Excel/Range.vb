@@ -395,6 +395,9 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Dim d As Double
                 If sFormat = "@" Then
                     oCell.SetP("Value", s)
+                ElseIf s.StartsWith("'") Then
+                    ' A leading apostrophe keeps what follows as text; it is not part of the value.
+                    oCell.SetP("Value", s.Substring(1))
                 ElseIf s.StartsWith("=") AndAlso s.Length > 1 Then
                     oCell.SetP("Formula", s)
                     ' A formula that starts with a date function gets a date format, as typing it does.

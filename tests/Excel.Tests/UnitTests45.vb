@@ -1,0 +1,43 @@
+' One test per unit of chapters 45 and 48 (values, comments, protection, sharing): the learner's work done
+' through the stand-in, then the unit's grade.
+Imports Microsoft.Office.Interop.Excel
+
+Public Class UnitTests45
+
+    <Fact>
+    Public Sub AU4x4501_KeepsTheLeadingZero()
+        Assert.Equal(100, Score(RunUnit("AU4x4501", Sub() Sheet().Range("C1").Value = "'0123456")))
+        Assert.Equal(0, Score(RunUnit("AU4x4501", Sub() Sheet().Range("C1").Value = "0123456")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4503_AveragesTheQuarters()
+        Assert.Equal(100, Score(RunUnit("AU4x4503", Sub() Sheet().Range("B2").Formula = "=AVERAGE(C2:F2)")))
+        Assert.Equal(0, Score(RunUnit("AU4x4503", Sub() Sheet().Range("B2").Formula = "=AVERAGE(C2:G2,0)")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4507_NotesTheCell()
+        Assert.Equal(100, Score(RunUnit("AU4x4507", Sub() Sheet().Range("H4").AddComment("Checked"))))
+        Assert.Equal(0, Score(RunUnit("AU4x4507")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4812_ProtectsTheWorkbookWithAPassword()
+        Assert.Equal(100, Score(RunUnit("AU4x4812", Sub() Book.Password = "secret")))
+        Assert.Equal(0, Score(RunUnit("AU4x4812")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4814_SharesTheWorkbook()
+        Assert.Equal(100, Score(RunUnit("AU4x4814", Sub() Book.SaveAs(Book.FullName, AccessMode:=XlSaveAsAccessMode.xlShared))))
+        Assert.Equal(0, Score(RunUnit("AU4x4814", Sub() Book.SaveAs(Book.FullName))))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4817_MarksTheWorkbookFinal()
+        Assert.Equal(100, Score(RunUnit("AU4x4817", Sub() Book.Final = True)))
+        Assert.Equal(0, Score(RunUnit("AU4x4817")))
+    End Sub
+
+End Class
