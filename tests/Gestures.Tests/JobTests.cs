@@ -162,6 +162,7 @@ namespace Gestures.Tests
                 Dump(g);
                 Assert.True(ended);
                 Assert.Equal(Game.StartMoney, g.Player.Money);
+                Assert.False(g.R.Blackout);
                 g.Menu("Jobs & Heists");
                 Assert.True(g.Shown("menu opened: Jobs"));
             }
