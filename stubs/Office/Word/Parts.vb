@@ -1098,7 +1098,7 @@ Public Class MailMerge
         Get
             If pioDocument.Data.MergeType = WdMailMergeMainDocType.wdNotAMergeDocument Then Return WdMailMergeState.wdNormalDocument
             If pioDocument.Data.MergeSource = "" Then Return WdMailMergeState.wdMainDocumentOnly
-            Return WdMailMergeState.wdMainAndSourceAndHeader
+            Return WdMailMergeState.wdMainAndDataSource
         End Get
     End Property
 
@@ -1123,17 +1123,29 @@ Public Class Envelope
     Friend ReadOnly ReturnText As New Story("")
     Public Property DefaultSize As String = "C5"
 
+    Friend Inserted As Boolean
+
+    ''' <summary>The addresses exist once the envelope was added to the document (else Word's error 5852).</summary>
     Public ReadOnly Property Address As Range
         Get
+            If Not Inserted Then Throw New COMException("This document has no envelope.", -2146822436)
             Return New Range(Nothing, AddressText, 0, AddressText.Text.Length)
         End Get
     End Property
 
     Public ReadOnly Property ReturnAddress As Range
         Get
+            If Not Inserted Then Throw New COMException("This document has no envelope.", -2146822436)
             Return New Range(Nothing, ReturnText, 0, ReturnText.Text.Length)
         End Get
     End Property
+
+    ''' <summary>Adds the envelope to the document with its addresses.</summary>
+    Public Sub Insert(Optional ByRef ExtractAddress As Object = Nothing, Optional ByRef Address As Object = Nothing, Optional ByRef AutoText As Object = Nothing, Optional ByRef OmitReturnAddress As Object = Nothing, Optional ByRef ReturnAddress As Object = Nothing, Optional ByRef ReturnAutoText As Object = Nothing, Optional ByRef PrintBarCode As Object = Nothing, Optional ByRef PrintFIMA As Object = Nothing, Optional ByRef Size As Object = Nothing)
+        AddressText.Text = If(Address Is Nothing, "", CStr(Address))
+        ReturnText.Text = If(ReturnAddress Is Nothing OrElse (OmitReturnAddress IsNot Nothing AndAlso CBool(OmitReturnAddress)), "", CStr(ReturnAddress))
+        Inserted = True
+    End Sub
 End Class
 
 <Serializable>
