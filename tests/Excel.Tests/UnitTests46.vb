@@ -1,0 +1,34 @@
+' One test per unit of chapter 46 (tables, filters, pivot tables) and of cell protection: the learner's work
+' done through the stand-in, then the unit's grade.
+Imports Microsoft.Office.Interop.Excel
+
+Public Class UnitTests46
+
+    <Fact>
+    Public Sub AU4x4601_RestylesTheTable()
+        Assert.Equal(100, Score(RunUnit("AU4x4601", Sub() Sheet().ListObjects(1).TableStyle = "TableStyleLight9")))
+        Assert.Equal(0, Score(RunUnit("AU4x4601")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4602_StressesTheLastColumnWithoutBands()
+        Assert.Equal(100, Score(RunUnit("AU4x4602", Sub()
+                                                       Sheet().ListObjects(1).ShowTableStyleLastColumn = True
+                                                       Sheet().ListObjects(1).ShowTableStyleRowStripes = False
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4602", Sub() Sheet().ListObjects(1).ShowTableStyleLastColumn = True)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4603_AddsTheTotalsRow()
+        Assert.Equal(100, Score(RunUnit("AU4x4603", Sub() Sheet().ListObjects(1).ShowTotals = True)))
+        Assert.Equal(0, Score(RunUnit("AU4x4603")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4813_UnlocksTheInputCells()
+        Assert.Equal(100, Score(RunUnit("AU4x4813", Sub() Sheet(2).Range("C4:G13").Locked = False)))
+        Assert.Equal(0, Score(RunUnit("AU4x4813", Sub() Sheet(2).Range("B3:H14").Locked = False)))
+    End Sub
+
+End Class
