@@ -86,11 +86,11 @@ namespace Gestures.Tests
 
         /// <summary>Diamond Casino: each approach and vault choice of the setup menu, through to the take paid.</summary>
         [Theory]
-        [InlineData(0, 0)]
-        [InlineData(1, 1)]
-        [InlineData(2, 2)]
-        [InlineData(3, 0)]
-        public void CasinoHeistPaysTheTake(int approach, int vault)
+        [InlineData(0, 0, 0)]
+        [InlineData(1, 1, 0)]
+        [InlineData(2, 2, 1)]
+        [InlineData(3, 0, 0)]
+        public void CasinoHeistPaysTheTake(int approach, int vault, int suits)
         {
             using (var g = new Game())
             {
@@ -98,6 +98,8 @@ namespace Gestures.Tests
                 for (int i = 0; i < approach; i++) g.Press("FrontendRight");
                 g.Press("FrontendDown");
                 for (int i = 0; i < vault; i++) g.Press("FrontendRight");
+                g.Press("FrontendDown");
+                for (int i = 0; i < suits; i++) g.Press("FrontendRight");
                 g.Pick("Start Heist");
                 bool over = g.RunUntil(() => g.JobOver, () => g.Autopilot(), 6000);
                 Dump(g);
