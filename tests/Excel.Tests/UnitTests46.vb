@@ -31,4 +31,10 @@ Public Class UnitTests46
         Assert.Equal(0, Score(RunUnit("AU4x4813", Sub() Sheet(2).Range("B3:H14").Locked = False)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4609_SumsTheRegionWithDSum()
+        Assert.Equal(100, Score(RunUnit("AU4x4609", Sub() Sheet().Range("I13").Formula = "=DSUM(A4:F20,""Total"",H1:I3)")))
+        Assert.Equal(0, Score(RunUnit("AU4x4609", Sub() Sheet().Range("I13").Formula = "=SUMIF(B5:B20,""North"",F5:F20)")))
+    End Sub
+
 End Class
