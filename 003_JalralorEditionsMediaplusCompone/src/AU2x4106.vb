@@ -246,11 +246,11 @@ Friend Class AU2x4106
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
-            ' Substring(0, 3) throws ArgumentOutOfRangeException when the Identite tag has
-            ' fewer than three characters; that case is swallowed and grading goes on to the
+            ' Substring(0, 8) throws ArgumentOutOfRangeException when the Identite tag has
+            ' fewer than eight characters; that case is swallowed and grading goes on to the
             ' full score.
             Try
-                If oPres.Slides(4).Tags("Identite").Substring(0, 3) = "JALRALOR" Then
+                If oPres.Slides(4).Tags("Identite").Substring(0, 8) = "JALRALOR" Then
                     result.Score = 0
                     result.Message = Me.Resources.GetStringValue("Html_Response_B")
 

@@ -670,7 +670,7 @@ Friend Class AU2x4206
             '*******************************************************************************
 
             'End if application IsNotInstalled
-            If Type.GetTypeFromProgID("PowerPoint.Application.12") Is Nothing Then
+            If Type.GetType("Microsoft.Office.Interop.PowerPoint.Application, Microsoft.Office.Interop.PowerPoint") Is Nothing Then
                 Trace.TraceInformation("Application IsNotInstalled")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndImmediateExit)
             End If

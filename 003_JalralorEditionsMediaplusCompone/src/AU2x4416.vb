@@ -290,10 +290,10 @@ Friend Class AU2x4416
                 ' The inner Try turns a failed identity check on any shape into a graded wrong
                 ' answer rather than an AU2x4416_Test_Error.
                 Try
-                    ' An Identite tag shorter than three characters makes Substring throw
+                    ' An Identite tag shorter than eight characters makes Substring throw
                     ' ArgumentOutOfRangeException. The handler below grades that the same as a
                     ' wrong identity.
-                    If oPresentation.Slides.Item(1).Shapes(i).Tags.Item("Identite").Substring(0, 3) <> "JALRALOR" Then
+                    If oPresentation.Slides.Item(1).Shapes(i).Tags.Item("Identite").Substring(0, 8) <> "JALRALOR" Then
                         Throw New ArgumentOutOfRangeException()
                     End If
 

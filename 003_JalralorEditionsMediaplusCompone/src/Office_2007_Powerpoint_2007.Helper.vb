@@ -339,11 +339,11 @@ Partial Class AU2x4318
         Try
             oListOfString.AddRange(New String() {"JALRALOR1", "JALRALOR2", "JALRALOR3", "JALRALOR4", "JALRALOR5", "JALRALOR6"})
             For j As Integer = 1 To oGroup.GroupItems.Count
-                ' Substring throws ArgumentOutOfRangeException for a tag shorter than three
+                ' Substring throws ArgumentOutOfRangeException for a tag shorter than eight
                 ' characters. Catching it here skips that member instead of failing the whole
                 ' check.
                 Try
-                    If oGroup.GroupItems(j).Tags("Identite").Substring(0, 3) = "JALRALOR" Then
+                    If oGroup.GroupItems(j).Tags("Identite").Substring(0, 8) = "JALRALOR" Then
                         oListOfStringTest.Add(oGroup.GroupItems(j).Tags("Identite"))
                     End If
                 Catch argofex As ArgumentOutOfRangeException

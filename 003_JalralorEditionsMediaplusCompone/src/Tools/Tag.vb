@@ -368,7 +368,7 @@ Namespace Tools
                             ' Each slide is read inside its own Try. A read that raises
                             ' ArgumentOutOfRangeException skips only that slide instead of failing
                             ' the whole count.
-                            If CType(oPresentation.Slides(nCpt), Slide).Tags("Identite").Substring(0, 3) = "JALRALOR" Then nTagCount += 1
+                            If CType(oPresentation.Slides(nCpt), Slide).Tags("Identite").Substring(0, 8) = "JALRALOR" Then nTagCount += 1
                         Catch Exc As ArgumentOutOfRangeException
                             'rien
                         End Try
@@ -431,7 +431,7 @@ Namespace Tools
                         For nCpt = 1 To nSlidesCount
 
                             Try
-                                If CType(oPresentation.Slides(nCpt), Slide).Tags("Identite").Substring(0, 3) = "JALRALOR" Then nShapeCpt = nShapeCpt - 1
+                                If CType(oPresentation.Slides(nCpt), Slide).Tags("Identite").Substring(0, 8) = "JALRALOR" Then nShapeCpt = nShapeCpt - 1
                             Catch Exc As ArgumentOutOfRangeException
                                 'rien
                             End Try
@@ -946,7 +946,7 @@ Namespace Tools
                 Try
                     For nCpt = 1 To oMaster.SlideMaster.CustomLayouts.Count
                         Try
-                            If CType(oMaster.SlideMaster.CustomLayouts(nCpt).Shapes(1).Tags("Identite"), String).Substring(0, 3) = "JALRALOR" Then nTagCount += 1
+                            If CType(oMaster.SlideMaster.CustomLayouts(nCpt).Shapes(1).Tags("Identite"), String).Substring(0, 8) = "JALRALOR" Then nTagCount += 1
                         Catch Exc As ArgumentOutOfRangeException
                             ' This is only ever set to True, never reset here. The caller's value
                             ' carries through, so it must pass False to get a meaningful result.

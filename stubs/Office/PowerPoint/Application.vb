@@ -22,6 +22,16 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Public Sub New()
             OfficeStandIn.Installation.Ensure()
             pioProcess = OfficeStandIn.Installation.StartProcess(ProcessName)
+            AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() EndProcess()
+            AddHandler AppDomain.CurrentDomain.UnhandledException, Sub() EndProcess()
+        End Sub
+
+        ''' <summary>The program's process ends with it (on Quit, or when the host ends).</summary>
+        Private Sub EndProcess()
+            If pioProcess IsNot Nothing AndAlso Not pioProcess.HasExited Then
+                pioProcess.Kill()
+                pioProcess.WaitForExit()
+            End If
         End Sub
 
         Public ReadOnly Property Windows As DocumentWindows
@@ -59,10 +69,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             For Each oPresentation As Presentation In Presentations
                 oPresentation.Close()
             Next
-            If pioProcess IsNot Nothing AndAlso Not pioProcess.HasExited Then
-                pioProcess.Kill()
-                pioProcess.WaitForExit()
-            End If
+            EndProcess()
         End Sub
 
         Friend Sub BringToFront(ByVal window As DocumentWindow)

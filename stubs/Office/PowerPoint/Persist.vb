@@ -32,7 +32,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
 
         Private Shared Function Write(ByVal p As Presentation) As XElement
             Return New XElement("presentation",
-                New XAttribute("templateName", p.TemplateName),
+                New XAttribute("templateName", If(p.TemplateName, "")),
                 New XAttribute("final", p.Final),
                 New XAttribute("snapToGrid", CInt(p.SnapToGrid)),
                 New XAttribute("slideSize", CInt(p.PageSetup.SlideSize)),
@@ -109,7 +109,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         End Function
 
         Private Shared Sub Read(ByVal p As Presentation, ByVal root As XElement)
-            p.TemplateName = CStr(root.Attribute("templateName"))
+            p.TemplateName = If(root.Attribute("templateName")?.Value, "")
             p.Final = CBool(If(root.Attribute("final")?.Value, "False"))
             p.SnapToGrid = CType(CInt(If(root.Attribute("snapToGrid")?.Value, "-1")), MsoTriState)
             p.PageSetup.SlideSize = CType(CInt(If(root.Attribute("slideSize")?.Value, "1")), PpSlideSizeType)

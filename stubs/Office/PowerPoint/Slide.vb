@@ -97,6 +97,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             Shapes = New Shapes(CType(Me, Slide))
             TimeLine = New TimeLine(CType(Me, Slide))
             Hyperlinks = New Hyperlinks(CType(Me, Slide))
+            If TypeOf Me Is NotesPageSlide Then Return
             NotesSlide = New NotesPageSlide
             NotesSlide.Shapes.AddPlaceholderShape("Slide Image Placeholder 1", PpPlaceholderType.ppPlaceholderTitle)
             NotesSlide.Shapes.AddPlaceholderShape("Notes Placeholder 2", PpPlaceholderType.ppPlaceholderBody)

@@ -266,8 +266,8 @@ Namespace My.Component
             Trace.Indent()
 
             Try
-                If Not o Is Nothing Then
-                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(pioApplication)
+                If Not o Is Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(o) Then
+                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(o)
                 End If
             Catch ex As Exception
                 Dim myEx As New WindowsApplicationException("Une erreur est survenue durant le déchargement d'un objet Interop", ex)

@@ -166,8 +166,8 @@ Namespace My.Component
 
                 ' Minimizing first and maximizing second leaves the window maximized whatever its
                 ' state was before.
-                ShowWindow(hWnd, enuWindowShowStyle.ShowMinimized)
-                ShowWindow(hWnd, enuWindowShowStyle.ShowMaximized)
+                If hWnd <> IntPtr.Zero Then ShowWindow(hWnd, enuWindowShowStyle.ShowMinimized)
+                If hWnd <> IntPtr.Zero Then ShowWindow(hWnd, enuWindowShowStyle.ShowMaximized)
 
             Catch ex As WindowsApplicationException
                 Throw

@@ -253,10 +253,9 @@ Namespace My.Component
 
             Try
 
-                ' GetTypeFromProgID returns Nothing when this ProgID is not registered. The ".12"
-                ' suffix asks for the PowerPoint 2007 version rather than any installed
-                ' PowerPoint, so another version alone gives the warning.
-                If Type.GetTypeFromProgID("PowerPoint.Application.12") Is Nothing Then
+                ' GetType returns Nothing when the PowerPoint 2007 program (its object model) is not
+                ' installed, which gives the warning.
+                If Type.GetType("Microsoft.Office.Interop.PowerPoint.Application, Microsoft.Office.Interop.PowerPoint") Is Nothing Then
 
                     Message = New MessageBoxContent
                     With Message
