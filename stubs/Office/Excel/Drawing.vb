@@ -933,7 +933,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Public Property CategoryNames As Object
             Get
-                Return GetP("CategoryNames")
+                If GetP("CategoryNames") IsNot Nothing Then Return GetP("CategoryNames")
+                ' The labels of the categories: the values of the first series' category cells.
+                Dim oSeries As Series = Owner.KidsOf(Of Series)().FirstOrDefault()
+                If oSeries Is Nothing OrElse oSeries.FormulaPart(1) = "" Then Return New String() {}
+                Dim oBook = Up(Of _Workbook)()
+                Dim oRange As New Range(oBook.AllSheets.OfType(Of Worksheet).First(), oSeries.FormulaPart(1))
+                Return oRange.CellPositions().Select(Function(p) Range.FormatValue(oRange.CellValue(p.Item1, p.Item2, False), "General")).ToArray()
             End Get
             Set(ByVal value As Object)
                 SetP("CategoryNames", value)
