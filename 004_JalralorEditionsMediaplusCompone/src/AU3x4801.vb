@@ -28,7 +28,7 @@ Class AU3x4801
     ''' The view type Test expects. The active window's view type is compared against this
     ''' field.
     ''' </summary>
-    Dim lView As Microsoft.Office.Interop.Word.WdViewType
+    Dim lView As Microsoft.Office.Interop.Word.WdViewType = Microsoft.Office.Interop.Word.WdViewType.wdPrintView
 
     ''' <summary>
     ''' Reads and writes the base class's pioPaths as the Word paths type. CType throws

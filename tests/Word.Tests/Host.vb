@@ -44,7 +44,7 @@ Public Module Host
             Assert.True(oPhase.Value.ReadyState = ReadyState.EnuReadyState.Ok, oPhase.Key & ": " & oPhase.Value.ReadyState.ToString & If(oPhase.Value.MessageBoxContent Is Nothing, "", " " & oPhase.Value.MessageBoxContent.Message))
         Next
         Assert.Equal(6, run.States.Count)
-        Assert.Equal(score, run.Result.Score)
+        Assert.True(score = run.Result.Score, "score " & run.Result.Score & ": " & run.Result.Message)
     End Sub
 
 End Module

@@ -9,7 +9,9 @@ Public Class WithoutTheLearner
      InlineData("AU3x4120"), InlineData("AU3x4310"), InlineData("AU3x4313"), InlineData("AU3x4314"), InlineData("AU3x4403"),
      InlineData("AU3x4408"), InlineData("AU3x4502"), InlineData("AU3x4503"), InlineData("AU3x4504"), InlineData("AU3x4505"),
      InlineData("AU3x4506"), InlineData("AU3x4507"), InlineData("AU3x4508"), InlineData("AU3x4509"), InlineData("AU3x4511"),
-     InlineData("AU3x4706"), InlineData("AU3x4707"), InlineData("AU3x4716")>
+     InlineData("AU3x4706"), InlineData("AU3x4707"), InlineData("AU3x4716"),
+     InlineData("AU3x4801"), InlineData("AU3x4802"), InlineData("AU3x4805"), InlineData("AU3x4809"), InlineData("AU3x4810"),
+     InlineData("AU3x4817")>
     Public Sub ScoresLess(ByVal unit As String)
         Dim oRun = Run(unit)
         Assert.True(oRun.Result Is Nothing OrElse oRun.Result.Score < 100, unit & " gave the full score for nothing")

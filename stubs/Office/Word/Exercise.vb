@@ -89,6 +89,8 @@ Friend NotInheritable Class Exercise
                     oDocument.Data.MergeType = CType(CInt(Attr(oElement, "type", "0")), WdMailMergeMainDocType)
             End Select
         Next
+        If root.Attribute("view") IsNot Nothing Then oDocument.ActiveWindow.View.Type = CType(CInt(Attr(root, "view")), WdViewType)
+        If root.Attribute("boundaries") IsNot Nothing Then oDocument.ActiveWindow.View.DisplayPageBoundaries = Attr(root, "boundaries") = "true"
         If root.Attribute("theme") IsNot Nothing Then _Document.SetTheme(oDocument.DocumentTheme, Attr(root, "theme"))
         If root.Attribute("template") IsNot Nothing Then oDocument.Data.Type = WdDocumentType.wdTypeTemplate
         oDocument.Data.TrackRevisions = Attr(root, "track") = "true"

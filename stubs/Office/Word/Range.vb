@@ -726,11 +726,13 @@ Public Class Selection
         Return 0
     End Function
 
-    ''' <summary>Moves to a bookmark (by Name), a page or a line (by Count).</summary>
+    ''' <summary>Moves to a bookmark (by Name), a page or a line (by Count, or by its number as Name).</summary>
     Public Function [GoTo](Optional ByRef What As Object = Nothing, Optional ByRef Which As Object = Nothing, Optional ByRef Count As Object = Nothing, Optional ByRef Name As Object = Nothing) As Range
         If TypeOf What Is System.Reflection.Missing Then What = Nothing
         If TypeOf Count Is System.Reflection.Missing Then Count = Nothing
         If TypeOf Name Is System.Reflection.Missing Then Name = Nothing
+        ' For pages and lines Word also takes the number as Name (as its recorded macros give it).
+        If Count Is Nothing AndAlso Name IsNot Nothing AndAlso IsNumeric(Name) Then Count = CInt(Name)
         Dim oBody As Story = Document.Data.Body
         Select Case CType(If(What, WdGoToItem.wdGoToPage), WdGoToItem)
             Case WdGoToItem.wdGoToBookmark

@@ -1,0 +1,49 @@
+Imports MsWord = Microsoft.Office.Interop.Word
+
+''' <summary>Units 3x48xx (long documents): the learner's work done through Word, graded by the unit's Test.</summary>
+<Collection("Word")>
+Public Class UnitTests48
+
+    <Fact>
+    Public Sub AU3x4801_PrintLayoutWithPageBoundaries()
+        AssertScore(Run("AU3x4801", Sub(w)
+                                        w.ActiveWindow.View.Type = MsWord.WdViewType.wdPrintView
+                                        w.ActiveWindow.View.DisplayPageBoundaries = True
+                                    End Sub), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4802_BackToPageFour()
+        AssertScore(Run("AU3x4802", Sub(w) w.Selection.GoTo(What:=MsWord.WdGoToItem.wdGoToPage, Count:=4)), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4805_OddAndEvenHeadersUnlinked()
+        AssertScore(Run("AU3x4805", Sub(w)
+                                        w.ActiveDocument.PageSetup.OddAndEvenPagesHeaderFooter = -1
+                                        w.ActiveDocument.Sections(2).Headers(MsWord.WdHeaderFooterIndex.wdHeaderFooterEvenPages).LinkToPrevious = False
+                                    End Sub), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4809_FootnoteInLowerCaseLetters()
+        AssertScore(Run("AU3x4809", Sub(w)
+                                        w.ActiveDocument.Footnotes.NumberStyle = MsWord.WdNoteNumberStyle.wdNoteNumberStyleLowercaseLetter
+                                        w.ActiveDocument.Footnotes.Add(w.Selection.Range, , "A note.")
+                                    End Sub), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4810_BookmarkOnTwoLines()
+        AssertScore(Run("AU3x4810", Sub(w)
+                                        Dim oDocument = w.ActiveDocument
+                                        w.ActiveDocument.Bookmarks.Add("Lines", oDocument.Range(oDocument.Paragraphs(2).Range.Start, oDocument.Paragraphs(3).Range.End - 1))
+                                    End Sub), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4817_TableOfContentsInserted()
+        AssertScore(Run("AU3x4817", Sub(w) w.ActiveDocument.TablesOfContents.Add(w.Selection.Range)), 100)
+    End Sub
+
+End Class
