@@ -72,24 +72,21 @@ Public Class SharedRules
         Assert.Equal("The document theme was changed.", oState.MessageBoxContent.Message)
     End Sub
 
-    Private Const Toolbars As String = "Software\Microsoft\Office\12.0\Common\Toolbars"
     Private Const WordOptions As String = "Software\Microsoft\Office\12.0\Word\Options"
 
     <Fact>
     Public Sub TestComplete_RestoresTheUsersSettingsAndEmptiesTheWorkingFolder()
         Prepare()
-        Registry.CurrentUser.CreateSubKey(Toolbars).SetValue("ScreenTipScheme", 1, RegistryValueKind.DWord)
         Registry.CurrentUser.CreateSubKey(WordOptions).DeleteValue("SQLSecurityCheck", False)
         Dim sDuring As String = Nothing
         Dim sWorkingFolder As String = Nothing
         Dim oRun = Run("AU3x4110", Sub(w)
-                                       sDuring = Registry.CurrentUser.OpenSubKey(Toolbars).GetValue("ScreenTipScheme").ToString() & "/" & Registry.CurrentUser.OpenSubKey(WordOptions).GetValue("SQLSecurityCheck").ToString()
+                                       sDuring = Registry.CurrentUser.OpenSubKey(WordOptions).GetValue("SQLSecurityCheck").ToString()
                                        sWorkingFolder = w.ActiveDocument.Path
                                        w.UserAddress = "Somewhere else"
                                    End Sub)
         Assert.Equal(6, oRun.States.Count)
-        Assert.Equal("0/0", sDuring)
-        Assert.Equal("1", Registry.CurrentUser.OpenSubKey(Toolbars).GetValue("ScreenTipScheme").ToString())
+        Assert.Equal("0", sDuring)
         Assert.Null(Registry.CurrentUser.OpenSubKey(WordOptions).GetValue("SQLSecurityCheck"))
         Assert.Empty(Directory.GetFiles(sWorkingFolder))
     End Sub
