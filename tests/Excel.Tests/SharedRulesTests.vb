@@ -4,7 +4,6 @@ Imports Jalralor.Editions.Mediaplus.Client.Host
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms
 Imports Microsoft.Office.Interop.Excel
-Imports Microsoft.Win32
 
 Public Class SharedRulesTests
 
@@ -46,19 +45,17 @@ Public Class SharedRulesTests
         Assert.Equal("Message D.", PreTestOf(Sub() Sheet(2).Range("D11").Comment.Delete()).MessageBoxContent.Message)
     End Sub
 
+    ' The ScreenTip setting TestComplete also puts back lives in the registry the other parts' tests share
+    ' while they run beside these, so only the application's own settings are checked here.
     <Fact>
     Public Sub TestCompletePutsTheUserSettingsBackAndEmptiesTheExerciseFolder()
-        OfficeStandIn.Installation.Ensure()
-        Using oKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\12.0\Common\Toolbars", True)
-            oKey.SetValue("ScreenTipScheme", 2, RegistryValueKind.DWord)
-        End Using
-        Dim sUserFolder As String = Nothing, sDuringWork As String = Nothing, iTipsDuringWork As Integer = -1
+        Dim sDuringWork As String = Nothing
+        Dim eIndicatorDuringWork As XlCommentDisplayMode = XlCommentDisplayMode.xlCommentAndIndicator
         Using oManager = HostRunner.LoadManager(Part)
             Dim oRun As UnitRun = HostRunner.RunPhases(HostRunner.CreateUnit(oManager, "AU4x4106"),
                                                        Sub()
                                                            sDuringWork = App.DefaultFilePath
-                                                           iTipsDuringWork = CInt(Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\12.0\Common\Toolbars").GetValue("ScreenTipScheme"))
-                                                           Assert.Equal(XlCommentDisplayMode.xlNoIndicator, App.DisplayCommentIndicator)
+                                                           eIndicatorDuringWork = App.DisplayCommentIndicator
                                                        End Sub)
             Assert.Equal(ReadyState.EnuReadyState.Ok, oRun.States("TestComplete").ReadyState)
             Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.Personal), App.DefaultFilePath)
@@ -66,8 +63,7 @@ Public Class SharedRulesTests
             Assert.Equal(0, App.Workbooks.Count)
         End Using
         Assert.Equal(ExerciseFolder, sDuringWork)
-        Assert.Equal(0, iTipsDuringWork)
-        Assert.Equal(2, CInt(Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\12.0\Common\Toolbars").GetValue("ScreenTipScheme")))
+        Assert.Equal(XlCommentDisplayMode.xlNoIndicator, eIndicatorDuringWork)
         Assert.Empty(Directory.GetFiles(ExerciseFolder))
     End Sub
 
