@@ -420,7 +420,7 @@ Public Class _Document
 
     ''' <summary>Selects the ranges every user may edit in a protected document; False when there is none.</summary>
     Public Function SelectAllEditableRanges(Optional ByRef EditorID As Object = Nothing) As Boolean
-        If Data.EditableRanges.Count = 0 Then Throw New COMException("No editable ranges.")
+        If Data.EditableRanges.Count = 0 Then Return False
         App.Selection.SetRange(Data.EditableRanges(0).Start, Data.EditableRanges(0).End)
         Return True
     End Function

@@ -882,6 +882,7 @@ Public Class InlineShapes
     End Sub
 
     Friend Overrides Function Items() As IList(Of InlineShape)
+        If pioDocument Is Nothing Then Return New List(Of InlineShape)
         Return pioDocument.Data.InlineShapeList
     End Function
 

@@ -231,8 +231,10 @@ Public Class Range
         End Get
     End Property
 
+    ''' <summary>The pictures in the line of the main text; a header, cell or comment holds none.</summary>
     Public ReadOnly Property InlineShapes As InlineShapes
         Get
+            If Doc Is Nothing OrElse Story IsNot Doc.Data.Body Then Return New InlineShapes(Nothing)
             Return Doc.InlineShapes
         End Get
     End Property
