@@ -32,4 +32,46 @@ Public Class UnitTests44
         Assert.Equal(0, Score(RunUnit("AU4x4410", Sub() CType(TheChart.ChartGroups(1), ChartGroup).GapWidth = 50)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4402_ResizesAndMovesTheChart()
+        Assert.Equal(100, Score(RunUnit("AU4x4402", Sub()
+                                                       With CType(Sheet().ChartObjects(), ChartObjects)
+                                                           .Width = 400
+                                                           .Height = 250
+                                                           .Left = 0
+                                                           .Top = 0
+                                                       End With
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4402", Sub() CType(Sheet().ChartObjects(), ChartObjects).Width = 400)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4404_CentresTheLabelsOfTheSecondSeries()
+        Assert.Equal(100, Score(RunUnit("AU4x4404", Sub()
+                                                       Dim oSeries As Series = CType(TheChart.SeriesCollection(2), Series)
+                                                       oSeries.HasDataLabels = True
+                                                       CType(oSeries.DataLabels(), DataLabels).Position = XlDataLabelPosition.xlLabelPositionCenter
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4404", Sub() CType(TheChart.SeriesCollection(2), Series).HasDataLabels = True)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4405_ColoursTheSecondSeries()
+        Assert.Equal(100, Score(RunUnit("AU4x4405", Sub()
+                                                       Dim oSeries As Series = CType(TheChart.SeriesCollection(2), Series)
+                                                       oSeries.Format.Fill.BackColor.RGB = 3619790
+                                                       oSeries.Border.ColorIndex = 18
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4405", Sub() CType(TheChart.SeriesCollection(2), Series).Format.Fill.BackColor.RGB = 3619790)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4406_SetsTheChartFontApartFromTheAxis()
+        Assert.Equal(100, Score(RunUnit("AU4x4406", Sub()
+                                                       TheChart.ChartArea.Font.Name = "Arial"
+                                                       TheChart.ChartArea.Font.Size = 12
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4406", Sub() TheChart.ChartArea.Font.Name = "Arial")))
+    End Sub
+
 End Class

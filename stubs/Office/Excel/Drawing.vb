@@ -719,9 +719,15 @@ Namespace Global.Microsoft.Office.Interop.Excel
         ''' <summary>The series' values (from the third part of its formula).</summary>
         Public Property Values As Object
             Get
-                Dim sRef As String = FormulaPart(2)
                 Dim oSheet = Up(Of _Workbook)().AllSheets.OfType(Of Worksheet).First()
-                Return New Range(oSheet, sRef).Value
+                Dim oRange As New Range(oSheet, FormulaPart(2))
+                Dim tValues = oRange.CellPositions().Select(Function(p) oRange.CellValue(p.Item1, p.Item2, False)).ToList()
+                ' A list from 1, as the object model gives it.
+                Dim a As Array = Array.CreateInstance(GetType(Object), New Integer() {tValues.Count}, New Integer() {1})
+                For i As Integer = 0 To tValues.Count - 1
+                    a.SetValue(tValues(i), i + 1)
+                Next
+                Return a
             End Get
             Set(ByVal value As Object)
                 SetP("Values", value)

@@ -114,7 +114,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Friend Prefix As String
 
         Friend Function GetF(ByVal name As String) As Object
-            Return Target.GetP(Prefix & name)
+            Dim v As Object = Target.GetP(Prefix & name)
+            ' A font or fill of a chart part has the same defaults as a cell's.
+            If v Is Nothing AndAlso Not TypeOf Target Is Range Then
+                Dim tParts As String() = Prefix.TrimEnd("."c).Split("."c)
+                Range.Defaults.TryGetValue(tParts(tParts.Length - 1) & "." & name, v)
+            End If
+            Return v
         End Function
 
         Friend Sub SetF(ByVal name As String, ByVal value As Object)
