@@ -74,4 +74,57 @@ Public Class UnitTests44
         Assert.Equal(0, Score(RunUnit("AU4x4406", Sub() TheChart.ChartArea.Font.Name = "Arial")))
     End Sub
 
+    ''' <summary>The text box of the first sheet.</summary>
+    Private Shared ReadOnly Property TheTextBox As Shape
+        Get
+            Return Sheet().Shapes.Item("TextBox 1")
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub AU4x4413_AddsATextBoxBesideTheChart()
+        Assert.Equal(100, Score(RunUnit("AU4x4413", Sub() Sheet().Shapes.AddTextbox(1, 20, 300, 144, 36).TextEffect.Text = "Quarterly sales")))
+        Assert.Equal(0, Score(RunUnit("AU4x4413", Sub() Sheet().Shapes.AddTextbox(1, 20, 300, 144, 36))))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4415_MovesTheTextBox()
+        Assert.Equal(100, Score(RunUnit("AU4x4415", Sub()
+                                                       TheTextBox.Left += 50
+                                                       TheTextBox.Top += 20
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4415", Sub() TheTextBox.Width += 10)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4416_SizesTheTextBox()
+        Assert.Equal(100, Score(RunUnit("AU4x4416", Sub()
+                                                       TheTextBox.Height = 72
+                                                       TheTextBox.Width = 144.5
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4416", Sub() TheTextBox.Height = 72)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4417_ShapesTheText()
+        Assert.Equal(100, Score(RunUnit("AU4x4417", Sub() TheTextBox.TextEffect.PresetShape = CType(40, Microsoft.Office.Core.MsoPresetTextEffectShape))))
+        Assert.Equal(0, Score(RunUnit("AU4x4417")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4418_TurnsTheBoxIntoANotchedArrow()
+        Assert.Equal(100, Score(RunUnit("AU4x4418", Sub() TheTextBox.AutoShapeType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeNotchedRightArrow)))
+        Assert.Equal(0, Score(RunUnit("AU4x4418", Sub() TheTextBox.AutoShapeType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeRightArrow)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4419_FillsAndTiltsTheArrow()
+        Assert.Equal(100, Score(RunUnit("AU4x4419", Sub()
+                                                       TheTextBox.AutoShapeType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeNotchedRightArrow
+                                                       TheTextBox.Fill.ForeColor.RGB = 255
+                                                       TheTextBox.ThreeD.SetPresetCamera(Microsoft.Office.Core.MsoPresetCamera.msoCameraIsometricLeftDown)
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4419", Sub() TheTextBox.AutoShapeType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeNotchedRightArrow)))
+    End Sub
+
 End Class
