@@ -36,4 +36,42 @@ Public Class UnitTests49
         AssertScore(Run("AU3x4909", Sub(w) w.ActiveDocument.Final = True), 100)
     End Sub
 
+    ''' <summary>The folder Word opens and saves in: the exercise's working folder.</summary>
+    Private Shared Function InWorkingFolder(ByVal w As MsWord.Application, ByVal file As String) As String
+        Return Path.Combine(w.Options.DefaultFilePath(MsWord.WdDefaultFilePath.wdCurrentFolderPath), file)
+    End Function
+
+    <Fact>
+    Public Sub AU3x4902_CopiesSavedWithTheText()
+        AssertScore(Run("AU3x4902", Sub(w)
+                                        w.Selection.EndKey(MsWord.WdUnits.wdStory)
+                                        w.Selection.TypeText(" searched words")
+                                        w.ActiveDocument.SaveAs(FileName:=InWorkingFolder(w, "AU3x4902_2.docx"))
+                                        w.ActiveDocument.SaveAs(FileName:=InWorkingFolder(w, "AU3x4902_3.docx"))
+                                    End Sub), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4911_PictureResizedAndFormatted()
+        AssertScore(Run("AU3x4911", Sub(w)
+                                        Dim oPicture = w.ActiveDocument.InlineShapes(1)
+                                        oPicture.Width = 150
+                                        oPicture.PictureFormat.Brightness = 0.75F
+                                        oPicture.PictureFormat.Contrast = 0.25F
+                                        oPicture.PictureFormat.ColorType = Microsoft.Office.Core.MsoPictureColorType.msoPictureGrayscale
+                                        w.ActiveDocument.Paragraphs(2).Alignment = MsWord.WdParagraphAlignment.wdAlignParagraphCenter
+                                        w.ActiveDocument.Paragraphs(3).Alignment = MsWord.WdParagraphAlignment.wdAlignParagraphCenter
+                                    End Sub), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4912_CopySaved()
+        AssertScore(Run("AU3x4912", Sub(w) w.ActiveDocument.SaveAs(FileName:=InWorkingFolder(w, "AU3x4912_2.docx"))), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4914_FormFieldsOnly()
+        AssertScore(Run("AU3x4914", Sub(w) w.ActiveDocument.Protect(MsWord.WdProtectionType.wdAllowOnlyFormFields)), 100)
+    End Sub
+
 End Class

@@ -104,7 +104,10 @@ Public Class _Document
 
     Friend Shared Function Load(ByVal application As _Application, ByVal file As String) As Document
         If Not IO.File.Exists(file) Then Throw New COMException("The file could not be found: " & file)
-        Dim oRoot As XElement = XElement.Load(file)
+        Dim oRoot As XElement
+        Using oStream As IO.Stream = IO.File.OpenRead(file)
+            oRoot = XElement.Load(oStream)
+        End Using
         If oRoot.Name.LocalName = "exercise" Then Return Exercise.Build(application, oRoot)
         Using oReader As Xml.XmlReader = oRoot.CreateReader()
             Return New Document(application, CType(Serializer.ReadObject(oReader), DocData))
