@@ -127,4 +127,32 @@ Public Class UnitTests44
         Assert.Equal(0, Score(RunUnit("AU4x4419", Sub() TheTextBox.AutoShapeType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeNotchedRightArrow)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4420_InsertsOnePicture()
+        Dim sPicture As String = Path.Combine(ExerciseFolder, "Logo.png")
+        Assert.Equal(100, Score(RunUnit("AU4x4420", Sub() Sheet().Shapes.AddPicture(sPicture, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue, 300, 300, 120, 90))))
+        Assert.Equal(0, Score(RunUnit("AU4x4420", Sub()
+                                                     Sheet().Shapes.AddPicture(sPicture, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue, 300, 300, 120, 90)
+                                                     Sheet().Shapes.AddPicture(sPicture, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue, 450, 300, 120, 90)
+                                                 End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4421_GreysThePicture()
+        Assert.Equal(100, Score(RunUnit("AU4x4421", Sub() Sheet().Shapes.Item("Picture 1").PictureFormat.ColorType = Microsoft.Office.Core.MsoPictureColorType.msoPictureGrayscale)))
+        Assert.Equal(0, Score(RunUnit("AU4x4421", Sub() Sheet().Shapes.Item("Picture 1").PictureFormat.ColorType = Microsoft.Office.Core.MsoPictureColorType.msoPictureBlackAndWhite)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4422_TurnsThePictureOnItsSide()
+        Assert.Equal(100, Score(RunUnit("AU4x4422", Sub() Sheet().Shapes.Item("Picture 1").Rotation = 270)))
+        Assert.Equal(0, Score(RunUnit("AU4x4422", Sub() Sheet().Shapes.Item("Picture 1").Rotation = 90)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4423_BringsTheTextBoxAboveThePicture()
+        Assert.Equal(100, Score(RunUnit("AU4x4423", Sub() TheTextBox.ZOrder(Microsoft.Office.Core.MsoZOrderCmd.msoBringToFront))))
+        Assert.Equal(0, Score(RunUnit("AU4x4423", Sub() TheTextBox.ZOrder(Microsoft.Office.Core.MsoZOrderCmd.msoSendToBack))))
+    End Sub
+
 End Class

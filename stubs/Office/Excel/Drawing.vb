@@ -251,6 +251,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Function
 
         Public Function AddPicture(ByVal Filename As String, ByVal LinkToFile As MsoTriState, ByVal SaveWithDocument As MsoTriState, ByVal Left As Single, ByVal Top As Single, ByVal Width As Single, ByVal Height As Single) As Shape
+            If Not IO.File.Exists(Filename) Then Throw New IO.FileNotFoundException("The picture file was not found.", Filename)
             Return AddShape(MsoShapeType.msoPicture, "Picture", Left, Top, Width, Height)
         End Function
 
