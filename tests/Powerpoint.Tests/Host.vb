@@ -9,6 +9,7 @@ Imports AppManager = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpo
 
 Public Module Host
 
+
     ''' <summary>The presentation program the part drives.</summary>
     Public ReadOnly Property App As Application
         Get

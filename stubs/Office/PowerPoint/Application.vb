@@ -100,6 +100,12 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                     pioApplication.ActiveWindow.ViewType = PpViewType.ppViewNormal
                 Case "ViewSlideSorterView"
                     pioApplication.ActiveWindow.ViewType = PpViewType.ppViewSlideSorter
+                Case "ViewSlideMasterView"
+                    pioApplication.ActiveWindow.ViewType = PpViewType.ppViewSlideMaster
+                Case "SelectAll"
+                    pioApplication.ActiveWindow.Selection.SelectAll()
+                Case "OutlineCollapse", "OutlineExpand", "OutlineCollapseAll", "OutlineExpandAll"
+                    pioApplication.ActiveWindow.Selection.Outline(idMso.StartsWith("OutlineCollapse"), idMso.EndsWith("All"))
                 Case Else
                     MyBase.ExecuteMso(idMso)
             End Select
@@ -126,6 +132,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Public ReadOnly Property Selection As New Selection(Me)
         Friend ReadOnly PaneList As New List(Of Pane)
         Friend ActivePaneIndex As Integer = 2
+        Friend ReadOnly Collapsed As New HashSet(Of Integer)
 
         Friend Sub New(ByVal application As _Application, ByVal presentation As Presentation)
             App = application
@@ -281,6 +288,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
 
         Public ReadOnly Property TextRange As TextRange
             Get
+                If pioText Is Nothing AndAlso pioSlides.Count > 0 AndAlso pioWindow.ActivePane.ViewType = PpViewType.ppViewOutline Then Return OutlineText()
                 If pioText Is Nothing Then Throw New System.Runtime.InteropServices.COMException("No text selected.")
                 Return pioText
             End Get
@@ -306,6 +314,45 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Friend Sub SelectText(ByVal range As TextRange)
             pioText = range
         End Sub
+
+        ''' <summary>Selects everything the active pane shows: every slide (and its outline text) in the
+        ''' outline pane, every shape of the slide in the slide pane.</summary>
+        Friend Sub SelectAll()
+            If pioWindow.ActivePane.ViewType = PpViewType.ppViewOutline Then
+                SelectSlides(pioWindow.Presentation.Slides.Items.ToList())
+            Else
+                SelectShapes(pioWindow.View.Slide.Shapes.Items.ToList(), True)
+            End If
+        End Sub
+
+        ''' <summary>Collapses (titles only) or expands the outline of the selected slides, or of all.</summary>
+        Friend Sub Outline(ByVal collapse As Boolean, ByVal all As Boolean)
+            For Each oSlide As Slide In If(all, pioWindow.Presentation.Slides.Items.ToList(), pioSlides)
+                If collapse Then pioWindow.Collapsed.Add(oSlide.SlideID) Else pioWindow.Collapsed.Remove(oSlide.SlideID)
+            Next
+            If pioWindow.ActivePane.ViewType = PpViewType.ppViewOutline Then SelectSlides(pioSlides)
+        End Sub
+
+        ''' <summary>The outline text of the selected slides, as the outline pane shows it: each title, then
+        ''' (unless collapsed) its body paragraphs one level lower.</summary>
+        Private Function OutlineText() As TextRange
+            Dim oStore As New TextStore
+            Dim bFirst As Boolean = True
+            For Each oSlide As Slide In pioSlides
+                For Each oShape As Shape In oSlide.Shapes
+                    If oShape.Type <> Microsoft.Office.Core.MsoShapeType.msoPlaceholder Then Continue For
+                    Dim bTitle As Boolean = oShape.PlaceholderFormat.Type = PpPlaceholderType.ppPlaceholderTitle
+                    If Not bTitle AndAlso pioWindow.Collapsed.Contains(oSlide.SlideID) Then Continue For
+                    Dim sText As String = oShape.TextFrame.TextRange.Text
+                    If sText = "" Then Continue For
+                    oStore.Replace(oStore.Chars.Count, 0, If(bFirst, "", vbCr) & sText)
+                    bFirst = False
+                Next
+            Next
+            Dim oRange As New TextRange
+            oRange.SetSpan(oStore, 0, oStore.Chars.Count, Math.Max(pioSlides.Count, 1))
+            Return oRange
+        End Function
     End Class
 
     Public Class SlideShowView
