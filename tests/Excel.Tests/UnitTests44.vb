@@ -155,4 +155,22 @@ Public Class UnitTests44
         Assert.Equal(0, Score(RunUnit("AU4x4423", Sub() TheTextBox.ZOrder(Microsoft.Office.Core.MsoZOrderCmd.msoSendToBack))))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4403_SelectsTheSecondSeries()
+        Assert.Equal(100, Score(RunUnit("AU4x4403", Sub() CType(TheChart.SeriesCollection(2), Series).Select())))
+        Assert.Equal(0, Score(RunUnit("AU4x4403", Sub() CType(TheChart.SeriesCollection(3), Series).Select())))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4412_PrintsTheChartInLandscape()
+        Assert.Equal(100, Score(RunUnit("AU4x4412", Sub() TheChart.PageSetup.Orientation = XlPageOrientation.xlLandscape)))
+        Assert.Equal(0, Score(RunUnit("AU4x4412", Sub() Sheet().PageSetup.Orientation = XlPageOrientation.xlLandscape)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4414_SelectsTheTextBox()
+        Assert.Equal(100, Score(RunUnit("AU4x4414", Sub() TheTextBox.Select())))
+        Assert.Equal(0, Score(RunUnit("AU4x4414", Sub() Sheet().Range("A1").Select())))
+    End Sub
+
 End Class

@@ -20,6 +20,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Friend Sub New()
             pioWorkbooks = New Workbooks(Me)
+            Bars.Application = Me
             pioProcess = OfficeStandIn.Installation.StartProcess(ProcessName)
             ' A fresh install has the built-in day and month lists.
             pioCustomLists.Add(New String() {"Sun", "Mon", "Tue", "Wed", "Thu", "Fri", "Sat"})
@@ -80,6 +81,14 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Get
                 Dim oSheet As Worksheet = TryCast(ActiveSheet, Worksheet)
                 If oSheet Is Nothing Then Return Nothing
+                ' A selected text box is seen through the object model's TextBox drawing object.
+                Dim oShape As Shape = TryCast(oSheet.SelectedObject, Shape)
+                If oShape IsNot Nothing AndAlso oShape.Type = MsoShapeType.msoTextBox Then
+                    Dim oTextBox As New TextBox
+                    oTextBox.Owner = oSheet
+                    oTextBox.Props("Name") = oShape.Name
+                    Return oTextBox
+                End If
                 If oSheet.SelectedObject IsNot Nothing Then Return oSheet.SelectedObject
                 Return oSheet.Range(oSheet.SelectionAddress)
             End Get
@@ -264,6 +273,14 @@ Namespace Global.Microsoft.Office.Interop.Excel
     ''' <summary>The application's command bars; a few ribbon commands act on the workbook.</summary>
     Public Class ApplicationCommandBars
         Inherits CommandBars
+
+        Friend Application As _Application
+
+        ''' <summary>The cell-text commands (indent, alignment) are off while a drawing object is selected.</summary>
+        Public Overrides Function GetEnabledMso(ByVal idMso As String) As Boolean
+            If idMso.StartsWith("Indent", StringComparison.OrdinalIgnoreCase) AndAlso Application IsNot Nothing Then Return TypeOf Application.Selection Is Range
+            Return MyBase.GetEnabledMso(idMso)
+        End Function
     End Class
 
     ''' <summary>A recorded macro of a workbook: Kind Get returns the application property named Property, Kind Set

@@ -203,7 +203,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public ReadOnly Property ChartObjects(Optional ByVal Index As Object = Nothing) As Object
             Get
                 Dim o As New ChartObjects(Me)
-                If Index Is Nothing Then Return o
+                If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then Return o
                 Return o.Item(Index)
             End Get
         End Property
