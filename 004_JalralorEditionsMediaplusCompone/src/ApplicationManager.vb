@@ -199,7 +199,18 @@ End Function
 Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
       Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
       Try
-
+            result = New Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result
+            Dim oDocument As Microsoft.Office.Interop.Word.Document = My.Component.ApplicationManager.Application.ActiveDocument
+            If Not IsAuthorValid(oDocument) Then
+                  result.Score = 0
+                  result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+            ElseIf Not IsFormattingValid(oDocument) Then
+                  result.Score = 0
+                  result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+            Else
+                  result.Score = 100
+                  result.Message = Resources.HtmlWellDone
+            End If
       Catch ex As Exceptions.WindowsApplicationException
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test")
             Throw

@@ -35,4 +35,11 @@ Public Class UnitTests43
         AssertScore(Run("AU3x4408", Sub(w) w.TaskPanes(MsWord.WdTaskPanes.wdTaskPaneStyleInspector).Visible = True), 100)
     End Sub
 
+    <Fact>
+    Public Sub AU3x4410_NewDocumentFromTheTemplate()
+        ' The learner picks the template in Word's own templates folder (Word gives its folders with backslashes).
+        Dim sTemplates As String = Path.Combine(Path.GetFullPath(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft")), "Templates", "JalralorWord")
+        AssertScore(Run("AU3x4410", Sub(w) w.Documents.Add(Template:=sTemplates & "\AU3x4410_1.dotx")), 100)
+    End Sub
+
 End Class

@@ -40,7 +40,7 @@ Public Class Documents
         Dim oDocument As Document
         If Template IsNot Nothing AndAlso CStr(Template) <> "" Then
             oDocument = Document.Load(pioApplication, CStr(Template))
-            oDocument.Data.TemplateName = IO.Path.GetFullPath(CStr(Template))
+            oDocument.Data.TemplateName = CStr(Template)
             oDocument.Data.BuildingBlocks.Clear()
         Else
             oDocument = New Document(pioApplication, New DocData)
