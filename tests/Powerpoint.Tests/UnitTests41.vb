@@ -6,6 +6,71 @@ Imports Microsoft.Office.Core
 Public Class UnitTests41
 
     <Fact>
+    Public Sub AU2x4101_SplitsThePanesOfTheNewPresentation()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4101")))
+        Assert.Equal(100, Score(RunUnit("AU2x4101", Sub()
+                                                         App.ActiveWindow.SplitHorizontal = 70
+                                                         App.ActiveWindow.SplitVertical = 25
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4102_SavesTheNewPresentationInTheExerciseFolder()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4102")))
+        Assert.Equal(100, Score(RunUnit("AU2x4102", Sub() Deck.SaveAs(Path.Combine(ExerciseFolder, "AU2x4102.pptx")))))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4103_ShowsTheSlideSorter()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4103")))
+        Assert.Equal(100, Score(RunUnit("AU2x4103", Sub() App.ActiveWindow.ViewType = PpViewType.ppViewSlideSorter)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4104_ZoomsTheSlidePane()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4104")))
+        Assert.Equal(100, Score(RunUnit("AU2x4104", Sub()
+                                                         App.ActiveWindow.Panes(2).Activate()
+                                                         App.ActiveWindow.View.Zoom = 75
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4105_SelectsTheSecondSlideInNormalView()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4105")))
+        Assert.Equal(100, Score(RunUnit("AU2x4105", Sub() Deck.Slides(2).Select())))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4106_AddsAFourthSlide()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4106")))
+        Assert.Equal(100, Score(RunUnit("AU2x4106", Sub() Deck.Slides.AddSlide(4, Deck.SlideMaster.CustomLayouts(2)))))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4107_DeletesTheFourthSlide()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4107")))
+        Assert.Equal(100, Score(RunUnit("AU2x4107", Sub() Deck.Slides(4).Delete())))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4108_SavesThePresentation()
+        Assert.Equal(100, Score(RunUnit("AU2x4108", Sub() Deck.Save())))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4109_TypesATitleAndTwoLevelsOfText()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4109")))
+        Assert.Equal(100, Score(RunUnit("AU2x4109", Sub()
+                                                         Dim oSlide As Slide = Deck.Slides(3)
+                                                         oSlide.Layout = PpSlideLayout.ppLayoutObject
+                                                         oSlide.Shapes(1).TextFrame.TextRange.Text = "Our results"
+                                                         oSlide.Shapes(2).TextFrame.TextRange.Text = "Sales grew" & vbCr & "By ten percent"
+                                                         oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(2).IndentLevel = 2
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4112_SlideThreeGetsTheObjectLayoutAndATwoLineTitle()
         Assert.NotEqual(100, Score(RunUnit("AU2x4112")))
         Assert.Equal(100, Score(RunUnit("AU2x4112", Sub()

@@ -151,7 +151,6 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         ''' <summary>The view of the window; in normal view it has three panes (outline/thumbnails, slide, notes).</summary>
         Public Property ViewType As PpViewType
             Get
-                If pioViewType = PpViewType.ppViewNormal Then Return ActivePane.ViewType
                 Return pioViewType
             End Get
             Set(ByVal value As PpViewType)
