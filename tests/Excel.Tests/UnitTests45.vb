@@ -40,4 +40,33 @@ Public Class UnitTests45
         Assert.Equal(0, Score(RunUnit("AU4x4817")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4505_RemovesTheSubtotalsKeepingTheOutline()
+        Assert.Equal(100, Score(RunUnit("AU4x4505", Sub()
+                                                       For r As Integer = 4 To 21
+                                                           Sheet().Rows(r).OutlineLevel = If(r = 9 OrElse r = 15 OrElse r = 21, 1, 2)
+                                                       Next
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4505")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4506_SavesTheReviewView()
+        Assert.Equal(100, Score(RunUnit("AU4x4506", Sub()
+                                                       App.ActiveWindow.Zoom = 110
+                                                       Sheet().PageSetup.CenterHorizontally = True
+                                                       Book.CustomViews.Add("Review")
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4506", Sub()
+                                                     App.ActiveWindow.Zoom = 110
+                                                     Book.CustomViews.Add("Review")
+                                                 End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4502_CreatesTheRegionList()
+        Assert.Equal(100, Score(RunUnit("AU4x4502", Sub() App.AddCustomList(New Object() {"North", "South", "East"}))))
+        Assert.Equal(0, Score(RunUnit("AU4x4502", Sub() App.AddCustomList(New Object() {"North", "West", "East"}))))
+    End Sub
+
 End Class

@@ -753,6 +753,12 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public Sub Show()
             Dim oBook = Up(Of _Workbook)()
             Dim oSheet = TryCast(oBook.ActiveSheet, Worksheet)
+            ' The view holds the whole hidden rows and columns state: what it does not hide is shown.
+            If oSheet IsNot Nothing Then
+                For Each k In oSheet.Props.Keys.Where(Function(x) x.StartsWith("RowHidden.") OrElse x.StartsWith("ColumnHidden.")).ToList()
+                    oSheet.SetP(k, Nothing)
+                Next
+            End If
             For Each kv In Props
                 If kv.Key.StartsWith("Window.") Then oBook.Windows(1).SetP(kv.Key.Substring(7), kv.Value)
                 If kv.Key.StartsWith("Sheet.") AndAlso oSheet IsNot Nothing Then oSheet.SetP(kv.Key.Substring(6), kv.Value)
@@ -780,8 +786,11 @@ Namespace Global.Microsoft.Office.Interop.Excel
             For Each kv In oBook.Windows(1).Props
                 o.Props("Window." & kv.Key) = kv.Value
             Next
+            o.Props("Window.Zoom") = oBook.Windows(1).Zoom
             Dim oSheet = TryCast(oBook.ActiveSheet, Worksheet)
             If oSheet IsNot Nothing Then
+                o.Props("Sheet.PageSetup.Orientation") = CInt(oSheet.PageSetup.Orientation)
+                o.Props("Sheet.PageSetup.CenterHorizontally") = oSheet.PageSetup.CenterHorizontally
                 For Each kv In oSheet.Props
                     If kv.Key.StartsWith("PageSetup.") OrElse kv.Key.StartsWith("RowHidden.") OrElse kv.Key.StartsWith("ColumnHidden.") Then o.Props("Sheet." & kv.Key) = kv.Value
                 Next
