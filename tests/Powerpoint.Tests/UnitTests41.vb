@@ -71,6 +71,50 @@ Public Class UnitTests41
     End Sub
 
     <Fact>
+    Public Sub AU2x4111_MovesTheSecondSlideAfterTheFourth()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4111")))
+        Assert.Equal(100, Score(RunUnit("AU2x4111", Sub() Deck.Slides(2).MoveTo(4))))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4113_DeletesTheCommentAndWritesNotes()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4113")))
+        Assert.Equal(100, Score(RunUnit("AU2x4113", Sub()
+                                                         Deck.Slides(3).Comments(1).Delete()
+                                                         Deck.Slides(3).NotesPage.Shapes(2).TextFrame.TextRange.Text = "Mention the new budget"
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4114_CorrectsTheSpellingMistakes()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4114")))
+        Assert.Equal(100, Score(RunUnit("AU2x4114", Sub()
+                                                         Dim oText As TextRange = Deck.Slides(2).Shapes(2).TextFrame.TextRange
+                                                         oText.Replace("recieve", "receive")
+                                                         oText.Replace("beleive", "believe")
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4115_ReplacesAWordWithASynonym()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4115")))
+        Assert.Equal(100, Score(RunUnit("AU2x4115", Sub() Deck.Slides(2).Shapes(2).TextFrame.TextRange.Paragraphs(4).Words(1).Text = "glad")))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4116_ReplacesAWordEverywhere()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4116")))
+        Assert.Equal(100, Score(RunUnit("AU2x4116", Sub()
+                                                         For Each oSlide As Slide In Deck.Slides
+                                                             For Each oShape As Shape In oSlide.Shapes
+                                                                 While oShape.TextFrame.TextRange.Replace("car", "coach") IsNot Nothing
+                                                                 End While
+                                                             Next
+                                                         Next
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4112_SlideThreeGetsTheObjectLayoutAndATwoLineTitle()
         Assert.NotEqual(100, Score(RunUnit("AU2x4112")))
         Assert.Equal(100, Score(RunUnit("AU2x4112", Sub()
