@@ -69,4 +69,21 @@ Public Class UnitTests45
         Assert.Equal(0, Score(RunUnit("AU4x4502", Sub() App.AddCustomList(New Object() {"North", "West", "East"}))))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4811_AddsAYesNoDocumentProperty()
+        Assert.Equal(100, Score(RunUnit("AU4x4811", Sub() Book.CustomDocumentProperties.Add("Checked", False, 2, True))))
+        Assert.Equal(0, Score(RunUnit("AU4x4811", Sub() Book.CustomDocumentProperties.Add("Checked", False, 4, "yes"))))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4815_FillsTheSharedWorkbook()
+        Assert.Equal(100, Score(RunUnit("AU4x4815", Sub()
+                                                       Sheet(2).Range("D5").Value = "Ann"
+                                                       Sheet(2).Range("D6").Value = "Bob"
+                                                       Sheet(2).Range("D10").Value = "Cid"
+                                                       Sheet(2).Range("D11").Value = "Dan"
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4815", Sub() Sheet(2).Range("D5").Value = "Ann")))
+    End Sub
+
 End Class

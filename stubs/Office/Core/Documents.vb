@@ -4,6 +4,8 @@ Namespace Global.Microsoft.Office.Core
     Public Class DocumentProperty
         Public Property Name As String
         Public Property Value As Object
+        ''' <summary>The kind of value (the object model's MsoDocProperties: 1 number, 2 yes/no, 3 date, 4 text, 5 decimal).</summary>
+        Public Property Type As Integer
     End Class
 
     ''' <summary>Read by name or place (from 1); callers reach it by reflection too, so Item is a public method.</summary>

@@ -704,11 +704,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Public Function Add(ByVal Name As String, ByVal LinkToContent As Boolean, Optional ByVal Type As Object = Nothing, Optional ByVal Value As Object = Nothing, Optional ByVal LinkSource As Object = Nothing) As DocumentProperty
             pioBook.SetP(pisPrefix & Name, Value)
+            If Type IsNot Nothing Then pioBook.SetP(pisPrefix.TrimEnd("."c) & "Type." & Name, CInt(Type))
             Return Item(Name)
         End Function
 
         Private Function List() As List(Of DocumentProperty)
-            Return pioBook.Props.Where(Function(kv) kv.Key.StartsWith(pisPrefix, StringComparison.OrdinalIgnoreCase)).Select(Function(kv) New DocumentProperty With {.Name = kv.Key.Substring(pisPrefix.Length), .Value = kv.Value}).ToList()
+            Dim sTypes As String = pisPrefix.TrimEnd("."c) & "Type."
+            Return pioBook.Props.Where(Function(kv) kv.Key.StartsWith(pisPrefix, StringComparison.OrdinalIgnoreCase)).Select(Function(kv) New DocumentProperty With {.Name = kv.Key.Substring(pisPrefix.Length), .Value = kv.Value, .Type = CInt(pioBook.GetP(sTypes & kv.Key.Substring(pisPrefix.Length), 4))}).ToList()
         End Function
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
