@@ -9,6 +9,10 @@ Imports AppManager = Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpo
 
 Public Module Host
 
+    ''' <summary>A file the learner uses (a theme, a picture…), shipped with the tests.</summary>
+    Public Function TestFile(ByVal name As String) As String
+        Return Path.Combine(Path.GetDirectoryName(GetType(Host).Assembly.Location), "TestData", name)
+    End Function
 
     ''' <summary>The presentation program the part drives.</summary>
     Public ReadOnly Property App As Application

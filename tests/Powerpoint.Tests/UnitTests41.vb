@@ -123,4 +123,22 @@ Public Class UnitTests41
                                                      End Sub)))
     End Sub
 
+    <Fact>
+    Public Sub AU2x4117_ShowsTheThirdSlideInASlideShow()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4117")))
+        Assert.Equal(100, Score(RunUnit("AU2x4117", Sub() Deck.SlideShowSettings.Run().View.GotoSlide(3))))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4120_CreatesANewPresentation()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4120")))
+        Assert.Equal(100, Score(RunUnit("AU2x4120", Sub() App.Presentations.Add())))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4121_AppliesTheTheme()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4121")))
+        Assert.Equal(100, Score(RunUnit("AU2x4121", Sub() Deck.ApplyTheme(TestFile("Urban.thmx")))))
+    End Sub
+
 End Class

@@ -74,7 +74,13 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Public ReadOnly Property HandoutMaster As Master
         Public ReadOnly Property NotesMaster As Master
         Public ReadOnly Property Signatures As New SignatureSet
-        Public ReadOnly Property BuiltInDocumentProperties As New DocumentProperties
+        ''' <summary>Typed Object, as in the program's object model; callers reach it late-bound or by reflection.</summary>
+        Public ReadOnly Property BuiltInDocumentProperties As Object
+            Get
+                Return DocumentProperties
+            End Get
+        End Property
+        Friend ReadOnly DocumentProperties As New DocumentPropertyList
 
         Friend Sub New(ByVal application As _Application)
             App = application
@@ -88,10 +94,10 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             Next
             Dim sNames As String() = {"Title", "Subject", "Author", "Keywords", "Comments", "Template", "Last author", "Revision number", "Application name", "Last print date", "Creation date", "Last save time", "Total editing time", "Number of pages", "Number of words", "Number of characters", "Security", "Category", "Format", "Manager", "Company", "Number of bytes", "Number of lines", "Number of paragraphs", "Number of slides", "Number of notes", "Number of hidden Slides", "Number of multimedia clips", "Hyperlink base", "Number of characters (with spaces)", "Content type", "Content status"}
             For Each sName As String In sNames
-                BuiltInDocumentProperties.Add(New DocumentProperty With {.Name = sName})
+                DocumentProperties.Items.Add(New DocumentProperty With {.Name = sName})
             Next
-            BuiltInDocumentProperties.Item("Creation date").Value = Date.Now
-            BuiltInDocumentProperties.Item("Application name").Value = "Microsoft Office PowerPoint"
+            DocumentProperties("Creation date").Value = Date.Now
+            DocumentProperties("Application name").Value = "Microsoft Office PowerPoint"
         End Sub
 
         Public ReadOnly Property Name As String
@@ -164,6 +170,25 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Friend Sub New(ByVal application As _Application)
             MyBase.New(application)
         End Sub
+    End Class
+
+    ''' <summary>The document properties of a presentation, read by name or place (from 1), its Item
+    ''' reached by reflection too.</summary>
+    Friend Class DocumentPropertyList
+        Friend ReadOnly Items As New List(Of DocumentProperty)
+
+        Default Public ReadOnly Property Item(ByVal Index As Object) As DocumentProperty
+            Get
+                If TypeOf Index Is String Then Return Items.Find(Function(p) p.Name = CStr(Index))
+                Return Items(CInt(Index) - 1)
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return Items.Count
+            End Get
+        End Property
     End Class
 
     Public Class PageSetup
