@@ -77,6 +77,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
             If TypeOf value Is Boolean Then Return If(CBool(value), "True", "False")
             If TypeOf value Is Date Then Return "#" & CDate(value).ToString("s", CultureInfo.InvariantCulture) & "#"
             If IsNumericValue(value) Then Return Convert.ToDouble(value).ToString("R", CultureInfo.InvariantCulture)
+            ' A list of values (import column types, filter criteria…) is written {a;b;c}.
+            If TypeOf value Is Array Then Return "{" & String.Join(";", CType(value, Array).Cast(Of Object).Select(Function(v) Encode(v).Replace(";", "\;"))) & "}"
             Dim s As String = CStr(value)
             If s.StartsWith("'") OrElse Not TypeOf Decode(s) Is String Then Return "'" & s
             Return s
@@ -85,6 +87,9 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Friend Shared Function Decode(ByVal s As String) As Object
             Dim d As Double
             If s.StartsWith("'") Then Return s.Substring(1)
+            If s.Length > 1 AndAlso s.StartsWith("{") AndAlso s.EndsWith("}") Then
+                Return System.Text.RegularExpressions.Regex.Split(s.Substring(1, s.Length - 2), "(?<!\\);").Where(Function(x) x <> "").Select(Function(x) Decode(x.Replace("\;", ";"))).ToArray()
+            End If
             If s = "True" Then Return True
             If s = "False" Then Return False
             If s.Length > 2 AndAlso s.StartsWith("#") AndAlso s.EndsWith("#") Then
