@@ -191,7 +191,7 @@ Partial Friend Class AU3x4814
             My.Component.ApplicationManager.Activate()
 
             'Chargement du fichier à modifier
-            rdyState = My.Component.PreTest.GetDocument(Resources, oDocument, Path.GetFullPath(String.Concat(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            rdyState = My.Component.PreTest.GetDocument(Resources, oDocument, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If rdyState.ReadyState <> enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return rdyState

@@ -831,6 +831,11 @@ Public Class Shape
     Public ReadOnly Property Shadow As New ShadowFormat
     Public ReadOnly Property PictureFormat As New PictureFormat
     Public ReadOnly Property WrapFormat As New WrapFormat
+    <NonSerialized> Friend Owner As List(Of Shape)
+
+    Public Sub Delete()
+        Owner.Remove(Me)
+    End Sub
 End Class
 
 Public Class Shapes
@@ -853,6 +858,7 @@ Public Class Shapes
     End Property
 
     Friend Overrides Function Items() As IList(Of Shape)
+        For Each oShape In pioList : oShape.Owner = pioList : Next
         Return pioList
     End Function
 
