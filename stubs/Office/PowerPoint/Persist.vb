@@ -39,6 +39,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 WriteTags(p.Tags),
                 p.Designs.Items.Select(Function(d) New XElement("design", New XAttribute("name", d.Name),
                     New XAttribute("background", d.SlideMaster.Background.Fill.ForeColor.RGB),
+                    WriteTheme(d.SlideMaster.Theme),
                     New XElement("master", WriteShapes(d.SlideMaster.Shapes)),
                     d.SlideMaster.CustomLayouts.Items.Select(Function(l) New XElement("layout", New XAttribute("name", l.Name), WriteShapes(l.Shapes))))),
                 p.Slides.Items.Select(Function(s) New XElement("slide",
@@ -117,6 +118,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             For Each oDesign As XElement In root.Elements("design")
                 Dim d As Design = p.Designs.Add(CStr(oDesign.Attribute("name")))
                 d.SlideMaster.Background.Fill.ForeColor.RGB = CInt(If(oDesign.Attribute("background")?.Value, "0"))
+                ReadTheme(d.SlideMaster.Theme, oDesign.Element("theme"))
                 If oDesign.Element("master") IsNot Nothing Then
                     d.SlideMaster.Shapes.Items.Clear()
                     ReadShapes(d.SlideMaster.Shapes, oDesign.Element("master"))
@@ -149,6 +151,29 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 For Each oComment As XElement In oSlide.Elements("comment")
                     s.Comments.Add(0, 0, CStr(oComment.Attribute("author")), "", oComment.Value)
                 Next
+            Next
+        End Sub
+
+        ''' <summary>A theme: its twelve colours (RGB, in the order of MsoThemeColorSchemeIndex) and its
+        ''' major and minor fonts (one per MsoFontLanguageIndex, "|"-separated).</summary>
+        Private Shared Function WriteTheme(ByVal theme As OfficeTheme) As XElement
+            Return New XElement("theme",
+                New XAttribute("colors", String.Join(",", Enumerable.Range(1, 12).Select(Function(i) theme.ThemeColorScheme.Colors(CType(i, MsoThemeColorSchemeIndex)).RGB))),
+                New XAttribute("major", String.Join("|", Enumerable.Range(1, 3).Select(Function(i) theme.ThemeFontScheme.MajorFont(CType(i, MsoFontLanguageIndex)).Name))),
+                New XAttribute("minor", String.Join("|", Enumerable.Range(1, 3).Select(Function(i) theme.ThemeFontScheme.MinorFont(CType(i, MsoFontLanguageIndex)).Name))))
+        End Function
+
+        Private Shared Sub ReadTheme(ByVal theme As OfficeTheme, ByVal element As XElement)
+            If element Is Nothing Then Return
+            Dim sColors As String() = If(element.Attribute("colors")?.Value, "").Split(","c)
+            For i As Integer = 1 To Math.Min(12, sColors.Length)
+                If sColors(i - 1) <> "" Then theme.ThemeColorScheme.Colors(CType(i, MsoThemeColorSchemeIndex)).RGB = CInt(sColors(i - 1))
+            Next
+            Dim sMajor As String() = If(element.Attribute("major")?.Value, "").Split("|"c)
+            Dim sMinor As String() = If(element.Attribute("minor")?.Value, "").Split("|"c)
+            For i As Integer = 1 To 3
+                theme.ThemeFontScheme.MajorFont(CType(i, MsoFontLanguageIndex)).Name = If(i <= sMajor.Length, sMajor(i - 1), "")
+                theme.ThemeFontScheme.MinorFont(CType(i, MsoFontLanguageIndex)).Name = If(i <= sMinor.Length, sMinor(i - 1), "")
             Next
         End Sub
 

@@ -247,11 +247,25 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             Owner = presentation
             Me.Name = name
             SlideMaster = New Master(presentation, Me, "Slide Master")
-            SlideMaster.Shapes.AddPlaceholderShape("Title Placeholder 1", PpPlaceholderType.ppPlaceholderTitle)
-            SlideMaster.Shapes.AddPlaceholderShape("Text Placeholder 2", PpPlaceholderType.ppPlaceholderBody)
+            MasterText(SlideMaster.Shapes.AddPlaceholderShape("Title Placeholder 1", PpPlaceholderType.ppPlaceholderTitle).TextFrame, False)
+            MasterText(SlideMaster.Shapes.AddPlaceholderShape("Text Placeholder 2", PpPlaceholderType.ppPlaceholderBody).TextFrame, True)
+            MasterText(SlideMaster.TextStyles(PpTextStyleType.ppBodyStyle).TextFrame, True)
+            MasterText(SlideMaster.TextStyles(PpTextStyleType.ppTitleStyle).TextFrame, False)
             Dim sLayouts As String() = {"Title Slide", "Title and Content", "Section Header", "Two Content", "Comparison", "Title Only", "Blank", "Content with Caption", "Picture with Caption", "Title and Vertical Text", "Vertical Title and Text"}
             For Each sLayout As String In sLayouts
                 SlideMaster.CustomLayouts.Add(sLayout)
+            Next
+        End Sub
+
+        ''' <summary>The prompt texts of a master or layout placeholder: a title, or the five body levels.</summary>
+        Friend Shared Sub MasterText(ByVal frame As TextFrame, ByVal body As Boolean)
+            If Not body Then
+                frame.TextRange.Text = "Click to edit Master title style"
+                Return
+            End If
+            frame.TextRange.Text = "Click to edit Master text styles" & vbCr & "Second level" & vbCr & "Third level" & vbCr & "Fourth level" & vbCr & "Fifth level"
+            For i As Integer = 1 To 5
+                frame.TextRange.Paragraphs(i).IndentLevel = i
             Next
         End Sub
 
@@ -344,8 +358,8 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         ''' <summary>A layout with a title and a body placeholder.</summary>
         Public Function Add(ByVal layoutName As String, Optional ByVal Index As Integer = -1) As CustomLayout
             Dim oLayout As New CustomLayout(pioMaster) With {.Name = layoutName}
-            oLayout.Shapes.AddPlaceholderShape("Title 1", PpPlaceholderType.ppPlaceholderTitle)
-            oLayout.Shapes.AddPlaceholderShape("Content Placeholder 2", PpPlaceholderType.ppPlaceholderBody)
+            Design.MasterText(oLayout.Shapes.AddPlaceholderShape("Title 1", PpPlaceholderType.ppPlaceholderTitle).TextFrame, False)
+            Design.MasterText(oLayout.Shapes.AddPlaceholderShape("Content Placeholder 2", PpPlaceholderType.ppPlaceholderBody).TextFrame, True)
             If Index < 1 OrElse Index > Items.Count Then Items.Add(oLayout) Else Items.Insert(Index - 1, oLayout)
             Return oLayout
         End Function

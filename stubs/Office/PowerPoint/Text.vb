@@ -234,6 +234,8 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
     ''' <summary>A view of a span's characters that reads the first one's format and writes them all.</summary>
     Public Class Font
         Friend Span As TextSpan
+        ''' <summary>The colour read from characters of several colours.</summary>
+        Public Const MixedColor As Integer = -2
 
         Private Function Read(Of T)(ByVal getter As Func(Of CharFormat, T)) As T
             Return getter(Span.CharFormats(0))
@@ -314,7 +316,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
 
         Public ReadOnly Property Color As ColorFormat
             Get
-                Return New ColorFormat(Function() Read(Function(f) f.Color), Sub(v) Write(Sub(f) f.Color = v))
+                Return New ColorFormat(Function() If(Span.CharFormats.Select(Function(f) f.Color).Distinct().Count() > 1, MixedColor, Read(Function(f) f.Color)), Sub(v) Write(Sub(f) f.Color = v))
             End Get
         End Property
     End Class

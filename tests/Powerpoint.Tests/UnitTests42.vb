@@ -1,0 +1,28 @@
+' One test per unit of the 42xx series (text formatting): the learner's work through the stand-in, then
+' the unit's grade (full score with it, less without).
+Imports Microsoft.Office.Interop.PowerPoint
+Imports Microsoft.Office.Core
+
+Public Class UnitTests42
+
+    ''' <summary>The n-th word of a shape's text on a slide, without its trailing space.</summary>
+    Private Shared Function Word(ByVal slide As Integer, ByVal shape As Integer, ByVal n As Integer) As TextRange
+        Return Deck.Slides(slide).Shapes(shape).TextFrame.TextRange.Words(n).TrimText
+    End Function
+
+    <Fact>
+    Public Sub AU2x4201_UnderlinesAndColoursOneWord()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4201")))
+        Assert.Equal(100, Score(RunUnit("AU2x4201", Sub()
+                                                         Word(3, 2, 3).Font.Underline = MsoTriState.msoTrue
+                                                         Word(3, 2, 3).Font.Color.RGB = &HC0
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4205_RightAlignsTheLastTwoParagraphs()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4205")))
+        Assert.Equal(100, Score(RunUnit("AU2x4205", Sub() Deck.Slides(3).Shapes(2).TextFrame.TextRange.Paragraphs(8, 2).ParagraphFormat.Alignment = PpParagraphAlignment.ppAlignRight)))
+    End Sub
+
+End Class
