@@ -208,6 +208,12 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Get
         End Property
 
+        Public ReadOnly Property Hyperlinks As Hyperlinks
+            Get
+                Return New Hyperlinks(CType(Me, Worksheet), Nothing)
+            End Get
+        End Property
+
         Public ReadOnly Property Comments As Comments
             Get
                 Return New Comments(Me)

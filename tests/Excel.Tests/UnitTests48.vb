@@ -1,0 +1,23 @@
+' One test per unit of chapter 48 (review, links, files): the learner's work done through the stand-in, then
+' the unit's grade.
+Imports Microsoft.Office.Interop.Excel
+
+Public Class UnitTests48
+
+    <Fact>
+    Public Sub AU4x4802_CorrectsTheSpelling()
+        Assert.Equal(100, Score(RunUnit("AU4x4802", Sub()
+                                                       Sheet().Range("D11").Value = "The total"
+                                                       Sheet().Range("D13").Value = "Goods received"
+                                                       Sheet().Range("C31").Value = "Delivery address"
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4802", Sub() Sheet().Range("D11").Value = "The total")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4803_LinksTheCellToTheRates()
+        Assert.Equal(100, Score(RunUnit("AU4x4803", Sub() Sheet().Hyperlinks.Add(Sheet().Range("B5"), "Rates.xlsx", ScreenTip:="Open the rates"))))
+        Assert.Equal(0, Score(RunUnit("AU4x4803", Sub() Sheet().Hyperlinks.Add(Sheet().Range("B5"), "Rates.xlsx"))))
+    End Sub
+
+End Class
