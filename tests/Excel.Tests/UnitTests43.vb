@@ -79,4 +79,17 @@ Public Class UnitTests43
         Assert.Equal(0, Score(RunUnit("AU4x4314", Sub() Sheet().PageSetup.CenterHeader = "&A")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4306_FillsTheWeeksAndTheLastRow()
+        Assert.Equal(100, Score(RunUnit("AU4x4306", Sub()
+                                                       For r As Integer = 4 To 18
+                                                           Sheet().Range("A" & r).Value = "Week " & (r - 2)
+                                                       Next
+                                                       For c As Integer = 2 To 11
+                                                           Sheet().Cells(18, c).Value = 10 * (c - 1)
+                                                       Next
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4306", Sub() Sheet().Range("A4").Value = "Week 2")))
+    End Sub
+
 End Class
