@@ -25,4 +25,22 @@ Public Class UnitTests42
         Assert.Equal(100, Score(RunUnit("AU2x4205", Sub() Deck.Slides(3).Shapes(2).TextFrame.TextRange.Paragraphs(8, 2).ParagraphFormat.Alignment = PpParagraphAlignment.ppAlignRight)))
     End Sub
 
+    <Fact>
+    Public Sub AU2x4208_ShowsTheRuler()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4208")))
+        Assert.Equal(100, Score(RunUnit("AU2x4208", Sub() App.CommandBars.ExecuteMso("ViewRulerPowerPoint"))))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4211_CopiesTheWordFormatToTheNextSlides()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4211")))
+        Assert.Equal(100, Score(RunUnit("AU2x4211", Sub()
+                                                         For Each oWord As Microsoft.Office.Core.TextRange2 In {Deck.Slides(4).Shapes(2).TextFrame2.TextRange.Words(3), Deck.Slides(5).Shapes(2).TextFrame2.TextRange.Words(3)}
+                                                             oWord.Font.Name = "Georgia"
+                                                             oWord.Font.Size = 24
+                                                             oWord.Font.Kerning = 11
+                                                         Next
+                                                     End Sub)))
+    End Sub
+
 End Class
