@@ -174,6 +174,7 @@ Friend Class AU3x4109
 			' GetFullPath makes the combined path absolute before it is passed to Word.
 			oDocument = oDocuments.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFoldersCopy.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
 			oDocument.Activate()
+			dDateTimeInit = IO.File.GetLastWriteTime(oDocument.FullName)
 
 			If Not oDocument Is Nothing Then
 				' This maximises the active window, which is the window of the document
