@@ -640,7 +640,7 @@ Friend Class AU4x4304
                 oFormatConditions = oCellule.FormatConditions
                 ' Read late-bound so that whatever object Item returns is queried without a cast.
                 ' Item(1) exists here only because NoFormatCondition returned False for the range.
-                oformatCondition = oFormatConditions.GetType().InvokeMember("Item", System.Reflection.BindingFlags.InvokeMethod, Nothing, oFormatConditions, New Object() {1})
+                oformatCondition = oFormatConditions.GetType().InvokeMember("Item", System.Reflection.BindingFlags.InvokeMethod Or System.Reflection.BindingFlags.GetProperty, Nothing, oFormatConditions, New Object() {1})
                 iType = oformatCondition.GetType().InvokeMember("Type", System.Reflection.BindingFlags.GetProperty, Nothing, oformatCondition, New Object() {})
                 ' Type 1 is xlCellValue, so the rule must test the cell value itself rather than a
                 ' formula expression. Only the first rule is read; ManyFormatCondition has already

@@ -92,4 +92,24 @@ Public Class UnitTests43
         Assert.Equal(0, Score(RunUnit("AU4x4306", Sub() Sheet().Range("A4").Value = "Week 2")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4304_HighlightsTheMarksOverOneHundredThirty()
+        Assert.Equal(100, Score(RunUnit("AU4x4304", Sub()
+                                                       Dim oCondition As FormatCondition = CType(Sheet().Range("K4:K18").FormatConditions.Add(XlFormatConditionType.xlCellValue, XlFormatConditionOperator.xlGreater, "=130"), FormatCondition)
+                                                       oCondition.Font.Color = &H6009C
+                                                       oCondition.Interior.Color = 0
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4304", Sub() Sheet().Range("K4:K18").FormatConditions.Add(XlFormatConditionType.xlCellValue, XlFormatConditionOperator.xlGreater, "=120"))))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4305_RecoloursTheHighlight()
+        Assert.Equal(100, Score(RunUnit("AU4x4305", Sub()
+                                                       Dim oCondition As FormatCondition = CType(Sheet().Range("K4:K18").FormatConditions(1), FormatCondition)
+                                                       oCondition.Font.Color = 255
+                                                       oCondition.Interior.Color = 65535
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4305", Sub() CType(Sheet().Range("K4:K18").FormatConditions(1), FormatCondition).Font.Color = 255)))
+    End Sub
+
 End Class

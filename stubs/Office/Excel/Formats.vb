@@ -632,9 +632,17 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property Borders As Object
             Get
-                Return StandInFacet.Make(Of Border)(Me, "Borders.")
+                Return New XlFormatBorders With {.Condition = Me}
             End Get
         End Property
+
+        ''' <summary>A format the condition does not set is Null (DBNull); colours not set are 0.</summary>
+        Friend Overrides Function GetP(ByVal key As String, Optional ByVal def As Object = Nothing) As Object
+            Dim v As Object = Nothing
+            If Props.TryGetValue(key, v) Then Return v
+            If key.Contains(".") Then Return If(key.EndsWith(".Color", StringComparison.OrdinalIgnoreCase), CObj(0.0), DBNull.Value)
+            Return def
+        End Function
 
         Public Sub Delete()
             Owner.Kids.Remove(Me)
@@ -925,6 +933,33 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 oSheet.SetP("RowHidden." & r, If(CInt(oSheet.Props(k)) > CInt(RowLevels), CObj(True), Nothing))
             Next
             Return True
+        End Function
+    End Class
+
+End Namespace
+
+Namespace Global.Microsoft.Office.Interop.Excel
+
+    ''' <summary>The four edges of a conditional format.</summary>
+    Public Class XlFormatBorders
+        Implements IEnumerable
+
+        Friend Condition As FormatCondition
+
+        Default Public ReadOnly Property Item(ByVal Index As XlBordersIndex) As Border
+            Get
+                Return StandInFacet.Make(Of Border)(Condition, "Borders." & CInt(Index) & ".")
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return 4
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return New XlBordersIndex() {XlBordersIndex.xlEdgeLeft, XlBordersIndex.xlEdgeTop, XlBordersIndex.xlEdgeBottom, XlBordersIndex.xlEdgeRight}.Select(Function(i) Item(i)).GetEnumerator()
         End Function
     End Class
 
