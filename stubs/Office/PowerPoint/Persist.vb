@@ -71,6 +71,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 New XAttribute("width", s.Width), New XAttribute("height", s.Height),
                 New XAttribute("rotation", s.Rotation),
                 New XAttribute("fill", s.Fill.ForeColor.RGB),
+                New XAttribute("fillType", CInt(s.Fill.Type)),
                 New XAttribute("progId", s.OLEFormat.ProgID),
                 If(s.TableData Is Nothing, Nothing, New XElement("table", New XAttribute("rows", s.TableData.RowList.Count), New XAttribute("columns", s.TableData.ColumnList.Count))),
                 WriteTags(s.Tags),
@@ -177,6 +178,11 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             Next
         End Sub
 
+        ''' <summary>A copy of a shape (its properties, text, tags and members) on the given shapes.</summary>
+        Friend Shared Function CopyShape(ByVal shape As Shape, ByVal shapes As Shapes) As Shape
+            Return ReadShape(shapes, WriteShape(shape))
+        End Function
+
         Private Shared Sub ReadTags(ByVal tags As Tags, ByVal element As XElement)
             For Each oTag As XElement In element.Elements("tag")
                 tags.Add(CStr(oTag.Attribute("name")), CStr(oTag.Attribute("value")))
@@ -204,6 +210,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 .Rotation = Number(e, "rotation", 0)}
             s.PlaceholderFormat.Type = CType(CInt(Number(e, "placeholder", 7)), PpPlaceholderType)
             s.Fill.ForeColor.RGB = CInt(Number(e, "fill", 0))
+            s.Fill.Type = CType(CInt(Number(e, "fillType", 1)), MsoFillType)
             s.OLEFormat.ProgID = If(e.Attribute("progId")?.Value, "")
             Dim oTable As XElement = e.Element("table")
             If oTable IsNot Nothing Then s.TableData = New Table(CInt(oTable.Attribute("rows")), CInt(oTable.Attribute("columns")), s.Width, s.Height)

@@ -197,6 +197,16 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             Parent.Items.Remove(CType(Me, Shape))
         End Sub
 
+        ''' <summary>A copy of the shape, tags included, a little lower and to the right.</summary>
+        Public Function Duplicate() As ShapeRange
+            Dim oCopy As Shape = Parent.Append(Persist.CopyShape(CType(Me, Shape), Parent), "Copy")
+            oCopy.Name = Nothing
+            oCopy.Name = Type.ToString().Replace("mso", "") & " " & oCopy.Id
+            oCopy.Left += 10
+            oCopy.Top += 10
+            Return New ShapeRange(New List(Of Shape) From {oCopy})
+        End Function
+
         Public Sub ZOrder(ByVal ZOrderCmd As MsoZOrderCmd)
             Parent.Items.Remove(CType(Me, Shape))
             If ZOrderCmd = MsoZOrderCmd.msoBringToFront Then Parent.Items.Add(CType(Me, Shape)) Else Parent.Items.Insert(0, CType(Me, Shape))

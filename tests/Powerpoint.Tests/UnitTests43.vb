@@ -1,0 +1,69 @@
+' One test per unit of the 43xx series (shapes, WordArt, pictures): the learner's work through the stand-in,
+' then the unit's grade (full score with it, less without).
+Imports Microsoft.Office.Interop.PowerPoint
+Imports Microsoft.Office.Core
+
+Public Class UnitTests43
+
+    ''' <summary>A shape of slide 1, where the shape exercises take place.</summary>
+    Private Shared Function Shape1(ByVal index As Integer) As Shape
+        Return Deck.Slides(1).Shapes(index)
+    End Function
+
+    <Fact>
+    Public Sub AU2x4301_SelectsOnlyTheTriangle()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4301")))
+        Assert.Equal(100, Score(RunUnit("AU2x4301", Sub() Shape1(2).Select())))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4302_SizesAndPlacesTheTriangle()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4302")))
+        Assert.Equal(100, Score(RunUnit("AU2x4302", Sub()
+                                                         Shape1(2).Width = 200 : Shape1(2).Height = 150
+                                                         Shape1(2).Left = 120 : Shape1(2).Top = 160
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4303_TurnsOffSnapToGrid()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4303")))
+        Assert.Equal(100, Score(RunUnit("AU2x4303", Sub() Deck.SnapToGrid = MsoTriState.msoFalse)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4304_DrawsOneRectangle()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4304")))
+        Assert.Equal(100, Score(RunUnit("AU2x4304", Sub() Deck.Slides(1).Shapes.AddShape(MsoAutoShapeType.msoShapeRectangle, 200, 200, 150, 80))))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4305_FillsSizesAndCopiesTheRectangle()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4305")))
+        Assert.Equal(100, Score(RunUnit("AU2x4305", Sub()
+                                                         Shape1(3).Fill.Solid()
+                                                         Shape1(3).Fill.ForeColor.RGB = 255
+                                                         Shape1(3).Height = 100 : Shape1(3).Width = 200
+                                                         Shape1(3).Duplicate()
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4306_MakesTheRectangleASquare()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4306")))
+        Assert.Equal(100, Score(RunUnit("AU2x4306", Sub()
+                                                         Shape1(4).Width = 80 : Shape1(4).Height = 80
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4307_ReshapesTheTriangle()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4307")))
+        Assert.Equal(100, Score(RunUnit("AU2x4307", Sub()
+                                                         Shape1(2).Width = 200 : Shape1(2).Height = 150
+                                                         Shape1(2).Left = 120 : Shape1(2).Top = 160
+                                                         Shape1(2).Adjustments(1) = 0.25
+                                                     End Sub)))
+    End Sub
+
+End Class
