@@ -112,4 +112,10 @@ Public Class UnitTests43
         Assert.Equal(0, Score(RunUnit("AU4x4305", Sub() CType(Sheet().Range("K4:K18").FormatConditions(1), FormatCondition).Font.Color = 255)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4302_PassesTheMarksAboveOneHundredTwenty()
+        Assert.Equal(100, Score(RunUnit("AU4x4302", Sub() Sheet().Range("L4").Formula = "=IF(K4>120,""Passed"",""Failed"")")))
+        Assert.Equal(0, Score(RunUnit("AU4x4302", Sub() Sheet().Range("L4").Formula = "=IF(K4>=120,""Passed"",""Failed"")")))
+    End Sub
+
 End Class
