@@ -118,4 +118,16 @@ Public Class UnitTests43
         Assert.Equal(0, Score(RunUnit("AU4x4302", Sub() Sheet().Range("L4").Formula = "=IF(K4>=120,""Passed"",""Failed"")")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4303_ShowsTheSuffixByFormat()
+        Assert.Equal(100, Score(RunUnit("AU4x4303", Sub()
+                                                       For Each oCell As Range In Sheet().Range("B4:B18")
+                                                           Dim s As String = CStr(oCell.Value)
+                                                           oCell.NumberFormat = "@""-STA"""
+                                                           oCell.Value = s.Substring(0, s.Length - 4)
+                                                       Next
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4303", Sub() Sheet().Range("B4:B18").NumberFormat = "@""-STA""")))
+    End Sub
+
 End Class
