@@ -166,4 +166,10 @@ Public Class UnitTests41
         Assert.Equal(0, Score(RunUnit("AU4x4122")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4123_OpensANewWorkbook()
+        Assert.Equal(100, Score(RunUnit("AU4x4123", Sub() App.Workbooks.Add())))
+        Assert.Equal(0, Score(RunUnit("AU4x4123")))
+    End Sub
+
 End Class
