@@ -66,4 +66,68 @@ Public Class UnitTests43
                                                      End Sub)))
     End Sub
 
+    <Fact>
+    Public Sub AU2x4308_FillsTheSquareWithTheDaybreakGradient()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4308")))
+        Assert.Equal(100, Score(RunUnit("AU2x4308", Sub() Shape1(4).Fill.PresetGradient(MsoGradientStyle.msoGradientHorizontal, 1, MsoPresetGradientType.msoGradientDaybreak))))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4309_GivesTheRectangleADashedThickOutline()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4309")))
+        Assert.Equal(100, Score(RunUnit("AU2x4309", Sub()
+                                                         Shape1(3).Line.Weight = 3
+                                                         Shape1(3).Line.DashStyle = MsoLineDashStyle.msoLineSysDash
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4310_GivesTheRectangleA3DCameraAndLight()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4310")))
+        Assert.Equal(100, Score(RunUnit("AU2x4310", Sub()
+                                                         Shape1(3).ThreeD.SetPresetCamera(MsoPresetCamera.msoCameraPerspectiveFront)
+                                                         Shape1(3).ThreeD.PresetLighting = MsoLightRigType.msoLightRigSoft
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4312_AppliesATextEffectToTheTitle()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4312")))
+        Assert.Equal(100, Score(RunUnit("AU2x4312", Sub() Shape1(1).TextEffect.PresetTextEffect = MsoPresetTextEffect.msoTextEffect24)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4313_GivesTheTitleAnOuterShadow()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4313")))
+        Assert.Equal(100, Score(RunUnit("AU2x4313", Sub()
+                                                         With Shape1(1).TextFrame2.TextRange.Font.Shadow
+                                                             .Visible = MsoTriState.msoTrue
+                                                             .Style = MsoShadowStyle.msoShadowStyleOuterShadow
+                                                             .OffsetX = 4
+                                                             .OffsetY = 3
+                                                         End With
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4314_LightensTheSquareFill()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4314")))
+        Assert.Equal(100, Score(RunUnit("AU2x4314", Sub() Shape1(4).Fill.ForeColor.TintAndShade = 0.01)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4315_RotatesTheWordArt()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4315")))
+        Assert.Equal(100, Score(RunUnit("AU2x4315", Sub() Shape1(5).Rotation = 15)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4317_MovesTheTitleInFrontOfTheTriangle()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4317")))
+        Assert.Equal(100, Score(RunUnit("AU2x4317", Sub()
+                                                         Shape1(1).Left = 50 : Shape1(1).Top = 400
+                                                         Shape1(1).ZOrder(MsoZOrderCmd.msoBringToFront)
+                                                     End Sub)))
+    End Sub
+
 End Class
