@@ -505,7 +505,6 @@ Friend Class DocData
     Public Body As New Story(vbCr)
     Public Marks As New List(Of Bookmark)
     Public TableList As New List(Of Table)
-    Public FieldList As New List(Of Field)
     Public CommentList As New List(Of Comment)
     Public RevisionList As New List(Of Revision)
     Public ShapeList As New List(Of Shape)

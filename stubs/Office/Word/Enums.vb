@@ -113,6 +113,7 @@ Public Enum WdFieldType
     wdFieldEmpty = -1
     wdFieldIndexEntry = 4
     wdFieldTOC = 13
+    wdFieldPage = 33
     wdFieldExpression = 34
     wdFieldQuote = 35
     wdFieldPageRef = 37

@@ -53,7 +53,8 @@ Friend NotInheritable Class Exercise
                         oTable.Cell(CInt(Attr(oCell, "r")), CInt(Attr(oCell, "c"))).Range.Text = oCell.Value
                     Next
                 Case "field"
-                    oDocument.Fields.Add(Place(oDocument, oElement), Nothing, Attr(oElement, "code"))
+                    Dim oAt As Range = Place(oDocument, oElement)
+                    oDocument.Fields.Add(oDocument.Range(oAt.End, oAt.End), Nothing, Attr(oElement, "code"))
                 Case "comment"
                     oDocument.Comments.Add(Place(oDocument, oElement), oElement.Value)
                 Case "revision"

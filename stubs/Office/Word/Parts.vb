@@ -430,16 +430,30 @@ End Class
 
 ' ---- fields, comments, revisions ----
 
-<Serializable>
+''' <summary>A field lives in its story's text as Chr(19) code Chr(21), as Word shows it with field codes.</summary>
 Public Class Field
-    Friend Start As Integer
-    Friend CodeText As String
-    Public Property Type As WdFieldType
+    Private ReadOnly pioDocument As _Document
+    Private ReadOnly pioStory As Story
+    Friend ReadOnly Start As Integer
+    Friend ReadOnly [End] As Integer
+
+    Friend Sub New(ByVal document As _Document, ByVal story As Story, ByVal start As Integer, ByVal [end] As Integer)
+        pioDocument = document
+        pioStory = story
+        Me.Start = start
+        Me.End = [end]
+    End Sub
 
     ''' <summary>The field's code (its instructions), e.g. " PAGEREF name \h ".</summary>
     Public ReadOnly Property Code As Range
         Get
-            Return New Range(Nothing, New Story(CodeText), 0, CodeText.Length)
+            Return New Range(pioDocument, pioStory, Start + 1, [End] - 1)
+        End Get
+    End Property
+
+    Public ReadOnly Property Type As WdFieldType
+        Get
+            Return Fields.FieldTypeOf(Code.Text)
         End Get
     End Property
 
@@ -458,32 +472,38 @@ Public Class Fields
         pioRange = range
     End Sub
 
+    ''' <summary>The fields whose start lies in the range (the whole main text for a document's fields).</summary>
     Friend Overrides Function Items() As IList(Of Field)
-        If pioDocument Is Nothing Then Return New List(Of Field)
-        Dim oFields = pioDocument.Data.FieldList.OrderBy(Function(f) f.Start)
-        If pioRange Is Nothing OrElse pioRange.Story IsNot pioDocument.Data.Body Then Return oFields.ToList()
-        Return oFields.Where(Function(f) f.Start >= pioRange.Start AndAlso f.Start <= pioRange.End).ToList()
+        Dim oRange As Range = If(pioRange, pioDocument.Content)
+        Dim sText As String = oRange.Story.Text
+        Dim oFields As New List(Of Field)
+        Dim iStart As Integer = sText.IndexOf(ChrW(19), oRange.Start)
+        While iStart >= 0 AndAlso iStart < Math.Max(oRange.End, oRange.Start + 1)
+            Dim iEnd As Integer = sText.IndexOf(ChrW(21), iStart)
+            If iEnd < 0 Then Exit While
+            oFields.Add(New Field(oRange.Doc, oRange.Story, iStart, iEnd + 1))
+            iStart = sText.IndexOf(ChrW(19), iEnd)
+        End While
+        Return oFields
     End Function
 
-    ''' <summary>Adds a field at the range; the type is read from the code's first word when not given.</summary>
+    ''' <summary>Puts a field in place of the range; the type is read from the code's first word when not given.</summary>
     Public Function Add(ByVal Range As Range, Optional ByRef Type As Object = Nothing, Optional ByRef Text As Object = Nothing, Optional ByRef PreserveFormatting As Object = Nothing) As Field
         Dim sCode As String = If(Text Is Nothing, "", CStr(Text))
-        Dim eType As WdFieldType = If(Type Is Nothing, WdFieldType.wdFieldEmpty, CType(Type, WdFieldType))
-        If eType = WdFieldType.wdFieldEmpty Then eType = FieldTypeOf(sCode)
-        If Type IsNot Nothing Then sCode = KeywordOf(eType) & " " & sCode
-        Dim oField As New Field With {.Start = Range.Start, .CodeText = " " & sCode.Trim() & " ", .Type = eType}
-        pioDocument.Data.FieldList.Add(oField)
-        pioDocument.Touch()
-        Return oField
+        If Type IsNot Nothing AndAlso CType(Type, WdFieldType) <> WdFieldType.wdFieldEmpty Then sCode = KeywordOf(CType(Type, WdFieldType)) & " " & sCode
+        Dim oPlace As New Range(Range.Doc, Range.Story, Range.Start, Range.End)
+        oPlace.Replace(ChrW(19) & " " & sCode.Trim() & " " & ChrW(21))
+        Return New Field(Range.Doc, Range.Story, oPlace.Start, oPlace.End)
     End Function
 
     Private Shared ReadOnly Keywords As New Dictionary(Of String, WdFieldType)(StringComparer.OrdinalIgnoreCase) From {
         {"XE", WdFieldType.wdFieldIndexEntry}, {"TOC", WdFieldType.wdFieldTOC}, {"=", WdFieldType.wdFieldExpression},
         {"QUOTE", WdFieldType.wdFieldQuote}, {"PAGEREF", WdFieldType.wdFieldPageRef}, {"FILLIN", WdFieldType.wdFieldFillIn},
-        {"CITATION", WdFieldType.wdFieldCitation}}
+        {"CITATION", WdFieldType.wdFieldCitation}, {"PAGE", WdFieldType.wdFieldPage}}
 
-    Private Shared Function FieldTypeOf(ByVal code As String) As WdFieldType
+    Friend Shared Function FieldTypeOf(ByVal code As String) As WdFieldType
         Dim sWord As String = code.Trim().Split(" "c)(0)
+        If sWord.StartsWith("=") Then sWord = "="
         Return If(Keywords.ContainsKey(sWord), Keywords(sWord), WdFieldType.wdFieldEmpty)
     End Function
 
@@ -686,7 +706,6 @@ End Class
 Public Class HeaderFooter
     Friend ReadOnly Text As New Story(vbCr)
     Friend ReadOnly ShapeList As New List(Of Shape)
-    Friend ReadOnly PageNumberList As New List(Of PageNumber)
     Public Property LinkToPrevious As Boolean = True
 
     Public ReadOnly Property Range As Range
@@ -697,7 +716,7 @@ Public Class HeaderFooter
 
     Public ReadOnly Property PageNumbers As PageNumbers
         Get
-            Return New PageNumbers(PageNumberList)
+            Return New PageNumbers(Me)
         End Get
     End Property
 
@@ -708,27 +727,32 @@ Public Class HeaderFooter
     End Property
 End Class
 
-<Serializable>
+''' <summary>A page number of a header or footer: a PAGE field in its text.</summary>
 Public Class PageNumber
+    Friend Sub New(ByVal alignment As Integer)
+        Me.Alignment = alignment
+    End Sub
     Public Property Alignment As Integer
 End Class
 
 Public Class PageNumbers
     Inherits ItemList(Of PageNumber)
-    Private ReadOnly pioList As List(Of PageNumber)
+    Private ReadOnly pioOwner As HeaderFooter
 
-    Friend Sub New(ByVal list As List(Of PageNumber))
-        pioList = list
+    Friend Sub New(ByVal owner As HeaderFooter)
+        pioOwner = owner
     End Sub
 
     Friend Overrides Function Items() As IList(Of PageNumber)
-        Return pioList
+        Return New Fields(Nothing, pioOwner.Range).Cast(Of Field)().Where(Function(f) f.Type = WdFieldType.wdFieldPage).Select(Function(f) New PageNumber(pioOwner.Range.ParagraphFormat.Alignment)).ToList()
     End Function
 
+    ''' <summary>Adds a PAGE field at the end of the header or footer, aligned as asked.</summary>
     Public Function Add(Optional ByRef PageNumberAlignment As Object = Nothing, Optional ByRef FirstPage As Object = Nothing) As PageNumber
-        Dim oNumber As New PageNumber With {.Alignment = If(PageNumberAlignment Is Nothing, 2, CInt(PageNumberAlignment))}
-        pioList.Add(oNumber)
-        Return oNumber
+        Dim oRange As Range = pioOwner.Range
+        oRange.InsertAfter(ChrW(19) & " PAGE " & ChrW(21))
+        If PageNumberAlignment IsNot Nothing Then oRange.ParagraphFormat.Alignment = CType(PageNumberAlignment, WdParagraphAlignment)
+        Return New PageNumber(oRange.ParagraphFormat.Alignment)
     End Function
 End Class
 

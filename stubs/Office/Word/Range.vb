@@ -117,9 +117,6 @@ Public Class Range
             For Each oMark As Bookmark In Doc.Data.Marks.Concat(Doc.Data.EditableRanges)
                 oMark.Start = Shift(oMark.Start) : oMark.End = Shift(oMark.End)
             Next
-            For Each oField As Field In Doc.Data.FieldList
-                oField.Start = Shift(oField.Start)
-            Next
             For Each oComment As Comment In Doc.Data.CommentList
                 oComment.Start = Shift(oComment.Start) : oComment.End = Shift(oComment.End)
             Next
