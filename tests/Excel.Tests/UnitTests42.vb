@@ -61,4 +61,13 @@ Public Class UnitTests42
         Assert.Equal(0, Score(RunUnit("AU4x4215", Sub() Sheet("Summary").Move(After:=Sheet("South")))))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4209_BreaksTheLabelOnTwoLines()
+        Assert.Equal(100, Score(RunUnit("AU4x4209", Sub()
+                                                       Sheet().Range("A5").Value = "Total" & vbLf & "sales"
+                                                       Sheet().Range("A5").WrapText = True
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4209", Sub() Sheet().Range("A5").WrapText = True)))
+    End Sub
+
 End Class
