@@ -130,4 +130,25 @@ Public Class UnitTests43
                                                      End Sub)))
     End Sub
 
+    <Fact>
+    Public Sub AU2x4316_AlignsTheThreeSquares()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4316")))
+        Assert.Equal(100, Score(RunUnit("AU2x4316", Sub()
+                                                         Shape1(2).Top = Shape1(3).Top
+                                                         Shape1(4).Top = Shape1(3).Top
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4320_SetsATransparentColourOnThePicture()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4320")))
+        Assert.Equal(100, Score(RunUnit("AU2x4320", Sub() Deck.Slides(4).Shapes(2).PictureFormat.TransparencyColor = &HFFFFFF)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4321_CropsThePicture()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4321")))
+        Assert.Equal(100, Score(RunUnit("AU2x4321", Sub() Deck.Slides(4).Shapes(2).PictureFormat.CropTop = 20)))
+    End Sub
+
 End Class
