@@ -140,6 +140,12 @@ Public Class UnitTests43
     End Sub
 
     <Fact>
+    Public Sub AU2x4318_GroupsTheSixCubes()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4318")))
+        Assert.Equal(100, Score(RunUnit("AU2x4318", Sub() Deck.Slides(1).Shapes.Range(New Object() {1, 2, 3, 4, 5, 6}).Group())))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4320_SetsATransparentColourOnThePicture()
         Assert.NotEqual(100, Score(RunUnit("AU2x4320")))
         Assert.Equal(100, Score(RunUnit("AU2x4320", Sub() Deck.Slides(4).Shapes(2).PictureFormat.TransparencyColor = &HFFFFFF)))
