@@ -70,4 +70,16 @@ Public Class UnitTests42
         Assert.Equal(0, Score(RunUnit("AU4x4209", Sub() Sheet().Range("A5").WrapText = True)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4210_StylesOnlyTheTwoTotals()
+        Assert.Equal(100, Score(RunUnit("AU4x4210", Sub() Sheet().Range("H12:I12").Style = "Good")))
+        Assert.Equal(0, Score(RunUnit("AU4x4210", Sub() Sheet().Range("H12:J12").Style = "Good")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4212_PastesTheValuesOnly()
+        Assert.Equal(100, Score(RunUnit("AU4x4212", Sub() Sheet().Range("C5:C11").Value = Sheet().Range("B5:B11").Value)))
+        Assert.Equal(0, Score(RunUnit("AU4x4212", Sub() Sheet().Range("B5:B11").Copy(Sheet().Range("C5")))))
+    End Sub
+
 End Class
