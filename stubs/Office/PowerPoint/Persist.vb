@@ -73,6 +73,8 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 New XAttribute("fill", s.Fill.ForeColor.RGB),
                 New XAttribute("fillType", CInt(s.Fill.Type)),
                 New XAttribute("progId", s.OLEFormat.ProgID),
+                New XAttribute("hasChart", s.HasChart = MsoTriState.msoTrue),
+                New XAttribute("hasSmartArt", s.HasSmartArt = MsoTriState.msoTrue),
                 If(s.TableData Is Nothing, Nothing, New XElement("table", New XAttribute("rows", s.TableData.RowList.Count), New XAttribute("columns", s.TableData.ColumnList.Count))),
                 WriteTags(s.Tags),
                 WriteText(s.TextFrame.Store),
@@ -212,6 +214,8 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             s.Fill.ForeColor.RGB = CInt(Number(e, "fill", 0))
             s.Fill.Type = CType(CInt(Number(e, "fillType", 1)), MsoFillType)
             s.OLEFormat.ProgID = If(e.Attribute("progId")?.Value, "")
+            If CBool(If(e.Attribute("hasChart")?.Value, CStr(s.Type = MsoShapeType.msoChart))) Then s.HasChart = MsoTriState.msoTrue
+            If CBool(If(e.Attribute("hasSmartArt")?.Value, CStr(s.Type = MsoShapeType.msoSmartArt))) Then s.HasSmartArt = MsoTriState.msoTrue
             Dim oTable As XElement = e.Element("table")
             If oTable IsNot Nothing Then s.TableData = New Table(CInt(oTable.Attribute("rows")), CInt(oTable.Attribute("columns")), s.Width, s.Height)
             ReadTags(s.Tags, e)

@@ -558,8 +558,15 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             Return RowList(Row - 1).CellList(Column - 1)
         End Function
 
+        ''' <summary>Built-in table styles this stand-in knows by id.</summary>
+        Private Shared ReadOnly pioStyles As New Dictionary(Of String, String) From {
+            {"{5C22544A-7EE6-4342-B048-85BDC9FD1C3A}", "Medium Style 2 - Accent 1"},
+            {"{2D5ABB26-0587-4C30-8999-92F81FD0307C}", "No Style, No Grid"}}
+
         Public Sub ApplyStyle(ByVal StyleID As String, Optional ByVal SaveFormatting As Boolean = False)
+            If Not pioStyles.ContainsKey(StyleID) Then Throw New System.Runtime.InteropServices.COMException("Unknown table style " & StyleID)
             Style.Id = StyleID
+            Style.Name = pioStyles(StyleID)
         End Sub
     End Class
 

@@ -1,0 +1,32 @@
+' One test per unit of the 44xx series (charts, objects, tables, SmartArt): the learner's work through the
+' stand-in, then the unit's grade (full score with it, less without).
+Imports Microsoft.Office.Interop.PowerPoint
+Imports Microsoft.Office.Core
+
+Public Class UnitTests44
+
+    <Fact>
+    Public Sub AU2x4402_SelectsTheChart()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4402")))
+        Assert.Equal(100, Score(RunUnit("AU2x4402", Sub() Deck.Slides(4).Shapes(2).Select())))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4407_EmbedsABitmapObject()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4407")))
+        Assert.Equal(100, Score(RunUnit("AU2x4407", Sub() Deck.Slides(1).Shapes.AddOLEObject(100, 100, 200, 150, "Paint.Picture"))))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4408_InsertsAFourByThreeTable()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4408")))
+        Assert.Equal(100, Score(RunUnit("AU2x4408", Sub() Deck.Slides(2).Shapes.AddTable(4, 3, 60, 130, 600, 200))))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4409_ChangesTheTableStyle()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4409")))
+        Assert.Equal(100, Score(RunUnit("AU2x4409", Sub() Deck.Slides(2).Shapes(2).Table.ApplyStyle("{2D5ABB26-0587-4C30-8999-92F81FD0307C}"))))
+    End Sub
+
+End Class
