@@ -4,6 +4,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Host
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms
 Imports Microsoft.Office.Interop.Excel
+Imports Microsoft.Win32
 
 Public Class SharedRulesTests
 
@@ -45,17 +46,28 @@ Public Class SharedRulesTests
         Assert.Equal("Message D.", PreTestOf(Sub() Sheet(2).Range("D11").Comment.Delete()).MessageBoxContent.Message)
     End Sub
 
-    ' The ScreenTip setting TestComplete also puts back lives in the registry the other parts' tests share
-    ' while they run beside these, so only the application's own settings are checked here.
+    Private Const ToolbarsKey As String = "Software\Microsoft\Office\12.0\Common\Toolbars"
+
+    Private Shared Function ScreenTips() As Integer
+        Using oKey As RegistryKey = Registry.CurrentUser.OpenSubKey(ToolbarsKey)
+            Return CInt(oKey.GetValue("ScreenTipScheme"))
+        End Using
+    End Function
+
     <Fact>
     Public Sub TestCompletePutsTheUserSettingsBackAndEmptiesTheExerciseFolder()
-        Dim sDuringWork As String = Nothing
+        OfficeStandIn.Installation.Ensure()
+        Using oKey As RegistryKey = Registry.CurrentUser.OpenSubKey(ToolbarsKey, True)
+            oKey.SetValue("ScreenTipScheme", 2, RegistryValueKind.DWord)
+        End Using
+        Dim sDuringWork As String = Nothing, iTipsDuringWork As Integer = -1
         Dim eIndicatorDuringWork As XlCommentDisplayMode = XlCommentDisplayMode.xlCommentAndIndicator
         Using oManager = HostRunner.LoadManager(Part)
             Dim oRun As UnitRun = HostRunner.RunPhases(HostRunner.CreateUnit(oManager, "AU4x4106"),
                                                        Sub()
                                                            sDuringWork = App.DefaultFilePath
                                                            eIndicatorDuringWork = App.DisplayCommentIndicator
+                                                           iTipsDuringWork = ScreenTips()
                                                        End Sub)
             Assert.Equal(ReadyState.EnuReadyState.Ok, oRun.States("TestComplete").ReadyState)
             Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.Personal), App.DefaultFilePath)
@@ -64,6 +76,8 @@ Public Class SharedRulesTests
         End Using
         Assert.Equal(ExerciseFolder, sDuringWork)
         Assert.Equal(XlCommentDisplayMode.xlNoIndicator, eIndicatorDuringWork)
+        Assert.Equal(0, iTipsDuringWork)
+        Assert.Equal(2, ScreenTips())
         Assert.Empty(Directory.GetFiles(ExerciseFolder))
     End Sub
 
