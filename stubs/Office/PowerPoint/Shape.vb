@@ -83,6 +83,12 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             Return Append(oShape, "Media")
         End Function
 
+        ''' <summary>A new chart (of the given type, as the ribbon's chart gallery inserts it).</summary>
+        Public Function AddChart(Optional ByVal Type As Integer = -1, Optional ByVal Left As Single = 100, Optional ByVal Top As Single = 100, Optional ByVal Width As Single = 480, Optional ByVal Height As Single = 320) As Shape
+            Dim oShape As New Shape(Me) With {.Type = MsoShapeType.msoChart, .HasChart = MsoTriState.msoTrue, .Left = Left, .Top = Top, .Width = Width, .Height = Height}
+            Return Append(oShape, "Chart")
+        End Function
+
         ''' <summary>A shape of another kind (chart, SmartArt, group...) as the ribbon inserts it.</summary>
         Public Function AddOfType(ByVal Type As MsoShapeType, Optional ByVal Name As String = "") As Shape
             Dim oShape As New Shape(Me) With {.Type = Type, .Name = Name, .Width = 400, .Height = 300}
