@@ -34,4 +34,10 @@ Public Class UnitTests47
         Assert.Equal(0, Score(RunUnit("AU4x4711", Sub() Sheet().Range("D4").Formula = "=ROUND(B4*C4,0)")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4713_AddsAndShowsTheBestScenario()
+        Assert.Equal(100, Score(RunUnit("AU4x4713", Sub() CType(Sheet().Scenarios(), Scenarios).Add("Best", Sheet().Range("D5"), "0.15").Show())))
+        Assert.Equal(0, Score(RunUnit("AU4x4713", Sub() CType(Sheet().Scenarios(), Scenarios).Add("Best", Sheet().Range("D5"), "0.15"))))
+    End Sub
+
 End Class
