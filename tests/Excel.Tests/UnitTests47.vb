@@ -40,4 +40,22 @@ Public Class UnitTests47
         Assert.Equal(0, Score(RunUnit("AU4x4713", Sub() CType(Sheet().Scenarios(), Scenarios).Add("Best", Sheet().Range("D5"), "0.15"))))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4709_TakesTheAbsoluteGap()
+        Assert.Equal(100, Score(RunUnit("AU4x4709", Sub() Sheet().Range("H4").Formula = "=ABS(IF(F4>G4,F4-G4,G4-F4))")))
+        Assert.Equal(0, Score(RunUnit("AU4x4709", Sub() Sheet().Range("H4").Formula = "=IF(F4>G4,F4-G4,G4-F4)")))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4710_FixesTheSumAndEntersAnArrayFormula()
+        Assert.Equal(100, Score(RunUnit("AU4x4710", Sub()
+                                                       Sheet().Range("A7").Formula = "=SUM($B$2:$B$6)"
+                                                       Sheet().Range("C9").FormulaArray = "=MAX(B2:B6)"
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4710", Sub()
+                                                     Sheet().Range("A7").Formula = "=SUM($B$2:$B$6)"
+                                                     Sheet().Range("C9").Formula = "=MAX(B2:B6)"
+                                                 End Sub)))
+    End Sub
+
 End Class
