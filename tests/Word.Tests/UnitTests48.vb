@@ -46,4 +46,27 @@ Public Class UnitTests48
         AssertScore(Run("AU3x4817", Sub(w) w.ActiveDocument.TablesOfContents.Add(w.Selection.Range)), 100)
     End Sub
 
+    <Fact>
+    Public Sub AU3x4806_PageNumbersInTheFooters()
+        AssertScore(Run("AU3x4806", Sub(w)
+                                        Dim oDocument = w.ActiveDocument
+                                        oDocument.PageSetup.OddAndEvenPagesHeaderFooter = -1
+                                        For Each iSection As Integer In {1, 2}
+                                            For Each eFooter In {MsWord.WdHeaderFooterIndex.wdHeaderFooterPrimary, MsWord.WdHeaderFooterIndex.wdHeaderFooterEvenPages}
+                                                Dim oFooter = oDocument.Sections(iSection).Footers(eFooter)
+                                                oFooter.Range.Text = "Page "
+                                                oFooter.PageNumbers.Add(If(eFooter = MsWord.WdHeaderFooterIndex.wdHeaderFooterPrimary, MsWord.WdParagraphAlignment.wdAlignParagraphLeft, MsWord.WdParagraphAlignment.wdAlignParagraphRight))
+                                            Next
+                                        Next
+                                    End Sub), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4811_CrossReferenceToTheBookmark()
+        AssertScore(Run("AU3x4811", Sub(w)
+                                        Dim oParagraph = w.ActiveDocument.Paragraphs(w.ActiveDocument.Paragraphs.Count).Range
+                                        w.ActiveDocument.Fields.Add(w.ActiveDocument.Range(oParagraph.End - 1, oParagraph.End - 1), MsWord.WdFieldType.wdFieldPageRef, "Part0 \h")
+                                    End Sub), 100)
+    End Sub
+
 End Class

@@ -92,6 +92,8 @@ Public Class Range
             Return sText
         End Get
         Set(ByVal value As String)
+            ' A story's last paragraph mark stays, as in Word.
+            If pioEnd > pioStart AndAlso pioEnd = Story.Text.Length AndAlso Story.Text.EndsWith(vbCr) AndAlso Not If(value, "").EndsWith(vbCr) Then pioEnd -= 1
             Replace(If(value, ""))
         End Set
     End Property
