@@ -58,4 +58,13 @@ Public Class UnitTests47
                                                  End Sub)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4705_CountsAndSumsOneTown()
+        Assert.Equal(100, Score(RunUnit("AU4x4705", Sub()
+                                                       Sheet(2).Range("B81").Formula = "=COUNTIF(C33:C77,""Lyon"")"
+                                                       Sheet(2).Range("B82").Formula = "=SUMIF(C33:C77,""Lyon"",E33:E77)"
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4705", Sub() Sheet(2).Range("B81").Formula = "=COUNTIF(C33:C77,""Lyon"")")))
+    End Sub
+
 End Class
