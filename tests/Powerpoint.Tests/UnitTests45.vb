@@ -26,4 +26,33 @@ Public Class UnitTests45
                                                      End Sub)))
     End Sub
 
+    <Fact>
+    Public Sub AU2x4518_GivesEverySlideTheTransitionAndSound()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4518")))
+        Assert.Equal(100, Score(RunUnit("AU2x4518", Sub()
+                                                         With Deck.Slides.Range().SlideShowTransition
+                                                             .EntryEffect = PpEntryEffect.ppEffectUncoverRight
+                                                             .SoundEffect.ImportFromFile(Path.Combine(ExerciseFolder, "Sound.wav"))
+                                                         End With
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4521_ShowsSlidesOneToFour()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4521")))
+        Assert.Equal(100, Score(RunUnit("AU2x4521", Sub()
+                                                         With Deck.SlideShowSettings
+                                                             .RangeType = PpSlideShowRangeType.ppShowSlideRange
+                                                             .StartingSlide = 1
+                                                             .EndingSlide = 4
+                                                         End With
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4522_ChangesThePenColour()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4522")))
+        Assert.Equal(100, Score(RunUnit("AU2x4522", Sub() Deck.SlideShowSettings.PointerColor.RGB = &HC8418C)))
+    End Sub
+
 End Class

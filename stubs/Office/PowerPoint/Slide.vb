@@ -176,7 +176,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
 
         Public ReadOnly Property SlideShowTransition As SlideShowTransition
             Get
-                Return Items(0).SlideShowTransition
+                Return New SlideShowTransition(Items.Select(Function(s) s.SlideShowTransition))
             End Get
         End Property
 
@@ -210,8 +210,37 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
     End Class
 
     Public Class SoundEffect
-        Public Property Type As PpSoundEffectType = PpSoundEffectType.ppSoundNone
-        Public Property Name As String = ""
+        Friend ReadOnly Owners As New List(Of SoundEffect)
+        Private pioType As PpSoundEffectType = PpSoundEffectType.ppSoundNone
+        Private pisName As String = ""
+
+        Public Sub New()
+            Owners.Add(Me)
+        End Sub
+
+        Friend Sub New(ByVal effects As IEnumerable(Of SoundEffect))
+            Owners.AddRange(effects)
+        End Sub
+
+        ''' <summary>Mixed when the slides of a range have different sounds.</summary>
+        Public Property Type As PpSoundEffectType
+            Get
+                If Owners.Select(Function(o) o.pioType).Distinct().Count() > 1 Then Return PpSoundEffectType.ppSoundEffectsMixed
+                Return Owners(0).pioType
+            End Get
+            Set(ByVal value As PpSoundEffectType)
+                Owners.ForEach(Sub(o) o.pioType = value)
+            End Set
+        End Property
+
+        Public Property Name As String
+            Get
+                Return Owners(0).pisName
+            End Get
+            Set(ByVal value As String)
+                Owners.ForEach(Sub(o) o.pisName = value)
+            End Set
+        End Property
 
         Public Sub ImportFromFile(ByVal FullName As String)
             If Not IO.File.Exists(FullName) Then Throw New System.Runtime.InteropServices.COMException("Sound file not found: " & FullName)
@@ -220,13 +249,80 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         End Sub
     End Class
 
+    ''' <summary>The transition of a slide, or of all the slides of a range (mixed values read as such).</summary>
     Public Class SlideShowTransition
-        Public Property EntryEffect As PpEntryEffect = PpEntryEffect.ppEffectNone
-        Public Property Hidden As MsoTriState = MsoTriState.msoFalse
-        Public Property AdvanceOnTime As MsoTriState = MsoTriState.msoFalse
-        Public Property AdvanceOnClick As MsoTriState = MsoTriState.msoTrue
+        Friend ReadOnly Owners As New List(Of SlideShowTransition)
+        Private pioEntryEffect As PpEntryEffect = PpEntryEffect.ppEffectNone
+        Private pioHidden As MsoTriState = MsoTriState.msoFalse
+        Private pioAdvanceOnTime As MsoTriState = MsoTriState.msoFalse
+        Private pioAdvanceOnClick As MsoTriState = MsoTriState.msoTrue
+        Private psAdvanceTime As Single
+        Private ReadOnly pioSound As New SoundEffect
+
+        Public Sub New()
+            Owners.Add(Me)
+        End Sub
+
+        Friend Sub New(ByVal transitions As IEnumerable(Of SlideShowTransition))
+            Owners.AddRange(transitions)
+        End Sub
+
+        Private Function Read(Of T)(ByVal getter As Func(Of SlideShowTransition, T), ByVal mixed As T) As T
+            If Owners.Select(getter).Distinct().Count() > 1 Then Return mixed
+            Return getter(Owners(0))
+        End Function
+
+        Public Property EntryEffect As PpEntryEffect
+            Get
+                Return Read(Function(o) o.pioEntryEffect, PpEntryEffect.ppEffectMixed)
+            End Get
+            Set(ByVal value As PpEntryEffect)
+                Owners.ForEach(Sub(o) o.pioEntryEffect = value)
+            End Set
+        End Property
+
+        Public Property Hidden As MsoTriState
+            Get
+                Return Read(Function(o) o.pioHidden, MsoTriState.msoTriStateMixed)
+            End Get
+            Set(ByVal value As MsoTriState)
+                Owners.ForEach(Sub(o) o.pioHidden = value)
+            End Set
+        End Property
+
+        Public Property AdvanceOnTime As MsoTriState
+            Get
+                Return Read(Function(o) o.pioAdvanceOnTime, MsoTriState.msoTriStateMixed)
+            End Get
+            Set(ByVal value As MsoTriState)
+                Owners.ForEach(Sub(o) o.pioAdvanceOnTime = value)
+            End Set
+        End Property
+
+        Public Property AdvanceOnClick As MsoTriState
+            Get
+                Return Read(Function(o) o.pioAdvanceOnClick, MsoTriState.msoTriStateMixed)
+            End Get
+            Set(ByVal value As MsoTriState)
+                Owners.ForEach(Sub(o) o.pioAdvanceOnClick = value)
+            End Set
+        End Property
+
         Public Property AdvanceTime As Single
-        Public ReadOnly Property SoundEffect As New SoundEffect
+            Get
+                Return Read(Function(o) o.psAdvanceTime, -2)
+            End Get
+            Set(ByVal value As Single)
+                Owners.ForEach(Sub(o) o.psAdvanceTime = value)
+            End Set
+        End Property
+
+        Public ReadOnly Property SoundEffect As SoundEffect
+            Get
+                If Owners.Count = 1 AndAlso Owners(0) Is Me Then Return pioSound
+                Return New SoundEffect(Owners.Select(Function(o) o.pioSound))
+            End Get
+        End Property
     End Class
 
     Public Class Timing
