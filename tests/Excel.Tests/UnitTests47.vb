@@ -67,4 +67,11 @@ Public Class UnitTests47
         Assert.Equal(0, Score(RunUnit("AU4x4705", Sub() Sheet(2).Range("B81").Formula = "=COUNTIF(C33:C77,""Lyon"")")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4708_ConsolidatesTheTwoRegions()
+        Dim tSources As Object() = {"Sheet4!R2C2:R4C3", "Sheet5!R2C2:R4C3"}
+        Assert.Equal(100, Score(RunUnit("AU4x4708", Sub() Sheet(6).Range("B2").Consolidate(tSources, XlConsolidationFunction.xlSum, True, True, True))))
+        Assert.Equal(0, Score(RunUnit("AU4x4708", Sub() Sheet(6).Range("B2").Consolidate(tSources, XlConsolidationFunction.xlSum, True, True, False))))
+    End Sub
+
 End Class

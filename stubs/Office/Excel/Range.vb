@@ -598,6 +598,34 @@ Namespace Global.Microsoft.Office.Interop.Excel
             oDest.Sheet.Changed()
         End Sub
 
+        ''' <summary>Consolidates the source ranges (addresses in R1C1 form, "Sheet1!R2C2:R4C3") into the range: each
+        ''' cell gets the function (xlSum: the sum) of the cells at the same place in the sources.</summary>
+        Public Function Consolidate(Optional ByVal Sources As Object = Nothing, Optional ByVal [Function] As Object = Nothing, Optional ByVal TopRow As Object = Nothing, Optional ByVal LeftColumn As Object = Nothing, Optional ByVal CreateLinks As Object = Nothing) As Object
+            Dim tSources As List(Of String) = CType(Sources, IEnumerable).Cast(Of Object).Select(Function(o) CStr(o)).ToList()
+            Sheet.SetP("Consolidation.Sources", String.Join("|", tSources))
+            Sheet.SetP("Consolidation.Function", CInt(If([Function], XlConsolidationFunction.xlSum)))
+            Sheet.SetP("Consolidation.TopRow", CBool(If(TopRow, False)))
+            Sheet.SetP("Consolidation.LeftColumn", CBool(If(LeftColumn, False)))
+            Sheet.SetP("Consolidation.CreateLinks", CBool(If(CreateLinks, False)))
+            Dim tRanges = tSources.Select(Function(s) New Range(Sheet, RangeAddress.FromR1C1(s, 1, 1))).ToList()
+            Dim a = tRanges(0).Areas1(0)
+            For r As Integer = 0 To a.Row2 - a.Row1
+                For c As Integer = 0 To a.Col2 - a.Col1
+                    Dim tValues = tRanges.Select(Function(x) x.CellValue(x.Areas1(0).Row1 + r, x.Areas1(0).Col1 + c, False)).Where(AddressOf IsNumericValue).Select(Function(v) Convert.ToDouble(v)).ToList()
+                    Dim dResult As Double
+                    Select Case CInt(If([Function], XlConsolidationFunction.xlSum))
+                        Case XlConsolidationFunction.xlMax : dResult = tValues.DefaultIfEmpty(0).Max()
+                        Case XlConsolidationFunction.xlMin : dResult = tValues.DefaultIfEmpty(0).Min()
+                        Case XlConsolidationFunction.xlCount : dResult = tValues.Count
+                        Case XlConsolidationFunction.xlAverage : dResult = tValues.DefaultIfEmpty(0).Average()
+                        Case Else : dResult = tValues.Sum()
+                    End Select
+                    If tValues.Count > 0 Then WriteCell(Row + r, Column + c, dResult)
+                Next
+            Next
+            Return True
+        End Function
+
         Public Sub Activate()
             Sheet.Activate()
             Sheet.ActiveCellAddress = RangeAddress.CellName(Row, Column)

@@ -325,9 +325,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Get
         End Property
 
+        ''' <summary>Top row, left column and links of the last consolidation: a list from 1.</summary>
         Public ReadOnly Property ConsolidationOptions As Object
             Get
-                Return New Object() {CBool(GetP("Consolidation.TopRow", False)), CBool(GetP("Consolidation.LeftColumn", False)), CBool(GetP("Consolidation.CreateLinks", False))}
+                Return FromOne(New Object() {CBool(GetP("Consolidation.TopRow", False)), CBool(GetP("Consolidation.LeftColumn", False)), CBool(GetP("Consolidation.CreateLinks", False))})
             End Get
         End Property
 
@@ -335,9 +336,17 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Get
                 Dim s As String = CStr(GetP("Consolidation.Sources", ""))
                 If s = "" Then Return Nothing
-                Return s.Split("|"c)
+                Return FromOne(s.Split("|"c))
             End Get
         End Property
+
+        Private Shared Function FromOne(ByVal items As IList) As Array
+            Dim a As Array = Array.CreateInstance(GetType(Object), New Integer() {items.Count}, New Integer() {1})
+            For i As Integer = 0 To items.Count - 1
+                a.SetValue(items(i), i + 1)
+            Next
+            Return a
+        End Function
 
         Private Function MergeList() As List(Of RangeArea)
             Return CStr(GetP("Merges", "")).Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(s) RangeAddress.ParseArea(s).Value).ToList()
