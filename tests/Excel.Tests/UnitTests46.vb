@@ -37,4 +37,21 @@ Public Class UnitTests46
         Assert.Equal(0, Score(RunUnit("AU4x4609", Sub() Sheet().Range("I13").Formula = "=SUMIF(B5:B20,""North"",F5:F20)")))
     End Sub
 
+    ''' <summary>A pivot table of the sales list on the second sheet, with the region in rows.</summary>
+    Private Shared Function SalesPivot() As PivotTable
+        Dim oTable As PivotTable = CType(Sheet(2).PivotTables(), PivotTables).Add(Sheet(1).Range("A1:D10"), Sheet(2).Range("A3"), "Sales")
+        CType(oTable.PivotFields("Region"), PivotField).Orientation = XlPivotFieldOrientation.xlRowField
+        Return oTable
+    End Function
+
+    <Fact>
+    Public Sub AU4x4610_PivotsTheSalesByRegionAndProduct()
+        Assert.Equal(100, Score(RunUnit("AU4x4610", Sub()
+                                                       Dim oTable As PivotTable = SalesPivot()
+                                                       CType(oTable.PivotFields("Product"), PivotField).Orientation = XlPivotFieldOrientation.xlColumnField
+                                                       oTable.AddDataField(oTable.PivotFields("Sales"), "Sum of Sales", XlConsolidationFunction.xlSum)
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4610", Sub() SalesPivot().AddDataField(CType(Sheet(2).PivotTables(1), PivotTable).PivotFields("Sales")))))
+    End Sub
+
 End Class
