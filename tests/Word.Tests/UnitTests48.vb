@@ -69,4 +69,12 @@ Public Class UnitTests48
                                     End Sub), 100)
     End Sub
 
+    <Fact>
+    Public Sub AU3x4819_CitationOfABookSource()
+        AssertScore(Run("AU3x4819", Sub(w)
+                                        w.ActiveDocument.Bibliography.Sources.Add("<b:Source xmlns:b=""http://schemas.openxmlformats.org/officeDocument/2006/bibliography""><b:Tag>Smi07</b:Tag><b:SourceType>Book</b:SourceType><b:Author><b:Author><b:NameList><b:Person><b:Last>Smith</b:Last></b:Person></b:NameList></b:Author></b:Author><b:Title>Letters</b:Title></b:Source>")
+                                        w.ActiveDocument.Fields.Add(w.Selection.Range, MsWord.WdFieldType.wdFieldCitation, "Smi07")
+                                    End Sub), 100)
+    End Sub
+
 End Class

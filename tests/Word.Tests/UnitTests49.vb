@@ -74,4 +74,13 @@ Public Class UnitTests49
         AssertScore(Run("AU3x4914", Sub(w) w.ActiveDocument.Protect(MsWord.WdProtectionType.wdAllowOnlyFormFields)), 100)
     End Sub
 
+    <Fact>
+    Public Sub AU3x4905_RevisionsAcceptedAndRejected()
+        AssertScore(Run("AU3x4905", Sub(w)
+                                        For Each oRevision As MsWord.Revision In w.ActiveDocument.Revisions
+                                            If oRevision.Author = "Marie" Then oRevision.Reject() Else oRevision.Accept()
+                                        Next
+                                    End Sub), 100)
+    End Sub
+
 End Class
