@@ -52,7 +52,7 @@ Public Class UnitTests45
     <Fact>
     Public Sub AU2x4522_ChangesThePenColour()
         Assert.NotEqual(100, Score(RunUnit("AU2x4522")))
-        Assert.Equal(100, Score(RunUnit("AU2x4522", Sub() Deck.SlideShowSettings.PointerColor.RGB = &HC8418C)))
+        Assert.Equal(100, Score(RunUnit("AU2x4522", Sub() Deck.SlideShowSettings.PointerColor.RGB = &HFF)))
     End Sub
 
 End Class

@@ -36,6 +36,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 New XAttribute("final", p.Final),
                 New XAttribute("snapToGrid", CInt(p.SnapToGrid)),
                 New XAttribute("slideSize", CInt(p.PageSetup.SlideSize)),
+                New XAttribute("pointerColor", p.SlideShowSettings.PointerColor.RGB),
                 WriteTags(p.Tags),
                 p.Designs.Items.Select(Function(d) New XElement("design", New XAttribute("name", d.Name),
                     New XAttribute("background", d.SlideMaster.Background.Fill.ForeColor.RGB),
@@ -117,6 +118,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             p.Final = CBool(If(root.Attribute("final")?.Value, "False"))
             p.SnapToGrid = CType(CInt(If(root.Attribute("snapToGrid")?.Value, "-1")), MsoTriState)
             p.PageSetup.SlideSize = CType(CInt(If(root.Attribute("slideSize")?.Value, "1")), PpSlideSizeType)
+            p.SlideShowSettings.PointerColor.RGB = CInt(If(root.Attribute("pointerColor")?.Value, "0"))
             ReadTags(p.Tags, root)
             For Each oDesign As XElement In root.Elements("design")
                 Dim d As Design = p.Designs.Add(CStr(oDesign.Attribute("name")))
