@@ -54,4 +54,51 @@ Public Class UnitTests46
         Assert.Equal(0, Score(RunUnit("AU4x4610", Sub() SalesPivot().AddDataField(CType(Sheet(2).PivotTables(1), PivotTable).PivotFields("Sales")))))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4611_SumsAndMaximisesTheSales()
+        Assert.Equal(100, Score(RunUnit("AU4x4611", Sub()
+                                                       Dim oTable As PivotTable = SalesPivot()
+                                                       CType(oTable.PivotFields("Product"), PivotField).Orientation = XlPivotFieldOrientation.xlColumnField
+                                                       oTable.AddDataField(oTable.PivotFields("Sales"), "Sum of Sales", XlConsolidationFunction.xlSum)
+                                                       oTable.AddDataField(oTable.PivotFields("Sales"), "Max of Sales", XlConsolidationFunction.xlMax)
+                                                       Sheet(2).Activate()
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4611", Sub()
+                                                     Dim oTable As PivotTable = SalesPivot()
+                                                     CType(oTable.PivotFields("Product"), PivotField).Orientation = XlPivotFieldOrientation.xlColumnField
+                                                     oTable.AddDataField(oTable.PivotFields("Sales"), "Sum of Sales", XlConsolidationFunction.xlSum)
+                                                     Sheet(2).Activate()
+                                                 End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4612_TurnsOnPivotSelection()
+        Assert.Equal(100, Score(RunUnit("AU4x4612", Sub()
+                                                       App.PivotTableSelection = True
+                                                       Sheet(2).Activate()
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4612", Sub() Sheet(2).Activate())))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4613_LaysThePivotOutInTabularForm()
+        Assert.Equal(100, Score(RunUnit("AU4x4613", Sub()
+                                                       CType(Sheet(2).PivotTables(1), PivotTable).RowAxisLayout(XlLayoutRowType.xlTabularRow)
+                                                       Sheet(2).Activate()
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4613", Sub() Sheet(2).Activate())))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4614_ChartsThePivotTable()
+        Assert.Equal(100, Score(RunUnit("AU4x4614", Sub()
+                                                       Sheet(2).Activate()
+                                                       Sheet(2).Shapes.AddChart().Chart.SetSourceData(Sheet(2).Range("A3"))
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4614", Sub()
+                                                     Sheet(2).Activate()
+                                                     Sheet(2).Shapes.AddChart().Chart.SetSourceData(Sheet(1).Range("A1:D10"))
+                                                 End Sub)))
+    End Sub
+
 End Class

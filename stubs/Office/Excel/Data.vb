@@ -329,6 +329,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Set
         End Property
 
+        ''' <summary>The pivot table's place (its top-left cell).</summary>
+        Public ReadOnly Property TableRange1 As Range
+            Get
+                Return New Range(Sheet, CStr(GetP("Destination", "A1")))
+            End Get
+        End Property
+
         Public Sub RowAxisLayout(ByVal RowLayout As XlLayoutRowType)
             LayoutRowDefault = RowLayout
         End Sub
@@ -399,6 +406,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Dim o = AddNew()
             o.Name = CStr(If(TableName, "PivotTable" & Count))
             Dim oSource As Range = CType(PivotCache, Range)
+            o.SetP("Destination", CType(TableDestination, Range).Sheet.Name & "!" & CType(TableDestination, Range).Address())
             o.SourceData = oSource.Sheet.Name & "!" & CStr(RangeAddress.ToR1C1(oSource.Address(), 0, 0))
             For Each oHead As Range In CType(oSource.Rows(1), Range)
                 o.AddKid(Of PivotField)().Props("Name") = CStr(oHead.Value)

@@ -533,6 +533,12 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Sub
 
         Public Sub SetSourceData(ByVal Source As Range, Optional ByVal PlotBy As Object = Nothing)
+            ' A chart of a pivot table's cells is a pivot chart of that table.
+            Dim oPivot = Source.Sheet.KidsOf(Of PivotTable)().FirstOrDefault(Function(p) p.TableRange1.Equals(New Range(Source.Sheet, New RangeArea(Source.Row, Source.Column, Source.Row, Source.Column))))
+            If oPivot IsNot Nothing Then
+                SetP("PivotSource", oPivot.Name)
+                Return
+            End If
             Kids.RemoveAll(Function(k) TypeOf k Is Series)
             For Each oColumn As Range In Source.Columns
                 If oColumn.Column = Source.Column Then Continue For
@@ -1015,7 +1021,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property PivotTable As Object
             Get
-                Return pioChart.GetP("PivotSource")
+                Return pioChart.Up(Of _Worksheet)().KidsOf(Of PivotTable)().FirstOrDefault(Function(p) p.Name = CStr(pioChart.GetP("PivotSource")))
             End Get
         End Property
     End Class

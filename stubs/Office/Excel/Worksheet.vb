@@ -259,7 +259,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public ReadOnly Property PivotTables(Optional ByVal Index As Object = Nothing) As Object
             Get
                 Dim o As New PivotTables(Me)
-                If Index Is Nothing Then Return o
+                If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then Return o
                 Return o.Item(Index)
             End Get
         End Property
@@ -273,7 +273,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public ReadOnly Property Scenarios(Optional ByVal Index As Object = Nothing) As Object
             Get
                 Dim o As New Scenarios(Me)
-                If Index Is Nothing Then Return o
+                If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then Return o
                 Return o.Item(Index)
             End Get
         End Property
