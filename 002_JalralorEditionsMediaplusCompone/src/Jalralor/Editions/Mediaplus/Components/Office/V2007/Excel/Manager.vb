@@ -53,7 +53,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel
 				TraceHelp.FinTrace(Me.GetType.ToString, "BeforeQuit", "False")
 				Return False
 			End If
-			' Reached only when the application is not busy. Any state other than FullReadyState
+			' Reached only when the application is not busy. Any state other than Ok
 			' blocks quitting with the same message as the busy case.
 			Dim lcReadyState As AssignedUnit.ReadyState = AssignedUnits.My.Component.PreTest.IsInEditMode(Resources)
 			If lcReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
