@@ -101,4 +101,10 @@ Public Class UnitTests46
                                                  End Sub)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4604_FiltersTwoRegions()
+        Assert.Equal(100, Score(RunUnit("AU4x4604", Sub() Sheet().Range("A1:D10").AutoFilter(2, "=North", XlAutoFilterOperator.xlOr, "=South"))))
+        Assert.Equal(0, Score(RunUnit("AU4x4604", Sub() Sheet().Range("A1:D10").AutoFilter(2, "=North"))))
+    End Sub
+
 End Class

@@ -626,6 +626,34 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Return True
         End Function
 
+        ''' <summary>Turns the filter buttons on for the range (or off, with no field), or filters a field (from 1): the
+        ''' rows whose cell does not meet the criteria are hidden.</summary>
+        Public Function AutoFilter(Optional ByVal Field As Object = Nothing, Optional ByVal Criteria1 As Object = Nothing, Optional ByVal [Operator] As Object = Nothing, Optional ByVal Criteria2 As Object = Nothing, Optional ByVal VisibleDropDown As Object = Nothing) As Object
+            If Field Is Nothing Then
+                If Sheet.AutoFilterMode Then Sheet.AutoFilterMode = False Else Sheet.SetP("AutoFilter.Range", Address(False, False))
+                Return True
+            End If
+            If Not Sheet.AutoFilterMode Then Sheet.SetP("AutoFilter.Range", Address(False, False))
+            Dim sKey As String = "AutoFilter." & CInt(Field) & "."
+            Dim tCriteria As Object() = If(TypeOf Criteria1 Is Array, CType(Criteria1, IEnumerable).Cast(Of Object).ToArray(), New Object() {Criteria1})
+            Sheet.SetP(sKey & "Criteria1", String.Join(ChrW(1), tCriteria.Select(Function(c) CStr(c))))
+            Sheet.SetP(sKey & "Operator", CInt(If([Operator], If(TypeOf Criteria1 Is Array, XlAutoFilterOperator.xlFilterValues, XlAutoFilterOperator.xlAnd))))
+            Sheet.SetP(sKey & "Criteria2", If(Criteria2 Is Nothing, Nothing, CObj(CStr(Criteria2))))
+            Dim a As RangeArea = New Range(Sheet, CStr(Sheet.GetP("AutoFilter.Range"))).Areas1(0)
+            Dim iCol As Integer = a.Col1 + CInt(Field) - 1
+            For r As Integer = a.Row1 + 1 To a.Row2
+                Dim v As Object = CellValue(r, iCol, False)
+                Dim bFirst As Boolean = tCriteria.Any(Function(c) FormulaEngine.Matches(v, c))
+                Dim bKeep As Boolean = bFirst
+                If Criteria2 IsNot Nothing Then
+                    Dim bSecond As Boolean = FormulaEngine.Matches(v, Criteria2)
+                    bKeep = If(CInt([Operator]) = XlAutoFilterOperator.xlOr, bFirst OrElse bSecond, bFirst AndAlso bSecond)
+                End If
+                Sheet.SetP("RowHidden." & r, If(bKeep, Nothing, CObj(True)))
+            Next
+            Return True
+        End Function
+
         Public Sub Activate()
             Sheet.Activate()
             Sheet.ActiveCellAddress = RangeAddress.CellName(Row, Column)
