@@ -35,6 +35,13 @@ Public Module Host
         End Get
     End Property
 
+    ''' <summary>The part's template folder (Paths.FullTemplatePath) under the Office templates of a fresh install.</summary>
+    Public ReadOnly Property TemplateFolder As String
+        Get
+            Return Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft", "Templates", "JalralorPowerPoint")
+        End Get
+    End Property
+
     ''' <summary>Runs the unit's six phases; learner is the work done before PreTest.</summary>
     Public Function RunUnit(ByVal unit As String, Optional ByVal learner As Action = Nothing) As UnitRun
         OfficeStandIn.Installation.Ensure()

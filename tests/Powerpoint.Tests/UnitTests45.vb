@@ -27,6 +27,30 @@ Public Class UnitTests45
     End Sub
 
     <Fact>
+    Public Sub AU2x4511_ReusesTwoSlidesOfTheOtherFile()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4511")))
+        Assert.Equal(100, Score(RunUnit("AU2x4511", Sub() Deck.Slides.InsertFromFile(Path.Combine(ExerciseFolder, "AU2x4511_2.pptx"), 2, 1, 2))))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4512_InsertsTheSoundPlayedOnEntry()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4512")))
+        Assert.Equal(100, Score(RunUnit("AU2x4512", Sub()
+                                                         Dim oSound As Shape = Deck.Slides(1).Shapes.AddMediaObject(Path.Combine(ExerciseFolder, "Sound.wav"))
+                                                         oSound.AnimationSettings.PlaySettings.PlayOnEntry = MsoTriState.msoTrue
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4513_AddsASoundButtonPlayedOnMouseOver()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4513")))
+        Assert.Equal(100, Score(RunUnit("AU2x4513", Sub()
+                                                         Dim oButton As Shape = Deck.Slides(7).Shapes.AddShape(MsoAutoShapeType.msoShapeActionButtonSound, 600, 450, 60, 60)
+                                                         oButton.ActionSettings(PpMouseActivation.ppMouseOver).SoundEffect.ImportFromFile(Path.Combine(TemplateFolder, "Sound.wav"))
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4518_GivesEverySlideTheTransitionAndSound()
         Assert.NotEqual(100, Score(RunUnit("AU2x4518")))
         Assert.Equal(100, Score(RunUnit("AU2x4518", Sub()

@@ -80,6 +80,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             If Not IO.File.Exists(FileName) Then Throw New System.Runtime.InteropServices.COMException("Media not found: " & FileName)
             Dim oShape As New Shape(Me) With {.Type = MsoShapeType.msoMedia, .MediaType = PpMediaType.ppMediaTypeSound, .Left = Left, .Top = Top, .Width = Width, .Height = Height}
             oShape.SoundFormat.SourceFullName = IO.Path.GetFullPath(FileName)
+            oShape.Name = IO.Path.GetFileName(FileName)
             Return Append(oShape, "Media")
         End Function
 
