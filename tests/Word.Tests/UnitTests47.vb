@@ -26,4 +26,9 @@ Public Class UnitTests47
         AssertScore(Run("AU3x4716", Sub(w) w.ActiveDocument.Fields.Add(w.Selection.Range, MsWord.WdFieldType.wdFieldFillIn, """Your name?""")), 100)
     End Sub
 
+    <Fact>
+    Public Sub AU3x4709_LettersMerged()
+        AssertScore(Run("AU3x4709", Sub(w) w.ActiveDocument.MailMerge.Execute()), 100)
+    End Sub
+
 End Class

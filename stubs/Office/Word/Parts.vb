@@ -1133,6 +1133,24 @@ Public Class MailMerge
         End Get
     End Property
 
+    ''' <summary>Merges the main document with its data source (the records are the rows after the header row of the
+    ''' source's first table): a new document (Letters1, Labels1...) with one section per record.</summary>
+    Public Sub Execute(Optional ByRef Pause As Object = Nothing)
+        If pioDocument.Data.MergeSource = "" Then Throw New COMException("This document has no data source.")
+        Dim oSource As Document = Document.Load(pioDocument.App, pioDocument.Data.MergeSource)
+        Dim iRecords As Integer = If(oSource.Data.TableList.Count > 0, oSource.Data.TableList(0).RowList.Count - 1, 0)
+        Dim sPrefix As String = {"Letters", "Labels", "Envelopes", "Catalog"}(Math.Max(0, CInt(pioDocument.Data.MergeType)))
+        Dim oMerged As New Document(pioDocument.App, New DocData)
+        oMerged.NewName = sPrefix & (pioDocument.App.DocumentList.Where(Function(d) d.Name.StartsWith(sPrefix)).Count() + 1)
+        Dim sMain As String = pioDocument.Data.Body.Text
+        oMerged.Data.Body = New Story(String.Join(ChrW(12), Enumerable.Repeat(sMain.TrimEnd(vbCr(0)), Math.Max(1, iRecords))) & vbCr)
+        For i As Integer = 2 To iRecords
+            oMerged.Data.Sections.Add(New Section)
+        Next
+        pioDocument.App.DocumentList.Add(oMerged)
+        oMerged.Activate()
+    End Sub
+
     Public Sub OpenDataSource(ByVal Name As String, Optional ByRef Format As Object = Nothing, Optional ByRef ConfirmConversions As Object = Nothing, Optional ByRef [ReadOnly] As Object = Nothing, Optional ByRef LinkToSource As Object = Nothing, Optional ByRef AddToRecentFiles As Object = Nothing, Optional ByRef PasswordDocument As Object = Nothing, Optional ByRef PasswordTemplate As Object = Nothing, Optional ByRef Revert As Object = Nothing, Optional ByRef WritePasswordDocument As Object = Nothing, Optional ByRef WritePasswordTemplate As Object = Nothing, Optional ByRef Connection As Object = Nothing, Optional ByRef SQLStatement As Object = Nothing, Optional ByRef SQLStatement1 As Object = Nothing, Optional ByRef OpenExclusive As Object = Nothing, Optional ByRef SubType As Object = Nothing)
         If Not IO.File.Exists(Name) Then Throw New COMException("The file could not be found: " & Name)
         If pioDocument.Data.MergeType = WdMailMergeMainDocType.wdNotAMergeDocument Then pioDocument.Data.MergeType = WdMailMergeMainDocType.wdFormLetters
