@@ -107,4 +107,18 @@ Public Class UnitTests46
         Assert.Equal(0, Score(RunUnit("AU4x4604", Sub() Sheet().Range("A1:D10").AutoFilter(2, "=North"))))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4608_AnswersInTheGrid()
+        Dim tAnswers As Object(,) = {{"Lyon", 120}, {"Paris", 340}, {"Nice", 95}, {"Lille", 80}, {"Nantes", 150}, {"Metz", 60}}
+        Assert.Equal(100, Score(RunUnit("AU4x4608", Sub()
+                                                       Sheet().Range("H5").Value = "Town"
+                                                       Sheet().Range("I5").Value = "Total"
+                                                       Sheet().Range("H6:I11").Value = tAnswers
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4608", Sub()
+                                                     Sheet().Range("H5").Value = "Town"
+                                                     Sheet().Range("I5").Value = "Total"
+                                                 End Sub)))
+    End Sub
+
 End Class
