@@ -110,6 +110,12 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                     MyBase.ExecuteMso(idMso)
             End Select
         End Sub
+
+        ''' <summary>"Encrypt document" shows pressed while the active presentation has a password.</summary>
+        Public Overrides Function GetPressedMso(ByVal idMso As String) As Boolean
+            If idMso = "FileDocumentEncrypt" Then Return pioApplication.ActivePresentation.Password <> ""
+            Return MyBase.GetPressedMso(idMso)
+        End Function
     End Class
 
     Public Class DocumentWindows

@@ -1,0 +1,35 @@
+' One test per unit of the 46xx series (finishing and sharing a presentation): the learner's work through
+' the stand-in, then the unit's grade (full score with it, less without).
+Imports Microsoft.Office.Interop.PowerPoint
+Imports Microsoft.Office.Core
+
+Public Class UnitTests46
+
+    <Fact>
+    Public Sub AU2x4607_WritesTheContentStatus()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4607")))
+        Assert.Equal(100, Score(RunUnit("AU2x4607", Sub() Deck.BuiltInDocumentProperties("Content status").Value = "Final draft")))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4608_ClearsTheNotesAndAddsOneComment()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4608")))
+        Assert.Equal(100, Score(RunUnit("AU2x4608", Sub()
+                                                         Deck.Slides(4).NotesPage(1).Shapes(2).TextFrame.TextRange.Text = ""
+                                                         Deck.Slides(4).Comments.Add(10, 10, "Learner", "L", "Check the plan")
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4609_MarksThePresentationFinal()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4609")))
+        Assert.Equal(100, Score(RunUnit("AU2x4609", Sub() Deck.Final = True)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4610_EncryptsThePresentation()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4610")))
+        Assert.Equal(100, Score(RunUnit("AU2x4610", Sub() Deck.Password = "s3cret")))
+    End Sub
+
+End Class
