@@ -121,4 +121,13 @@ Public Class UnitTests46
                                                  End Sub)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4615_SortsTheCodesAndLooksOneUp()
+        Assert.Equal(100, Score(RunUnit("AU4x4615", Sub()
+                                                       Sheet().Range("A33:E77").Sort(Sheet().Range("A33"), XlSortOrder.xlAscending)
+                                                       Sheet().Range("I33").Formula = "=VLOOKUP(H33,A33:D77,4,FALSE)"
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4615", Sub() Sheet().Range("I33").Formula = "=VLOOKUP(H33,A33:D77,4,FALSE)")))
+    End Sub
+
 End Class

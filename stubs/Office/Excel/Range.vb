@@ -654,6 +654,53 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Return True
         End Function
 
+        ''' <summary>Sorts the rows of the range by the column of Key1 (xlAscending or xlDescending); with Header xlYes
+        ''' (1) the first row stays on top. Numbers come before text, empty cells last.</summary>
+        Public Function Sort(Optional ByVal Key1 As Object = Nothing, Optional ByVal Order1 As Object = Nothing, Optional ByVal Key2 As Object = Nothing, Optional ByVal Type As Object = Nothing, Optional ByVal Order2 As Object = Nothing, Optional ByVal Key3 As Object = Nothing, Optional ByVal Order3 As Object = Nothing, Optional ByVal Header As Object = Nothing) As Object
+            Dim a = First
+            Dim iFirst As Integer = a.Row1 + If(Header IsNot Nothing AndAlso CInt(Header) = 1, 1, 0)
+            Dim iKey As Integer = If(Key1 Is Nothing, a.Col1, CType(Key1, Range).Column)
+            Dim bDown As Boolean = Order1 IsNot Nothing AndAlso CInt(Order1) = XlSortOrder.xlDescending
+            Dim tRows As New List(Of Dictionary(Of Integer, Dictionary(Of String, Object)))
+            For r As Integer = iFirst To a.Row2
+                Dim tRow As New Dictionary(Of Integer, Dictionary(Of String, Object))
+                For c As Integer = a.Col1 To a.Col2
+                    Dim oCell = Sheet.GetCell(r, c, False)
+                    If oCell IsNot Nothing Then
+                        tRow(c) = oCell.Props.Where(Function(kv) kv.Key <> "Ref").ToDictionary(Function(kv) kv.Key, Function(kv) kv.Value)
+                        Sheet.RemoveCell(oCell)
+                    End If
+                Next
+                tRows.Add(tRow)
+            Next
+            Dim fKey As Func(Of Dictionary(Of Integer, Dictionary(Of String, Object)), Object) = Function(t) If(t.ContainsKey(iKey) AndAlso t(iKey).ContainsKey("Value"), t(iKey)("Value"), Nothing)
+            Dim tSorted = tRows.Select(Function(t, i) Tuple.Create(t, i)).ToList()
+            tSorted.Sort(Function(x, y)
+                             Dim vx = fKey(x.Item1), vy = fKey(y.Item1)
+                             If vx Is Nothing OrElse vy Is Nothing Then Return If(vx Is Nothing, If(vy Is Nothing, x.Item2.CompareTo(y.Item2), 1), -1)
+                             Dim c As Integer
+                             If IsNumericValue(vx) <> IsNumericValue(vy) Then
+                                 c = If(IsNumericValue(vx), -1, 1)
+                             ElseIf IsNumericValue(vx) Then
+                                 c = Convert.ToDouble(vx).CompareTo(Convert.ToDouble(vy))
+                             Else
+                                 c = String.Compare(CStr(vx), CStr(vy), StringComparison.OrdinalIgnoreCase)
+                             End If
+                             If bDown Then c = -c
+                             Return If(c = 0, x.Item2.CompareTo(y.Item2), c)
+                         End Function)
+            For i As Integer = 0 To tSorted.Count - 1
+                For Each kv In tSorted(i).Item1
+                    Dim oCell = Sheet.GetCell(iFirst + i, kv.Key, True)
+                    For Each p In kv.Value
+                        oCell.Props(p.Key) = p.Value
+                    Next
+                Next
+            Next
+            Sheet.Changed()
+            Return True
+        End Function
+
         Public Sub Activate()
             Sheet.Activate()
             Sheet.ActiveCellAddress = RangeAddress.CellName(Row, Column)
