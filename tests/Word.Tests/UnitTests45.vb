@@ -81,4 +81,9 @@ Public Class UnitTests45
                                     End Sub), 100)
     End Sub
 
+    <Fact>
+    Public Sub AU3x4512_TotalByFormula()
+        AssertScore(Run("AU3x4512", Sub(w) Table(w).Cell(7, 2).Formula("=SUM(ABOVE)")), 100)
+    End Sub
+
 End Class

@@ -15,7 +15,11 @@ Public Class _Application
     ''' <summary>The name the program's process has, as Word's is named.</summary>
     Public Shared ProcessName As String = "WINWORD"
 
+    ''' <summary>The application last started: the one whose active window decides how fields show.</summary>
+    Friend Shared Current As _Application
+
     Public Sub New()
+        Current = Me
         OfficeStandIn.Installation.Ensure()
         pioProcess = OfficeStandIn.Installation.StartProcess(ProcessName)
         WordStandIn.Desktop.AddMainWindow(pioProcess.MainWindowHandle, "Microsoft Word")

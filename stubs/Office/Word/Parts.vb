@@ -285,6 +285,12 @@ Public Class Cell
         End Get
     End Property
 
+    ''' <summary>Puts a formula field (e.g. =SUM(ABOVE)) in the cell.</summary>
+    Public Sub Formula(Optional ByRef Formula As Object = Nothing, Optional ByRef NumFormat As Object = Nothing)
+        Dim oRange As Range = Range
+        oRange.Fields.Add(oRange, WdFieldType.wdFieldEmpty, If(Formula Is Nothing, "=SUM(ABOVE)", CStr(Formula)))
+    End Sub
+
     ''' <summary>Merges this cell with another of the same column (below it) or row (after it).</summary>
     Public Sub Merge(ByVal MergeTo As Cell)
         For Each oRow In Owner.RowList

@@ -87,7 +87,7 @@ Public Class Range
     ''' <summary>The text; a cell's text ends with the end-of-cell mark Chr(13) &amp; Chr(7).</summary>
     Public Property Text As String
         Get
-            Dim sText As String = Story.Text.Substring(pioStart, pioEnd - pioStart)
+            Dim sText As String = Rendered(Story.Text.Substring(pioStart, pioEnd - pioStart))
             If Cell IsNot Nothing Then sText = sText & ChrW(13) & ChrW(7)
             Return sText
         End Get
@@ -97,6 +97,32 @@ Public Class Range
             Replace(If(value, ""))
         End Set
     End Property
+
+    ''' <summary>Fields show their codes when the active window shows field codes, else their results.</summary>
+    Private Function Rendered(ByVal text As String) As String
+        If Not text.Contains(ChrW(19)) Then Return text
+        Dim oApplication As _Application = _Application.Current
+        If oApplication IsNot Nothing AndAlso oApplication.ActiveDoc IsNot Nothing AndAlso oApplication.ActiveDoc.ActiveWindow.View.ShowFieldCodes Then Return text
+        Return System.Text.RegularExpressions.Regex.Replace(text, ChrW(19) & "([^" & ChrW(21) & "]*)" & ChrW(21), Function(m) FieldResult(m.Groups(1).Value))
+    End Function
+
+    ''' <summary>A field's result: a page number, or the sum of the numbers above a formula's cell.</summary>
+    Private Function FieldResult(ByVal code As String) As String
+        Dim sCode As String = code.Trim()
+        If sCode.StartsWith("=") AndAlso Cell IsNot Nothing AndAlso sCode.Replace(" ", "").ToUpperInvariant() = "=SUM(ABOVE)" Then
+            Dim dSum As Double = 0
+            For Each oRow As Row In Cell.Owner.RowList
+                If oRow.CellList.Contains(Cell) Then Exit For
+                For Each oCell As Cell In oRow.CellList.Where(Function(c) c.ColumnIndex = Cell.ColumnIndex)
+                    Dim dValue As Double
+                    If Double.TryParse(oCell.Text.Text.Trim(), Globalization.NumberStyles.Any, Globalization.CultureInfo.CurrentCulture, dValue) Then dSum += dValue
+                Next
+            Next
+            Return dSum.ToString(Globalization.CultureInfo.CurrentCulture)
+        End If
+        If sCode.StartsWith("PAGE ", StringComparison.OrdinalIgnoreCase) OrElse sCode.Equals("PAGE", StringComparison.OrdinalIgnoreCase) Then Return "1"
+        Return ""
+    End Function
 
     ''' <summary>Replaces the range's text, moving what follows (bookmarks, fields, comments...) with it.</summary>
     Friend Sub Replace(ByVal value As String)
@@ -636,9 +662,10 @@ Public Class Characters
         pioRange = range
     End Sub
 
+    ''' <summary>A cell's end mark counts as a character, as in Word.</summary>
     Public ReadOnly Property Count As Integer
         Get
-            Return pioRange.End - pioRange.Start
+            Return pioRange.End - pioRange.Start + If(pioRange.Cell IsNot Nothing, 1, 0)
         End Get
     End Property
 
