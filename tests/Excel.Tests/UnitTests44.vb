@@ -173,4 +173,10 @@ Public Class UnitTests44
         Assert.Equal(0, Score(RunUnit("AU4x4414", Sub() Sheet().Range("A1").Select())))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4401_ChartsTheQuarters()
+        Assert.Equal(100, Score(RunUnit("AU4x4401", Sub() Sheet().Shapes.AddChart(XlChartType.xlColumnClustered).Chart.SetSourceData(Sheet().Range("A1:E3")))))
+        Assert.Equal(0, Score(RunUnit("AU4x4401", Sub() Sheet().Shapes.AddChart(XlChartType.xlColumnClustered).Chart.SetSourceData(Sheet().Range("A1:D3")))))
+    End Sub
+
 End Class

@@ -949,10 +949,16 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 If GetP("CategoryNames") IsNot Nothing Then Return GetP("CategoryNames")
                 ' The labels of the categories: the values of the first series' category cells.
                 Dim oSeries As Series = Owner.KidsOf(Of Series)().FirstOrDefault()
-                If oSeries Is Nothing OrElse oSeries.FormulaPart(1) = "" Then Return New String() {}
+                If oSeries Is Nothing OrElse oSeries.FormulaPart(1) = "" Then Return Array.CreateInstance(GetType(Object), New Integer() {0}, New Integer() {1})
                 Dim oBook = Up(Of _Workbook)()
                 Dim oRange As New Range(oBook.AllSheets.OfType(Of Worksheet).First(), oSeries.FormulaPart(1))
-                Return oRange.CellPositions().Select(Function(p) Range.FormatValue(oRange.CellValue(p.Item1, p.Item2, False), "General")).ToArray()
+                Dim tNames = oRange.CellPositions().Select(Function(p) Range.FormatValue(oRange.CellValue(p.Item1, p.Item2, False), "General")).ToList()
+                ' A list from 1, as the object model gives it.
+                Dim a As Array = Array.CreateInstance(GetType(Object), New Integer() {tNames.Count}, New Integer() {1})
+                For i As Integer = 0 To tNames.Count - 1
+                    a.SetValue(tNames(i), i + 1)
+                Next
+                Return a
             End Get
             Set(ByVal value As Object)
                 SetP("CategoryNames", value)
