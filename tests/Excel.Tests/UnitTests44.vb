@@ -179,4 +179,10 @@ Public Class UnitTests44
         Assert.Equal(0, Score(RunUnit("AU4x4401", Sub() Sheet().Shapes.AddChart(XlChartType.xlColumnClustered).Chart.SetSourceData(Sheet().Range("A1:D3")))))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4409_AddsTheFifthSeries()
+        Assert.Equal(100, Score(RunUnit("AU4x4409", Sub() CType(TheChart.SeriesCollection(), SeriesCollection).NewSeries().Formula = "=SERIES(Sheet1!$F$1,Sheet1!$A$2:$A$3,Sheet1!$F$2:$F$3,5)")))
+        Assert.Equal(0, Score(RunUnit("AU4x4409", Sub() CType(TheChart.SeriesCollection(), SeriesCollection).NewSeries().Formula = "=SERIES(Sheet1!$E$1,Sheet1!$A$2:$A$3,Sheet1!$E$2:$E$3,5)")))
+    End Sub
+
 End Class
