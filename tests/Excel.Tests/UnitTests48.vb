@@ -20,4 +20,10 @@ Public Class UnitTests48
         Assert.Equal(0, Score(RunUnit("AU4x4803", Sub() Sheet().Hyperlinks.Add(Sheet().Range("B5"), "Rates.xlsx"))))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4801_ReplacesTheTemporaryPrefix()
+        Assert.Equal(100, Score(RunUnit("AU4x4801", Sub() Sheet().Cells.Replace("TMP-", "REF-"))))
+        Assert.Equal(0, Score(RunUnit("AU4x4801", Sub() Sheet().Cells.Replace("TMP-", ""))))
+    End Sub
+
 End Class

@@ -701,6 +701,22 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Return True
         End Function
 
+        ''' <summary>Replaces What by Replacement in the text and formulas of the cells (xlPart: anywhere in them).</summary>
+        Public Function Replace(ByVal What As Object, ByVal Replacement As Object, Optional ByVal LookAt As Object = Nothing, Optional ByVal SearchOrder As Object = Nothing, Optional ByVal MatchCase As Object = Nothing, Optional ByVal MatchByte As Object = Nothing, Optional ByVal SearchFormat As Object = Nothing, Optional ByVal ReplaceFormat As Object = Nothing) As Boolean
+            Dim sWhat As String = CStr(What), sWith As String = CStr(Replacement)
+            Dim bWhole As Boolean = LookAt IsNot Nothing AndAlso CInt(LookAt) = XlLookAt.xlWhole
+            Dim eCompare As StringComparison = If(MatchCase IsNot Nothing AndAlso CBool(MatchCase), StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)
+            For Each oCell In Sheet.CellMap.Values.Where(Function(c) Contains(c.Row, c.Column)).ToList()
+                Dim sText As String = If(CStr(oCell.GetP("Formula")), FormatValue(oCell.GetP("Value"), "General"))
+                If sText = "" OrElse sText.IndexOf(sWhat, eCompare) < 0 Then Continue For
+                If bWhole AndAlso Not String.Equals(sText, sWhat, eCompare) Then Continue For
+                Dim sNew As String = System.Text.RegularExpressions.Regex.Replace(sText, System.Text.RegularExpressions.Regex.Escape(sWhat), sWith.Replace("$", "$$"), If(eCompare = StringComparison.Ordinal, System.Text.RegularExpressions.RegexOptions.None, System.Text.RegularExpressions.RegexOptions.IgnoreCase))
+                WriteCell(oCell.Row, oCell.Column, sNew)
+            Next
+            Sheet.Changed()
+            Return True
+        End Function
+
         Public Sub Activate()
             Sheet.Activate()
             Sheet.ActiveCellAddress = RangeAddress.CellName(Row, Column)
