@@ -77,4 +77,13 @@ Public Class UnitTests48
                                     End Sub), 100)
     End Sub
 
+    <Fact>
+    Public Sub AU3x4804_RightAlignedHeaderOnTheFirstSection()
+        AssertScore(Run("AU3x4804", Sub(w)
+                                        Dim oHeader = w.ActiveDocument.Sections(1).Headers(MsWord.WdHeaderFooterIndex.wdHeaderFooterPrimary)
+                                        oHeader.Range.Text = "My report"
+                                        oHeader.Range.ParagraphFormat.Alignment = MsWord.WdParagraphAlignment.wdAlignParagraphRight
+                                    End Sub), 100)
+    End Sub
+
 End Class

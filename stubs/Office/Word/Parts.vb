@@ -948,6 +948,7 @@ Public Class ContentControls
     End Sub
 
     Friend Overrides Function Items() As IList(Of ContentControl)
+        If pioDocument Is Nothing Then Return New List(Of ContentControl)
         Return pioDocument.Data.ContentControlList
     End Function
 

@@ -266,6 +266,7 @@ Public Class Range
 
     Public ReadOnly Property ContentControls As ContentControls
         Get
+            If Doc Is Nothing OrElse Story IsNot Doc.Data.Body Then Return New ContentControls(Nothing)
             Return Doc.ContentControls
         End Get
     End Property
