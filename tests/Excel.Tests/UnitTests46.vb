@@ -130,4 +130,20 @@ Public Class UnitTests46
         Assert.Equal(0, Score(RunUnit("AU4x4615", Sub() Sheet().Range("I33").Formula = "=VLOOKUP(H33,A33:D77,4,FALSE)")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4606_ResetsTheTableAndDropsItsLastRow()
+        Assert.Equal(100, Score(RunUnit("AU4x4606", Sub()
+                                                       Dim oTable As ListObject = Sheet().ListObjects(1)
+                                                       Sheet().ShowAllData()
+                                                       oTable.Sort.SortFields.Clear()
+                                                       Sheet().Range("A89:D89").ClearContents()
+                                                       oTable.Resize(Sheet().Range("A1:D88"))
+                                                       oTable.ShowTotals = True
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4606", Sub()
+                                                     Sheet().ListObjects(1).Sort.SortFields.Clear()
+                                                     Sheet().ListObjects(1).ShowTotals = True
+                                                 End Sub)))
+    End Sub
+
 End Class

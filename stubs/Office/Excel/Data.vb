@@ -65,6 +65,11 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Set
         End Property
 
+        ''' <summary>Gives the table a new range (same header row).</summary>
+        Public Sub Resize(ByVal Range As Range)
+            SetP("Range", Range.Address(False, False))
+        End Sub
+
         Public Property ShowTableStyleLastColumn As Boolean
             Get
                 Return CBool(GetP("ShowTableStyleLastColumn", False))
