@@ -146,4 +146,10 @@ Public Class UnitTests46
                                                  End Sub)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4607_WritesTheFilterCriteria()
+        Assert.Equal(100, Score(RunUnit("AU4x4607", Sub() Sheet().Range("H1:I3").Value = New Object(,) {{"Region", "Sales"}, {"North", ">100"}, {"South", ">200"}})))
+        Assert.Equal(0, Score(RunUnit("AU4x4607", Sub() Sheet().Range("H1:I2").Value = New Object(,) {{"Region", "Sales"}, {"North", ">100"}})))
+    End Sub
+
 End Class
