@@ -39,6 +39,14 @@ Public Module Host
         End Get
     End Property
 
+    ''' <summary>The part's folder in the user's Office templates (TemplateFolder: the Templates key of the Office
+    ''' settings under the application data folder, then Templates_Folder), made as Office makes it.</summary>
+    Public Function TemplateFolder() As String
+        Dim sFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft", "Templates", "Jalralor")
+        Directory.CreateDirectory(sFolder)
+        Return sFolder
+    End Function
+
     ''' <summary>Runs the unit's six phases; learner is the work done before PreTest.</summary>
     Public Function RunUnit(ByVal unit As String, Optional ByVal learner As Action = Nothing) As UnitRun
         OfficeStandIn.Installation.Ensure()

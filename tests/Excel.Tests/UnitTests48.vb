@@ -26,4 +26,13 @@ Public Class UnitTests48
         Assert.Equal(0, Score(RunUnit("AU4x4801", Sub() Sheet().Cells.Replace("TMP-", ""))))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4805_SavesTheWorkbookAsATemplate()
+        Assert.Equal(100, Score(RunUnit("AU4x4805", Sub()
+                                                       Threading.Thread.Sleep(20)
+                                                       Book.SaveAs(Path.Combine(TemplateFolder(), "Budget.xltx"), XlFileFormat.xlOpenXMLTemplate)
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4805")))
+    End Sub
+
 End Class
