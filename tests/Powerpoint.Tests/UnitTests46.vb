@@ -6,6 +6,12 @@ Imports Microsoft.Office.Core
 Public Class UnitTests46
 
     <Fact>
+    Public Sub AU2x4606_SavesACopyForEarlierVersions()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4606")))
+        Assert.Equal(100, Score(RunUnit("AU2x4606", Sub() Deck.SaveCopyAs(Path.Combine(ExerciseFolder, "AU2x4606_2.ppt"), PpSaveAsFileType.ppSaveAsPresentation))))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4607_WritesTheContentStatus()
         Assert.NotEqual(100, Score(RunUnit("AU2x4607")))
         Assert.Equal(100, Score(RunUnit("AU2x4607", Sub() Deck.BuiltInDocumentProperties("Content status").Value = "Final draft")))

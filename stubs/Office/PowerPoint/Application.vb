@@ -150,7 +150,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
 
         Public ReadOnly Property Caption As String
             Get
-                Return Presentation.Name
+                Return Presentation.Name & If(Presentation.CompatibilityMode, " [Compatibility Mode]", "")
             End Get
         End Property
 

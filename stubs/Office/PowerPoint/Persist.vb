@@ -15,7 +15,9 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             If format = PpSaveAsFileType.ppSaveAsXMLPresentation Then
                 FlatPackage.Write(presentation).Save(fileName)
             Else
-                Write(presentation).Save(fileName)
+                Dim oRoot As XElement = Write(presentation)
+                If format = PpSaveAsFileType.ppSaveAsPresentation OrElse format = PpSaveAsFileType.ppSaveAsTemplate OrElse (format = PpSaveAsFileType.ppSaveAsDefault AndAlso presentation.CompatibilityMode) Then oRoot.Add(New XAttribute("format", "97-2003"))
+                oRoot.Save(fileName)
             End If
         End Sub
 
@@ -28,6 +30,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             End Try
             If oRoot.Name.LocalName <> "presentation" Then Throw New System.Runtime.InteropServices.COMException("PowerPoint cannot read " & fileName)
             Read(presentation, oRoot)
+            presentation.CompatibilityMode = (CStr(oRoot.Attribute("format")) = "97-2003")
         End Sub
 
         Private Shared Function Write(ByVal p As Presentation) As XElement

@@ -49,6 +49,18 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             End If
         End Sub
 
+        ''' <summary>A presentation by its place (from 1) or by its name.</summary>
+        Default Public Overrides ReadOnly Property Item(ByVal Index As Object) As Presentation
+            Get
+                If TypeOf Index Is String Then
+                    Dim oPresentation As Presentation = Items.Find(Function(p) String.Equals(p.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
+                    If oPresentation Is Nothing Then Throw New System.Runtime.InteropServices.COMException("No presentation named " & CStr(Index))
+                    Return oPresentation
+                End If
+                Return MyBase.Item(Index)
+            End Get
+        End Property
+
         Friend Sub Remove(ByVal presentation As Presentation)
             Items.Remove(presentation)
             pioApplication.WindowList.RemoveAll(Function(w) w.Presentation Is presentation)
@@ -58,6 +70,8 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
     Public Class _Presentation
         Friend ReadOnly App As _Application
         Friend IsReadOnly As Boolean
+        ''' <summary>Opened from a file of the 97-2003 format: PowerPoint 2007 works on it in compatibility mode.</summary>
+        Friend CompatibilityMode As Boolean
         Friend NextSlideID As Integer = 256
 
         Public Property FullName As String
