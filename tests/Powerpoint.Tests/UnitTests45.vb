@@ -12,6 +12,12 @@ Public Class UnitTests45
     End Sub
 
     <Fact>
+    Public Sub AU2x4504_ShowsTheSlideMaster()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4504")))
+        Assert.Equal(100, Score(RunUnit("AU2x4504", Sub() App.CommandBars.ExecuteMso("ViewSlideMasterView"))))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4509_ShowsTheNotesMaster()
         Assert.NotEqual(100, Score(RunUnit("AU2x4509")))
         Assert.Equal(100, Score(RunUnit("AU2x4509", Sub() App.ActiveWindow.ViewType = PpViewType.ppViewNotesMaster)))
