@@ -22,6 +22,11 @@ Public Class _Application
         Current = Me
         OfficeStandIn.Installation.Ensure()
         pioProcess = OfficeStandIn.Installation.StartProcess(ProcessName)
+        ' Word's process is listed under its name by the time New returns.
+        Dim oStarted As Date = Date.Now
+        While Not Process.GetProcessesByName(ProcessName).Any(Function(p) p.Id = pioProcess.Id) AndAlso (Date.Now - oStarted).TotalSeconds < 10
+            Threading.Thread.Sleep(10)
+        End While
         WordStandIn.Desktop.AddMainWindow(pioProcess.MainWindowHandle, "Microsoft Word")
         CommandBars = New WordCommandBars(pioProcess.MainWindowHandle)
         pioDocuments = New Documents(Me)
@@ -105,6 +110,10 @@ Public Class _Application
         WordStandIn.Desktop.RemoveWindow(pioProcess.MainWindowHandle)
         If Not pioProcess.HasExited Then pioProcess.Kill()
         pioProcess.WaitForExit()
+        Dim oEnded As Date = Date.Now
+        While Process.GetProcessesByName(ProcessName).Any(Function(p) p.Id = pioProcess.Id) AndAlso (Date.Now - oEnded).TotalSeconds < 10
+            Threading.Thread.Sleep(10)
+        End While
     End Sub
 
 End Class
