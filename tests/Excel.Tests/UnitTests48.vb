@@ -35,4 +35,19 @@ Public Class UnitTests48
         Assert.Equal(0, Score(RunUnit("AU4x4805")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4806_BandsTheRowsOfTheTemplate()
+        Dim sCreator As String = Path.Combine(TemplateFolder(), "Exercise4806.xlsx")
+        Assert.Equal(100, Score(RunUnit("AU4x4806", Sub()
+                                                       App.Workbooks.Open(sCreator)
+                                                       For r As Integer = 20 To 24
+                                                           Sheet().Range("C" & r & ":G" & r).Interior.Color = If(r Mod 2 = 0, 15726063, 14674911)
+                                                       Next
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4806", Sub()
+                                                     App.Workbooks.Open(sCreator)
+                                                     Sheet().Range("C20:G24").Interior.Color = 15726063
+                                                 End Sub)))
+    End Sub
+
 End Class

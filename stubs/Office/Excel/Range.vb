@@ -963,6 +963,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         ''' <summary>Reads (or with Text, writes) the cell's note.</summary>
         Public Function NoteText(Optional ByVal Text As Object = Nothing, Optional ByVal Start As Object = Nothing, Optional ByVal Length As Object = Nothing) As String
+            If TypeOf Text Is System.Reflection.Missing Then Text = Nothing
             Dim oCell As Cell = Cell(Text IsNot Nothing)
             If Text IsNot Nothing Then
                 oCell.SetP("Comment", CStr(Text))
