@@ -68,6 +68,18 @@ Public Class UnitTests45
     End Sub
 
     <Fact>
+    Public Sub AU2x4519_AdvancesEverySlideAfterOneSecond()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4519")))
+        Assert.Equal(100, Score(RunUnit("AU2x4519", Sub()
+                                                         With Deck.Slides.Range().SlideShowTransition
+                                                             .AdvanceOnTime = MsoTriState.msoTrue
+                                                             .AdvanceTime = 1
+                                                         End With
+                                                         Deck.SlideShowSettings.AdvanceMode = PpSlideShowAdvanceMode.ppSlideShowUseSlideTimings
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4521_ShowsSlidesOneToFour()
         Assert.NotEqual(100, Score(RunUnit("AU2x4521")))
         Assert.Equal(100, Score(RunUnit("AU2x4521", Sub()

@@ -52,6 +52,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                     New XAttribute("design", s.Design.Index),
                     New XAttribute("name", If(s.Name, "")),
                     WriteTags(s.Tags),
+                    WriteTransition(s.SlideShowTransition),
                     New XElement("notes", WriteShapes(s.NotesSlide.Shapes)),
                     s.Comments.Items.Select(Function(c) New XElement("comment", New XAttribute("author", If(c.Author, "")), c.Text)),
                     WriteShapes(s.Shapes))))
@@ -150,6 +151,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 s.Name = If(oSlide.Attribute("name")?.Value, "")
                 If s.Name = "" Then s.Name = "Slide" & s.SlideID
                 ReadTags(s.Tags, oSlide)
+                ReadTransition(s.SlideShowTransition, oSlide.Element("transition"))
                 s.Shapes.Items.Clear()
                 ReadShapes(s.Shapes, oSlide)
                 If oSlide.Element("notes") IsNot Nothing Then
@@ -183,6 +185,23 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 theme.ThemeFontScheme.MajorFont(CType(i, MsoFontLanguageIndex)).Name = If(i <= sMajor.Length, sMajor(i - 1), "")
                 theme.ThemeFontScheme.MinorFont(CType(i, MsoFontLanguageIndex)).Name = If(i <= sMinor.Length, sMinor(i - 1), "")
             Next
+        End Sub
+
+        ''' <summary>How the slide comes on in a show: effect, sound, timing, hidden.</summary>
+        Private Shared Function WriteTransition(ByVal t As SlideShowTransition) As XElement
+            Return New XElement("transition", New XAttribute("effect", CInt(t.EntryEffect)), New XAttribute("sound", t.SoundEffect.Name),
+                                New XAttribute("soundType", CInt(t.SoundEffect.Type)), New XAttribute("onTime", CInt(t.AdvanceOnTime)),
+                                New XAttribute("time", t.AdvanceTime), New XAttribute("hidden", CInt(t.Hidden)))
+        End Function
+
+        Private Shared Sub ReadTransition(ByVal t As SlideShowTransition, ByVal e As XElement)
+            If e Is Nothing Then Return
+            t.EntryEffect = CType(CInt(Number(e, "effect", 0)), PpEntryEffect)
+            t.SoundEffect.Name = If(e.Attribute("sound")?.Value, "")
+            t.SoundEffect.Type = CType(CInt(Number(e, "soundType", 0)), PpSoundEffectType)
+            t.AdvanceOnTime = CType(CInt(Number(e, "onTime", 0)), MsoTriState)
+            t.AdvanceTime = Number(e, "time", 0)
+            t.Hidden = CType(CInt(Number(e, "hidden", 0)), MsoTriState)
         End Sub
 
         ''' <summary>A copy of a shape (its properties, text, tags and members) on the given shapes.</summary>
