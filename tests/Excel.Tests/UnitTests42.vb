@@ -82,4 +82,18 @@ Public Class UnitTests42
         Assert.Equal(0, Score(RunUnit("AU4x4212", Sub() Sheet().Range("B5:B11").Copy(Sheet().Range("C5")))))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4206_TotalsTheRowAndShadesIt()
+        Assert.Equal(100, Score(RunUnit("AU4x4206", Sub()
+                                                       Sheet().Range("B11").Value = "Total"
+                                                       Sheet().Range("G11").Value = "Total"
+                                                       For Each sColumn As String In New String() {"D", "E", "J", "K", "L"}
+                                                           Sheet().Range(sColumn & "11").Formula = "=SUM(" & sColumn & "5:" & sColumn & "10)"
+                                                       Next
+                                                       Sheet().Range("A11:E11").Interior.TintAndShade = 0.05
+                                                       Sheet().Range("G11:L11").Interior.TintAndShade = 0.05
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4206", Sub() Sheet().Range("A11:L11").Interior.TintAndShade = 0.05)))
+    End Sub
+
 End Class
