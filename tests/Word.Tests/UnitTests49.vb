@@ -83,4 +83,18 @@ Public Class UnitTests49
                                     End Sub), 100)
     End Sub
 
+    <Fact>
+    Public Sub AU3x4913_BookmarksFilledOnceUnprotected()
+        AssertScore(Run("AU3x4913", Sub(w)
+                                        Dim oDocument = w.ActiveDocument
+                                        oDocument.Unprotect()
+                                        For Each sName In {"s01", "s02", "s03"}
+                                            ' Typing over a bookmark's range removes it in Word: it is added again around the text.
+                                            Dim oRange = oDocument.Bookmarks(sName).Range
+                                            oRange.Text = "Filled " & sName
+                                            oDocument.Bookmarks.Add(sName, oRange)
+                                        Next
+                                    End Sub), 100)
+    End Sub
+
 End Class
