@@ -419,7 +419,7 @@ Friend Class AU2x4416
             ' first has the working folders closed, and a failure there is returned instead.
             If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                 If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction Then
-                    TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.SourceFilePath, Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return TestComplete
@@ -443,7 +443,7 @@ Friend Class AU2x4416
 
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.SourceFilePath, Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return TestComplete

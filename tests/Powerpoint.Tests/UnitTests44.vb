@@ -57,4 +57,14 @@ Public Class UnitTests44
                                                      End Sub)))
     End Sub
 
+    <Fact>
+    Public Sub AU2x4416_LinksTheTitleToTheLastSlide()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4416")))
+        Assert.Equal(100, Score(RunUnit("AU2x4416", Sub()
+                                                         Dim oTitle As TextRange = Deck.Slides(1).Shapes(1).TextFrame.TextRange
+                                                         oTitle.Text = "Go to the summary"
+                                                         oTitle.ActionSettings(PpMouseActivation.ppMouseClick).Hyperlink.SubAddress = "-1,-1,LAST"
+                                                     End Sub)))
+    End Sub
+
 End Class

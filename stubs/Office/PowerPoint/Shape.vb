@@ -90,12 +90,6 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             Return Append(oShape, "Chart")
         End Function
 
-        ''' <summary>A shape of another kind (chart, SmartArt, group...) as the ribbon inserts it.</summary>
-        Public Function AddOfType(ByVal Type As MsoShapeType, Optional ByVal Name As String = "") As Shape
-            Dim oShape As New Shape(Me) With {.Type = Type, .Name = Name, .Width = 400, .Height = 300}
-            Return Append(oShape, Type.ToString().Replace("mso", ""))
-        End Function
-
         Public Function Range(Optional ByVal Index As Object = Nothing) As ShapeRange
             If Index Is Nothing Then Return New ShapeRange(Items.ToList())
             If TypeOf Index Is Array Then Return New ShapeRange((From o As Object In CType(Index, Array) Select Item(o)).ToList())
@@ -151,6 +145,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
 
         Friend Sub New(ByVal parent As Shapes)
             Me.Parent = parent
+            TextFrame.Store.Owner = CType(Me, Shape)
         End Sub
 
         Public ReadOnly Property TextFrame2 As TextFrame2
@@ -407,15 +402,29 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
     Public Class ActionSetting
         Public Property Action As PpActionType = PpActionType.ppActionNone
         Public ReadOnly Property SoundEffect As New SoundEffect
-        Public ReadOnly Property Hyperlink As New Hyperlink
+        Public ReadOnly Property Hyperlink As Hyperlink
+
+        Friend Sub New(ByVal link As Hyperlink)
+            Hyperlink = link
+        End Sub
     End Class
 
+    ''' <summary>What clicking or pointing at a shape (or at a text range, whose link shows on its slide) does.</summary>
     Public Class ActionSettings
         Private ReadOnly pioSettings As New Dictionary(Of PpMouseActivation, ActionSetting)
+        Private ReadOnly pioMakeLink As Func(Of Hyperlink)
+
+        Public Sub New()
+            pioMakeLink = Function() New Hyperlink
+        End Sub
+
+        Friend Sub New(ByVal makeLink As Func(Of Hyperlink))
+            pioMakeLink = makeLink
+        End Sub
 
         Default Public ReadOnly Property Item(ByVal Index As PpMouseActivation) As ActionSetting
             Get
-                If Not pioSettings.ContainsKey(Index) Then pioSettings(Index) = New ActionSetting
+                If Not pioSettings.ContainsKey(Index) Then pioSettings(Index) = New ActionSetting(pioMakeLink())
                 Return pioSettings(Index)
             End Get
         End Property

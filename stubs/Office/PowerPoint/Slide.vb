@@ -397,11 +397,37 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         End Function
     End Class
 
+    ''' <summary>A link; one set on a text range shows in its slide's Hyperlinks once it has an address.</summary>
     Public Class Hyperlink
-        Public Property Type As MsoHyperlinkType = MsoHyperlinkType.msoHyperlinkRange
-        Public Property Address As String = ""
-        Public Property SubAddress As String = ""
+        Friend Slide As Slide
+        Private psAddress As String = ""
+        Private psSubAddress As String = ""
+        Public Property Type As MsoHyperlinkType = MsoHyperlinkType.msoHyperlinkShape
         Public Property TextToDisplay As String = ""
+
+        Public Property Address As String
+            Get
+                Return psAddress
+            End Get
+            Set(ByVal value As String)
+                psAddress = value
+                Register()
+            End Set
+        End Property
+
+        Public Property SubAddress As String
+            Get
+                Return psSubAddress
+            End Get
+            Set(ByVal value As String)
+                psSubAddress = value
+                Register()
+            End Set
+        End Property
+
+        Private Sub Register()
+            If Slide IsNot Nothing AndAlso Not Slide.Hyperlinks.Items.Contains(Me) Then Slide.Hyperlinks.Items.Add(Me)
+        End Sub
     End Class
 
     ''' <summary>The hyperlinks of a slide: those set on its text ranges and shapes.</summary>
@@ -410,12 +436,6 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
 
         Friend Sub New(ByVal slide As Slide)
         End Sub
-
-        Public Function Add(ByVal TextToDisplay As String, ByVal SubAddress As String, Optional ByVal Address As String = "") As Hyperlink
-            Dim oLink As New Hyperlink With {.TextToDisplay = TextToDisplay, .SubAddress = SubAddress, .Address = Address}
-            Items.Add(oLink)
-            Return oLink
-        End Function
     End Class
 
 End Namespace

@@ -49,6 +49,8 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
 
     ''' <summary>The text of one frame: characters, each with its format, and paragraphs split at vbCr.</summary>
     Public Class TextStore
+        ''' <summary>The shape the text belongs to, when it is a shape's.</summary>
+        Friend Owner As Shape
         Friend Chars As New List(Of Char)
         Friend Formats As New List(Of CharFormat)
         Friend Paras As New List(Of ParaFormat) From {New ParaFormat}
@@ -518,6 +520,15 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             If oFound IsNot Nothing Then oFound.Text = ReplaceWhat
             Return oFound
         End Function
+
+        ''' <summary>Actions on the range: a hyperlink set here shows in the slide's Hyperlinks.</summary>
+        Public ReadOnly Property ActionSettings As ActionSettings
+            Get
+                Dim sText As String = Text
+                Dim oSlide As Slide = If(Store.Owner Is Nothing OrElse Store.Owner.Parent Is Nothing, Nothing, Store.Owner.Parent.Owner)
+                Return New ActionSettings(Function() New Hyperlink With {.Slide = oSlide, .TextToDisplay = sText, .Type = MsoHyperlinkType.msoHyperlinkRange})
+            End Get
+        End Property
 
         Public Function InsertAfter(Optional ByVal NewText As String = "") As TextRange
             Dim oRange As New TextRange
