@@ -91,6 +91,17 @@ Public Class UnitTests43
     End Sub
 
     <Fact>
+    Public Sub AU2x4311_InsertsAWordArtWithItsEffect()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4311")))
+        Assert.Equal(100, Score(RunUnit("AU2x4311", Sub()
+                                                         Dim oWordArt As Shape = Deck.Slides(1).Shapes.AddShape(MsoAutoShapeType.msoShapeRectangle, 150, 300, 400, 80)
+                                                         oWordArt.ShapeStyle = MsoShapeStyleIndex.msoShapeStyleNotAPreset
+                                                         oWordArt.TextFrame.TextRange.Text = "Special offer"
+                                                         oWordArt.TextEffect.PresetTextEffect = MsoPresetTextEffect.msoTextEffect27
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4312_AppliesATextEffectToTheTitle()
         Assert.NotEqual(100, Score(RunUnit("AU2x4312")))
         Assert.Equal(100, Score(RunUnit("AU2x4312", Sub() Shape1(1).TextEffect.PresetTextEffect = MsoPresetTextEffect.msoTextEffect24)))
