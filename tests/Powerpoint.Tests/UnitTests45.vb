@@ -18,6 +18,17 @@ Public Class UnitTests45
     End Sub
 
     <Fact>
+    Public Sub AU2x4508_PutsEverySlideOnTheSecondMaster()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4508")))
+        Assert.Equal(100, Score(RunUnit("AU2x4508", Sub()
+                                                         For Each oSlide As Slide In Deck.Slides
+                                                             oSlide.CustomLayout = Deck.Designs(2).SlideMaster.CustomLayouts(oSlide.CustomLayout.Index)
+                                                         Next
+                                                         Deck.Slides(1).Layout = PpSlideLayout.ppLayoutCustom
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4509_ShowsTheNotesMaster()
         Assert.NotEqual(100, Score(RunUnit("AU2x4509")))
         Assert.Equal(100, Score(RunUnit("AU2x4509", Sub() App.ActiveWindow.ViewType = PpViewType.ppViewNotesMaster)))
