@@ -50,4 +50,19 @@ Public Class UnitTests48
                                                  End Sub)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4809_ImportsTheQuotesFile()
+        Dim sFile As String = Path.Combine(ExerciseFolder, "Quotes.txt")
+        Assert.Equal(100, Score(RunUnit("AU4x4809", Sub()
+                                                       Sheet(2).Activate()
+                                                       Dim oQuery As QueryTable = Sheet(2).QueryTables.Add("TEXT;" & sFile, Sheet(2).Range("A3"))
+                                                       oQuery.Name = "Quotes"
+                                                       oQuery.Refresh(False)
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4809", Sub()
+                                                     Sheet(2).Activate()
+                                                     Sheet(2).QueryTables.Add("TEXT;" & sFile, Sheet(2).Range("A3"))
+                                                 End Sub)))
+    End Sub
+
 End Class
