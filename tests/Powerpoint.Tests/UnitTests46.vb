@@ -6,6 +6,12 @@ Imports Microsoft.Office.Core
 Public Class UnitTests46
 
     <Fact>
+    Public Sub AU2x4601_SavesThePresentationAsATemplate()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4601")))
+        Assert.Equal(100, Score(RunUnit("AU2x4601", Sub() Deck.SaveAs(Path.Combine(TemplateFolder, "au2x4601.potx"), PpSaveAsFileType.ppSaveAsOpenXMLTemplate))))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4606_SavesACopyForEarlierVersions()
         Assert.NotEqual(100, Score(RunUnit("AU2x4606")))
         Assert.Equal(100, Score(RunUnit("AU2x4606", Sub() Deck.SaveCopyAs(Path.Combine(ExerciseFolder, "AU2x4606_2.ppt"), PpSaveAsFileType.ppSaveAsPresentation))))
