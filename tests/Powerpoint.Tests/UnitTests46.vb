@@ -12,6 +12,12 @@ Public Class UnitTests46
     End Sub
 
     <Fact>
+    Public Sub AU2x4602_MakesANewPhotoAlbum()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4602")))
+        Assert.Equal(100, Score(RunUnit("AU2x4602", Sub() App.CommandBars.ExecuteMso("PhotoAlbumNew"))))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4606_SavesACopyForEarlierVersions()
         Assert.NotEqual(100, Score(RunUnit("AU2x4606")))
         Assert.Equal(100, Score(RunUnit("AU2x4606", Sub() Deck.SaveCopyAs(Path.Combine(ExerciseFolder, "AU2x4606_2.ppt"), PpSaveAsFileType.ppSaveAsPresentation))))

@@ -102,6 +102,10 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                     pioApplication.ActiveWindow.ViewType = PpViewType.ppViewSlideSorter
                 Case "ViewSlideMasterView"
                     pioApplication.ActiveWindow.ViewType = PpViewType.ppViewSlideMaster
+                Case "PhotoAlbumNew"
+                    Dim oAlbum As Presentation = pioApplication.Presentations.Add()
+                    oAlbum.PhotoAlbum = True
+                    oAlbum.Slides.AddSlide(1, oAlbum.SlideMaster.CustomLayouts(1)).Shapes(1).TextFrame.TextRange.Text = "Photo Album"
                 Case "SelectAll"
                     pioApplication.ActiveWindow.Selection.SelectAll()
                 Case "OutlineCollapse", "OutlineExpand", "OutlineCollapseAll", "OutlineExpandAll"
@@ -110,6 +114,12 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                     MyBase.ExecuteMso(idMso)
             End Select
         End Sub
+
+        ''' <summary>"Edit photo album" is enabled only on a photo album.</summary>
+        Public Overrides Function GetEnabledMso(ByVal idMso As String) As Boolean
+            If idMso = "PhotoAlbumEdit" Then Return pioApplication.WindowList.Count > 0 AndAlso pioApplication.ActivePresentation.PhotoAlbum
+            Return MyBase.GetEnabledMso(idMso)
+        End Function
 
         ''' <summary>"Encrypt document" shows pressed while the active presentation has a password.</summary>
         Public Overrides Function GetPressedMso(ByVal idMso As String) As Boolean

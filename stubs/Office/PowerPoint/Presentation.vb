@@ -72,6 +72,8 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Friend IsReadOnly As Boolean
         ''' <summary>Opened from a file of the 97-2003 format: PowerPoint 2007 works on it in compatibility mode.</summary>
         Friend CompatibilityMode As Boolean
+        ''' <summary>Made by the ribbon's New Photo Album.</summary>
+        Friend PhotoAlbum As Boolean
         Friend NextSlideID As Integer = 256
 
         Public Property FullName As String
