@@ -65,4 +65,10 @@ Public Class UnitTests48
                                                  End Sub)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4810_RefreshesTheImportedRates()
+        Assert.Equal(100, Score(RunUnit("AU4x4810", Sub() Sheet(2).QueryTables(1).Refresh(False))))
+        Assert.Equal(0, Score(RunUnit("AU4x4810")))
+    End Sub
+
 End Class

@@ -435,6 +435,17 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Get
         End Property
 
+        ''' <summary>The query's name; its connection takes the same name.</summary>
+        Public Shadows Property Name As String
+            Get
+                Return MyBase.Name
+            End Get
+            Set(ByVal value As String)
+                MyBase.Name = value
+                If WorkbookConnection IsNot Nothing Then WorkbookConnection.Name = value
+            End Set
+        End Property
+
         Public ReadOnly Property WorkbookConnection As WorkbookConnection
             Get
                 Return KidsOf(Of WorkbookConnection)().FirstOrDefault()
