@@ -157,6 +157,12 @@ Public Class UnitTests43
     End Sub
 
     <Fact>
+    Public Sub AU2x4319_InsertsThePictureOnTheFourthSlide()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4319")))
+        Assert.Equal(100, Score(RunUnit("AU2x4319", Sub() Deck.Slides(4).Shapes.AddPicture(Path.Combine(ExerciseFolder, "Picture.png"), MsoTriState.msoFalse, MsoTriState.msoTrue, 100, 100, 320, 240))))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4320_SetsATransparentColourOnThePicture()
         Assert.NotEqual(100, Score(RunUnit("AU2x4320")))
         Assert.Equal(100, Score(RunUnit("AU2x4320", Sub() Deck.Slides(4).Shapes(2).PictureFormat.TransparencyColor = &HFFFFFF)))

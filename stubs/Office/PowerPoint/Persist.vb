@@ -312,7 +312,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         End Function
 
         Private Shared Function Shape(ByVal s As Shape) As XElement
-            Dim oNv As New XElement(P + "cNvPr", New XAttribute("id", s.Id), New XAttribute("name", If(s.Name, "")))
+            Dim oNv As New XElement(P + "cNvPr", New XAttribute("id", s.Id), New XAttribute("name", If(s.Name, "")), New XAttribute("descr", s.AlternativeText))
             Dim oOff As New XElement(A + "xfrm", New XElement(A + "off", New XAttribute("x", CLng(s.Left * 12700)), New XAttribute("y", CLng(s.Top * 12700))),
                                      New XElement(A + "ext", New XAttribute("cx", CLng(s.Width * 12700)), New XAttribute("cy", CLng(s.Height * 12700))))
             Select Case s.Type

@@ -53,7 +53,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
 
         Public Function AddPicture(ByVal FileName As String, ByVal LinkToFile As MsoTriState, ByVal SaveWithDocument As MsoTriState, ByVal Left As Single, ByVal Top As Single, Optional ByVal Width As Single = 100, Optional ByVal Height As Single = 100) As Shape
             If Not IO.File.Exists(FileName) Then Throw New System.Runtime.InteropServices.COMException("Picture not found: " & FileName)
-            Dim oShape As New Shape(Me) With {.Type = If(LinkToFile = MsoTriState.msoFalse, MsoShapeType.msoPicture, MsoShapeType.msoLinkedPicture), .Left = Left, .Top = Top, .Width = Width, .Height = Height}
+            Dim oShape As New Shape(Me) With {.Type = If(LinkToFile = MsoTriState.msoFalse, MsoShapeType.msoPicture, MsoShapeType.msoLinkedPicture), .Left = Left, .Top = Top, .Width = Width, .Height = Height, .AlternativeText = IO.Path.GetFileName(FileName)}
             Return Append(oShape, "Picture")
         End Function
 
@@ -139,6 +139,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Public ReadOnly Property PlaceholderFormat As New PlaceholderFormat
         Public ReadOnly Property Adjustments As New Adjustments
         Public ReadOnly Property TextEffect As New TextEffectFormat With {.Frame = TextFrame}
+        Public Property AlternativeText As String = ""
         Public Property ShapeStyle As MsoShapeStyleIndex = MsoShapeStyleIndex.msoShapeStylePreset1
         Public ReadOnly Property OLEFormat As New OLEFormat
         Public ReadOnly Property SoundFormat As New SoundFormat
