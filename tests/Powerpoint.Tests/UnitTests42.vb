@@ -43,4 +43,10 @@ Public Class UnitTests42
                                                      End Sub)))
     End Sub
 
+    <Fact>
+    Public Sub AU2x4212_DemotesThreeLinesInTheOutline()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4212")))
+        Assert.Equal(100, Score(RunUnit("AU2x4212", Sub() Deck.Slides(2).Shapes(2).TextFrame.TextRange.Paragraphs(2, 3).IndentLevel = 2)))
+    End Sub
+
 End Class
