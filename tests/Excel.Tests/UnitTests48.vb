@@ -71,4 +71,10 @@ Public Class UnitTests48
         Assert.Equal(0, Score(RunUnit("AU4x4810")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4808_ConvertsTheWorkbookToTheNewFormat()
+        Assert.Equal(100, Score(RunUnit("AU4x4808", Sub() Book.SaveAs(Path.Combine(ExerciseFolder, "Exercise4808.xlsx"), XlFileFormat.xlWorkbookDefault))))
+        Assert.Equal(0, Score(RunUnit("AU4x4808")))
+    End Sub
+
 End Class
