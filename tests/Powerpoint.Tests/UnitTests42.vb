@@ -49,4 +49,16 @@ Public Class UnitTests42
         Assert.Equal(100, Score(RunUnit("AU2x4212", Sub() Deck.Slides(2).Shapes(2).TextFrame.TextRange.Paragraphs(2, 3).IndentLevel = 2)))
     End Sub
 
+    <Fact>
+    Public Sub AU2x4214_MovesALineUpAndCollapsesTheOtherSlides()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4214")))
+        Assert.Equal(100, Score(RunUnit("AU2x4214", Sub()
+                                                         Deck.Slides(2).Shapes(2).TextFrame.TextRange.Text = "Plan" & vbCr & "Ship" & vbCr & "Build" & vbCr & "Test"
+                                                         App.ActiveWindow.Panes(1).Activate()
+                                                         App.CommandBars.ExecuteMso("OutlineCollapseAll")
+                                                         Deck.Slides(2).Select()
+                                                         App.CommandBars.ExecuteMso("OutlineExpand")
+                                                     End Sub)))
+    End Sub
+
 End Class

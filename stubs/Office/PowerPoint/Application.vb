@@ -349,10 +349,9 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         End Sub
 
         ''' <summary>The outline text of the selected slides, as the outline pane shows it: each title, then
-        ''' (unless collapsed) its body paragraphs one level lower.</summary>
+        ''' (unless collapsed) its body paragraphs, every paragraph with its mark.</summary>
         Private Function OutlineText() As TextRange
             Dim oStore As New TextStore
-            Dim bFirst As Boolean = True
             For Each oSlide As Slide In pioSlides
                 For Each oShape As Shape In oSlide.Shapes
                     If oShape.Type <> Microsoft.Office.Core.MsoShapeType.msoPlaceholder Then Continue For
@@ -360,8 +359,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                     If Not bTitle AndAlso pioWindow.Collapsed.Contains(oSlide.SlideID) Then Continue For
                     Dim sText As String = oShape.TextFrame.TextRange.Text
                     If sText = "" Then Continue For
-                    oStore.Replace(oStore.Chars.Count, 0, If(bFirst, "", vbCr) & sText)
-                    bFirst = False
+                    oStore.Replace(oStore.Chars.Count, 0, sText & vbCr)
                 Next
             Next
             Dim oRange As New TextRange
