@@ -265,7 +265,7 @@ Friend Class AU4x4510
             End If
 
             ' The count checks above guarantee exactly one watch exists at this point.
-            lowatch = My.Component.ApplicationManager.Application.Watches(0)
+            lowatch = My.Component.ApplicationManager.Application.Watches(1)
 
             loRng = lowatch.Source
             ' Address with default arguments gives the absolute A1 form without sheet or

@@ -86,4 +86,13 @@ Public Class UnitTests45
         Assert.Equal(0, Score(RunUnit("AU4x4815", Sub() Sheet(2).Range("D5").Value = "Ann")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4510_WatchesTheTotal()
+        Assert.Equal(100, Score(RunUnit("AU4x4510", Sub()
+                                                       App.CommandBars("Watch Window").Visible = True
+                                                       App.Watches.Add(Sheet().Range("J9"))
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4510", Sub() App.Watches.Add(Sheet().Range("J9")))))
+    End Sub
+
 End Class

@@ -882,9 +882,12 @@ Namespace Global.Microsoft.Office.Interop.Excel
     Public Class Watch
         Inherits DataObject
 
+        Friend Cell As Range
+
+        ''' <summary>The watched cell.</summary>
         Public ReadOnly Property Source As Object
             Get
-                Return GetP("Source")
+                Return Cell
             End Get
         End Property
     End Class
@@ -918,8 +921,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         ''' <summary>Watches a cell: Source is its address on its sheet ("Sheet1!$J$9").</summary>
         Public Function Add(ByVal Source As Object) As Watch
             Dim oRange As Range = CType(Source, Range)
-            Dim o As New Watch
-            o.Props("Source") = oRange.Address()
+            Dim o As New Watch With {.Cell = oRange}
             o.Props("Name") = oRange.Sheet.Name & "!" & oRange.Address()
             pioKids.Add(o)
             Return o
