@@ -50,6 +50,12 @@ Public Class UnitTests42
     End Sub
 
     <Fact>
+    Public Sub AU2x4213_ShowsOnlyTheTitlesInTheOutline()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4213")))
+        Assert.Equal(100, Score(RunUnit("AU2x4213", Sub() App.CommandBars.ExecuteMso("OutlineCollapseAll"))))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4214_MovesALineUpAndCollapsesTheOtherSlides()
         Assert.NotEqual(100, Score(RunUnit("AU2x4214")))
         Assert.Equal(100, Score(RunUnit("AU2x4214", Sub()

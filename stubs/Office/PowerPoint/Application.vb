@@ -363,7 +363,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 Next
             Next
             Dim oRange As New TextRange
-            oRange.SetSpan(oStore, 0, oStore.Chars.Count, Math.Max(pioSlides.Count, 1))
+            oRange.SetSpan(oStore, 0, oStore.Chars.Count, 1)
             Return oRange
         End Function
     End Class
