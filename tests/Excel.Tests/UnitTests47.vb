@@ -74,4 +74,18 @@ Public Class UnitTests47
         Assert.Equal(0, Score(RunUnit("AU4x4708", Sub() Sheet(6).Range("B2").Consolidate(tSources, XlConsolidationFunction.xlSum, True, True, False))))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4704_FlagsTheTwoTowns()
+        Assert.Equal(100, Score(RunUnit("AU4x4704", Sub()
+                                                       For r As Integer = 33 To 77
+                                                           Sheet(2).Range("F" & r).Formula = "=IF(OR(C" & r & "=""Lyon"",C" & r & "=""Paris""),""Yes"","""")"
+                                                       Next
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4704", Sub()
+                                                     For r As Integer = 33 To 77
+                                                         Sheet(2).Range("F" & r).Formula = "=IF(AND(C" & r & "=""Lyon"",C" & r & "=""Paris""),""Yes"","""")"
+                                                     Next
+                                                 End Sub)))
+    End Sub
+
 End Class
