@@ -107,6 +107,41 @@ Friend Class AU3x4703
         Return MyBase.PreInit()
     End Function
 
+    Public Overrides Function Init() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+        Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
+        Try
+            Dim oFiles As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
+            oFiles.SourceFolder = Paths.SourceFilePath
+            oFiles.DestinationFolder = Paths(Resources)
+            oFiles.FileInfosList.Add(New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1")))
+            Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(oFiles)
+
+            ' The template folder PreInit emptied receives the exercise's template.
+            Dim oTemplates As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
+            oTemplates.SourceFolder = Paths.SourceFilePath
+            oTemplates.DestinationFolder = Paths.FullTemplatePath(Resources)
+            Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(oTemplates)
+
+            My.Component.ApplicationManager.Application.Documents.Open(IO.Path.GetFullPath(IO.Path.Combine(oFiles.DestinationFolder, Resources.GetStringValue("File_DestinationName_1")))).Activate()
+            My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Word.WdWindowState.wdWindowStateMaximize
+
+            My.Component.Init.SaveParamDocument(pioUserParameters)
+            My.Component.Init.FinalTasks(Resources, Paths)
+
+        Catch ex As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
+            Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Init")
+            Throw
+        Catch ex As Exception
+            Dim oEx As New Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, ex)
+            oEx.ErrorNumber = enuExceptionNumber.AU3x4703_Init_Error
+            Trace.TraceError("Error : " & oEx.ToString)
+            Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Init")
+            Throw oEx
+        End Try
+        Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Init")
+        Return MyBase.Init()
+    End Function
+
 #End Region
 
 #Region " - Init Complete Chargement de l'application - "

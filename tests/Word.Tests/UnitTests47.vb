@@ -31,4 +31,46 @@ Public Class UnitTests47
         AssertScore(Run("AU3x4709", Sub(w) w.ActiveDocument.MailMerge.Execute()), 100)
     End Sub
 
+    ''' <summary>The learner's template folder (Word's user templates, the part's subfolder).</summary>
+    Private Shared ReadOnly Property Templates As String
+        Get
+            Return Path.Combine(Path.GetFullPath(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft")), "Templates", "JalralorWord")
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub AU3x4701_AutoTextSavedInTheAttachedTemplate()
+        AssertScore(Run("AU3x4701", Sub(w)
+                                        Dim oDocument = w.ActiveDocument
+                                        oDocument.AttachedTemplate = Path.Combine(Templates, "AU3x4701_2.dotx")
+                                        Dim oRange = oDocument.Paragraphs(2).Range
+                                        oRange.End -= 1
+                                        CType(oDocument.AttachedTemplate, MsWord.Template).BuildingBlockEntries.Add("Greeting", 9, "JALRALOR", oRange)
+                                        oDocument.Save()
+                                        oDocument.Close()
+                                    End Sub), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4702_BothDocumentsOpenTheLetterActive()
+        AssertScore(Run("AU3x4702", Sub(w)
+                                        Dim oLetter = w.ActiveDocument
+                                        w.Documents.Open(Path.Combine(oLetter.Path, "AU3x4702_3.docx"))
+                                        oLetter.Activate()
+                                    End Sub), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4704_AutoTextRemovedFromTemplateAndDocument()
+        AssertScore(Run("AU3x4704", Sub(w)
+                                        Dim oDocument = w.ActiveDocument
+                                        Dim oTemplate = w.Documents.Open(Path.Combine(Templates, "AU3x4704_2.dotx"))
+                                        CType(oTemplate.AttachedTemplate, MsWord.Template).BuildingBlockEntries(1).Delete()
+                                        oTemplate.Close()
+                                        oDocument.Paragraphs(2).Range.Delete()
+                                        oDocument.Save()
+                                        oDocument.Close()
+                                    End Sub), 100)
+    End Sub
+
 End Class

@@ -97,4 +97,9 @@ Public Class UnitTests49
                                     End Sub), 100)
     End Sub
 
+    <Fact>
+    Public Sub AU3x4910_SignatureRemoved()
+        AssertScore(Run("AU3x4910", Sub(w) w.ActiveDocument.Signatures(1).Delete()), 100)
+    End Sub
+
 End Class

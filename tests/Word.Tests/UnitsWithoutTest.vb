@@ -19,7 +19,7 @@ Public Class UnitsWithoutTest
      InlineData("AU3x4411"), InlineData("AU3x4412"), InlineData("AU3x4413"), InlineData("AU3x4501"), InlineData("AU3x4601"),
      InlineData("AU3x4602"), InlineData("AU3x4603"), InlineData("AU3x4604"), InlineData("AU3x4605"), InlineData("AU3x4606"),
      InlineData("AU3x4607"), InlineData("AU3x4608"), InlineData("AU3x4609"), InlineData("AU3x4610"), InlineData("AU3x4611"),
-     InlineData("AU3x4612"), InlineData("AU3x4613"), InlineData("AU3x4705"), InlineData("AU3x4708"), InlineData("AU3x4710"),
+     InlineData("AU3x4612"), InlineData("AU3x4613"), InlineData("AU3x4703"), InlineData("AU3x4705"), InlineData("AU3x4708"), InlineData("AU3x4710"),
      InlineData("AU3x4711"), InlineData("AU3x4712"), InlineData("AU3x4713"), InlineData("AU3x4714"), InlineData("AU3x4803"),
      InlineData("AU3x4807"), InlineData("AU3x4808"), InlineData("AU3x4812"), InlineData("AU3x4813"), InlineData("AU3x4814"),
      InlineData("AU3x4816"), InlineData("AU3x4818"), InlineData("AU3x4915"), InlineData("AU3x4916"), InlineData("AU3x4917")>

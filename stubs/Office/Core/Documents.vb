@@ -26,12 +26,23 @@ Namespace Global.Microsoft.Office.Core
 
     Public Class Signature
         Public ReadOnly Property Details As New SignatureInfo
+        Friend Owner As SignatureSet
+
+        ''' <summary>Removes the signature from its document.</summary>
+        Public Sub Delete()
+            If Owner IsNot Nothing Then Owner.Remove(Me)
+        End Sub
     End Class
 
     Public Class SignatureSet
         Inherits List(Of Signature)
 
         Public Property ShowSignaturesPane As Boolean
+
+        Public Shadows Sub Add(ByVal item As Signature)
+            item.Owner = Me
+            MyBase.Add(item)
+        End Sub
 
         Default Public Shadows ReadOnly Property Item(ByVal index As Integer) As Signature
             Get

@@ -332,9 +332,10 @@ Public Class _Document
         oTheme.Save(file)
     End Sub
 
-    ''' <summary>The template the document is attached to; set with a template file name.</summary>
+    ''' <summary>The template the document is attached to; set with a template file name. A template file is its own.</summary>
     Public Property AttachedTemplate As Object
         Get
+            If Data.Type = WdDocumentType.wdTypeTemplate AndAlso FilePath <> "" Then Return New Template(App, FilePath)
             Return New Template(App, If(Data.TemplateName = "", "Normal.dotm", Data.TemplateName))
         End Get
         Set(ByVal value As Object)

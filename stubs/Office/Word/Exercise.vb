@@ -86,6 +86,10 @@ Friend NotInheritable Class Exercise
                     oDocument.Data.BuildingBlocks.Add(New BuildingBlock With {.Name = Attr(oElement, "name"), .CategoryName = Attr(oElement, "category", "General"), .Value = oElement.Value, .InsertOptions = CType(CInt(Attr(oElement, "insert", "0")), WdBuildingBlockInsertOptions)})
                 Case "toc"
                     oDocument.TablesOfContents.Add(oDocument.Content)
+                Case "signature"
+                    Dim oSignature As New Microsoft.Office.Core.Signature
+                    oSignature.Details.SignatureText = oElement.Value
+                    oDocument.Signatures.Add(oSignature)
                 Case "merge"
                     oDocument.Data.MergeType = CType(CInt(Attr(oElement, "type", "0")), WdMailMergeMainDocType)
             End Select
