@@ -18,6 +18,16 @@ Public Class UnitTests45
     End Sub
 
     <Fact>
+    Public Sub AU2x4505_KeepsTwoLayoutsOnTheFirstMaster()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4505")))
+        Assert.Equal(100, Score(RunUnit("AU2x4505", Sub()
+                                                         For i As Integer = 11 To 3 Step -1
+                                                             Deck.Designs(1).SlideMaster.CustomLayouts(i).Delete()
+                                                         Next
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4508_PutsEverySlideOnTheSecondMaster()
         Assert.NotEqual(100, Score(RunUnit("AU2x4508")))
         Assert.Equal(100, Score(RunUnit("AU2x4508", Sub()
