@@ -12,6 +12,16 @@ Public Class UnitTests45
     End Sub
 
     <Fact>
+    Public Sub AU2x4502_NumbersEverySlideButTheFirst()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4502")))
+        Assert.Equal(100, Score(RunUnit("AU2x4502", Sub()
+                                                         For i As Integer = 2 To Deck.Slides.Count
+                                                             Deck.Slides(i).HeadersFooters.SlideNumber.Visible = MsoTriState.msoTrue
+                                                         Next
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4504_ShowsTheSlideMaster()
         Assert.NotEqual(100, Score(RunUnit("AU2x4504")))
         Assert.Equal(100, Score(RunUnit("AU2x4504", Sub() App.CommandBars.ExecuteMso("ViewSlideMasterView"))))
