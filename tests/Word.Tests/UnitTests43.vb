@@ -42,4 +42,20 @@ Public Class UnitTests43
         AssertScore(Run("AU3x4410", Sub(w) w.Documents.Add(Template:=sTemplates & "\AU3x4410_1.dotx")), 100)
     End Sub
 
+    <Fact>
+    Public Sub AU3x4401_OpulentColoursSavedAsTheme()
+        AssertScore(Run("AU3x4401", Sub(w)
+                                        Dim oDocument = w.ActiveDocument
+                                        ' Design, Colors, Opulent: the colours of Word's Opulent theme on the document's Verve theme.
+                                        Dim oOpulent = w.Documents.Add(Visible:=False)
+                                        oOpulent.ApplyDocumentTheme(w.Options.DefaultFilePath(MsWord.WdDefaultFilePath.wdProgramPath) & "\..\Document Themes\Opulent.thmx")
+                                        For i As Integer = 1 To 12
+                                            oDocument.DocumentTheme.ThemeColorScheme.Colors(CType(i, Microsoft.Office.Core.MsoThemeColorSchemeIndex)).RGB = oOpulent.DocumentTheme.ThemeColorScheme.Colors(CType(i, Microsoft.Office.Core.MsoThemeColorSchemeIndex)).RGB
+                                        Next
+                                        oOpulent.Close(False)
+                                        oDocument.Activate()
+                                        oDocument.SaveCurrentTheme(Path.Combine(Path.GetFullPath(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft")), "Templates", "Document Themes", "MyTheme.thmx"))
+                                    End Sub), 100)
+    End Sub
+
 End Class
