@@ -88,4 +88,10 @@ Public Class UnitTests47
                                                  End Sub)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4706_MultipliesTheTableByAnArrayFormula()
+        Assert.Equal(100, Score(RunUnit("AU4x4706", Sub() Sheet(3).Range("B16:D18").FormulaArray = "=B3:D5*10")))
+        Assert.Equal(0, Score(RunUnit("AU4x4706", Sub() Sheet(3).Range("B16:D18").Formula = "=B3*10")))
+    End Sub
+
 End Class

@@ -37,6 +37,9 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Private ReadOnly pioSheet As Worksheet
         Private ReadOnly piRow, piCol As Integer
+        ''' <summary>For an array formula, the top-left cell of its array: a range then gives the value at the
+        ''' cell's place in the array (0 when the formula is not an array formula).</summary>
+        Private piOriginRow, piOriginCol As Integer
         Private ReadOnly ptTokens As New List(Of KeyValuePair(Of String, String))
         Private piPos As Integer
         <ThreadStatic> Private Shared piDepth As Integer
@@ -59,9 +62,9 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Sub
 
         ''' <summary>The result of a formula (without "=") for the object model: a value, or an error code.</summary>
-        Friend Shared Function Evaluate(ByVal sheet As Worksheet, ByVal text As String, ByVal row As Integer, ByVal col As Integer) As Object
+        Friend Shared Function Evaluate(ByVal sheet As Worksheet, ByVal text As String, ByVal row As Integer, ByVal col As Integer, Optional ByVal originRow As Integer = 0, Optional ByVal originCol As Integer = 0) As Object
             Try
-                Dim o As New FormulaEngine(sheet, text, row, col)
+                Dim o As New FormulaEngine(sheet, text, row, col) With {.piOriginRow = originRow, .piOriginCol = originCol}
                 Dim v As Object = o.Scalar(o.Expression())
                 If o.piPos < o.ptTokens.Count Then Throw New CellError(ErrName)
                 Return If(v Is Nothing, CObj(0.0), v)
@@ -70,10 +73,14 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Try
         End Function
 
-        Friend Shared Function CellResult(ByVal sheet As Worksheet, ByVal formula As String, ByVal row As Integer, ByVal col As Integer) As Object
+        Friend Shared Function CellResult(ByVal sheet As Worksheet, ByVal formula As String, ByVal row As Integer, ByVal col As Integer, Optional ByVal arrayOrigin As String = Nothing) As Object
             If piDepth > 200 Then Return 0.0
             piDepth += 1
             Try
+                If arrayOrigin IsNot Nothing Then
+                    Dim oOrigin = RangeAddress.ParseCell(arrayOrigin)
+                    Return Evaluate(sheet, formula.TrimStart("="c), row, col, oOrigin.Item1, oOrigin.Item2)
+                End If
                 Return Evaluate(sheet, formula.TrimStart("="c), row, col)
             Finally
                 piDepth -= 1
@@ -254,6 +261,11 @@ Namespace Global.Microsoft.Office.Interop.Excel
             If a.Count = 1 Then Return CellOf(r.Sheet, a.Row1, a.Col1)
             If a.Col1 = a.Col2 AndAlso piRow >= a.Row1 AndAlso piRow <= a.Row2 Then Return CellOf(r.Sheet, piRow, a.Col1)
             If a.Row1 = a.Row2 AndAlso piCol >= a.Col1 AndAlso piCol <= a.Col2 Then Return CellOf(r.Sheet, a.Row1, piCol)
+            If piOriginRow > 0 Then
+                Dim iRow As Integer = a.Row1 + piRow - piOriginRow, iCol As Integer = a.Col1 + piCol - piOriginCol
+                If Not a.Contains(iRow, iCol) Then Throw New CellError(ErrNA)
+                Return CellOf(r.Sheet, iRow, iCol)
+            End If
             Throw New CellError(ErrValue)
         End Function
 

@@ -352,7 +352,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Dim v As Object
             Dim sFormula As String = CStr(oCell.GetP("Formula"))
             If sFormula IsNot Nothing Then
-                v = FormulaEngine.CellResult(Sheet, sFormula, row, col)
+                v = FormulaEngine.CellResult(Sheet, sFormula, row, col, CStr(oCell.GetP("ArrayOrigin")))
             Else
                 v = oCell.GetP("Value")
             End If
@@ -382,6 +382,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Dim oCell As Cell = Sheet.GetCell(row, col, True)
             oCell.SetP("Formula", Nothing)
             oCell.SetP("HasArray", Nothing)
+            oCell.SetP("ArrayOrigin", Nothing)
             If value Is Nothing OrElse TypeOf value Is DBNull OrElse (TypeOf value Is String AndAlso CStr(value) = "") Then
                 oCell.SetP("Value", Nothing)
                 Return
@@ -454,6 +455,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Set(ByVal value As Object)
                 WriteValues(value)
                 SetP("HasArray", True)
+                SetP("ArrayOrigin", RangeAddress.CellName(Row, Column))
             End Set
         End Property
 

@@ -173,7 +173,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         ''' <summary>Evaluates a formula (without "=") on this sheet.</summary>
         Public Function Evaluate(ByVal Name As Object) As Object
-            Return FormulaEngine.Evaluate(CType(Me, Worksheet), CStr(Name), 1, 1)
+            ' Evaluated as an array formula at A1: a range gives its first value.
+            Return FormulaEngine.Evaluate(CType(Me, Worksheet), CStr(Name), 1, 1, 1, 1)
         End Function
 
         Friend Property ActiveCellAddress As String
