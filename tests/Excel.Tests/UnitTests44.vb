@@ -185,4 +185,15 @@ Public Class UnitTests44
         Assert.Equal(0, Score(RunUnit("AU4x4409", Sub() CType(TheChart.SeriesCollection(), SeriesCollection).NewSeries().Formula = "=SERIES(Sheet1!$E$1,Sheet1!$A$2:$A$3,Sheet1!$E$2:$E$3,5)")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4411_SavesTheChartAsATemplate()
+        TemplateFolder() ' the user's templates folder, as Office leaves it
+        Assert.Equal(100, Score(RunUnit("AU4x4411", Sub() TheChart.SaveChartTemplate(App().TemplatesPath & "Sales.crtx"))))
+        Assert.Equal(0, Score(RunUnit("AU4x4411", Sub()
+                                                      TheChart.ChartStyle = 26
+                                                      TheChart.SaveChartTemplate(App().TemplatesPath & "Sales.crtx")
+                                                  End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4411", Sub() TheChart.SaveChartTemplate(App().TemplatesPath & "Other.crtx"))))
+    End Sub
+
 End Class

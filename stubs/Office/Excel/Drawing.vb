@@ -521,6 +521,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
             For Each kv In oTemplate.Props
                 SetP(kv.Key, kv.Value)
             Next
+            ' A template keeps its series with their data; a chart without data takes them.
+            If Not Kids.OfType(Of Series)().Any() Then
+                For Each oSeries In oTemplate.Kids.OfType(Of Series)().ToList()
+                    oSeries.Owner = Me
+                    Kids.Add(oSeries)
+                Next
+            End If
         End Sub
 
         ''' <summary>Saves the chart's settings as a chart template file.</summary>
@@ -528,6 +535,9 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Dim e As New XElement("Chart")
             For Each kv In Props
                 e.SetAttributeValue(kv.Key, Encode(kv.Value))
+            Next
+            For Each oSeries In Kids.OfType(Of Series)()
+                e.Add(oSeries.ToXml())
             Next
             e.Save(Filename)
         End Sub
