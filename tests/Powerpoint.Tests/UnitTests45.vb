@@ -88,6 +88,19 @@ Public Class UnitTests45
     End Sub
 
     <Fact>
+    Public Sub AU2x4517_ChainsTheAnimationsWithTheirDelays()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4517")))
+        Assert.Equal(100, Score(RunUnit("AU2x4517", Sub()
+                                                         Dim oSequence As Sequence = Deck.Slides(1).TimeLine.MainSequence
+                                                         Dim sDelays As Single() = {0, 0.5, 1, 0}
+                                                         For i As Integer = 1 To 4
+                                                             oSequence(i).Timing.TriggerType = MsoAnimTriggerType.msoAnimTriggerWithPrevious
+                                                             oSequence(i).Timing.TriggerDelayTime = sDelays(i - 1)
+                                                         Next
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4518_GivesEverySlideTheTransitionAndSound()
         Assert.NotEqual(100, Score(RunUnit("AU2x4518")))
         Assert.Equal(100, Score(RunUnit("AU2x4518", Sub()

@@ -55,7 +55,10 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                     WriteTransition(s.SlideShowTransition),
                     New XElement("notes", WriteShapes(s.NotesSlide.Shapes)),
                     s.Comments.Items.Select(Function(c) New XElement("comment", New XAttribute("author", If(c.Author, "")), c.Text)),
-                    WriteShapes(s.Shapes))))
+                    WriteShapes(s.Shapes),
+                    s.TimeLine.MainSequence.Items.Select(Function(e) New XElement("effect", New XAttribute("shape", s.Shapes.Items.IndexOf(e.Shape) + 1),
+                        New XAttribute("type", CInt(e.EffectType)), New XAttribute("trigger", CInt(e.Timing.TriggerType)), New XAttribute("delay", e.Timing.TriggerDelayTime),
+                        New XAttribute("after", CInt(e.EffectInformation.AfterEffect)))))))
         End Function
 
         Private Shared Function WriteTags(ByVal tags As Tags) As IEnumerable(Of XElement)
@@ -82,6 +85,8 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 New XAttribute("hasSmartArt", s.HasSmartArt = MsoTriState.msoTrue),
                 If(s.TableData Is Nothing, Nothing, New XElement("table", New XAttribute("rows", s.TableData.RowList.Count), New XAttribute("columns", s.TableData.ColumnList.Count))),
                 WriteTags(s.Tags),
+                New XElement("anim", New XAttribute("entry", CInt(s.AnimationSettings.EntryEffect)), New XAttribute("level", CInt(s.AnimationSettings.TextLevelEffect)),
+                             New XAttribute("unit", CInt(s.AnimationSettings.TextUnitEffect)), New XAttribute("after", CInt(s.AnimationSettings.AfterEffect))),
                 WriteText(s.TextFrame.Store),
                 s.Members.Select(Function(m) WriteShape(m)))
         End Function
@@ -154,6 +159,13 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 ReadTransition(s.SlideShowTransition, oSlide.Element("transition"))
                 s.Shapes.Items.Clear()
                 ReadShapes(s.Shapes, oSlide)
+                s.TimeLine.MainSequence.Items.Clear()
+                For Each oEffect As XElement In oSlide.Elements("effect")
+                    Dim oShape As Shape = s.Shapes(CInt(Number(oEffect, "shape", 1)))
+                    Dim oNew As Effect = s.TimeLine.MainSequence.AddEffect(oShape, CType(CInt(Number(oEffect, "type", 0)), MsoAnimEffect), 0, CType(CInt(Number(oEffect, "trigger", 1)), MsoAnimTriggerType))
+                    oNew.Timing.TriggerDelayTime = Number(oEffect, "delay", 0)
+                    oNew.EffectInformation.AfterEffect = CType(CInt(Number(oEffect, "after", 0)), MsoAnimAfterEffect)
+                Next
                 If oSlide.Element("notes") IsNot Nothing Then
                     s.NotesSlide.Shapes.Items.Clear()
                     ReadShapes(s.NotesSlide.Shapes, oSlide.Element("notes"))
@@ -243,6 +255,13 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             Dim oTable As XElement = e.Element("table")
             If oTable IsNot Nothing Then s.TableData = New Table(CInt(oTable.Attribute("rows")), CInt(oTable.Attribute("columns")), s.Width, s.Height)
             ReadTags(s.Tags, e)
+            Dim oAnim As XElement = e.Element("anim")
+            If oAnim IsNot Nothing Then
+                s.AnimationSettings.EntryEffect = CType(CInt(Number(oAnim, "entry", 0)), PpEntryEffect)
+                s.AnimationSettings.TextLevelEffect = CType(CInt(Number(oAnim, "level", 0)), PpTextLevelEffect)
+                s.AnimationSettings.TextUnitEffect = CType(CInt(Number(oAnim, "unit", 0)), PpTextUnitEffect)
+                s.AnimationSettings.AfterEffect = CType(CInt(Number(oAnim, "after", 0)), PpAfterEffect)
+            End If
             Dim oText As XElement = e.Element("text")
             If oText IsNot Nothing Then
                 Dim oStore As TextStore = s.TextFrame.Store

@@ -133,7 +133,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Public ReadOnly Property Fill As New FillFormat
         Public ReadOnly Property Line As New LineFormat
         Public ReadOnly Property ThreeD As New ThreeDFormat
-        Public ReadOnly Property AnimationSettings As New AnimationSettings
+        Public ReadOnly Property AnimationSettings As New AnimationSettings With {.Shape = CType(Me, Shape)}
         Public ReadOnly Property ActionSettings As New ActionSettings
         Public ReadOnly Property PictureFormat As New PictureFormat
         Public ReadOnly Property PlaceholderFormat As New PlaceholderFormat
@@ -388,9 +388,11 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Public Property HideWhileNotPlaying As MsoTriState = MsoTriState.msoFalse
     End Class
 
+    ''' <summary>The older view of a shape's entrance animation; an entry effect set here stands in the
+    ''' slide's main animation sequence (and goes from it when set to none).</summary>
     Public Class AnimationSettings
-        Public Property Animate As MsoTriState = MsoTriState.msoFalse
-        Public Property EntryEffect As PpEntryEffect = PpEntryEffect.ppEffectNone
+        Friend Shape As Shape
+        Private pioEntryEffect As PpEntryEffect = PpEntryEffect.ppEffectNone
         Public Property TextLevelEffect As PpTextLevelEffect = PpTextLevelEffect.ppAnimateLevelNone
         Public Property TextUnitEffect As PpTextUnitEffect = PpTextUnitEffect.ppAnimateByParagraph
         Public Property AnimateTextInReverse As MsoTriState = MsoTriState.msoFalse
@@ -398,6 +400,32 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Public Property AdvanceTime As Single
         Public ReadOnly Property SoundEffect As New SoundEffect
         Public ReadOnly Property PlaySettings As New PlaySettings
+
+        Public Property Animate As MsoTriState
+            Get
+                Return If(pioEntryEffect = PpEntryEffect.ppEffectNone, MsoTriState.msoFalse, MsoTriState.msoTrue)
+            End Get
+            Set(ByVal value As MsoTriState)
+                If value = MsoTriState.msoFalse Then EntryEffect = PpEntryEffect.ppEffectNone Else If pioEntryEffect = PpEntryEffect.ppEffectNone Then EntryEffect = PpEntryEffect.ppEffectCut
+            End Set
+        End Property
+
+        Public Property EntryEffect As PpEntryEffect
+            Get
+                Return pioEntryEffect
+            End Get
+            Set(ByVal value As PpEntryEffect)
+                pioEntryEffect = value
+                Dim oSequence As Sequence = If(Shape Is Nothing OrElse Shape.Parent Is Nothing OrElse Shape.Parent.Owner Is Nothing, Nothing, Shape.Parent.Owner.TimeLine.MainSequence)
+                If oSequence Is Nothing Then Return
+                Dim bIn As Boolean = oSequence.Items.Exists(Function(e) e.Shape Is Shape)
+                If value = PpEntryEffect.ppEffectNone Then
+                    oSequence.Items.RemoveAll(Function(e) e.Shape Is Shape)
+                ElseIf Not bIn Then
+                    oSequence.AddEffect(Shape, MsoAnimEffect.msoAnimEffectCustom)
+                End If
+            End Set
+        End Property
     End Class
 
     Public Class ActionSetting

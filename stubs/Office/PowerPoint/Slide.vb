@@ -346,15 +346,24 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             Me.EffectType = effectType
         End Sub
 
+        ''' <summary>As the animation pane names it: the shape's text, or else its name.</summary>
         Public ReadOnly Property DisplayName As String
             Get
-                Return Shape.Name & ": " & EffectType.ToString().Replace("msoAnimEffect", "")
+                Dim sText As String = Shape.TextFrame.TextRange.Paragraphs(1).Text.TrimEnd(ChrW(13))
+                Return If(sText <> "", sText, Shape.Name)
             End Get
         End Property
 
         Public Sub Delete()
             Shape.Parent.Owner.TimeLine.MainSequence.Items.Remove(Me)
         End Sub
+
+        ''' <summary>The place (from 1) of the effect in its sequence.</summary>
+        Public ReadOnly Property Index As Integer
+            Get
+                Return Shape.Parent.Owner.TimeLine.MainSequence.Items.IndexOf(Me) + 1
+            End Get
+        End Property
     End Class
 
     Public Class Sequence
