@@ -77,4 +77,16 @@ Public Class UnitTests48
         Assert.Equal(0, Score(RunUnit("AU4x4808")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4819_RecordsAMacro()
+        Assert.Equal(100, Score(RunUnit("AU4x4819", Sub()
+                                                       App.CommandBars.ExecuteMso("MacroRecord")
+                                                       Sheet().Range("A1").Value = "Recorded"
+                                                       App.CommandBars("Stop Recording").Controls(1).Execute()
+                                                   End Sub)))
+        ' Still recording, then no macro at all.
+        Assert.Equal(0, Score(RunUnit("AU4x4819", Sub() App.CommandBars.ExecuteMso("MacroRecord"))))
+        Assert.Equal(0, Score(RunUnit("AU4x4819")))
+    End Sub
+
 End Class

@@ -31,9 +31,28 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Next
             ' Show All Comments (1964) shows or hides every comment; Stop Recording ends the macro recorder.
             Bars.Item("Reviewing").Controls.Add(New CommandBarControl With {.Id = 1964, .Caption = "Show All &Comments", .Action = Sub() DisplayCommentIndicator = If(DisplayCommentIndicator = XlCommentDisplayMode.xlCommentAndIndicator, XlCommentDisplayMode.xlCommentIndicatorOnly, XlCommentDisplayMode.xlCommentAndIndicator)})
-            Bars.Item("Stop Recording").Controls.Add(New CommandBarControl With {.Id = 2186, .Caption = "Stop Recording", .Action = Sub() SetP("Recording", False)})
+            Bars.Item("Stop Recording").Controls.Add(New CommandBarControl With {.Id = 2186, .Caption = "Stop Recording", .Action = AddressOf StopRecording})
             ' The menu bar's File menu (control 18) is disabled while a cell is being edited.
             Bars.Item("Worksheet Menu Bar").Controls.Add(New CommandBarControl With {.Id = 18, .Caption = "&File"})
+        End Sub
+
+        ''' <summary>Record Macro (ribbon command MacroRecord): a new macro MacroN of Module1 in the active workbook,
+        ''' recorded until Stop Recording. The stand-in keeps no recorded steps: running it does nothing.</summary>
+        Friend Sub StartRecording()
+            Dim oBook As Workbook = ActiveWorkbook
+            If oBook Is Nothing OrElse CBool(GetP("Recording", False)) Then Throw New System.Runtime.InteropServices.COMException("The macro recorder cannot start.")
+            Dim iNumber As Integer = 1
+            While oBook.KidsOf(Of Macro)().Any(Function(m) String.Equals(m.Name, "Macro" & iNumber, StringComparison.OrdinalIgnoreCase))
+                iNumber += 1
+            End While
+            oBook.AddKid(Of Macro)().Name = "Macro" & iNumber
+            SetP("Recording", True)
+        End Sub
+
+        ''' <summary>Stop Recording; with no recording going on the command is disabled and Execute fails.</summary>
+        Friend Sub StopRecording()
+            If Not CBool(GetP("Recording", False)) Then Throw New System.Runtime.InteropServices.COMException("The command is not available.")
+            SetP("Recording", False)
         End Sub
 
         Public ReadOnly Property Workbooks As Workbooks
@@ -238,7 +257,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public Function Run(Optional ByVal Macro As Object = Nothing, Optional ByVal Arg1 As Object = Nothing, Optional ByVal Arg2 As Object = Nothing) As Object
             Dim sMacro As String = CStr(Macro)
             Dim iBang As Integer = sMacro.IndexOf("!"c)
-            Dim oBook As Workbook = If(iBang < 0, ActiveWorkbook, pioWorkbooks.Find(sMacro.Substring(0, iBang)))
+            Dim oBook As Workbook = If(iBang < 0, ActiveWorkbook, pioWorkbooks.Find(sMacro.Substring(0, iBang).Trim("'"c)))
             If oBook Is Nothing Then Throw New System.Runtime.InteropServices.COMException("Cannot run the macro '" & sMacro & "'.")
             Dim sName As String = sMacro.Substring(iBang + 1)
             Dim oMacro As Macro = oBook.KidsOf(Of Macro)().FirstOrDefault(Function(m) String.Equals(m.Name, sName, StringComparison.OrdinalIgnoreCase) OrElse sName.EndsWith("." & m.Name, StringComparison.OrdinalIgnoreCase))
@@ -281,6 +300,16 @@ Namespace Global.Microsoft.Office.Interop.Excel
             If idMso.StartsWith("Indent", StringComparison.OrdinalIgnoreCase) AndAlso Application IsNot Nothing Then Return TypeOf Application.Selection Is Range
             Return MyBase.GetEnabledMso(idMso)
         End Function
+
+        Public Overrides Sub ExecuteMso(ByVal idMso As String)
+            If String.Equals(idMso, "MacroRecord", StringComparison.OrdinalIgnoreCase) AndAlso Application IsNot Nothing Then
+                Application.StartRecording()
+            ElseIf String.Equals(idMso, "MacroRecordingStop", StringComparison.OrdinalIgnoreCase) AndAlso Application IsNot Nothing Then
+                Application.StopRecording()
+            Else
+                MyBase.ExecuteMso(idMso)
+            End If
+        End Sub
     End Class
 
     ''' <summary>A recorded macro of a workbook: Kind Get returns the application property named Property, Kind Set
@@ -298,7 +327,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Property
 
         Friend Function Execute(ByVal application As _Application, ByVal argument As Object) As Object
-            Dim sProperty As String = CStr(GetP("Property"))
+            Dim sProperty As String = CStr(GetP("Property", ""))
+            If sProperty = "" Then Return Nothing ' a macro recorded in the stand-in: no steps kept
             If String.Equals(CStr(GetP("Kind")), "Set", StringComparison.OrdinalIgnoreCase) Then
                 CallByName(application, sProperty, CallType.Let, argument)
                 Return Nothing
