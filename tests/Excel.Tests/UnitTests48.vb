@@ -89,4 +89,14 @@ Public Class UnitTests48
         Assert.Equal(0, Score(RunUnit("AU4x4819")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4807_PublishesTheFirstSheetAsAWebPage()
+        Dim sPage As String = Path.Combine(ExerciseFolder, "Exercise4807.mht")
+        Assert.Equal(100, Score(RunUnit("AU4x4807", Sub() Book.PublishObjects.Add(XlSourceType.xlSourceSheet, sPage, "Sheet1", HtmlType:=XlHtmlType.xlHtmlStatic).Publish(True))))
+        ' The whole workbook, then another sheet, then no page.
+        Assert.Equal(0, Score(RunUnit("AU4x4807", Sub() Book.SaveCopyAs(sPage))))
+        Assert.Equal(0, Score(RunUnit("AU4x4807", Sub() Book.PublishObjects.Add(XlSourceType.xlSourceSheet, sPage, "Sheet2").Publish(True))))
+        Assert.Equal(0, Score(RunUnit("AU4x4807")))
+    End Sub
+
 End Class

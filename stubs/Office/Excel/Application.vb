@@ -674,6 +674,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
             ToXml().Save(pisFullName)
         End Sub
 
+        ''' <summary>The items published as web pages (File, Save As, Web Page, Publish).</summary>
+        Public ReadOnly Property PublishObjects As PublishObjects
+            Get
+                Return New PublishObjects(Me)
+            End Get
+        End Property
+
         Public Sub SaveCopyAs(ByVal Filename As String)
             ToXml().Save(System.IO.Path.GetFullPath(Filename))
         End Sub
@@ -690,6 +697,58 @@ Namespace Global.Microsoft.Office.Interop.Excel
             For Each oWindow In KidsOf(Of Window)()
                 oWindow.Owner = Me
             Next
+        End Sub
+    End Class
+
+    Public Class PublishObjects
+        Inherits StandInObject
+
+        Private ReadOnly pioBook As _Workbook
+
+        Friend Sub New(ByVal book As _Workbook)
+            pioBook = book
+        End Sub
+
+        Public Function Add(ByVal SourceType As XlSourceType, ByVal Filename As String, Optional ByVal Sheet As Object = Nothing, Optional ByVal Source As Object = Nothing, Optional ByVal HtmlType As Object = Nothing, Optional ByVal DivID As Object = Nothing, Optional ByVal Title As Object = Nothing) As PublishObject
+            Return New PublishObject(pioBook, SourceType, Filename, If(Sheet Is Nothing, "", CStr(Sheet)))
+        End Function
+    End Class
+
+    ''' <summary>A web page of the workbook or of one sheet. The page is written in the stand-in's workbook form;
+    ''' a single sheet's page holds that sheet alone, without the sheet's custom properties.</summary>
+    Public Class PublishObject
+        Inherits StandInObject
+
+        Private ReadOnly pioBook As _Workbook
+        Private ReadOnly piSourceType As XlSourceType
+        Private ReadOnly pisSheet As String
+
+        Friend Sub New(ByVal book As _Workbook, ByVal sourceType As XlSourceType, ByVal fileName As String, ByVal sheet As String)
+            pioBook = book
+            piSourceType = sourceType
+            pisSheet = sheet
+            SetP("Filename", fileName)
+        End Sub
+
+        Public ReadOnly Property Filename As String
+            Get
+                Return CStr(GetP("Filename"))
+            End Get
+        End Property
+
+        Public Sub Publish(Optional ByVal Create As Object = Nothing)
+            Dim e As XElement = pioBook.ToXml()
+            If piSourceType <> XlSourceType.xlSourceWorkbook Then
+                For Each oSheet In e.Elements().Where(Function(x) x.Name.LocalName = "Worksheet" OrElse x.Name.LocalName = "Chart").ToList()
+                    If Not String.Equals(CStr(oSheet.Attribute("Name")), pisSheet, StringComparison.OrdinalIgnoreCase) Then
+                        oSheet.Remove()
+                    Else
+                        oSheet.Elements("CustomProperty").Remove()
+                    End If
+                Next
+                e.SetAttributeValue("ActiveSheet", Nothing)
+            End If
+            e.Save(System.IO.Path.GetFullPath(Filename))
         End Sub
     End Class
 

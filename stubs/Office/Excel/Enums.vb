@@ -341,9 +341,28 @@ Namespace Global.Microsoft.Office.Interop.Excel
         xlWorkbookNormal = -4143
         xlTemplate = 17
         xlHtml = 44
+        xlWebArchive = 45
         xlWorkbookDefault = 51
         xlOpenXMLWorkbookMacroEnabled = 52
         xlOpenXMLTemplate = 54
+    End Enum
+
+    Public Enum XlSourceType
+        xlSourceWorkbook = 0
+        xlSourceSheet = 1
+        xlSourcePrintArea = 2
+        xlSourceAutoFilter = 3
+        xlSourceRange = 4
+        xlSourceChart = 5
+        xlSourcePivotTable = 6
+        xlSourceQuery = 7
+    End Enum
+
+    Public Enum XlHtmlType
+        xlHtmlStatic = 0
+        xlHtmlCalc = 1
+        xlHtmlList = 2
+        xlHtmlChart = 3
     End Enum
 
 End Namespace
