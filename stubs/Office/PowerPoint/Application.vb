@@ -22,6 +22,12 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Public Sub New()
             OfficeStandIn.Installation.Ensure()
             pioProcess = OfficeStandIn.Installation.StartProcess(ProcessName)
+            ' The new process shows under the program's name once it has started; wait for that, as
+            ' the program's own start-up does before it answers.
+            Dim dLimit As Date = Date.Now.AddSeconds(5)
+            While Not Process.GetProcessesByName(ProcessName).Any(Function(p) p.Id = pioProcess.Id) AndAlso Date.Now < dLimit
+                Threading.Thread.Sleep(10)
+            End While
             AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() EndProcess()
             AddHandler AppDomain.CurrentDomain.UnhandledException, Sub() EndProcess()
         End Sub
