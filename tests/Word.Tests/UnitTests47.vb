@@ -73,4 +73,18 @@ Public Class UnitTests47
                                     End Sub), 100)
     End Sub
 
+    <Fact>
+    Public Sub AU3x4715_MergeFieldOnEveryLabel()
+        AssertScore(Run("AU3x4715", Sub(w)
+                                        Dim oLabels = w.ActiveDocument.Tables(1)
+                                        For iRow As Integer = 1 To 7
+                                            For Each iColumn In {1, 3, 5}
+                                                Dim oLine = oLabels.Cell(iRow, iColumn).Range.Paragraphs(4).Range
+                                                oLine.End = oLine.Start
+                                                w.ActiveDocument.Fields.Add(oLine, MsWord.WdFieldType.wdFieldMergeField, "Customer")
+                                            Next
+                                        Next
+                                    End Sub), 100)
+    End Sub
+
 End Class

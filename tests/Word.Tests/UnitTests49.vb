@@ -102,4 +102,20 @@ Public Class UnitTests49
         AssertScore(Run("AU3x4910", Sub(w) w.ActiveDocument.Signatures(1).Delete()), 100)
     End Sub
 
+    <Fact>
+    Public Sub AU3x4906_ReviewersChangesCombined()
+        AssertScore(Run("AU3x4906", Sub(w) w.ActiveDocument.Merge(Path.Combine(w.ActiveDocument.Path, "AU3x4906_2.docx"))), 100)
+    End Sub
+
+    <Fact>
+    Public Sub AU3x4906_OwnChangeBeforeTheReviewersScoresLess()
+        Dim oRun = Run("AU3x4906", Sub(w)
+                                       Dim oDocument = w.ActiveDocument
+                                       oDocument.Merge(Path.Combine(oDocument.Path, "AU3x4906_2.docx"))
+                                       oDocument.TrackRevisions = True
+                                       oDocument.Paragraphs(1).Range.InsertBefore("Draft: ")
+                                   End Sub)
+        Assert.True(oRun.Result.Score < 100)
+    End Sub
+
 End Class

@@ -15,7 +15,7 @@ Public Class WithoutTheLearner
      InlineData("AU3x4909"), InlineData("AU3x4902"), InlineData("AU3x4911"), InlineData("AU3x4912"), InlineData("AU3x4914"),
      InlineData("AU3x4410"), InlineData("AU3x4806"), InlineData("AU3x4811"),
      InlineData("AU3x4819"), InlineData("AU3x4905"), InlineData("AU3x4709"), InlineData("AU3x4512"), InlineData("AU3x4804"), InlineData("AU3x4913"),
-     InlineData("AU3x4701"), InlineData("AU3x4702"), InlineData("AU3x4704"), InlineData("AU3x4910"), InlineData("AU3x4401")>
+     InlineData("AU3x4701"), InlineData("AU3x4702"), InlineData("AU3x4704"), InlineData("AU3x4910"), InlineData("AU3x4401"), InlineData("AU3x4715")>
     Public Sub ScoresLess(ByVal unit As String)
         Dim oRun = Run(unit)
         Assert.True(oRun.Result Is Nothing OrElse oRun.Result.Score < 100, unit & " gave the full score for nothing")

@@ -288,6 +288,37 @@ Public Class _Document
         Touch()
     End Sub
 
+    ''' <summary>Merges the tracked changes of another copy of the document: each insertion, deletion and format
+    ''' change is made here at the same place of the same paragraph, and tracked under its own author.</summary>
+    Public Sub Merge(ByVal FileName As String, Optional ByRef MergeTarget As Object = Nothing, Optional ByRef DetectFormatChanges As Object = Nothing, Optional ByRef UseFormattingFrom As Object = Nothing, Optional ByRef AddToRecentFiles As Object = Nothing)
+        Dim oCopy As DocData = Load(App, IO.Path.GetFullPath(FileName)).Data
+        Dim oOther As Story = oCopy.Body
+        Dim bTrack As Boolean = Data.TrackRevisions
+        Data.TrackRevisions = False
+        For Each oRevision As Revision In oCopy.RevisionList.OrderBy(Function(r) r.Start).ToList()
+            Dim iParagraph As Integer = oOther.ParagraphIndex(oRevision.Start)
+            Dim iAt As Integer = Data.Body.ParagraphStart(iParagraph) + oRevision.Start - oOther.ParagraphStart(iParagraph)
+            Dim oHere As New Range(Me, Data.Body, iAt, iAt)
+            Select Case oRevision.Type
+                Case WdRevisionType.wdRevisionInsert
+                    oHere.Replace(oOther.Text.Substring(oRevision.Start, oRevision.End - oRevision.Start))
+                Case WdRevisionType.wdRevisionDelete
+                    oHere.End = iAt + oRevision.DeletedText.Length
+                    oHere.Replace("")
+                Case Else
+                    oHere.End = iAt + oRevision.End - oRevision.Start
+                    For i As Integer = iParagraph To oOther.ParagraphIndex(Math.Max(oRevision.Start, oRevision.End - 1))
+                        Dim oFrom As ParagraphFormat = oOther.Paras(i)
+                        Data.Body.Paras(i).CopyFrom(oFrom)
+                        Data.Body.Paras(i).FontItalic = oFrom.FontItalic : Data.Body.Paras(i).FontColor = oFrom.FontColor : Data.Body.Paras(i).FontBold = oFrom.FontBold
+                    Next
+            End Select
+            Data.RevisionList.Add(New Revision With {.Start = iAt, .End = oHere.End, .Author = oRevision.Author, .Type = oRevision.Type, .DeletedText = oRevision.DeletedText})
+        Next
+        Data.TrackRevisions = bTrack
+        Touch()
+    End Sub
+
     ''' <summary>The learner's Save Current Theme command (Design tab; Word 2007 gives it no object-model member):
     ''' writes the document's theme colours and fonts to a theme file.</summary>
     Public Sub SaveCurrentTheme(ByVal FileName As String)

@@ -118,6 +118,7 @@ Public Enum WdFieldType
     wdFieldQuote = 35
     wdFieldPageRef = 37
     wdFieldFillIn = 39
+    wdFieldMergeField = 59
     wdFieldCitation = 96
 End Enum
 

@@ -22,6 +22,11 @@ Friend NotInheritable Class Exercise
         Return document.Range(CInt(Attr(element, "start", "0")), CInt(Attr(element, "end", "0")))
     End Function
 
+    ''' <summary>A revision's kind: inserted or deleted text, a character or a paragraph format change.</summary>
+    Private Shared ReadOnly RevisionTypes As New Dictionary(Of String, WdRevisionType) From {
+        {"insert", WdRevisionType.wdRevisionInsert}, {"delete", WdRevisionType.wdRevisionDelete},
+        {"format", WdRevisionType.wdRevisionProperty}, {"paragraph", WdRevisionType.wdRevisionParagraphProperty}}
+
     Friend Shared Function Build(ByVal application As _Application, ByVal root As XElement) As Document
         Dim oDocument As New Document(application, New DocData)
         Dim oParagraphs As List(Of XElement) = root.Elements("p").ToList()
@@ -50,7 +55,7 @@ Friend NotInheritable Class Exercise
                     Dim oTable As Table = oDocument.Tables.Add(oDocument.Content, CInt(Attr(oElement, "rows", "1")), CInt(Attr(oElement, "cols", "1")))
                     If oElement.Attribute("style") IsNot Nothing Then oTable.Style = Attr(oElement, "style")
                     For Each oCell As XElement In oElement.Elements("cell")
-                        oTable.Cell(CInt(Attr(oCell, "r")), CInt(Attr(oCell, "c"))).Range.Text = oCell.Value
+                        oTable.Cell(CInt(Attr(oCell, "r")), CInt(Attr(oCell, "c"))).Range.Text = oCell.Value.Replace("\r", vbCr).Replace("\v", ChrW(11))
                     Next
                 Case "field"
                     Dim oAt As Range = Place(oDocument, oElement)
@@ -59,7 +64,7 @@ Friend NotInheritable Class Exercise
                     oDocument.Comments.Add(Place(oDocument, oElement), oElement.Value)
                 Case "revision"
                     Dim oRange As Range = Place(oDocument, oElement)
-                    oDocument.Data.RevisionList.Add(New Revision With {.Start = oRange.Start, .End = oRange.End, .Author = Attr(oElement, "author"), .Type = If(Attr(oElement, "type") = "delete", WdRevisionType.wdRevisionDelete, WdRevisionType.wdRevisionInsert), .DeletedText = Attr(oElement, "deleted")})
+                    oDocument.Data.RevisionList.Add(New Revision With {.Start = oRange.Start, .End = oRange.End, .Author = Attr(oElement, "author"), .Type = RevisionTypes(Attr(oElement, "type", "insert")), .DeletedText = Attr(oElement, "deleted")})
                 Case "shape"
                     Dim oShape As Shape = oDocument.Shapes.AddShape(CInt(Attr(oElement, "type", "1")), 0, 0, CSng(Val(Attr(oElement, "width", "100"))), CSng(Val(Attr(oElement, "height", "50"))))
                     If oElement.Attribute("name") IsNot Nothing Then oShape.Name = Attr(oElement, "name")

@@ -85,6 +85,8 @@ End Class
 <Serializable>
 Public Class Table
     Friend ReadOnly RowList As New List(Of Row)
+    ''' <summary>The paragraph of the main text the table stands before.</summary>
+    Friend Anchor As Integer
     Private pioStyle As String = "Table Grid"
 
     Friend Sub New(ByVal rows As Integer, ByVal columns As Integer)
@@ -144,6 +146,7 @@ Public Class Tables
 
     Public Function Add(ByVal Range As Range, ByVal NumRows As Integer, ByVal NumColumns As Integer, Optional ByRef DefaultTableBehavior As Object = Nothing, Optional ByRef AutoFitBehavior As Object = Nothing) As Table
         Dim oTable As New Table(NumRows, NumColumns)
+        If Range.Story Is pioDocument.Data.Body Then oTable.Anchor = Range.Story.ParagraphIndex(Range.Start)
         pioDocument.Data.TableList.Add(oTable)
         pioDocument.Touch()
         Return oTable
@@ -505,7 +508,7 @@ Public Class Fields
     Private Shared ReadOnly Keywords As New Dictionary(Of String, WdFieldType)(StringComparer.OrdinalIgnoreCase) From {
         {"XE", WdFieldType.wdFieldIndexEntry}, {"TOC", WdFieldType.wdFieldTOC}, {"=", WdFieldType.wdFieldExpression},
         {"QUOTE", WdFieldType.wdFieldQuote}, {"PAGEREF", WdFieldType.wdFieldPageRef}, {"FILLIN", WdFieldType.wdFieldFillIn},
-        {"CITATION", WdFieldType.wdFieldCitation}, {"PAGE", WdFieldType.wdFieldPage}}
+        {"CITATION", WdFieldType.wdFieldCitation}, {"PAGE", WdFieldType.wdFieldPage}, {"MERGEFIELD", WdFieldType.wdFieldMergeField}}
 
     Friend Shared Function FieldTypeOf(ByVal code As String) As WdFieldType
         Dim sWord As String = code.Trim().Split(" "c)(0)
@@ -574,6 +577,8 @@ Public Enum WdRevisionType
     wdNoRevision = 0
     wdRevisionInsert = 1
     wdRevisionDelete = 2
+    wdRevisionProperty = 3
+    wdRevisionParagraphProperty = 10
 End Enum
 
 ''' <summary>A tracked change: inserted text stays in the text; deleted text is kept aside until accepted or rejected.</summary>

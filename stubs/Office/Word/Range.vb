@@ -106,7 +106,7 @@ Public Class Range
         Return System.Text.RegularExpressions.Regex.Replace(text, ChrW(19) & "([^" & ChrW(21) & "]*)" & ChrW(21), Function(m) FieldResult(m.Groups(1).Value))
     End Function
 
-    ''' <summary>A field's result: a page number, or the sum of the numbers above a formula's cell.</summary>
+    ''' <summary>A field's result: a page number, the sum of the numbers above a formula's cell, a merge field's name.</summary>
     Private Function FieldResult(ByVal code As String) As String
         Dim sCode As String = code.Trim()
         If sCode.StartsWith("=") AndAlso Cell IsNot Nothing AndAlso sCode.Replace(" ", "").ToUpperInvariant() = "=SUM(ABOVE)" Then
@@ -121,6 +121,8 @@ Public Class Range
             Return dSum.ToString(Globalization.CultureInfo.CurrentCulture)
         End If
         If sCode.StartsWith("PAGE ", StringComparison.OrdinalIgnoreCase) OrElse sCode.Equals("PAGE", StringComparison.OrdinalIgnoreCase) Then Return "1"
+        ' A merge field shows its field's name between chevrons (the stand-in previews no record).
+        If sCode.StartsWith("MERGEFIELD ", StringComparison.OrdinalIgnoreCase) Then Return ChrW(171) & sCode.Substring(11).Trim().Trim(""""c) & ChrW(187)
         Return ""
     End Function
 
@@ -320,15 +322,27 @@ Public Class Paragraphs
         Return Enumerable.Range(iFirst, Math.Min(iLast, pioRange.Story.Paras.Count - 1) - iFirst + 1).ToList()
     End Function
 
+    ''' <summary>The range's paragraphs; a document's whole main text also holds its tables' cell paragraphs, row
+    ''' after row, each table before the paragraph it stands at.</summary>
+    Private Function List() As List(Of Paragraph)
+        Dim oList As List(Of Paragraph) = Indexes().Select(Function(i) New Paragraph(pioRange.Doc, pioRange.Story, i)).ToList()
+        If pioRange.Doc Is Nothing OrElse pioRange.Story IsNot pioRange.Doc.Data.Body OrElse pioRange.Start > 0 OrElse pioRange.End < pioRange.Story.Text.Length Then Return oList
+        For Each oTable As Table In pioRange.Doc.Data.TableList.AsEnumerable().Reverse().OrderByDescending(Function(t) t.Anchor)
+            Dim oCells = oTable.RowList.SelectMany(Function(r) r.CellList).SelectMany(Function(c) Enumerable.Range(0, c.Text.Paras.Count).Select(Function(i) New Paragraph(pioRange.Doc, c.Text, i)))
+            oList.InsertRange(Math.Min(oTable.Anchor, oList.Count), oCells)
+        Next
+        Return oList
+    End Function
+
     Public ReadOnly Property Count As Integer
         Get
-            Return Indexes().Count
+            Return List().Count
         End Get
     End Property
 
     Default Public ReadOnly Property Item(ByVal Index As Integer) As Paragraph
         Get
-            Return New Paragraph(pioRange.Doc, pioRange.Story, Indexes()(Index - 1))
+            Return List()(Index - 1)
         End Get
     End Property
 
@@ -381,7 +395,7 @@ Public Class Paragraphs
     End Property
 
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return Indexes().Select(Function(i) New Paragraph(pioRange.Doc, pioRange.Story, i)).ToArray().GetEnumerator()
+        Return List().ToArray().GetEnumerator()
     End Function
 End Class
 
