@@ -88,6 +88,19 @@ Public Class UnitTests45
     End Sub
 
     <Fact>
+    Public Sub AU2x4515_StartsTheAnimationsOnClickAfterTheButton()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4515")))
+        Assert.Equal(100, Score(RunUnit("AU2x4515", Sub()
+                                                         Deck.Slides(1).Shapes(1).AnimationSettings.EntryEffect = PpEntryEffect.ppEffectBoxIn
+                                                         Dim oSequence As Sequence = Deck.Slides(1).TimeLine.MainSequence
+                                                         oSequence(1).Timing.TriggerType = MsoAnimTriggerType.msoAnimTriggerAfterPrevious
+                                                         For i As Integer = 2 To 4
+                                                             oSequence(i).Timing.TriggerType = MsoAnimTriggerType.msoAnimTriggerOnPageClick
+                                                         Next
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4517_ChainsTheAnimationsWithTheirDelays()
         Assert.NotEqual(100, Score(RunUnit("AU2x4517")))
         Assert.Equal(100, Score(RunUnit("AU2x4517", Sub()
