@@ -99,4 +99,10 @@ Public Class UnitTests48
         Assert.Equal(0, Score(RunUnit("AU4x4807")))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4816_MergesTheSecondUsersCopy()
+        Assert.Equal(100, Score(RunUnit("AU4x4816", Sub() Book.MergeWorkbook(Path.Combine(ExerciseFolder, "Exercise4816_2.xlsx")))))
+        Assert.Equal(0, Score(RunUnit("AU4x4816", Sub() Sheet().Range("B4").Value = 1250)))
+    End Sub
+
 End Class

@@ -153,6 +153,16 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Set
         End Property
 
+        ''' <summary>The name of the person using the program (Excel Options, Popular); a shared workbook's changes carry it.</summary>
+        Public Property UserName As String
+            Get
+                Return CStr(GetP("UserName", Environment.UserName))
+            End Get
+            Set(ByVal value As String)
+                SetP("UserName", value)
+            End Set
+        End Property
+
         Public Property DisplayCommentIndicator As XlCommentDisplayMode
             Get
                 Return CType(GetP("DisplayCommentIndicator", XlCommentDisplayMode.xlCommentIndicatorOnly), XlCommentDisplayMode)
@@ -635,14 +645,82 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Set
         End Property
 
+        ''' <summary>True lists the tracked changes of a shared workbook on a new sheet named History; False removes it.</summary>
         Public Property ListChangesOnNewSheet As Boolean
             Get
                 Return CBool(GetP("ListChangesOnNewSheet", False))
             End Get
             Set(ByVal value As Boolean)
+                Dim oOld = AllSheets.OfType(Of Worksheet)().FirstOrDefault(Function(w) String.Equals(w.Name, "History", StringComparison.OrdinalIgnoreCase))
+                If oOld IsNot Nothing Then Kids.Remove(oOld)
+                If value AndAlso MultiUserEditing Then ListChanges()
                 SetP("ListChangesOnNewSheet", value)
             End Set
         End Property
+
+        ''' <summary>Set while the stand-in writes cells that are not a user's change (merges, the History sheet).</summary>
+        Friend NotTracking As Boolean
+
+        ''' <summary>In a shared workbook, records a cell change by the application's user.</summary>
+        Friend Sub TrackChange(ByVal sheet As String, ByVal cell As String, ByVal value As Object)
+            If NotTracking OrElse Not MultiUserEditing Then Return
+            Dim oChange As Change = AddKid(Of Change)()
+            oChange.SetP("Who", If(pioApplication Is Nothing, Environment.UserName, pioApplication.UserName))
+            oChange.SetP("When", Date.Now.AddTicks(-(Date.Now.Ticks Mod TimeSpan.TicksPerSecond)))
+            oChange.SetP("Sheet", sheet)
+            oChange.SetP("Range", cell)
+            oChange.SetP("NewValue", value)
+        End Sub
+
+        Private Sub ListChanges()
+            Dim tChanges = KidsOf(Of Change)()
+            Dim oLast As StandInObject = AllSheets.Last()
+            NotTracking = True
+            Try
+                Dim oHistory As Worksheet = CType(Worksheets.Add(After:=oLast), Worksheet)
+                oHistory.Name = "History"
+                Dim tHeads As String() = {"Action Number", "Date", "Time", "Who", "Change", "Sheet", "Range", "New Value", "Old Value"}
+                For i As Integer = 0 To tHeads.Length - 1
+                    oHistory.Cells(1, i + 1).Value = tHeads(i)
+                Next
+                For i As Integer = 0 To tChanges.Count - 1
+                    Dim oChange = tChanges(i)
+                    Dim dWhen As Date = CDate(oChange.GetP("When", Date.Now))
+                    oHistory.Cells(i + 2, 1).Value = i + 1
+                    oHistory.Cells(i + 2, 2).Value = dWhen.Date
+                    oHistory.Cells(i + 2, 3).Value = dWhen.TimeOfDay.TotalDays
+                    oHistory.Cells(i + 2, 4).Value = oChange.GetP("Who")
+                    oHistory.Cells(i + 2, 5).Value = "Cell Change"
+                    oHistory.Cells(i + 2, 6).Value = oChange.GetP("Sheet")
+                    oHistory.Cells(i + 2, 7).Value = oChange.GetP("Range")
+                    oHistory.Cells(i + 2, 8).Value = oChange.GetP("NewValue")
+                Next
+            Finally
+                NotTracking = False
+            End Try
+        End Sub
+
+        ''' <summary>Compare and Merge Workbooks: brings in the changes of another copy of this shared workbook that
+        ''' this one lacks, with their author.</summary>
+        Public Sub MergeWorkbook(ByVal Filename As Object)
+            If Not MultiUserEditing Then Throw New System.Runtime.InteropServices.COMException("Only a shared workbook can be merged.")
+            Dim oOther As XElement = XElement.Load(System.IO.Path.GetFullPath(CStr(Filename)))
+            If Not CBool(Decode(If(CStr(oOther.Attribute("MultiUserEditing")), "False"))) Then Throw New System.Runtime.InteropServices.COMException("'" & CStr(Filename) & "' is not a shared copy of this workbook.")
+            NotTracking = True
+            Try
+                For Each e In oOther.Elements("Change")
+                    Dim oChange = CType(FromXml(e, Me), Change)
+                    Dim sKey As String = e.ToString()
+                    If KidsOf(Of Change)().Any(Function(c) c.ToXml().ToString() = sKey) Then Continue For
+                    Kids.Add(oChange)
+                    Dim oSheet = AllSheets.OfType(Of Worksheet)().FirstOrDefault(Function(w) String.Equals(w.Name, CStr(oChange.GetP("Sheet")), StringComparison.OrdinalIgnoreCase))
+                    If oSheet IsNot Nothing Then oSheet.Range(CStr(oChange.GetP("Range"))).Value = oChange.GetP("NewValue")
+                Next
+            Finally
+                NotTracking = False
+            End Try
+            Changed()
+        End Sub
 
         Public Sub HighlightChangesOptions(Optional ByVal [When] As Object = Nothing, Optional ByVal Who As Object = Nothing, Optional ByVal Where As Object = Nothing)
             SetP("HighlightChanges.When", [When])
@@ -698,6 +776,11 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 oWindow.Owner = Me
             Next
         End Sub
+    End Class
+
+    ''' <summary>A tracked change of a shared workbook: Who, When, Sheet, Range, NewValue.</summary>
+    Public Class Change
+        Inherits StandInObject
     End Class
 
     Public Class PublishObjects

@@ -380,6 +380,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
         ''' the cell is formatted as text), a date a date serial.</summary>
         Friend Sub WriteCell(ByVal row As Integer, ByVal col As Integer, ByVal value As Object)
             Dim oCell As Cell = Sheet.GetCell(row, col, True)
+            Dim oBook = Sheet.Up(Of _Workbook)()
+            If oBook IsNot Nothing Then oBook.TrackChange(Sheet.Name, RangeAddress.CellName(row, col), value)
             oCell.SetP("Formula", Nothing)
             oCell.SetP("HasArray", Nothing)
             oCell.SetP("ArrayOrigin", Nothing)
