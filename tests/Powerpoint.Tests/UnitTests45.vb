@@ -88,6 +88,19 @@ Public Class UnitTests45
     End Sub
 
     <Fact>
+    Public Sub AU2x4514_AnimatesTheButtonTitleAndSubtitleInOrder()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4514")))
+        Assert.Equal(100, Score(RunUnit("AU2x4514", Sub()
+                                                         Dim oSlide As Slide = Deck.Slides(1)
+                                                         oSlide.TimeLine.MainSequence.AddEffect(oSlide.Shapes(3), MsoAnimEffect.msoAnimEffectAppear)
+                                                         oSlide.Shapes(1).AnimationSettings.EntryEffect = PpEntryEffect.ppEffectBoxIn
+                                                         oSlide.Shapes(1).AnimationSettings.TextLevelEffect = PpTextLevelEffect.ppAnimateByAllLevels
+                                                         oSlide.TimeLine.MainSequence.AddEffect(oSlide.Shapes(2), MsoAnimEffect.msoAnimEffectWave)
+                                                         oSlide.TimeLine.MainSequence.AddEffect(oSlide.Shapes(2), MsoAnimEffect.msoAnimEffectFly)
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4515_StartsTheAnimationsOnClickAfterTheButton()
         Assert.NotEqual(100, Score(RunUnit("AU2x4515")))
         Assert.Equal(100, Score(RunUnit("AU2x4515", Sub()
