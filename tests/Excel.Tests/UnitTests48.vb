@@ -105,4 +105,10 @@ Public Class UnitTests48
         Assert.Equal(0, Score(RunUnit("AU4x4816", Sub() Sheet().Range("B4").Value = 1250)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4818_RemovesTheSignature()
+        Assert.Equal(100, Score(RunUnit("AU4x4818", Sub() Book.Signatures(1).Delete())))
+        Assert.Equal(0, Score(RunUnit("AU4x4818")))
+    End Sub
+
 End Class

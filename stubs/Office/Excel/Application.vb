@@ -552,17 +552,36 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Return Nothing
         End Function
 
+        Private pioSignatures As SignatureSet
+        Private ReadOnly pioSignatureKids As New Dictionary(Of Signature, WorkbookSignature)
+
+        ''' <summary>The workbook's digital signatures; one removed with Delete leaves the workbook.</summary>
         Public ReadOnly Property Signatures As SignatureSet
             Get
-                Dim oSet As New SignatureSet
-                For Each oSignature In KidsOf(Of WorkbookSignature)()
-                    Dim o As New Signature
-                    o.Details.SignatureText = CStr(oSignature.GetP("SignatureText", ""))
-                    oSet.Add(o)
-                Next
-                Return oSet
+                If pioSignatures Is Nothing Then
+                    pioSignatures = New SignatureSet
+                    For Each oSignature In KidsOf(Of WorkbookSignature)()
+                        Dim o As New Signature
+                        o.Details.SignatureText = CStr(oSignature.GetP("SignatureText", ""))
+                        pioSignatures.Add(o)
+                        pioSignatureKids(o) = oSignature
+                    Next
+                End If
+                SyncSignatures()
+                Return pioSignatures
             End Get
         End Property
+
+        Friend Sub SyncSignatures()
+            If pioSignatures Is Nothing Then Return
+            For Each kv In pioSignatureKids.ToList()
+                If Not pioSignatures.Contains(kv.Key) Then
+                    Kids.Remove(kv.Value)
+                    pioSignatureKids.Remove(kv.Key)
+                    Changed()
+                End If
+            Next
+        End Sub
 
         Public ReadOnly Property Theme As OfficeTheme
             Get
@@ -748,6 +767,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             If AccessMode IsNot Nothing AndAlso CInt(AccessMode) = XlSaveAsAccessMode.xlShared Then SetP("MultiUserEditing", True)
             If FileFormat IsNot Nothing Then SetP("FileFormat", CInt(FileFormat))
             pisFullName = System.IO.Path.GetFullPath(CStr(Filename))
+            SyncSignatures()
             Props("Saved") = True
             ToXml().Save(pisFullName)
         End Sub
@@ -760,6 +780,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Property
 
         Public Sub SaveCopyAs(ByVal Filename As String)
+            SyncSignatures()
             ToXml().Save(System.IO.Path.GetFullPath(Filename))
         End Sub
 
