@@ -581,7 +581,8 @@ Public Enum WdRevisionType
     wdRevisionParagraphProperty = 10
 End Enum
 
-''' <summary>A tracked change: inserted text stays in the text; deleted text is kept aside until accepted or rejected.</summary>
+''' <summary>A tracked change: inserted text stays in the text; deleted text is kept aside until accepted or rejected;
+''' a format change marks the text it formatted.</summary>
 <Serializable>
 Public Class Revision
     <NonSerialized> Friend Doc As _Document
@@ -606,7 +607,7 @@ Public Class Revision
         Doc.Data.RevisionList.Remove(Me)
         Dim bTrack As Boolean = Doc.Data.TrackRevisions
         Doc.Data.TrackRevisions = False
-        If Type = WdRevisionType.wdRevisionInsert Then Range.Replace("") Else Range.Replace(DeletedText)
+        If Type = WdRevisionType.wdRevisionInsert Then Range.Replace("") Else If Type = WdRevisionType.wdRevisionDelete Then Range.Replace(DeletedText)
         Doc.Data.TrackRevisions = bTrack
     End Sub
 End Class
