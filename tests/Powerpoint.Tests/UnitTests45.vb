@@ -114,6 +114,17 @@ Public Class UnitTests45
     End Sub
 
     <Fact>
+    Public Sub AU2x4516_AnimatesTheTextByItsSecondLevel()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4516")))
+        Assert.Equal(100, Score(RunUnit("AU2x4516", Sub()
+                                                         Dim oSlide As Slide = Deck.Slides(2)
+                                                         oSlide.Shapes(1).AnimationSettings.EntryEffect = PpEntryEffect.ppEffectBoxIn
+                                                         oSlide.Shapes(2).AnimationSettings.EntryEffect = PpEntryEffect.ppEffectBoxIn
+                                                         oSlide.Shapes(2).AnimationSettings.TextLevelEffect = PpTextLevelEffect.ppAnimateBySecondLevel
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4517_ChainsTheAnimationsWithTheirDelays()
         Assert.NotEqual(100, Score(RunUnit("AU2x4517")))
         Assert.Equal(100, Score(RunUnit("AU2x4517", Sub()

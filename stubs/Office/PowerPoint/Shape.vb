@@ -393,11 +393,34 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
     Public Class AnimationSettings
         Friend Shape As Shape
         Private pioEntryEffect As PpEntryEffect = PpEntryEffect.ppEffectNone
-        Public Property TextLevelEffect As PpTextLevelEffect = PpTextLevelEffect.ppAnimateLevelNone
+        Private pioTextLevel As PpTextLevelEffect = PpTextLevelEffect.ppAnimateLevelNone
         Public Property TextUnitEffect As PpTextUnitEffect = PpTextUnitEffect.ppAnimateByParagraph
         Public Property AnimateTextInReverse As MsoTriState = MsoTriState.msoFalse
         Public Property AfterEffect As PpAfterEffect = PpAfterEffect.ppAfterEffectNothing
         Public Property AdvanceTime As Single
+
+        ''' <summary>Animating the text by its first to fifth level gives each paragraph of those levels an
+        ''' effect of its own in the main sequence, where the shape's first effect stood.</summary>
+        Public Property TextLevelEffect As PpTextLevelEffect
+            Get
+                Return pioTextLevel
+            End Get
+            Set(ByVal value As PpTextLevelEffect)
+                pioTextLevel = value
+                Dim oSequence As Sequence = If(Shape Is Nothing OrElse Shape.Parent Is Nothing OrElse Shape.Parent.Owner Is Nothing, Nothing, Shape.Parent.Owner.TimeLine.MainSequence)
+                If oSequence Is Nothing OrElse value < PpTextLevelEffect.ppAnimateByFirstLevel OrElse value > PpTextLevelEffect.ppAnimateByFifthLevel Then Return
+                Dim i As Integer = oSequence.Items.FindIndex(Function(e) e.Shape Is Shape)
+                If i < 0 Then Return
+                Dim oFirst As Effect = oSequence.Items(i)
+                oSequence.Items.RemoveAll(Function(e) e.Shape Is Shape)
+                Dim iCount As Integer = Math.Max(1, Shape.TextFrame.Store.Paras.Where(Function(p) p.IndentLevel <= CInt(value)).Count())
+                For k As Integer = 1 To iCount
+                    Dim oEffect As New Effect(Shape, oFirst.EffectType)
+                    oEffect.Timing.TriggerType = oFirst.Timing.TriggerType
+                    oSequence.Items.Insert(i + k - 1, oEffect)
+                Next
+            End Set
+        End Property
         Public ReadOnly Property SoundEffect As New SoundEffect
         Public ReadOnly Property PlaySettings As New PlaySettings
 
