@@ -42,6 +42,13 @@ Public Module Host
         End Get
     End Property
 
+    ''' <summary>The document themes folder (Paths.FullThemesPath) of a fresh install.</summary>
+    Public ReadOnly Property ThemesFolder As String
+        Get
+            Return Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft", "Templates", "Document Themes")
+        End Get
+    End Property
+
     ''' <summary>Runs the unit's six phases; learner is the work done before PreTest.</summary>
     Public Function RunUnit(ByVal unit As String, Optional ByVal learner As Action = Nothing) As UnitRun
         OfficeStandIn.Installation.Ensure()

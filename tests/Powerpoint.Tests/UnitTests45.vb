@@ -22,6 +22,23 @@ Public Class UnitTests45
     End Sub
 
     <Fact>
+    Public Sub AU2x4503_SavesItsOwnThemeForOtherPresentations()
+        If File.Exists(Path.Combine(ThemesFolder, "Gothic.thmx")) Then File.Delete(Path.Combine(ThemesFolder, "Gothic.thmx"))
+        Assert.NotEqual(100, Score(RunUnit("AU2x4503")))
+        Assert.Equal(100, Score(RunUnit("AU2x4503", Sub()
+                                                         Dim oTheme As OfficeTheme = Deck.Designs(1).SlideMaster.Theme
+                                                         Dim iColors As Integer() = {0, 16777215, 3160910, 13233915, 3056368, 5137573, 8424373, 7182531, 7640481, 2717121, 2039725, 3130623}
+                                                         For i As Integer = 1 To 12
+                                                             oTheme.ThemeColorScheme.Colors(CType(i, MsoThemeColorSchemeIndex)).RGB = iColors(i - 1)
+                                                         Next
+                                                         oTheme.ThemeFontScheme.MajorFont(MsoFontLanguageIndex.msoThemeComplexScript).Name = "Century Gothic"
+                                                         oTheme.ThemeFontScheme.MinorFont(MsoFontLanguageIndex.msoThemeComplexScript).Name = "Century Gothic"
+                                                         Directory.CreateDirectory(ThemesFolder)
+                                                         Deck.SaveCopyAs(Path.Combine(ThemesFolder, "Gothic.thmx"), PpSaveAsFileType.ppSaveAsOpenXMLTheme)
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4504_ShowsTheSlideMaster()
         Assert.NotEqual(100, Score(RunUnit("AU2x4504")))
         Assert.Equal(100, Score(RunUnit("AU2x4504", Sub() App.CommandBars.ExecuteMso("ViewSlideMasterView"))))

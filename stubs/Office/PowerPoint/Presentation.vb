@@ -162,7 +162,8 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             App.Presentations.Remove(CType(Me, Presentation))
         End Sub
 
-        ''' <summary>Applies a theme file saved by this stand-in: its design replaces the first one.</summary>
+        ''' <summary>Applies a theme file saved by this stand-in: its name, background, colours and fonts go
+        ''' to the first design.</summary>
         Public Sub ApplyTheme(ByVal themeName As String)
             If Not IO.File.Exists(themeName) Then Throw New System.Runtime.InteropServices.COMException("Theme not found: " & themeName)
             Dim oTheme As New Presentation(App)
@@ -171,6 +172,13 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             If Designs.Count = 0 Then Designs.Add(sName)
             Designs(1).Name = sName
             Designs(1).SlideMaster.Background.Fill.ForeColor.RGB = oTheme.SlideMaster.Background.Fill.ForeColor.RGB
+            For i As Integer = 1 To 12
+                Designs(1).SlideMaster.Theme.ThemeColorScheme.Colors(CType(i, MsoThemeColorSchemeIndex)).RGB = oTheme.SlideMaster.Theme.ThemeColorScheme.Colors(CType(i, MsoThemeColorSchemeIndex)).RGB
+            Next
+            For i As Integer = 1 To 3
+                Designs(1).SlideMaster.Theme.ThemeFontScheme.MajorFont(CType(i, MsoFontLanguageIndex)).Name = oTheme.SlideMaster.Theme.ThemeFontScheme.MajorFont(CType(i, MsoFontLanguageIndex)).Name
+                Designs(1).SlideMaster.Theme.ThemeFontScheme.MinorFont(CType(i, MsoFontLanguageIndex)).Name = oTheme.SlideMaster.Theme.ThemeFontScheme.MinorFont(CType(i, MsoFontLanguageIndex)).Name
+            Next
             TemplateName = IO.Path.GetFileName(themeName)
             Saved = MsoTriState.msoFalse
         End Sub
