@@ -96,4 +96,12 @@ Public Class UnitTests42
         Assert.Equal(0, Score(RunUnit("AU4x4206", Sub() Sheet().Range("A11:L11").Interior.TintAndShade = 0.05)))
     End Sub
 
+    <Fact>
+    Public Sub AU4x4204_MovesTheTitleToA1()
+        Assert.Equal(100, Score(RunUnit("AU4x4204", Sub() Sheet().Range("H1:I1").Cut(Sheet().Range("A1")))))
+        ' Copied instead of moved, then the text alone moved (the name stays on H1:I1).
+        Assert.Equal(0, Score(RunUnit("AU4x4204", Sub() Sheet().Range("H1:I1").Copy(Sheet().Range("A1")))))
+        Assert.Equal(0, Score(RunUnit("AU4x4204", Sub() Sheet().Range("H1").Cut(Sheet().Range("A1")))))
+    End Sub
+
 End Class

@@ -236,6 +236,19 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Set
         End Property
 
+        ''' <summary>An edge never coloured: xlColorIndexNone without a line, xlColorIndexAutomatic with one.</summary>
+        Public Shadows Property ColorIndex As Object
+            Get
+                Dim o As Object = MyBase.ColorIndex
+                If o IsNot Nothing AndAlso Not TypeOf o Is DBNull Then Return o
+                If o Is Nothing Then Return If(CInt(LineStyle) = Constants.xlNone, CInt(XlColorIndex.xlColorIndexNone), CInt(XlColorIndex.xlColorIndexAutomatic))
+                Return o
+            End Get
+            Set(ByVal value As Object)
+                MyBase.ColorIndex = value
+            End Set
+        End Property
+
         Friend Overrides Sub Touched()
             Mirror("Color", GetF("Color"))
             Mirror("ColorIndex", GetF("ColorIndex"))

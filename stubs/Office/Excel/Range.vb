@@ -602,6 +602,44 @@ Namespace Global.Microsoft.Office.Interop.Excel
             oDest.Sheet.Changed()
         End Sub
 
+        ''' <summary>Moves the cells (values, formats, comments) to Destination, leaving empty cells behind; formulas keep
+        ''' their references, and names of cells in the range follow them. (Without a destination Excel cuts to the clipboard; the stand-in moves only.)</summary>
+        Public Function Cut(Optional ByVal Destination As Object = Nothing) As Object
+            If Destination Is Nothing Then Throw New System.Runtime.InteropServices.COMException("The stand-in cuts only to a destination.")
+            Dim oDest As Range = CType(Destination, Range)
+            Dim a = First, d = oDest.Areas1(0)
+            Dim tSource = CellPositions().Select(Function(p) Tuple.Create(p, Sheet.GetCell(p.Item1, p.Item2, False))).
+                Select(Function(t) Tuple.Create(t.Item1, If(t.Item2 Is Nothing, Nothing, t.Item2.Props.Where(Function(kv) kv.Key <> "Ref").ToList()))).ToList()
+            Clear()
+            For Each oSource In tSource
+                Dim r As Integer = d.Row1 + oSource.Item1.Item1 - a.Row1, c As Integer = d.Col1 + oSource.Item1.Item2 - a.Col1
+                Dim oOld = oDest.Sheet.GetCell(r, c, False)
+                If oOld IsNot Nothing Then oDest.Sheet.RemoveCell(oOld)
+                If oSource.Item2 IsNot Nothing Then
+                    Dim oNew = oDest.Sheet.GetCell(r, c, True)
+                    For Each kv In oSource.Item2
+                        oNew.Props(kv.Key) = kv.Value
+                    Next
+                End If
+            Next
+            ' A name that refers to cells inside the moved range follows them.
+            Dim oBook = Sheet.Up(Of _Workbook)()
+            If oBook IsNot Nothing Then
+                For Each oName In oBook.KidsOf(Of Name)()
+                    Dim m = System.Text.RegularExpressions.Regex.Match(CStr(oName.RefersTo), "^=(?:'?([^'!]+)'?!)?(.+)$")
+                    If Not m.Success OrElse Not (m.Groups(1).Value = "" OrElse String.Equals(m.Groups(1).Value, Sheet.Name, StringComparison.OrdinalIgnoreCase)) Then Continue For
+                    Dim n = RangeAddress.ParseArea(m.Groups(2).Value)
+                    If Not n.HasValue OrElse Not a.Contains(n.Value.Row1, n.Value.Col1) OrElse Not a.Contains(n.Value.Row2, n.Value.Col2) Then Continue For
+                    Dim oMoved As New RangeArea(n.Value.Row1 + d.Row1 - a.Row1, n.Value.Col1 + d.Col1 - a.Col1, n.Value.Row2 + d.Row1 - a.Row1, n.Value.Col2 + d.Col1 - a.Col1)
+                    Dim sSheet As String = oDest.Sheet.Name
+                    If sSheet.Contains(" ") Then sSheet = "'" & sSheet & "'"
+                    oName.RefersTo = "=" & sSheet & "!" & RangeAddress.Format(oMoved)
+                Next
+            End If
+            oDest.Sheet.Changed()
+            Return True
+        End Function
+
         ''' <summary>Consolidates the source ranges (addresses in R1C1 form, "Sheet1!R2C2:R4C3") into the range: each
         ''' cell gets the function (xlSum: the sum) of the cells at the same place in the sources.</summary>
         Public Function Consolidate(Optional ByVal Sources As Object = Nothing, Optional ByVal [Function] As Object = Nothing, Optional ByVal TopRow As Object = Nothing, Optional ByVal LeftColumn As Object = Nothing, Optional ByVal CreateLinks As Object = Nothing) As Object
