@@ -50,4 +50,10 @@ Public Class UnitTests46
         Assert.Equal(100, Score(RunUnit("AU2x4610", Sub() Deck.Password = "s3cret")))
     End Sub
 
+    <Fact>
+    Public Sub AU2x4611_RemovesTheSignature()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4611")))
+        Assert.Equal(100, Score(RunUnit("AU2x4611", Sub() Deck.Signatures(1).Delete())))
+    End Sub
+
 End Class

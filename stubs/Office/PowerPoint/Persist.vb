@@ -41,6 +41,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 New XAttribute("slideSize", CInt(p.PageSetup.SlideSize)),
                 New XAttribute("pointerColor", p.SlideShowSettings.PointerColor.RGB),
                 WriteTags(p.Tags),
+                p.Signatures.Select(Function(g) New XElement("signature", New XAttribute("text", If(g.Details.SignatureText, "")))),
                 p.Designs.Items.Select(Function(d) New XElement("design", New XAttribute("name", d.Name),
                     New XAttribute("background", d.SlideMaster.Background.Fill.ForeColor.RGB),
                     WriteTheme(d.SlideMaster.Theme),
@@ -129,6 +130,11 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             p.PageSetup.SlideSize = CType(CInt(If(root.Attribute("slideSize")?.Value, "1")), PpSlideSizeType)
             p.SlideShowSettings.PointerColor.RGB = CInt(If(root.Attribute("pointerColor")?.Value, "0"))
             ReadTags(p.Tags, root)
+            For Each oSignature As XElement In root.Elements("signature")
+                Dim oNew As New Signature
+                oNew.Details.SignatureText = CStr(oSignature.Attribute("text"))
+                p.Signatures.Add(oNew)
+            Next
             For Each oDesign As XElement In root.Elements("design")
                 Dim d As Design = p.Designs.Add(CStr(oDesign.Attribute("name")))
                 d.SlideMaster.Background.Fill.ForeColor.RGB = CInt(If(oDesign.Attribute("background")?.Value, "0"))
