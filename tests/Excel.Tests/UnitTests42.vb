@@ -1,5 +1,6 @@
 ' One test per unit of chapter 42 (display, columns, cells, sheets): the learner's work done through the
 ' stand-in, then the unit's grade.
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Microsoft.Office.Interop.Excel
 
 Public Class UnitTests42
@@ -102,6 +103,15 @@ Public Class UnitTests42
         ' Copied instead of moved, then the text alone moved (the name stays on H1:I1).
         Assert.Equal(0, Score(RunUnit("AU4x4204", Sub() Sheet().Range("H1:I1").Copy(Sheet().Range("A1")))))
         Assert.Equal(0, Score(RunUnit("AU4x4204", Sub() Sheet().Range("H1").Cut(Sheet().Range("A1")))))
+    End Sub
+
+    <Fact>
+    Public Sub AU4x4203_DeletesTheCellsShiftingUp()
+        Assert.Equal(100, Score(RunUnit("AU4x4203", Sub() Sheet().Range("A5:E5").Delete(XlDeleteShiftDirection.xlShiftUp))))
+        ' Shifted left, then nothing deleted; deleting the whole row moves every marked comment, and PreTest starts again.
+        Assert.Equal(0, Score(RunUnit("AU4x4203", Sub() Sheet().Range("A5:E5").Delete(XlDeleteShiftDirection.xlShiftToLeft))))
+        Assert.Equal(0, Score(RunUnit("AU4x4203")))
+        Assert.Equal(ReadyState.EnuReadyState.ShowDialogAndStartAgain, RunUnit("AU4x4203", Sub() Sheet().Range("5:5").Delete()).States("PreTest").ReadyState)
     End Sub
 
 End Class

@@ -570,6 +570,27 @@ Namespace Global.Microsoft.Office.Interop.Excel
                     Sheet.MoveCell(oCell, oCell.Row, oCell.Column - (a.Col2 - a.Col1 + 1))
                 End If
             Next
+            ' Names: one of deleted cells only refers to #REF!; one of cells that moved follows them.
+            Dim oBook = Sheet.Up(Of _Workbook)()
+            If oBook IsNot Nothing Then
+                For Each oName In oBook.KidsOf(Of Name)()
+                    Dim m = System.Text.RegularExpressions.Regex.Match(CStr(oName.RefersTo), "^=(?:'?([^'!]+)'?!)?(.+)$")
+                    If Not m.Success OrElse Not (m.Groups(1).Value = "" OrElse String.Equals(m.Groups(1).Value, Sheet.Name, StringComparison.OrdinalIgnoreCase)) Then Continue For
+                    Dim n = RangeAddress.ParseArea(m.Groups(2).Value)
+                    If Not n.HasValue Then Continue For
+                    Dim sSheet As String = Sheet.Name
+                    If sSheet.Contains(" ") Then sSheet = "'" & sSheet & "'"
+                    If a.Contains(n.Value.Row1, n.Value.Col1) AndAlso a.Contains(n.Value.Row2, n.Value.Col2) Then
+                        oName.RefersTo = "=" & sSheet & "!#REF!"
+                    ElseIf bUp AndAlso n.Value.Row1 > a.Row2 AndAlso n.Value.Col1 >= a.Col1 AndAlso n.Value.Col2 <= a.Col2 Then
+                        Dim iBy As Integer = a.Row2 - a.Row1 + 1
+                        oName.RefersTo = "=" & sSheet & "!" & RangeAddress.Format(New RangeArea(n.Value.Row1 - iBy, n.Value.Col1, n.Value.Row2 - iBy, n.Value.Col2))
+                    ElseIf Not bUp AndAlso n.Value.Col1 > a.Col2 AndAlso n.Value.Row1 >= a.Row1 AndAlso n.Value.Row2 <= a.Row2 Then
+                        Dim iBy As Integer = a.Col2 - a.Col1 + 1
+                        oName.RefersTo = "=" & sSheet & "!" & RangeAddress.Format(New RangeArea(n.Value.Row1, n.Value.Col1 - iBy, n.Value.Row2, n.Value.Col2 - iBy))
+                    End If
+                Next
+            End If
             Sheet.Changed()
         End Sub
 
@@ -782,6 +803,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Dim tCells = Sheet.CellMap.Values.Where(Function(c) Contains(c.Row, c.Column)).OrderBy(Function(c) c.Row).ThenBy(Function(c) c.Column).ToList()
             For Each oCell In tCells
                 Dim oText As Object = If(bFormulas AndAlso oCell.GetP("Formula") IsNot Nothing, oCell.GetP("Formula"), FormatValue(CellValue(oCell.Row, oCell.Column, False), "General"))
+                ' LookIn xlComments searches the cells' comments.
+                If LookIn IsNot Nothing AndAlso CInt(LookIn) = XlFindLookIn.xlComments Then oText = oCell.GetP("Comment", "")
                 Dim s As String = CStr(oText)
                 Dim bHit As Boolean = If(bWhole, String.Equals(s, sWhat, If(bCase, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)), s.IndexOf(sWhat, If(bCase, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)) >= 0)
                 If bHit Then Return New Range(Sheet, New RangeArea(oCell.Row, oCell.Column, oCell.Row, oCell.Column))
