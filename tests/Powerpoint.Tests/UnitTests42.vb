@@ -67,4 +67,17 @@ Public Class UnitTests42
                                                      End Sub)))
     End Sub
 
+    <Fact>
+    Public Sub AU2x4215_BuildsAFourSlidePresentationFromTheOutline()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4215")))
+        Assert.Equal(100, Score(RunUnit("AU2x4215", Sub()
+                                                         Dim oNew As Presentation = App.Presentations.Add()
+                                                         For i As Integer = 1 To 4
+                                                             Dim oSlide As Slide = oNew.Slides.AddSlide(i, oNew.SlideMaster.CustomLayouts(2))
+                                                             oSlide.Shapes(1).TextFrame.TextRange.Text = "Chapter " & i
+                                                             oSlide.Shapes(2).TextFrame.TextRange.Text = "Point " & i
+                                                         Next
+                                                     End Sub)))
+    End Sub
+
 End Class
