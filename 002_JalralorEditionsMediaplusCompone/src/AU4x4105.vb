@@ -610,23 +610,23 @@ Friend Class AU4x4105
             End If
 
             'On verifie que le premier format soit celui du jour
-            If Microsoft.VisualBasic.Left(sCellNumberFormat, iDay) = iDay & CType(Resources, V1.ResourceManager).GetStringValue("Var_DayParameter") Then
+            If Microsoft.VisualBasic.Left(sCellNumberFormat, iDay) = StrDup(iDay, CType(Resources, V1.ResourceManager).GetStringValue("Var_DayParameter")) Then
                 ' Mid is 1-based: a start of iDay + 2 skips the day part and one separator.
                 ' With iDay 2, the month part is read from the fourth character.
                 bIsDayOk = True
 
                 'On verifie que le second format soit celui du mois
-                If Microsoft.VisualBasic.Mid(sCellNumberFormat, iDay + 2, iMonth) = iMonth & CType(Resources, V1.ResourceManager).GetStringValue("Var_MonthParameter") Then
+                If Microsoft.VisualBasic.Mid(sCellNumberFormat, iDay + 2, iMonth) = StrDup(iMonth, CType(Resources, V1.ResourceManager).GetStringValue("Var_MonthParameter")) Then
                     bIsMonthOk = True
                 End If
 
-            ElseIf Microsoft.VisualBasic.Left(sCellNumberFormat, iMonth) = iMonth & CType(Resources, V1.ResourceManager).GetStringValue("Var_MonthParameter") Then
+            ElseIf Microsoft.VisualBasic.Left(sCellNumberFormat, iMonth) = StrDup(iMonth, CType(Resources, V1.ResourceManager).GetStringValue("Var_MonthParameter")) Then
 
                 'On verifie que le premier format soit celui du mois
                 bIsMonthOk = True
 
                 'On verifie que le second format soit celui du jour
-                If Microsoft.VisualBasic.Mid(sCellNumberFormat, iMonth + 2, iDay) = iDay & CType(Resources, V1.ResourceManager).GetStringValue("Var_DayParameter") Then
+                If Microsoft.VisualBasic.Mid(sCellNumberFormat, iMonth + 2, iDay) = StrDup(iDay, CType(Resources, V1.ResourceManager).GetStringValue("Var_DayParameter")) Then
                     bIsDayOk = True
                 End If
             End If

@@ -39,6 +39,20 @@ Public Class UnitTests41
     End Sub
 
     <Fact>
+    Public Sub AU4x4105_TypesTheDateAsDayMonthAndTheTexts()
+        Assert.Equal(100, Score(RunUnit("AU4x4105", Sub()
+                                                       With Sheet()
+                                                           .Range("C3").Value = New Date(2008, 3, 3)
+                                                           .Range("C3").NumberFormat = "dd/mm"
+                                                           .Range("E4").Value = "Supplier"
+                                                           .Range("B10").Value = "Printer"
+                                                           .Range("A11").Value = "Total"
+                                                       End With
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4105", Sub() Sheet().Range("C3").Value = New Date(2008, 3, 3))))
+    End Sub
+
+    <Fact>
     Public Sub AU4x4106_TypesTheTotalLabel()
         Assert.Equal(100, Score(RunUnit("AU4x4106", Sub() Sheet().Range("A13").Value = "Total")))
         Assert.Equal(0, Score(RunUnit("AU4x4106")))
