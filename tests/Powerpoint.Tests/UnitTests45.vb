@@ -178,6 +178,15 @@ Public Class UnitTests45
     End Sub
 
     <Fact>
+    Public Sub AU2x4520_MakesACustomShowOfFourSlides()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4520")))
+        Assert.Equal(100, Score(RunUnit("AU2x4520", Sub()
+                                                         Dim iIds As Integer() = {Deck.Slides(1).SlideID, Deck.Slides(2).SlideID, Deck.Slides(5).SlideID, Deck.Slides(7).SlideID}
+                                                         Deck.SlideShowSettings.NamedSlideShows.Add("Short version", iIds)
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4521_ShowsSlidesOneToFour()
         Assert.NotEqual(100, Score(RunUnit("AU2x4521")))
         Assert.Equal(100, Score(RunUnit("AU2x4521", Sub()

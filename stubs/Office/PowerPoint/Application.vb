@@ -418,20 +418,35 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
 
     Public Class NamedSlideShow
         Public Property Name As String
-        Public Property SlideIDs As Object
+        Friend ReadOnly Ids As New List(Of Integer)
+
+        ''' <summary>The ids of the show's slides, read from 1 as the program's arrays are (place 0 unused).</summary>
+        Public ReadOnly Property SlideIDs As Object
+            Get
+                Dim oIds As Object() = New Object(Ids.Count) {}
+                For i As Integer = 1 To Ids.Count
+                    oIds(i) = Ids(i - 1)
+                Next
+                Return oIds
+            End Get
+        End Property
 
         Public ReadOnly Property Count As Integer
             Get
-                Return CType(SlideIDs, Array).Length
+                Return Ids.Count
             End Get
         End Property
+
     End Class
 
     Public Class NamedSlideShows
         Inherits PpCollection(Of NamedSlideShow)
 
         Public Function Add(ByVal Name As String, ByVal safeArrayOfSlideIDs As Object) As NamedSlideShow
-            Dim oShow As New NamedSlideShow With {.Name = Name, .SlideIDs = safeArrayOfSlideIDs}
+            Dim oShow As New NamedSlideShow With {.Name = Name}
+            For Each oId As Object In CType(safeArrayOfSlideIDs, Array)
+                oShow.Ids.Add(CInt(oId))
+            Next
             Items.Add(oShow)
             Return oShow
         End Function
