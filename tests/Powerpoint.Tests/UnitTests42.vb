@@ -26,6 +26,17 @@ Public Class UnitTests42
     End Sub
 
     <Fact>
+    Public Sub AU2x4206_ChangesOneBulletAndHidesTheNext()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4206")))
+        Assert.Equal(100, Score(RunUnit("AU2x4206", Sub()
+                                                         Dim oText As TextRange = Deck.Slides(3).Shapes(2).TextFrame.TextRange
+                                                         oText.Paragraphs(8).ParagraphFormat.Bullet.Character = 216
+                                                         oText.Paragraphs(8).ParagraphFormat.Bullet.Font.Name = "Wingdings"
+                                                         oText.Paragraphs(9).ParagraphFormat.Bullet.Visible = MsoTriState.msoFalse
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4208_ShowsTheRuler()
         Assert.NotEqual(100, Score(RunUnit("AU2x4208")))
         Assert.Equal(100, Score(RunUnit("AU2x4208", Sub() App.CommandBars.ExecuteMso("ViewRulerPowerPoint"))))
