@@ -43,6 +43,18 @@ Public Class UnitTests42
     End Sub
 
     <Fact>
+    Public Sub AU2x4209_IndentsThreeParagraphsOneLevelDown()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4209")))
+        Assert.Equal(100, Score(RunUnit("AU2x4209", Sub()
+                                                         With Deck.Slides(3).Shapes(2).TextFrame2.TextRange.Paragraphs(5, 3)
+                                                             .ParagraphFormat.IndentLevel = 2
+                                                             .ParagraphFormat.LeftIndent = 38
+                                                             .ParagraphFormat.FirstLineIndent = -18
+                                                         End With
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4211_CopiesTheWordFormatToTheNextSlides()
         Assert.NotEqual(100, Score(RunUnit("AU2x4211")))
         Assert.Equal(100, Score(RunUnit("AU2x4211", Sub()
