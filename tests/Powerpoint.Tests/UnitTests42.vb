@@ -55,6 +55,17 @@ Public Class UnitTests42
     End Sub
 
     <Fact>
+    Public Sub AU2x4210_SetsOneLeftTabOnTheSecondLevelLine()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4210")))
+        Assert.Equal(100, Score(RunUnit("AU2x4210", Sub()
+                                                         Dim oText As Microsoft.Office.Core.TextRange2 = Deck.Slides(2).Shapes(2).TextFrame2.TextRange
+                                                         oText.Paragraphs(3).Text = "Break " & vbVerticalTab & vbTab & "coffee " & vbVerticalTab & vbTab & "lunch" & vbCr
+                                                         oText.Paragraphs(3).ParagraphFormat.IndentLevel = 2
+                                                         oText.Paragraphs(3).ParagraphFormat.TabStops.Add(MsoTabStopType.msoTabStopLeft, 54)
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4211_CopiesTheWordFormatToTheNextSlides()
         Assert.NotEqual(100, Score(RunUnit("AU2x4211")))
         Assert.Equal(100, Score(RunUnit("AU2x4211", Sub()
