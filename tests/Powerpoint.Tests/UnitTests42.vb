@@ -20,6 +20,12 @@ Public Class UnitTests42
     End Sub
 
     <Fact>
+    Public Sub AU2x4204_EnlargesOneWord()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4204")))
+        Assert.Equal(100, Score(RunUnit("AU2x4204", Sub() Word(3, 2, 11).Font.Size = 28)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4205_RightAlignsTheLastTwoParagraphs()
         Assert.NotEqual(100, Score(RunUnit("AU2x4205")))
         Assert.Equal(100, Score(RunUnit("AU2x4205", Sub() Deck.Slides(3).Shapes(2).TextFrame.TextRange.Paragraphs(8, 2).ParagraphFormat.Alignment = PpParagraphAlignment.ppAlignRight)))

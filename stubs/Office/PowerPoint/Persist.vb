@@ -45,6 +45,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 p.Designs.Items.Select(Function(d) New XElement("design", New XAttribute("name", d.Name),
                     New XAttribute("background", d.SlideMaster.Background.Fill.ForeColor.RGB),
                     WriteTheme(d.SlideMaster.Theme),
+                    New XElement("bodyStyle", WriteText(d.SlideMaster.TextStyles(PpTextStyleType.ppBodyStyle).TextFrame.Store)),
                     New XElement("master", WriteShapes(d.SlideMaster.Shapes)),
                     d.SlideMaster.CustomLayouts.Items.Select(Function(l) New XElement("layout", New XAttribute("name", l.Name), WriteShapes(l.Shapes))))),
                 p.Slides.Items.Select(Function(s) New XElement("slide",
@@ -139,6 +140,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 Dim d As Design = p.Designs.Add(CStr(oDesign.Attribute("name")))
                 d.SlideMaster.Background.Fill.ForeColor.RGB = CInt(If(oDesign.Attribute("background")?.Value, "0"))
                 ReadTheme(d.SlideMaster.Theme, oDesign.Element("theme"))
+                If oDesign.Element("bodyStyle") IsNot Nothing Then ReadText(d.SlideMaster.TextStyles(PpTextStyleType.ppBodyStyle).TextFrame.Store, oDesign.Element("bodyStyle").Element("text"))
                 If oDesign.Element("master") IsNot Nothing Then
                     d.SlideMaster.Shapes.Items.Clear()
                     ReadShapes(d.SlideMaster.Shapes, oDesign.Element("master"))
@@ -222,6 +224,36 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             t.Hidden = CType(CInt(Number(e, "hidden", 0)), MsoTriState)
         End Sub
 
+        ''' <summary>Fills a text store (emptied first) from a <text> element: paragraphs with their level and
+        ''' alignment, runs with their font, size and styles.</summary>
+        Private Shared Sub ReadText(ByVal oStore As TextStore, ByVal oText As XElement)
+            If oText Is Nothing Then Return
+            oStore.Replace(0, oStore.Chars.Count, "")
+            oStore.Paras.RemoveRange(1, oStore.Paras.Count - 1)
+            Dim bFirst As Boolean = True
+            For Each oPara As XElement In oText.Elements("p")
+                If Not bFirst Then oStore.Replace(oStore.Chars.Count, 0, vbCr)
+                bFirst = False
+                Dim oFormat As ParaFormat = oStore.Paras.Last()
+                oFormat.IndentLevel = CInt(Number(oPara, "level", 1))
+                oFormat.Alignment = CType(CInt(Number(oPara, "align", 1)), PpParagraphAlignment)
+                For Each oRun As XElement In oPara.Elements("r")
+                    Dim iStart As Integer = oStore.Chars.Count
+                    oStore.Replace(iStart, 0, oRun.Value)
+                    For i As Integer = iStart To oStore.Chars.Count - 1
+                        With oStore.Formats(i)
+                            .Name = If(oRun.Attribute("font")?.Value, .Name)
+                            .Size = Number(oRun, "size", .Size)
+                            .Bold = CBool(If(oRun.Attribute("b")?.Value, "False"))
+                            .Italic = CBool(If(oRun.Attribute("i")?.Value, "False"))
+                            .Underline = CBool(If(oRun.Attribute("u")?.Value, "False"))
+                        End With
+                    Next
+                Next
+                If Not oPara.Elements("r").Any() AndAlso oPara.Value <> "" Then oStore.Replace(oStore.Chars.Count, 0, oPara.Value)
+            Next
+        End Sub
+
         ''' <summary>A copy of a shape (its properties, text, tags and members) on the given shapes.</summary>
         Friend Shared Function CopyShape(ByVal shape As Shape, ByVal shapes As Shapes) As Shape
             Return ReadShape(shapes, WriteShape(shape))
@@ -268,32 +300,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 s.AnimationSettings.TextUnitEffect = CType(CInt(Number(oAnim, "unit", 0)), PpTextUnitEffect)
                 s.AnimationSettings.AfterEffect = CType(CInt(Number(oAnim, "after", 0)), PpAfterEffect)
             End If
-            Dim oText As XElement = e.Element("text")
-            If oText IsNot Nothing Then
-                Dim oStore As TextStore = s.TextFrame.Store
-                Dim bFirst As Boolean = True
-                For Each oPara As XElement In oText.Elements("p")
-                    If Not bFirst Then oStore.Replace(oStore.Chars.Count, 0, vbCr)
-                    bFirst = False
-                    Dim oFormat As ParaFormat = oStore.Paras.Last()
-                    oFormat.IndentLevel = CInt(Number(oPara, "level", 1))
-                    oFormat.Alignment = CType(CInt(Number(oPara, "align", 1)), PpParagraphAlignment)
-                    For Each oRun As XElement In oPara.Elements("r")
-                        Dim iStart As Integer = oStore.Chars.Count
-                        oStore.Replace(iStart, 0, oRun.Value)
-                        For i As Integer = iStart To oStore.Chars.Count - 1
-                            With oStore.Formats(i)
-                                .Name = If(oRun.Attribute("font")?.Value, .Name)
-                                .Size = Number(oRun, "size", .Size)
-                                .Bold = CBool(If(oRun.Attribute("b")?.Value, "False"))
-                                .Italic = CBool(If(oRun.Attribute("i")?.Value, "False"))
-                                .Underline = CBool(If(oRun.Attribute("u")?.Value, "False"))
-                            End With
-                        Next
-                    Next
-                    If Not oPara.Elements("r").Any() AndAlso oPara.Value <> "" Then oStore.Replace(oStore.Chars.Count, 0, oPara.Value)
-                Next
-            End If
+            ReadText(s.TextFrame.Store, e.Element("text"))
             For Each oMember As XElement In e.Elements("shape")
                 Dim m As Shape = ReadShape(shapes, oMember)
                 m.GroupParent = s

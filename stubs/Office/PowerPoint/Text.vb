@@ -262,8 +262,10 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             End Set
         End Property
 
+        ''' <summary>Mixed sizes read as -2, as the object model gives mixed values.</summary>
         Public Property Size As Single
             Get
+                If Span.CharFormats.Select(Function(f) f.Size).Distinct().Count() > 1 Then Return -2
                 Return Read(Function(f) f.Size)
             End Get
             Set(ByVal value As Single)
