@@ -20,6 +20,12 @@ Public Class UnitTests42
     End Sub
 
     <Fact>
+    Public Sub AU2x4202_ChangesTheFontOfOneWord()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4202")))
+        Assert.Equal(100, Score(RunUnit("AU2x4202", Sub() Word(3, 2, 3).Font.Name = "Arial")))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4204_EnlargesOneWord()
         Assert.NotEqual(100, Score(RunUnit("AU2x4204")))
         Assert.Equal(100, Score(RunUnit("AU2x4204", Sub() Word(3, 2, 11).Font.Size = 28)))
