@@ -49,6 +49,14 @@ Public Class UnitTests42
     End Sub
 
     <Fact>
+    Public Sub AU2x4207_SpacesTheLastParagraph()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4207")))
+        Assert.Equal(100, Score(RunUnit("AU2x4207", Sub()
+                                                         Deck.Slides(3).Shapes(2).TextFrame.TextRange.Paragraphs(9).ParagraphFormat.SpaceBefore = 6
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4208_ShowsTheRuler()
         Assert.NotEqual(100, Score(RunUnit("AU2x4208")))
         Assert.Equal(100, Score(RunUnit("AU2x4208", Sub() App.CommandBars.ExecuteMso("ViewRulerPowerPoint"))))

@@ -99,7 +99,8 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             Dim oRuns = store.Units("p", 0, store.Chars.Count)
             For i As Integer = 0 To oRuns.Count - 1
                 Dim oPara As ParaFormat = store.Paras(Math.Min(i, store.Paras.Count - 1))
-                Dim oElement As New XElement("p", New XAttribute("level", oPara.IndentLevel), New XAttribute("align", CInt(oPara.Alignment)))
+                Dim oElement As New XElement("p", New XAttribute("level", oPara.IndentLevel), New XAttribute("align", CInt(oPara.Alignment)),
+                                             New XAttribute("before", oPara.SpaceBefore), New XAttribute("after", oPara.SpaceAfter), New XAttribute("within", oPara.SpaceWithin))
                 Dim iStart As Integer = oRuns(i)(0)
                 Dim iEnd As Integer = iStart + oRuns(i)(1)
                 If iEnd > iStart AndAlso store.Chars(iEnd - 1) = vbCr Then iEnd -= 1
@@ -237,6 +238,9 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 Dim oFormat As ParaFormat = oStore.Paras.Last()
                 oFormat.IndentLevel = CInt(Number(oPara, "level", 1))
                 oFormat.Alignment = CType(CInt(Number(oPara, "align", 1)), PpParagraphAlignment)
+                oFormat.SpaceBefore = Number(oPara, "before", 0)
+                oFormat.SpaceAfter = Number(oPara, "after", 0)
+                oFormat.SpaceWithin = Number(oPara, "within", 1)
                 For Each oRun As XElement In oPara.Elements("r")
                     Dim iStart As Integer = oStore.Chars.Count
                     oStore.Replace(iStart, 0, oRun.Value)
