@@ -125,6 +125,7 @@ Class AU2x4108 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Assi
                  MsoTriState.msoFalse, _
                  MsoTriState.msoFalse, _
                  MsoTriState.msoTrue)
+            dOpenDate = Now
 
             If (ioPresentation IsNot Nothing) Then
                 My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PpWindowState.ppWindowMaximized

@@ -55,6 +55,7 @@ Public Class UnitTests41
 
     <Fact>
     Public Sub AU2x4108_SavesThePresentation()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4108")))
         Assert.Equal(100, Score(RunUnit("AU2x4108", Sub() Deck.Save())))
     End Sub
 
