@@ -21,6 +21,22 @@ Public Class UnitTests48
     End Sub
 
     <Fact>
+    Public Sub AU4x4804_SavesTheCurrentThemeAsAThemeFile()
+        ' As the Save Current Theme dialog does: the workbook's theme written as a theme file in Document Themes.
+        Dim sFile As String = Path.Combine(Path.GetDirectoryName(TemplateFolder()), "Document Themes", "Budget.thmx")
+        Assert.Equal(100, Score(RunUnit("AU4x4804", Sub()
+                                                       Dim oTheme As Microsoft.Office.Core.OfficeTheme = Book.Theme
+                                                       Dim fFonts = Function(f As Microsoft.Office.Core.ThemeFonts) String.Join(",", Enumerable.Range(1, 3).Select(Function(i) f(CType(i, Microsoft.Office.Core.MsoFontLanguageIndex)).Name))
+                                                       Directory.CreateDirectory(Path.GetDirectoryName(sFile))
+                                                       Dim oFile As New Xml.Linq.XElement("Theme", New Xml.Linq.XAttribute("Name", "Budget"),
+                                                           New Xml.Linq.XAttribute("Colors", String.Join(",", Enumerable.Range(1, 12).Select(Function(i) oTheme.ThemeColorScheme.Colors(CType(i, Microsoft.Office.Core.MsoThemeColorSchemeIndex)).RGB))),
+                                                           New Xml.Linq.XAttribute("MajorFonts", fFonts(oTheme.ThemeFontScheme.MajorFont)), New Xml.Linq.XAttribute("MinorFonts", fFonts(oTheme.ThemeFontScheme.MinorFont)))
+                                                       oFile.Save(sFile)
+                                                   End Sub)))
+        Assert.Equal(0, Score(RunUnit("AU4x4804")))
+    End Sub
+
+    <Fact>
     Public Sub AU4x4801_ReplacesTheTemporaryPrefix()
         Assert.Equal(100, Score(RunUnit("AU4x4801", Sub() Sheet().Cells.Replace("TMP-", "REF-"))))
         Assert.Equal(0, Score(RunUnit("AU4x4801", Sub() Sheet().Cells.Replace("TMP-", ""))))
