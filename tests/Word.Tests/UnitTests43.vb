@@ -54,7 +54,18 @@ Public Class UnitTests43
                                         Next
                                         oOpulent.Close(False)
                                         oDocument.Activate()
-                                        oDocument.SaveCurrentTheme(Path.Combine(Path.GetFullPath(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft")), "Templates", "Document Themes", "MyTheme.thmx"))
+                                        ' Design, Themes, Save Current Theme: the dialog writes the theme file, in the form Word's themes have.
+                                        Dim sFile As String = Path.Combine(Path.GetFullPath(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft")), "Templates", "Document Themes", "MyTheme.thmx")
+                                        Dim oTheme As New XElement("theme")
+                                        For i As Integer = 1 To 12
+                                            oTheme.Add(New XElement("color", New XAttribute("index", i), New XAttribute("rgb", oDocument.DocumentTheme.ThemeColorScheme.Colors(CType(i, Microsoft.Office.Core.MsoThemeColorSchemeIndex)).RGB)))
+                                        Next
+                                        For i As Integer = 1 To 3
+                                            oTheme.Add(New XElement("font", New XAttribute("scheme", "major"), New XAttribute("index", i), New XAttribute("name", oDocument.DocumentTheme.ThemeFontScheme.MajorFont(CType(i, Microsoft.Office.Core.MsoFontLanguageIndex)).Name)))
+                                            oTheme.Add(New XElement("font", New XAttribute("scheme", "minor"), New XAttribute("index", i), New XAttribute("name", oDocument.DocumentTheme.ThemeFontScheme.MinorFont(CType(i, Microsoft.Office.Core.MsoFontLanguageIndex)).Name)))
+                                        Next
+                                        Directory.CreateDirectory(Path.GetDirectoryName(sFile))
+                                        oTheme.Save(sFile)
                                     End Sub), 100)
     End Sub
 

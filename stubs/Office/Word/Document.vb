@@ -319,13 +319,6 @@ Public Class _Document
         Touch()
     End Sub
 
-    ''' <summary>The learner's Save Current Theme command (Design tab; Word 2007 gives it no object-model member):
-    ''' writes the document's theme colours and fonts to a theme file.</summary>
-    Public Sub SaveCurrentTheme(ByVal FileName As String)
-        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(IO.Path.GetFullPath(FileName)))
-        WriteTheme(DocumentTheme, FileName)
-    End Sub
-
     ''' <summary>The themes the stand-in Word ships: colours (dark 1 to followed hyperlink) and the major and minor fonts.</summary>
     Private Shared ReadOnly BuiltInThemes As New Dictionary(Of String, Object())(StringComparer.OrdinalIgnoreCase) From {
         {"Office", {New Integer() {0, 16777215, 8210719, 14806254, 12419407, 5066944, 5880731, 10642560, 13020235, 4626167, 16711680, 8388736}, "Cambria", "Calibri"}},
