@@ -111,6 +111,12 @@ Public Class SharedRulesTests
         Dim oUnit = HostRunner.CreateUnit(oManager, "AU2x4103")
         HostRunner.RunPhases(oUnit)
         Assert.True(oManager.BeforeQuit(oBox))
+        ' A dialog box of the program open: the client may not quit yet.
+        App.CommandBars.ExecuteMso("FilePublishSlides")
+        Assert.False(oManager.BeforeQuit(oBox))
+        Assert.Equal("PowerPoint is busy: close its dialog boxes first.", oBox.Message)
+        PowerPointStandIn.Desktop.SendMessage(PowerPointStandIn.Desktop.FindWindow("#32770", "Publish Slides"), &H10)
+        Assert.True(oManager.BeforeQuit(oBox))
         Assert.Single(Process.GetProcessesByName(Application.ProcessName))
         oManager.SetFocusApplication()
         Assert.Equal(PpWindowState.ppWindowMaximized, App.WindowState)

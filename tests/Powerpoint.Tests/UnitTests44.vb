@@ -18,6 +18,42 @@ Public Class UnitTests44
     End Sub
 
     <Fact>
+    Public Sub AU2x4403_MakesTheChartA3DStackedColumn()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4403", Sub() Deck.Slides(4).Shapes(2).Chart.ChartType = 54)))
+        Assert.Equal(100, Score(RunUnit("AU2x4403", Sub() Deck.Slides(4).Shapes(2).Chart.ChartType = 55)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4404_LaysOutTheChartTitlesAxesAndTicks()
+        Dim oLayout As Action(Of Integer) = Sub(tickMark)
+                                                With Deck.Slides(4).Shapes(2).Chart
+                                                    .HasTitle = True
+                                                    .Axes(1).HasTitle = True
+                                                    .Axes(2).HasTitle = True
+                                                    .HasAxis(3) = False
+                                                    .Axes(1).MajorTickMark = tickMark
+                                                End With
+                                            End Sub
+        Assert.NotEqual(100, Score(RunUnit("AU2x4404", Sub() oLayout(3))))
+        Assert.Equal(100, Score(RunUnit("AU2x4404", Sub() oLayout(-4142))))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4405_GivesTheChartStyle19()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4405", Sub() Deck.Slides(4).Shapes(2).Chart.ChartStyle = 18)))
+        Assert.Equal(100, Score(RunUnit("AU2x4405", Sub() Deck.Slides(4).Shapes(2).Chart.ChartStyle = 19)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4406_SavesTheChartAsATemplate()
+        Dim sTemplate As String = Path.Combine(Path.GetDirectoryName(TemplateFolder), "Charts", "JALRALOR.crtx")
+        If File.Exists(sTemplate) Then File.Delete(sTemplate)
+        Assert.NotEqual(100, Score(RunUnit("AU2x4406")))
+        Assert.Equal(100, Score(RunUnit("AU2x4406", Sub() Deck.Slides(4).Shapes(2).Chart.SaveChartTemplate(sTemplate))))
+        File.Delete(sTemplate)
+    End Sub
+
+    <Fact>
     Public Sub AU2x4407_EmbedsABitmapObject()
         Assert.NotEqual(100, Score(RunUnit("AU2x4407")))
         Assert.Equal(100, Score(RunUnit("AU2x4407", Sub() Deck.Slides(1).Shapes.AddOLEObject(100, 100, 200, 150, "Paint.Picture"))))
@@ -33,6 +69,21 @@ Public Class UnitTests44
     Public Sub AU2x4409_ChangesTheTableStyle()
         Assert.NotEqual(100, Score(RunUnit("AU2x4409")))
         Assert.Equal(100, Score(RunUnit("AU2x4409", Sub() Deck.Slides(2).Shapes(2).Table.ApplyStyle("{2D5ABB26-0587-4C30-8999-92F81FD0307C}"))))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4410_BevelsTheTableCellsAndCentresTheirText()
+        Dim oCells As Action(Of MsoPresetMaterial) = Sub(material)
+                                                        For Each oRow As Row In Deck.Slides(2).Shapes(2).Table.Rows
+                                                            For Each oCell As Cell In oRow.Cells
+                                                                oCell.Shape.ThreeD.BevelTopType = MsoBevelType.msoBevelSoftRound
+                                                                oCell.Shape.ThreeD.PresetMaterial = material
+                                                                oCell.Shape.TextFrame.VerticalAnchor = MsoVerticalAnchor.msoAnchorMiddle
+                                                            Next
+                                                        Next
+                                                    End Sub
+        Assert.NotEqual(100, Score(RunUnit("AU2x4410", Sub() oCells(MsoPresetMaterial.msoMaterialPlastic2))))
+        Assert.Equal(100, Score(RunUnit("AU2x4410", Sub() oCells(MsoPresetMaterial.msoMaterialDarkEdge))))
     End Sub
 
     <Fact>
@@ -55,6 +106,17 @@ Public Class UnitTests44
                                                          Dim oShape As Shape = Deck.Slides(2).Shapes(2)
                                                          oShape.Left = (Deck.PageSetup.SlideWidth - oShape.Width) / 2
                                                      End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4413_InsertsAnOrganizationChart()
+        Dim oInsert As Action(Of String) = Sub(layout)
+                                               App.ActiveWindow.View.GotoSlide(3)
+                                               App.CommandBars.ExecuteMso("SmartArtInsert")
+                                               PowerPointStandIn.Desktop.Click(PowerPointStandIn.Desktop.FindWindow("#32770", "Choose a SmartArt Graphic"), layout)
+                                           End Sub
+        Assert.NotEqual(100, Score(RunUnit("AU2x4413", Sub() oInsert("Hierarchy"))))
+        Assert.Equal(100, Score(RunUnit("AU2x4413", Sub() oInsert("Organization Chart"))))
     End Sub
 
     <Fact>

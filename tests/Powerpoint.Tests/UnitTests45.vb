@@ -55,6 +55,24 @@ Public Class UnitTests45
     End Sub
 
     <Fact>
+    Public Sub AU2x4506_AddsAPicturePlaceholderToTheLayout()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4506", Sub() Deck.Designs(2).SlideMaster.CustomLayouts(1).Shapes.AddShape(MsoAutoShapeType.msoShapeRectangle, 10, 10, 50, 50))))
+        Assert.Equal(100, Score(RunUnit("AU2x4506", Sub() Deck.Designs(2).SlideMaster.CustomLayouts(1).Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderPicture, 100, 100, 200, 150))))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4507_FadesAPictureBehindTheSecondMaster()
+        Dim oBackground As Action(Of Single) = Sub(transparency)
+                                                   With Deck.Designs(2).SlideMaster.Background.Fill
+                                                       .UserPicture(Path.Combine(ExerciseFolder, "Picture.png"))
+                                                       .Transparency = transparency
+                                                   End With
+                                               End Sub
+        Assert.NotEqual(100, Score(RunUnit("AU2x4507", Sub() oBackground(0.2F))))
+        Assert.Equal(100, Score(RunUnit("AU2x4507", Sub() oBackground(0.8F))))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4508_PutsEverySlideOnTheSecondMaster()
         Assert.NotEqual(100, Score(RunUnit("AU2x4508")))
         Assert.Equal(100, Score(RunUnit("AU2x4508", Sub()

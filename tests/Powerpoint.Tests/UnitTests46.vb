@@ -18,6 +18,36 @@ Public Class UnitTests46
     End Sub
 
     <Fact>
+    Public Sub AU2x4603_OpensPackageForCDAndItsOptions()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4603", Sub() App.CommandBars.ExecuteMso("FilePackageForCD"))))
+        Assert.Equal(100, Score(RunUnit("AU2x4603", Sub()
+                                                         App.CommandBars.ExecuteMso("FilePackageForCD")
+                                                         PowerPointStandIn.Desktop.Click(PowerPointStandIn.Desktop.FindWindow("#32770", "Package for CD"), "Options...")
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4604_PublishesSlides2To3AsAWebPage()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4604", Sub() Deck.SaveCopyAs(Path.Combine(ExerciseFolder, "AU2x4604.mht"), PpSaveAsFileType.ppSaveAsWebArchive))))
+        Assert.Equal(100, Score(RunUnit("AU2x4604", Sub()
+                                                         Deck.BuiltInDocumentProperties("Title").Value = "Our plan"
+                                                         With Deck.PublishObjects(1)
+                                                             .FileName = Path.Combine(ExerciseFolder, "AU2x4604.htm")
+                                                             .SourceType = PpPublishSourceType.ppPublishSlideRange
+                                                             .RangeStart = 2
+                                                             .RangeEnd = 3
+                                                             .Publish()
+                                                         End With
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4605_OpensThePublishSlidesBox()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4605")))
+        Assert.Equal(100, Score(RunUnit("AU2x4605", Sub() App.CommandBars.ExecuteMso("FilePublishSlides"))))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4606_SavesACopyForEarlierVersions()
         Assert.NotEqual(100, Score(RunUnit("AU2x4606")))
         Assert.Equal(100, Score(RunUnit("AU2x4606", Sub() Deck.SaveCopyAs(Path.Combine(ExerciseFolder, "AU2x4606_2.ppt"), PpSaveAsFileType.ppSaveAsPresentation))))

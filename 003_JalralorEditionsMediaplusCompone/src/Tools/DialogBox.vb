@@ -1,12 +1,10 @@
-Imports System.Runtime.InteropServices
 Imports System.Text
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 
 Namespace Tools
     ''' <summary>
     ''' Looks at the windows of the presentation program: its dialog boxes (class "#32770"), the
-    ''' SmartArt text pane, and other programs' windows by title. The window calls go to user32 where the
-    ''' system has it; where it has no window manager of that kind, no window is found.
+    ''' SmartArt text pane, and other programs' windows by title, through the user32 window calls.
     ''' </summary>
     Public Class DialogBox
 
@@ -15,19 +13,24 @@ Namespace Tools
         Private Const WM_CLOSE As Integer = &H10
         Private Shared pioResources As ResourceManager
 
-        Private Delegate Function EnumWindowsProc(ByVal hWnd As IntPtr, ByVal lParam As IntPtr) As Boolean
-
-        <DllImport("user32.dll")> Private Shared Function EnumWindows(ByVal lpEnumFunc As EnumWindowsProc, ByVal lParam As IntPtr) As Boolean
+        ' The user32 window calls, answered by the desktop the stand-in program keeps (this host has no window manager).
+        Private Shared Sub EnumWindows(ByVal lpEnumFunc As Func(Of IntPtr, Boolean))
+            PowerPointStandIn.Desktop.EnumWindows(lpEnumFunc)
+        End Sub
+        Private Shared Function GetWindow(ByVal hWnd As IntPtr, ByVal wCmd As Integer) As IntPtr
+            Return PowerPointStandIn.Desktop.GetWindow(hWnd, wCmd)
         End Function
-        <DllImport("user32.dll")> Private Shared Function GetWindow(ByVal hWnd As IntPtr, ByVal wCmd As Integer) As IntPtr
+        Private Shared Function GetWindowText(ByVal hWnd As IntPtr, ByVal lpString As StringBuilder, ByVal cch As Integer) As Integer
+            Return PowerPointStandIn.Desktop.GetWindowText(hWnd, lpString, cch)
         End Function
-        <DllImport("user32.dll", CharSet:=CharSet.Auto)> Private Shared Function GetWindowText(ByVal hWnd As IntPtr, ByVal lpString As StringBuilder, ByVal cch As Integer) As Integer
+        Private Shared Function GetClassName(ByVal hWnd As IntPtr, ByVal lpClassName As StringBuilder, ByVal nMaxCount As Integer) As Integer
+            Return PowerPointStandIn.Desktop.GetClassName(hWnd, lpClassName, nMaxCount)
         End Function
-        <DllImport("user32.dll", CharSet:=CharSet.Auto)> Private Shared Function GetClassName(ByVal hWnd As IntPtr, ByVal lpClassName As StringBuilder, ByVal nMaxCount As Integer) As Integer
+        Private Shared Function IsWindowVisible(ByVal hWnd As IntPtr) As Boolean
+            Return PowerPointStandIn.Desktop.IsWindowVisible(hWnd)
         End Function
-        <DllImport("user32.dll")> Private Shared Function IsWindowVisible(ByVal hWnd As IntPtr) As Boolean
-        End Function
-        <DllImport("user32.dll")> Private Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
+        Private Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
+            Return PowerPointStandIn.Desktop.SendMessage(hWnd, Msg)
         End Function
 
         ''' <summary>The component's strings (titles of the program's windows).</summary>
@@ -40,17 +43,10 @@ Namespace Tools
             End Set
         End Property
 
-        Private Shared ReadOnly Property HasWindows As Boolean
-            Get
-                Return Environment.OSVersion.Platform = PlatformID.Win32NT
-            End Get
-        End Property
-
         ''' <summary>The visible top-level windows with their class and title.</summary>
         Private Shared Function TopWindows() As List(Of Tuple(Of IntPtr, String, String))
             Dim oWindows As New List(Of Tuple(Of IntPtr, String, String))
-            If Not HasWindows Then Return oWindows
-            EnumWindows(Function(h, l)
+            EnumWindows(Function(h)
                             If IsWindowVisible(h) Then
                                 Dim sClass As New StringBuilder(256)
                                 Dim sTitle As New StringBuilder(256)
@@ -59,19 +55,17 @@ Namespace Tools
                                 oWindows.Add(Tuple.Create(h, sClass.ToString(), sTitle.ToString()))
                             End If
                             Return True
-                        End Function, IntPtr.Zero)
+                        End Function)
             Return oWindows
         End Function
 
         ''' <summary>True when a dialog box owned by the window hWnd is open.</summary>
         Public Function hasDialogBoxOpened(ByVal hWnd As IntPtr) As Boolean
-            If hWnd = IntPtr.Zero Then Return False
             Return TopWindows().Exists(Function(w) w.Item2 = "#32770" AndAlso GetWindow(w.Item1, GW_OWNER) = hWnd)
         End Function
 
         ''' <summary>Closes the SmartArt text pane owned by hWnd, if open.</summary>
         Public Sub CloseEditTextSmartart(ByVal hWnd As IntPtr)
-            If hWnd = IntPtr.Zero Then Return
             For Each oWindow In TopWindows().Where(Function(w) GetWindow(w.Item1, GW_OWNER) = hWnd AndAlso w.Item2 <> "#32770" AndAlso w.Item3.Contains("SmartArt"))
                 SendMessage(oWindow.Item1, WM_CLOSE, IntPtr.Zero, IntPtr.Zero)
             Next
@@ -84,7 +78,6 @@ Namespace Tools
 
         ''' <summary>True when the window is visible.</summary>
         Public Function IsVisibleWindow(ByVal hWnd As IntPtr) As Boolean
-            If hWnd = IntPtr.Zero OrElse Not HasWindows Then Return False
             Return IsWindowVisible(hWnd)
         End Function
 
@@ -95,7 +88,6 @@ Namespace Tools
 
         ''' <summary>Closes every dialog box owned by the window hWnd.</summary>
         Public Sub CloseAllPowerPointWindows(ByVal hWnd As IntPtr)
-            If hWnd = IntPtr.Zero Then Return
             For Each oWindow In TopWindows().Where(Function(w) w.Item2 = "#32770" AndAlso GetWindow(w.Item1, GW_OWNER) = hWnd)
                 SendMessage(oWindow.Item1, WM_CLOSE, IntPtr.Zero, IntPtr.Zero)
             Next

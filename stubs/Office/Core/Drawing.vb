@@ -85,6 +85,42 @@ Namespace Global.Microsoft.Office.Core
         msoLightRigBalanced = 14
     End Enum
 
+    Public Enum MsoBevelType
+        msoBevelTypeMixed = -2
+        msoBevelNone = 1
+        msoBevelRelaxedInset = 2
+        msoBevelCircle = 3
+        msoBevelSlope = 4
+        msoBevelCross = 5
+        msoBevelAngle = 6
+        msoBevelSoftRound = 7
+        msoBevelConvex = 8
+        msoBevelCoolSlant = 9
+        msoBevelDivot = 10
+        msoBevelRiblet = 11
+        msoBevelHardEdge = 12
+        msoBevelArtDeco = 13
+    End Enum
+
+    Public Enum MsoPresetMaterial
+        msoPresetMaterialMixed = -2
+        msoMaterialMatte = 1
+        msoMaterialPlastic = 2
+        msoMaterialMetal = 3
+        msoMaterialWireFrame = 4
+        msoMaterialMatte2 = 5
+        msoMaterialPlastic2 = 6
+        msoMaterialMetal2 = 7
+        msoMaterialWarmMatte = 8
+        msoMaterialTranslucentPowder = 9
+        msoMaterialPowder = 10
+        msoMaterialDarkEdge = 11
+        msoMaterialSoftEdge = 12
+        msoMaterialClear = 13
+        msoMaterialFlat = 14
+        msoMaterialSoftMetal = 15
+    End Enum
+
     Public Enum MsoPresetTextEffect
         msoTextEffectMixed = -2
         msoTextEffect1 = 0

@@ -28,6 +28,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             While Not Process.GetProcessesByName(ProcessName).Any(Function(p) p.Id = pioProcess.Id) AndAlso Date.Now < dLimit
                 Threading.Thread.Sleep(10)
             End While
+            PowerPointStandIn.Desktop.AddMainWindow(MainWindow, "PP12FrameClass", Caption)
             AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() EndProcess()
             AddHandler AppDomain.CurrentDomain.UnhandledException, Sub() EndProcess()
         End Sub
@@ -35,10 +36,18 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         ''' <summary>The program's process ends with it (on Quit, or when the host ends).</summary>
         Private Sub EndProcess()
             If pioProcess IsNot Nothing AndAlso Not pioProcess.HasExited Then
+                PowerPointStandIn.Desktop.RemoveWindow(MainWindow)
                 pioProcess.Kill()
                 pioProcess.WaitForExit()
             End If
         End Sub
+
+        ''' <summary>The program's main window on the desktop: the handle its process reports.</summary>
+        Friend ReadOnly Property MainWindow As IntPtr
+            Get
+                Return pioProcess.MainWindowHandle
+            End Get
+        End Property
 
         Public ReadOnly Property Windows As DocumentWindows
             Get
@@ -98,6 +107,11 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             pioApplication = application
         End Sub
 
+        ''' <summary>The SmartArt layouts the insert box offers: its button, the layout id and its category.</summary>
+        Private Shared ReadOnly SmartArtLayouts As New Dictionary(Of String, String()) From {
+            {"Basic Block List", {"default", "list"}}, {"Basic Process", {"process1", "process"}},
+            {"Organization Chart", {"orgChart1", "hierarchy"}}, {"Hierarchy", {"hierarchy1", "hierarchy"}}}
+
         Public Overrides Sub ExecuteMso(ByVal idMso As String)
             Select Case idMso
                 Case "FileSave"
@@ -112,6 +126,22 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                     Dim oAlbum As Presentation = pioApplication.Presentations.Add()
                     oAlbum.PhotoAlbum = True
                     oAlbum.Slides.AddSlide(1, oAlbum.SlideMaster.CustomLayouts(1)).Shapes(1).TextFrame.TextRange.Text = "Photo Album"
+                Case "FilePackageForCD"
+                    ' Package for CD, whose Options... button opens its Options box over it.
+                    PowerPointStandIn.Desktop.OpenDialog(pioApplication.MainWindow, "Package for CD", New Dictionary(Of String, Action(Of IntPtr)) From {{"Options...", Sub(h) PowerPointStandIn.Desktop.OpenDialog(h, "Options")}})
+                Case "SmartArtInsert"
+                    ' Choose a SmartArt Graphic: each layout button inserts that graphic on the slide shown and closes the box.
+                    Dim oButtons As New Dictionary(Of String, Action(Of IntPtr))
+                    For Each oLayout In SmartArtLayouts
+                        Dim sLayout As String() = oLayout.Value
+                        oButtons.Add(oLayout.Key, Sub(h)
+                                                      Dim oShape As Shape = pioApplication.ActiveWindow.View.Slide.Shapes.Append(New Shape(pioApplication.ActiveWindow.View.Slide.Shapes) With {.Type = MsoShapeType.msoSmartArt, .HasSmartArt = MsoTriState.msoTrue, .Left = 120, .Top = 130, .Width = 480, .Height = 320, .SmartArtLayout = sLayout}, "Diagram")
+                                                      PowerPointStandIn.Desktop.RemoveWindow(h)
+                                                  End Sub)
+                    Next
+                    PowerPointStandIn.Desktop.OpenDialog(pioApplication.MainWindow, "Choose a SmartArt Graphic", oButtons)
+                Case "FilePublishSlides"
+                    PowerPointStandIn.Desktop.OpenDialog(pioApplication.MainWindow, "Publish Slides")
                 Case "SelectAll"
                     pioApplication.ActiveWindow.Selection.SelectAll()
                 Case "OutlineCollapse", "OutlineExpand", "OutlineCollapseAll", "OutlineExpandAll"
@@ -170,10 +200,12 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             End Get
         End Property
 
-        ''' <summary>The view of the window; in normal view it has three panes (outline/thumbnails, slide, notes).</summary>
+        ''' <summary>The view of the window; in normal view it has three panes (outline/thumbnails, slide, notes).
+        ''' The slide master view is a normal view whose two panes show the masters (thumbnails, slide master):
+        ''' the window reads as normal, its active pane as the slide master.</summary>
         Public Property ViewType As PpViewType
             Get
-                Return pioViewType
+                Return If(pioViewType = PpViewType.ppViewSlideMaster, PpViewType.ppViewNormal, pioViewType)
             End Get
             Set(ByVal value As PpViewType)
                 Select Case value
@@ -199,6 +231,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
 
         Public ReadOnly Property Panes As Panes
             Get
+                If pioViewType = PpViewType.ppViewSlideMaster Then Return New Panes(New List(Of Pane) From {New Pane(Me, PpViewType.ppViewMasterThumbnails), New Pane(Me, pioViewType)})
                 Return New Panes(If(pioViewType = PpViewType.ppViewNormal, PaneList, New List(Of Pane) From {New Pane(Me, pioViewType)}))
             End Get
         End Property

@@ -14,6 +14,8 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Friend Shared Sub Save(ByVal presentation As Presentation, ByVal fileName As String, ByVal format As PpSaveAsFileType)
             If format = PpSaveAsFileType.ppSaveAsXMLPresentation Then
                 FlatPackage.Write(presentation).Save(fileName)
+            ElseIf format = PpSaveAsFileType.ppSaveAsHTML OrElse format = PpSaveAsFileType.ppSaveAsWebArchive Then
+                WebPage.Write(presentation, fileName, format = PpSaveAsFileType.ppSaveAsWebArchive, 1, presentation.Slides.Count)
             Else
                 Dim oRoot As XElement = Write(presentation)
                 If format = PpSaveAsFileType.ppSaveAsPresentation OrElse format = PpSaveAsFileType.ppSaveAsTemplate OrElse (format = PpSaveAsFileType.ppSaveAsDefault AndAlso presentation.CompatibilityMode) Then oRoot.Add(New XAttribute("format", "97-2003"))
@@ -84,6 +86,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 New XAttribute("fillType", CInt(s.Fill.Type)),
                 New XAttribute("progId", s.OLEFormat.ProgID),
                 New XAttribute("hasChart", s.HasChart = MsoTriState.msoTrue),
+                New XAttribute("chartType", s.Chart.ChartType),
                 New XAttribute("hasSmartArt", s.HasSmartArt = MsoTriState.msoTrue),
                 If(s.TableData Is Nothing, Nothing, New XElement("table", New XAttribute("rows", s.TableData.RowList.Count), New XAttribute("columns", s.TableData.ColumnList.Count))),
                 WriteTags(s.Tags),
@@ -294,6 +297,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             s.OLEFormat.ProgID = If(e.Attribute("progId")?.Value, "")
             If CBool(If(e.Attribute("hasChart")?.Value, CStr(s.Type = MsoShapeType.msoChart))) Then s.HasChart = MsoTriState.msoTrue
             If CBool(If(e.Attribute("hasSmartArt")?.Value, CStr(s.Type = MsoShapeType.msoSmartArt))) Then s.HasSmartArt = MsoTriState.msoTrue
+            If e.Attribute("chartType") IsNot Nothing Then s.Chart.ChartType = CInt(e.Attribute("chartType"))
             Dim oTable As XElement = e.Element("table")
             If oTable IsNot Nothing Then s.TableData = New Table(CInt(oTable.Attribute("rows")), CInt(oTable.Attribute("columns")), s.Width, s.Height)
             ReadTags(s.Tags, e)
@@ -323,6 +327,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Private Shared ReadOnly P As XNamespace = "http://schemas.openxmlformats.org/presentationml/2006/main"
         Private Shared ReadOnly A As XNamespace = "http://schemas.openxmlformats.org/drawingml/2006/main"
         Private Shared ReadOnly R As XNamespace = "http://schemas.openxmlformats.org/officeDocument/2006/relationships"
+        Private Shared ReadOnly C As XNamespace = "http://schemas.openxmlformats.org/drawingml/2006/chart"
 
         Private Sub New()
         End Sub
@@ -344,6 +349,33 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                     New XAttribute(XNamespace.Xmlns + "p", P.NamespaceName), New XAttribute(XNamespace.Xmlns + "a", A.NamespaceName), New XAttribute(XNamespace.Xmlns + "r", R.NamespaceName),
                     New XElement(P + "cSld", New XElement(P + "spTree", oSlide.Shapes.Items.Select(Function(s) Shape(s)))))))
             Next
+            ' The SmartArt graphics: a slide's relationships name each one's layout part, which gives its id and category.
+            Dim Rel As XNamespace = "http://schemas.openxmlformats.org/package/2006/relationships"
+            Dim Dgm As XNamespace = "http://schemas.openxmlformats.org/drawingml/2006/diagram"
+            Dim iDiagram As Integer = 0
+            For Each oSlide As Slide In presentation.Slides
+                Dim oRels As New XElement(Rel + "Relationships")
+                For Each oShape As Shape In oSlide.Shapes.Items.Where(Function(sh) sh.HasSmartArt = MsoTriState.msoTrue)
+                    iDiagram += 1
+                    oRels.Add(New XElement(Rel + "Relationship", New XAttribute("Id", "rId" & iDiagram), New XAttribute("Type", R.NamespaceName & "/diagramLayout"), New XAttribute("Target", "../diagrams/layout" & iDiagram & ".xml")))
+                    oPackage.Add(Part("/ppt/diagrams/layout" & iDiagram & ".xml", New XElement(Dgm + "layoutDef", New XAttribute(XNamespace.Xmlns + "dgm", Dgm.NamespaceName),
+                        New XAttribute("uniqueId", "urn:microsoft.com/office/officeart/2005/8/layout/" & oShape.SmartArtLayout(0)),
+                        New XElement(Dgm + "catLst", New XElement(Dgm + "cat", New XAttribute("type", oShape.SmartArtLayout(1)), New XAttribute("pri", 1000))))))
+                Next
+                If oRels.HasElements Then oPackage.Add(Part("/ppt/slides/_rels/slide" & oSlide.SlideIndex & ".xml.rels", oRels))
+            Next
+            ' The slide masters' parts (one per design) with their background.
+            For Each oDesign As Design In presentation.Designs.Items
+                oPackage.Add(Part("/ppt/slideMasters/slideMaster" & (presentation.Designs.Items.IndexOf(oDesign) + 1) & ".xml", New XElement(P + "sldMaster",
+                    New XAttribute(XNamespace.Xmlns + "p", P.NamespaceName), New XAttribute(XNamespace.Xmlns + "a", A.NamespaceName), New XAttribute(XNamespace.Xmlns + "r", R.NamespaceName),
+                    New XElement(P + "cSld", New XElement(P + "bg", New XElement(P + "bgPr", Fill(oDesign.SlideMaster.Background.Fill)))))))
+            Next
+            ' The charts' parts, numbered in the order the slides show them.
+            Dim iChart As Integer = 0
+            For Each oShape As Shape In presentation.Slides.Items.SelectMany(Function(sl) sl.Shapes.Items).Where(Function(sh) sh.HasChart = MsoTriState.msoTrue)
+                iChart += 1
+                oPackage.Add(Part("/ppt/charts/chart" & iChart & ".xml", ChartSpace(oShape.Chart)))
+            Next
             Return New XDocument(New XProcessingInstruction("mso-application", "progid=""PowerPoint.Show"""), oPackage)
         End Function
 
@@ -356,12 +388,88 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                     Return New XElement(P + "grpSp", New XElement(P + "nvGrpSpPr", oNv), New XElement(P + "grpSpPr", oOff), s.Members.Select(Function(m) Shape(m)))
                 Case MsoShapeType.msoPicture
                     Return New XElement(P + "pic", New XElement(P + "nvPicPr", oNv), New XElement(P + "spPr", oOff))
-                Case MsoShapeType.msoTable, MsoShapeType.msoChart, MsoShapeType.msoSmartArt, MsoShapeType.msoEmbeddedOLEObject, MsoShapeType.msoLinkedOLEObject
+                Case MsoShapeType.msoTable
+                    Return New XElement(P + "graphicFrame", New XElement(P + "nvGraphicFramePr", oNv), New XElement(P + "xfrm", oOff.Elements()),
+                        New XElement(A + "graphic", New XElement(A + "graphicData", New XAttribute("uri", A.NamespaceName & "/table"), Table(s.TableData))))
+                Case MsoShapeType.msoChart, MsoShapeType.msoSmartArt, MsoShapeType.msoEmbeddedOLEObject, MsoShapeType.msoLinkedOLEObject
                     Return New XElement(P + "graphicFrame", New XElement(P + "nvGraphicFramePr", oNv), New XElement(P + "xfrm", oOff.Elements()))
             End Select
             Return New XElement(P + "sp", New XElement(P + "nvSpPr", oNv), New XElement(P + "spPr", oOff),
                 New XElement(P + "txBody", s.TextFrame.TextRange.Text.Split(vbCr.ToCharArray()).Select(Function(para) New XElement(A + "p", New XElement(A + "r", New XElement(A + "t", para))))))
         End Function
+
+        ''' <summary>A chart's part (c:chartSpace): its style, title, plot area (group, axes) and legend.</summary>
+        Friend Shared Function ChartSpace(ByVal chart As Chart) As XElement
+            Return New XElement(C + "chartSpace",
+                    New XAttribute(XNamespace.Xmlns + "c", C.NamespaceName), New XAttribute(XNamespace.Xmlns + "a", A.NamespaceName), New XAttribute(XNamespace.Xmlns + "r", R.NamespaceName),
+                    New XElement(C + "style", New XAttribute("val", chart.ChartStyle)),
+                    New XElement(C + "chart", If(chart.HasTitle, New XElement(C + "title"), Nothing),
+                        New XElement(C + "plotArea", New XElement(C + "layout"), Plot(chart),
+                            {"catAx", "valAx", "serAx"}.Select(Function(sAxis, i) ChartAxis(chart, sAxis, i + 1))),
+                        If(chart.HasLegend, New XElement(C + "legend",
+                            New XElement(C + "legendPos", New XAttribute("val", New Dictionary(Of Integer, String) From {{-4152, "r"}, {-4131, "l"}, {-4160, "t"}, {-4107, "b"}, {2, "tr"}}(chart.Legend.Position))),
+                            If(chart.Legend.IncludeInLayout, Nothing, New XElement(C + "overlay", New XAttribute("val", 1)))), Nothing)))
+        End Function
+
+        ''' <summary>A fill: a picture or texture (a:blipFill, its opacity as a:alphaModFix, tiled or stretched), else a solid colour.</summary>
+        Private Shared Function Fill(ByVal f As FillFormat) As XElement
+            If f.Type = MsoFillType.msoFillPicture OrElse f.Type = MsoFillType.msoFillTextured Then
+                Return New XElement(A + "blipFill", New XElement(A + "blip", New XAttribute(R + "embed", "rId1"),
+                        If(f.Transparency = 0, Nothing, New XElement(A + "alphaModFix", New XAttribute("amt", CInt(Math.Round((1 - f.Transparency) * 100000)))))),
+                    If(f.TextureTile = MsoTriState.msoTrue, New XElement(A + "tile"), New XElement(A + "stretch", New XElement(A + "fillRect"))))
+            End If
+            Return New XElement(A + "solidFill", New XElement(A + "srgbClr", New XAttribute("val", (f.ForeColor.RGB And &HFF).ToString("X2") & ((f.ForeColor.RGB >> 8) And &HFF).ToString("X2") & ((f.ForeColor.RGB >> 16) And &HFF).ToString("X2"))))
+        End Function
+
+        ''' <summary>An axis of the plot area (the series axis only on 3-D charts): c:delete once hidden, its title, its major tick marks.</summary>
+        Private Shared Function ChartAxis(ByVal chart As Chart, ByVal name As String, ByVal type As Integer) As XElement
+            If type = 3 AndAlso Not chart.HasDepth Then Return Nothing
+            If Not chart.HasAxis(type) Then Return New XElement(C + name, New XElement(C + "delete", New XAttribute("val", 1)))
+            Dim oAxis As Axis = chart.Axes(type)
+            Return New XElement(C + name, If(oAxis.HasTitle, New XElement(C + "title"), Nothing),
+                New XElement(C + "majorTickMark", New XAttribute("val", New Dictionary(Of Integer, String) From {{-4142, "none"}, {2, "in"}, {3, "out"}, {4, "cross"}}(oAxis.MajorTickMark))))
+        End Function
+
+        ''' <summary>The chart group of a chart's plot area for its type (XlChartType number): the group element,
+        ''' bar direction, grouping and one c:ser per series.</summary>
+        Private Shared Function Plot(ByVal chart As Chart) As XElement
+            Dim oTypes As New Dictionary(Of Integer, String()) From {
+                {51, {"barChart", "col", "clustered"}}, {52, {"barChart", "col", "stacked"}}, {53, {"barChart", "col", "percentStacked"}},
+                {54, {"bar3DChart", "col", "clustered"}}, {55, {"bar3DChart", "col", "stacked"}}, {56, {"bar3DChart", "col", "percentStacked"}},
+                {-4100, {"bar3DChart", "col", "standard"}}, {57, {"barChart", "bar", "clustered"}}, {58, {"barChart", "bar", "stacked"}},
+                {59, {"barChart", "bar", "percentStacked"}}, {60, {"bar3DChart", "bar", "clustered"}}, {61, {"bar3DChart", "bar", "stacked"}},
+                {62, {"bar3DChart", "bar", "percentStacked"}}, {4, {"lineChart", "", "standard"}}, {63, {"lineChart", "", "stacked"}},
+                {64, {"lineChart", "", "percentStacked"}}, {1, {"areaChart", "", "standard"}}, {76, {"areaChart", "", "stacked"}}, {5, {"pieChart", "", ""}}}
+            If Not oTypes.ContainsKey(chart.ChartType) Then Throw New System.Runtime.InteropServices.COMException("Chart type not drawn by this stand-in: " & chart.ChartType)
+            Dim sType As String() = oTypes(chart.ChartType)
+            Return New XElement(C + sType(0),
+                If(sType(1) = "", Nothing, New XElement(C + "barDir", New XAttribute("val", sType(1)))),
+                If(sType(2) = "", Nothing, New XElement(C + "grouping", New XAttribute("val", sType(2)))),
+                Enumerable.Range(0, chart.SeriesCount).Select(Function(i) New XElement(C + "ser", New XElement(C + "idx", New XAttribute("val", i)))))
+        End Function
+
+        ''' <summary>A table (a:tbl): its grid, rows and cells; a cell's properties carry its vertical anchor and, once
+        ''' it has a bevel, its 3-D (material and bevel preset).</summary>
+        Private Shared Function Table(ByVal t As Table) As XElement
+            Return New XElement(A + "tbl",
+                New XElement(A + "tblGrid", t.ColumnList.Select(Function(c) New XElement(A + "gridCol", New XAttribute("w", CLng(c.Width * 12700))))),
+                t.RowList.Select(Function(r) New XElement(A + "tr", New XAttribute("h", CLng(r.Height * 12700)),
+                    r.CellList.Select(Function(c) New XElement(A + "tc",
+                        New XElement(A + "txBody", New XElement(A + "bodyPr"), New XElement(A + "p")),
+                        New XElement(A + "tcPr", New XAttribute("anchor", If(c.Shape.TextFrame.VerticalAnchor = MsoVerticalAnchor.msoAnchorMiddle, "ctr", If(c.Shape.TextFrame.VerticalAnchor = MsoVerticalAnchor.msoAnchorBottom, "b", "t"))),
+                            If(c.Shape.ThreeD.BevelTopType = MsoBevelType.msoBevelNone, Nothing,
+                               New XElement(A + "cell3D", New XAttribute("prstMaterial", Materials(CInt(c.Shape.ThreeD.PresetMaterial) - 1)),
+                                   New XElement(A + "bevel", New XAttribute("prst", Preset(c.Shape.ThreeD.BevelTopType.ToString(), "msoBevel")))))))))))
+        End Function
+
+        ''' <summary>The DrawingML name of a preset: the object model's name without its prefix, lower camel case.</summary>
+        Private Shared Function Preset(ByVal name As String, ByVal prefix As String) As String
+            Dim s As String = name.Substring(prefix.Length)
+            Return Char.ToLowerInvariant(s(0)) & s.Substring(1)
+        End Function
+
+        ''' <summary>DrawingML's material names in the object model's order (msoMaterialMatte = 1...).</summary>
+        Private Shared ReadOnly Materials As String() = {"legacyMatte", "legacyPlastic", "legacyMetal", "legacyWireframe", "matte", "plastic", "metal", "warmMatte", "translucentPowder", "powder", "dkEdge", "softEdge", "clear", "flat", "softmetal"}
 
     End Class
 

@@ -90,6 +90,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Public ReadOnly Property HandoutMaster As Master
         Public ReadOnly Property NotesMaster As Master
         Public ReadOnly Property Signatures As New SignatureSet
+        Public ReadOnly Property PublishObjects As PublishObjects
         ''' <summary>Typed Object, as in the program's object model; callers reach it late-bound or by reflection.</summary>
         Public ReadOnly Property BuiltInDocumentProperties As Object
             Get
@@ -105,6 +106,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             HandoutMaster = New Master(CType(Me, Presentation), Nothing, "Handout Master")
             NotesMaster = New Master(CType(Me, Presentation), Nothing, "Notes Master")
             SlideShowSettings.Presentation = CType(Me, Presentation)
+            PublishObjects = New PublishObjects(CType(Me, Presentation))
             For Each sShape As String In {"Header Placeholder 1", "Date Placeholder 2", "Footer Placeholder 3", "Slide Number Placeholder 4"}
                 HandoutMaster.Shapes.AddPlaceholderShape(sShape, PpPlaceholderType.ppPlaceholderBody)
             Next

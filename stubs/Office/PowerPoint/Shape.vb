@@ -41,6 +41,13 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             Return Append(oShape, name)
         End Function
 
+        ''' <summary>Adds a placeholder of a type (as on a layout in master view), named after its kind.</summary>
+        Public Function AddPlaceholder(ByVal Type As PpPlaceholderType, Optional ByVal Left As Single = 0, Optional ByVal Top As Single = 0, Optional ByVal Width As Single = 100, Optional ByVal Height As Single = 100) As Shape
+            Dim oShape As New Shape(Me) With {.Type = MsoShapeType.msoPlaceholder, .Left = Left, .Top = Top, .Width = Width, .Height = Height}
+            oShape.PlaceholderFormat.Type = Type
+            Return Append(oShape, If(Type = PpPlaceholderType.ppPlaceholderPicture, "Picture Placeholder", If(Type = PpPlaceholderType.ppPlaceholderTitle, "Title", "Content Placeholder")))
+        End Function
+
         Public Function AddShape(ByVal Type As MsoAutoShapeType, ByVal Left As Single, ByVal Top As Single, ByVal Width As Single, ByVal Height As Single) As Shape
             Dim oShape As New Shape(Me) With {.Type = MsoShapeType.msoAutoShape, .AutoShapeType = Type, .Left = Left, .Top = Top, .Width = Width, .Height = Height}
             Return Append(oShape, Type.ToString().Replace("msoShape", ""))
@@ -127,7 +134,10 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Public Property Visible As MsoTriState = MsoTriState.msoTrue
         Public Property MediaType As PpMediaType = PpMediaType.ppMediaTypeOther
         Public Property HasChart As MsoTriState = MsoTriState.msoFalse
+        Public ReadOnly Property Chart As New Chart
         Public Property HasSmartArt As MsoTriState = MsoTriState.msoFalse
+        ''' <summary>A SmartArt graphic's layout: its id and its category (as its layout part names them).</summary>
+        Friend SmartArtLayout As String() = {"default", "list"}
         Public ReadOnly Property Tags As New Tags
         Public ReadOnly Property TextFrame As New TextFrame
         Public ReadOnly Property Fill As New FillFormat
@@ -371,12 +381,67 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Public ReadOnly Property ForeColor As New ColorFormat
     End Class
 
+    ''' <summary>The chart of a chart shape: the style it is drawn with (1 to 48; 2 by default), its type (the
+    ''' object model's XlChartType numbers, clustered column 51 by default) and its series (a new chart has three).</summary>
+    Public Class Chart
+        Public Property ChartStyle As Integer = 2
+        Public Property ChartType As Integer = 51
+        Friend SeriesCount As Integer = 3
+        Public Property HasTitle As Boolean
+        Public Property HasLegend As Boolean = True
+        Public ReadOnly Property Legend As New Legend
+        Private ReadOnly pioAxes As New Dictionary(Of Integer, Axis) From {{1, New Axis}, {2, New Axis}, {3, New Axis}}
+
+        ''' <summary>Saves the chart as a chart template (the chart's part), in a folder made if missing.</summary>
+        Public Sub SaveChartTemplate(ByVal FileName As String)
+            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(IO.Path.GetFullPath(FileName)))
+            FlatPackage.ChartSpace(Me).Save(FileName)
+        End Sub
+
+        ''' <summary>True for the 3-D types that have a series (depth) axis: 3-D column, line, area.</summary>
+        Friend ReadOnly Property HasDepth As Boolean
+            Get
+                Return ChartType = -4100 OrElse ChartType = -4101 OrElse ChartType = -4098
+            End Get
+        End Property
+
+        ''' <summary>An axis: xlCategory (1), xlValue (2), xlSeriesAxis (3, only on 3-D charts).</summary>
+        Public Function Axes(ByVal Type As Integer, Optional ByVal AxisGroup As Integer = 1) As Axis
+            If Not pioAxes.ContainsKey(Type) OrElse (Type = 3 AndAlso Not HasDepth) OrElse Not pioAxes(Type).Shown Then Throw New System.Runtime.InteropServices.COMException("The chart has no such axis.")
+            Return pioAxes(Type)
+        End Function
+
+        Public Property HasAxis(ByVal Index1 As Integer, Optional ByVal Index2 As Integer = 1) As Boolean
+            Get
+                Return pioAxes(Index1).Shown AndAlso (Index1 <> 3 OrElse HasDepth)
+            End Get
+            Set(ByVal value As Boolean)
+                pioAxes(Index1).Shown = value
+            End Set
+        End Property
+    End Class
+
+    Public Class Axis
+        Friend Shown As Boolean = True
+        Public Property HasTitle As Boolean
+        ''' <summary>XlTickMark: none -4142, inside 2, outside 3 (the default), cross 4.</summary>
+        Public Property MajorTickMark As Integer = 3
+    End Class
+
+    Public Class Legend
+        ''' <summary>XlLegendPosition: right -4152 (the default), left -4131, top -4160, bottom -4107, corner 2.</summary>
+        Public Property Position As Integer = -4152
+        Public Property IncludeInLayout As Boolean = True
+    End Class
+
     Public Class ThreeDFormat
         Public Property PresetLighting As MsoLightRigType = MsoLightRigType.msoLightRigMixed
         Public Property PresetCamera As MsoPresetCamera = MsoPresetCamera.msoPresetCameraMixed
         Public Property RotationX As Single
         Public Property RotationY As Single
         Public Property RotationZ As Single
+        Public Property BevelTopType As MsoBevelType = MsoBevelType.msoBevelNone
+        Public Property PresetMaterial As MsoPresetMaterial = MsoPresetMaterial.msoMaterialPlastic2
 
         Public Sub SetPresetCamera(ByVal PresetCamera As MsoPresetCamera)
             Me.PresetCamera = PresetCamera
