@@ -120,6 +120,19 @@ Public Class UnitTests44
     End Sub
 
     <Fact>
+    Public Sub AU2x4415_RestylesTheSmartArtAsAnOrganizationChart()
+        Dim oRestyle As Action(Of String) = Sub(style)
+                                                With Deck.Slides(3).Shapes(2).SmartArt
+                                                    .Layout = "Organization Chart"
+                                                    .Color = "Transparent Gradient Range - Accent 1"
+                                                    .QuickStyle = style
+                                                End With
+                                            End Sub
+        Assert.NotEqual(100, Score(RunUnit("AU2x4415", Sub() oRestyle("Intense Effect"))))
+        Assert.Equal(100, Score(RunUnit("AU2x4415", Sub() oRestyle("Polished"))))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4416_LinksTheTitleToTheLastSlide()
         Assert.NotEqual(100, Score(RunUnit("AU2x4416")))
         Assert.Equal(100, Score(RunUnit("AU2x4416", Sub()

@@ -107,11 +107,6 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             pioApplication = application
         End Sub
 
-        ''' <summary>The SmartArt layouts the insert box offers: its button, the layout id and its category.</summary>
-        Private Shared ReadOnly SmartArtLayouts As New Dictionary(Of String, String()) From {
-            {"Basic Block List", {"default", "list"}}, {"Basic Process", {"process1", "process"}},
-            {"Organization Chart", {"orgChart1", "hierarchy"}}, {"Hierarchy", {"hierarchy1", "hierarchy"}}}
-
         Public Overrides Sub ExecuteMso(ByVal idMso As String)
             Select Case idMso
                 Case "FileSave"
@@ -132,12 +127,12 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 Case "SmartArtInsert"
                     ' Choose a SmartArt Graphic: each layout button inserts that graphic on the slide shown and closes the box.
                     Dim oButtons As New Dictionary(Of String, Action(Of IntPtr))
-                    For Each oLayout In SmartArtLayouts
-                        Dim sLayout As String() = oLayout.Value
-                        oButtons.Add(oLayout.Key, Sub(h)
-                                                      Dim oShape As Shape = pioApplication.ActiveWindow.View.Slide.Shapes.Append(New Shape(pioApplication.ActiveWindow.View.Slide.Shapes) With {.Type = MsoShapeType.msoSmartArt, .HasSmartArt = MsoTriState.msoTrue, .Left = 120, .Top = 130, .Width = 480, .Height = 320, .SmartArtLayout = sLayout}, "Diagram")
-                                                      PowerPointStandIn.Desktop.RemoveWindow(h)
-                                                  End Sub)
+                    For Each sLayout As String In SmartArt.Layouts.Keys
+                        oButtons.Add(sLayout, Sub(h)
+                                                  Dim oShape As Shape = pioApplication.ActiveWindow.View.Slide.Shapes.Append(New Shape(pioApplication.ActiveWindow.View.Slide.Shapes) With {.Type = MsoShapeType.msoSmartArt, .HasSmartArt = MsoTriState.msoTrue, .Left = 120, .Top = 130, .Width = 480, .Height = 320}, "Diagram")
+                                                  oShape.SmartArt.Layout = sLayout
+                                                  PowerPointStandIn.Desktop.RemoveWindow(h)
+                                              End Sub)
                     Next
                     PowerPointStandIn.Desktop.OpenDialog(pioApplication.MainWindow, "Choose a SmartArt Graphic", oButtons)
                 Case "FilePublishSlides"

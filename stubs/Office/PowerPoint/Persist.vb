@@ -357,10 +357,14 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 Dim oRels As New XElement(Rel + "Relationships")
                 For Each oShape As Shape In oSlide.Shapes.Items.Where(Function(sh) sh.HasSmartArt = MsoTriState.msoTrue)
                     iDiagram += 1
-                    oRels.Add(New XElement(Rel + "Relationship", New XAttribute("Id", "rId" & iDiagram), New XAttribute("Type", R.NamespaceName & "/diagramLayout"), New XAttribute("Target", "../diagrams/layout" & iDiagram & ".xml")))
-                    oPackage.Add(Part("/ppt/diagrams/layout" & iDiagram & ".xml", New XElement(Dgm + "layoutDef", New XAttribute(XNamespace.Xmlns + "dgm", Dgm.NamespaceName),
-                        New XAttribute("uniqueId", "urn:microsoft.com/office/officeart/2005/8/layout/" & oShape.SmartArtLayout(0)),
-                        New XElement(Dgm + "catLst", New XElement(Dgm + "cat", New XAttribute("type", oShape.SmartArtLayout(1)), New XAttribute("pri", 1000))))))
+                    For Each oDef In {Tuple.Create("Layout", "layout", "layoutDef", SmartArt.Layouts(oShape.SmartArt.Layout)),
+                                      Tuple.Create("Colors", "colors", "colorsDef", SmartArt.ColorSets(oShape.SmartArt.Color)),
+                                      Tuple.Create("QuickStyle", "quickStyle", "styleDef", SmartArt.Styles(oShape.SmartArt.QuickStyle))}
+                        oRels.Add(New XElement(Rel + "Relationship", New XAttribute("Id", "rId" & oRels.Elements().Count() + 1), New XAttribute("Type", R.NamespaceName & "/diagram" & oDef.Item1), New XAttribute("Target", "../diagrams/" & oDef.Item2 & iDiagram & ".xml")))
+                        oPackage.Add(Part("/ppt/diagrams/" & oDef.Item2 & iDiagram & ".xml", New XElement(Dgm + oDef.Item3, New XAttribute(XNamespace.Xmlns + "dgm", Dgm.NamespaceName),
+                            New XAttribute("uniqueId", "urn:microsoft.com/office/officeart/2005/8/" & If(oDef.Item1 = "QuickStyle", "quickstyle", oDef.Item2) & "/" & oDef.Item4(0)),
+                            New XElement(Dgm + "catLst", New XElement(Dgm + "cat", New XAttribute("type", oDef.Item4(1)), New XAttribute("pri", 1000))))))
+                    Next
                 Next
                 If oRels.HasElements Then oPackage.Add(Part("/ppt/slides/_rels/slide" & oSlide.SlideIndex & ".xml.rels", oRels))
             Next

@@ -136,8 +136,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Public Property HasChart As MsoTriState = MsoTriState.msoFalse
         Public ReadOnly Property Chart As New Chart
         Public Property HasSmartArt As MsoTriState = MsoTriState.msoFalse
-        ''' <summary>A SmartArt graphic's layout: its id and its category (as its layout part names them).</summary>
-        Friend SmartArtLayout As String() = {"default", "list"}
+        Public ReadOnly Property SmartArt As New SmartArt
         Public ReadOnly Property Tags As New Tags
         Public ReadOnly Property TextFrame As New TextFrame
         Public ReadOnly Property Fill As New FillFormat
@@ -379,6 +378,56 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Public Property Transparency As Single
         Public Property DashStyle As MsoLineDashStyle = MsoLineDashStyle.msoLineSolid
         Public ReadOnly Property ForeColor As New ColorFormat
+    End Class
+
+    ''' <summary>A SmartArt graphic as the SmartArt Tools galleries set it: its layout, colours and style, each
+    ''' chosen by its name in the gallery and kept as the id and category its part carries.</summary>
+    Public Class SmartArt
+        Friend Shared ReadOnly Layouts As New Dictionary(Of String, String()) From {
+            {"Basic Block List", {"default", "list"}}, {"Basic Process", {"process1", "process"}},
+            {"Organization Chart", {"orgChart1", "hierarchy"}}, {"Hierarchy", {"hierarchy1", "hierarchy"}}}
+        Friend Shared ReadOnly ColorSets As New Dictionary(Of String, String()) From {
+            {"Colored Outline - Accent 1", {"accent1_1", "accent1"}}, {"Colored Fill - Accent 1", {"accent1_2", "accent1"}},
+            {"Gradient Range - Accent 1", {"accent1_3", "accent1"}}, {"Gradient Loop - Accent 1", {"accent1_4", "accent1"}},
+            {"Transparent Gradient Range - Accent 1", {"accent1_5", "accent1"}}}
+        Friend Shared ReadOnly Styles As New Dictionary(Of String, String()) From {
+            {"Simple Fill", {"simple1", "simple"}}, {"Subtle Effect", {"simple3", "simple"}}, {"Intense Effect", {"simple5", "simple"}},
+            {"Polished", {"3d1", "3D"}}, {"Inset", {"3d2", "3D"}}, {"Cartoon", {"3d3", "3D"}}}
+        Private pioLayout As String = "Basic Block List"
+        Private pioColor As String = "Colored Fill - Accent 1"
+        Private pioStyle As String = "Simple Fill"
+
+        Private Shared Function Pick(ByVal gallery As Dictionary(Of String, String()), ByVal name As String) As String
+            If Not gallery.ContainsKey(name) Then Throw New System.Runtime.InteropServices.COMException("Not in the gallery: " & name)
+            Return name
+        End Function
+
+        Public Property Layout As String
+            Get
+                Return pioLayout
+            End Get
+            Set(ByVal value As String)
+                pioLayout = Pick(Layouts, value)
+            End Set
+        End Property
+
+        Public Property Color As String
+            Get
+                Return pioColor
+            End Get
+            Set(ByVal value As String)
+                pioColor = Pick(ColorSets, value)
+            End Set
+        End Property
+
+        Public Property QuickStyle As String
+            Get
+                Return pioStyle
+            End Get
+            Set(ByVal value As String)
+                pioStyle = Pick(Styles, value)
+            End Set
+        End Property
     End Class
 
     ''' <summary>The chart of a chart shape: the style it is drawn with (1 to 48; 2 by default), its type (the
