@@ -667,7 +667,7 @@ Friend Class AU2x4414
         Try
             ' The copy goes to the template folder that PreInit empties. The open presentation
             ' itself is not saved by this step.
-            oPresentation.SaveCopyAs(csPathXmlFile, Microsoft.Office.Interop.PowerPoint.PpSaveAsFileType.ppSaveAsOpenXMLPresentation)
+            oPresentation.SaveCopyAs(csPathXmlFile, Microsoft.Office.Interop.PowerPoint.PpSaveAsFileType.ppSaveAsXMLPresentation)
             oDom.Load(csPathXmlFile)
 
             oNsmgr = New XmlNamespaceManager(oDom.NameTable)

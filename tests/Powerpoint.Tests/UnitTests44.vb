@@ -120,6 +120,12 @@ Public Class UnitTests44
     End Sub
 
     <Fact>
+    Public Sub AU2x4414_RemovesABoxFromTheOrganizationChart()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4414")))
+        Assert.Equal(100, Score(RunUnit("AU2x4414", Sub() Deck.Slides(3).Shapes(2).SmartArt.AllNodes(2).Delete())))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4415_RestylesTheSmartArtAsAnOrganizationChart()
         Dim oRestyle As Action(Of String) = Sub(style)
                                                 With Deck.Slides(3).Shapes(2).SmartArt

@@ -88,6 +88,8 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 New XAttribute("hasChart", s.HasChart = MsoTriState.msoTrue),
                 New XAttribute("chartType", s.Chart.ChartType),
                 New XAttribute("hasSmartArt", s.HasSmartArt = MsoTriState.msoTrue),
+                If(s.HasSmartArt = MsoTriState.msoTrue, New XElement("smartArt", New XAttribute("layout", s.SmartArt.Layout), New XAttribute("color", s.SmartArt.Color), New XAttribute("style", s.SmartArt.QuickStyle),
+                    s.SmartArt.AllNodes.Items.Select(Function(n) New XElement("node", New XAttribute("level", n.Level)))), Nothing),
                 If(s.TableData Is Nothing, Nothing, New XElement("table", New XAttribute("rows", s.TableData.RowList.Count), New XAttribute("columns", s.TableData.ColumnList.Count))),
                 WriteTags(s.Tags),
                 New XElement("anim", New XAttribute("entry", CInt(s.AnimationSettings.EntryEffect)), New XAttribute("level", CInt(s.AnimationSettings.TextLevelEffect)),
@@ -298,6 +300,14 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             If CBool(If(e.Attribute("hasChart")?.Value, CStr(s.Type = MsoShapeType.msoChart))) Then s.HasChart = MsoTriState.msoTrue
             If CBool(If(e.Attribute("hasSmartArt")?.Value, CStr(s.Type = MsoShapeType.msoSmartArt))) Then s.HasSmartArt = MsoTriState.msoTrue
             If e.Attribute("chartType") IsNot Nothing Then s.Chart.ChartType = CInt(e.Attribute("chartType"))
+            Dim oSmartArt As XElement = e.Element("smartArt")
+            If oSmartArt IsNot Nothing Then
+                s.SmartArt.Layout = If(oSmartArt.Attribute("layout")?.Value, s.SmartArt.Layout)
+                s.SmartArt.Color = If(oSmartArt.Attribute("color")?.Value, s.SmartArt.Color)
+                s.SmartArt.QuickStyle = If(oSmartArt.Attribute("style")?.Value, s.SmartArt.QuickStyle)
+                s.SmartArt.AllNodes.Items.Clear()
+                s.SmartArt.AllNodes.Items.AddRange(oSmartArt.Elements("node").Select(Function(n) New SmartArtNode With {.Owner = s.SmartArt, .pioLevel = CInt(Number(n, "level", 1))}))
+            End If
             Dim oTable As XElement = e.Element("table")
             If oTable IsNot Nothing Then s.TableData = New Table(CInt(oTable.Attribute("rows")), CInt(oTable.Attribute("columns")), s.Width, s.Height)
             ReadTags(s.Tags, e)

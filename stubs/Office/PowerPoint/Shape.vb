@@ -189,6 +189,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
 
         Public ReadOnly Property GroupItems As GroupShapes
             Get
+                If HasSmartArt = MsoTriState.msoTrue Then Return New GroupShapes(SmartArt.Drawing(CType(Me, Shape)))
                 If Type <> MsoShapeType.msoGroup Then Throw New System.Runtime.InteropServices.COMException("This shape is not a group.")
                 Return New GroupShapes(Members)
             End Get
@@ -397,6 +398,31 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Private pioColor As String = "Colored Fill - Accent 1"
         Private pioStyle As String = "Simple Fill"
 
+        ''' <summary>The graphic's points in text-pane order, each at its outline level (1 = top); a new graphic
+        ''' has the five top-level points of the default list.</summary>
+        Public ReadOnly Property AllNodes As New SmartArtNodes
+
+        Public Sub New()
+            For i As Integer = 1 To 5
+                AllNodes.Items.Add(New SmartArtNode With {.Owner = Me, .pioLevel = 1})
+            Next
+        End Sub
+
+        ''' <summary>The shapes the graphic is drawn with: a box per point and, in a hierarchy, a connector from each
+        ''' point below the top to its parent.</summary>
+        Friend Function Drawing(ByVal owner As Shape) As List(Of Shape)
+            Dim oShapes As New List(Of Shape)
+            For Each oNode As SmartArtNode In AllNodes.Items
+                oShapes.Add(New Shape(owner.Parent) With {.GroupParent = owner, .Name = "Rectangle " & (oShapes.Count + 1)})
+            Next
+            If Layouts(pioLayout)(1) = "hierarchy" Then
+                For Each oNode As SmartArtNode In AllNodes.Items.Where(Function(n) n.Level > 1)
+                    oShapes.Add(New Shape(owner.Parent) With {.GroupParent = owner, .Name = "Elbow Connector " & (oShapes.Count + 1)})
+                Next
+            End If
+            Return oShapes
+        End Function
+
         Private Shared Function Pick(ByVal gallery As Dictionary(Of String, String()), ByVal name As String) As String
             If Not gallery.ContainsKey(name) Then Throw New System.Runtime.InteropServices.COMException("Not in the gallery: " & name)
             Return name
@@ -428,6 +454,32 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 pioStyle = Pick(Styles, value)
             End Set
         End Property
+    End Class
+
+    Public Class SmartArtNodes
+        Inherits PpCollection(Of SmartArtNode)
+    End Class
+
+    ''' <summary>A point of a SmartArt graphic (a box in its drawing).</summary>
+    Public Class SmartArtNode
+        Friend Owner As SmartArt
+        Friend pioLevel As Integer
+
+        Public ReadOnly Property Level As Integer
+            Get
+                Return pioLevel
+            End Get
+        End Property
+
+        ''' <summary>Deletes the point with the points below it.</summary>
+        Public Sub Delete()
+            Dim oItems As List(Of SmartArtNode) = Owner.AllNodes.Items
+            Dim i As Integer = oItems.IndexOf(Me)
+            Do While i + 1 < oItems.Count AndAlso oItems(i + 1).Level > Level
+                oItems.RemoveAt(i + 1)
+            Loop
+            oItems.RemoveAt(i)
+        End Sub
     End Class
 
     ''' <summary>The chart of a chart shape: the style it is drawn with (1 to 48; 2 by default), its type (the
