@@ -131,6 +131,21 @@ Public Class UnitTests41
     End Sub
 
     <Fact>
+    Public Sub AU2x4118_SetsTheSlidesTo16By9()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4118")))
+        Assert.Equal(100, Score(RunUnit("AU2x4118", Sub() Deck.PageSetup.SlideSize = PpSlideSizeType.ppSlideSizeOnScreen16x9)))
+    End Sub
+
+    <Fact>
+    Public Sub AU2x4119_PreviewsAllSlidesAsHandoutsOfTwo()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4119")))
+        Assert.Equal(100, Score(RunUnit("AU2x4119", Sub()
+                                                         App.ActiveWindow.ViewType = PpViewType.ppViewPrintPreview
+                                                         App.ActiveWindow.View.PrintOptions.OutputType = PpPrintOutputType.ppPrintOutputTwoSlideHandouts
+                                                     End Sub)))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4120_CreatesANewPresentation()
         Assert.NotEqual(100, Score(RunUnit("AU2x4120")))
         Assert.Equal(100, Score(RunUnit("AU2x4120", Sub() App.Presentations.Add())))
