@@ -10,6 +10,7 @@ Public Class SharedRulesTests
 
     Private Shared ReadOnly Property Part As Reflection.Assembly
         Get
+            OfficeStandIn.Installation.Ensure()
             Return GetType(Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.Manager).Assembly
         End Get
     End Property

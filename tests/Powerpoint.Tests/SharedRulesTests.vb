@@ -102,6 +102,7 @@ Public Class SharedRulesTests
 
     <Fact>
     Public Sub TheManagerSetsThePathsLetsTheClientQuitAndClosesTheApplication()
+        OfficeStandIn.Installation.Ensure()
         Dim oManager = HostRunner.LoadManager(GetType(Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.Manager).Assembly)
         Dim oPaths = Assert.IsType(Of Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.Component.Paths)(oManager.pioPaths)
         Assert.Equal(Path.Combine(Path.GetDirectoryName(GetType(Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.Manager).Assembly.Location), "Data"), oPaths.SourceFilePath)
