@@ -116,7 +116,7 @@ Public Class SharedRulesTests
         App.CommandBars.ExecuteMso("FilePublishSlides")
         Assert.False(oManager.BeforeQuit(oBox))
         Assert.Equal("PowerPoint is busy: close its dialog boxes first.", oBox.Message)
-        PowerPointStandIn.Desktop.SendMessage(PowerPointStandIn.Desktop.FindWindow("#32770", "Publish Slides"), &H10)
+        OfficeStandIn.Desktop.SendMessage(OfficeStandIn.Desktop.FindWindow("#32770", "Publish Slides"), &H10)
         Assert.True(oManager.BeforeQuit(oBox))
         Assert.Single(Process.GetProcessesByName(Application.ProcessName))
         oManager.SetFocusApplication()

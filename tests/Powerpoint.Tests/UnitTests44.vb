@@ -113,7 +113,7 @@ Public Class UnitTests44
         Dim oInsert As Action(Of String) = Sub(layout)
                                                App.ActiveWindow.View.GotoSlide(3)
                                                App.CommandBars.ExecuteMso("SmartArtInsert")
-                                               PowerPointStandIn.Desktop.Click(PowerPointStandIn.Desktop.FindWindow("#32770", "Choose a SmartArt Graphic"), layout)
+                                               OfficeStandIn.Desktop.Click(OfficeStandIn.Desktop.FindWindow("#32770", "Choose a SmartArt Graphic"), layout)
                                            End Sub
         Assert.NotEqual(100, Score(RunUnit("AU2x4413", Sub() oInsert("Hierarchy"))))
         Assert.Equal(100, Score(RunUnit("AU2x4413", Sub() oInsert("Organization Chart"))))

@@ -22,7 +22,7 @@ Public Class UnitTests46
         Assert.NotEqual(100, Score(RunUnit("AU2x4603", Sub() App.CommandBars.ExecuteMso("FilePackageForCD"))))
         Assert.Equal(100, Score(RunUnit("AU2x4603", Sub()
                                                          App.CommandBars.ExecuteMso("FilePackageForCD")
-                                                         PowerPointStandIn.Desktop.Click(PowerPointStandIn.Desktop.FindWindow("#32770", "Package for CD"), "Options...")
+                                                         OfficeStandIn.Desktop.Click(OfficeStandIn.Desktop.FindWindow("#32770", "Package for CD"), "Options...")
                                                      End Sub)))
     End Sub
 

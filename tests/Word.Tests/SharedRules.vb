@@ -98,14 +98,14 @@ Public Class SharedRules
             Dim oContent As MessageBoxContent = Nothing
             Assert.False(oManager.BeforeQuit(oContent))
             Assert.Equal("Please close the dialog box open in Word.", oContent.Message)
-            WordStandIn.Desktop.SendMessage(FindDialog(), &H10)
+            OfficeStandIn.Desktop.SendMessage(FindDialog(), &H10)
             Assert.True(oManager.BeforeQuit(oContent))
         End Using
     End Sub
 
     ''' <summary>The handle of Word's Find and Replace box, the window above Word's main window.</summary>
     Private Shared Function FindDialog() As IntPtr
-        Return WordStandIn.Desktop.GetWindow(AppManagerProcess.MainWindowHandle, 3)
+        Return OfficeStandIn.Desktop.GetWindow(AppManagerProcess.MainWindowHandle, 3)
     End Function
 
     Private Shared ReadOnly Property AppManagerProcess As Process
@@ -120,7 +120,7 @@ Public Class SharedRules
             HostRunner.RunPhases(HostRunner.CreateUnit(oManager, "AU3x4306"), Sub() Word.CommandBars.ExecuteMso("FindDialog"))
             Dim oContent As MessageBoxContent = Nothing
             Assert.True(oManager.BeforeQuit(oContent))
-            Assert.False(WordStandIn.Desktop.IsOpen("Find and Replace"))
+            Assert.Equal(IntPtr.Zero, OfficeStandIn.Desktop.FindWindow(OfficeStandIn.Desktop.DialogClass, "Find and Replace"))
         End Using
     End Sub
 

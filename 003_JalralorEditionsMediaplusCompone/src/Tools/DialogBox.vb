@@ -15,22 +15,22 @@ Namespace Tools
 
         ' The user32 window calls, answered by the desktop the stand-in program keeps (this host has no window manager).
         Private Shared Sub EnumWindows(ByVal lpEnumFunc As Func(Of IntPtr, Boolean))
-            PowerPointStandIn.Desktop.EnumWindows(lpEnumFunc)
+            OfficeStandIn.Desktop.EnumWindows(lpEnumFunc)
         End Sub
         Private Shared Function GetWindow(ByVal hWnd As IntPtr, ByVal wCmd As Integer) As IntPtr
-            Return PowerPointStandIn.Desktop.GetWindow(hWnd, wCmd)
+            Return OfficeStandIn.Desktop.GetWindow(hWnd, wCmd)
         End Function
         Private Shared Function GetWindowText(ByVal hWnd As IntPtr, ByVal lpString As StringBuilder, ByVal cch As Integer) As Integer
-            Return PowerPointStandIn.Desktop.GetWindowText(hWnd, lpString, cch)
+            Return OfficeStandIn.Desktop.GetWindowText(hWnd, lpString, cch)
         End Function
         Private Shared Function GetClassName(ByVal hWnd As IntPtr, ByVal lpClassName As StringBuilder, ByVal nMaxCount As Integer) As Integer
-            Return PowerPointStandIn.Desktop.GetClassName(hWnd, lpClassName, nMaxCount)
+            Return OfficeStandIn.Desktop.GetClassName(hWnd, lpClassName, nMaxCount)
         End Function
         Private Shared Function IsWindowVisible(ByVal hWnd As IntPtr) As Boolean
-            Return PowerPointStandIn.Desktop.IsWindowVisible(hWnd)
+            Return OfficeStandIn.Desktop.IsWindowVisible(hWnd)
         End Function
         Private Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
-            Return PowerPointStandIn.Desktop.SendMessage(hWnd, Msg)
+            Return OfficeStandIn.Desktop.SendMessage(hWnd, Msg)
         End Function
 
         ''' <summary>The component's strings (titles of the program's windows).</summary>

@@ -30,7 +30,7 @@ Namespace Tools
     ''' To get extended error information, call GetLastError.</returns>
     ''' <remarks></remarks>
     Private Shared Function GetWindow(ByVal hWnd As IntPtr, ByVal wCmd As Integer) As IntPtr
-      Return WordStandIn.Desktop.GetWindow(hWnd, wCmd)
+      Return OfficeStandIn.Desktop.GetWindow(hWnd, wCmd)
     End Function
 
     ''' <summary>
@@ -44,7 +44,7 @@ Namespace Tools
     ''' This function cannot retrieve the text of an edit control in another application.</returns>
     ''' <remarks>GetWindowText</remarks>
     Private Shared Function GetWindowText(ByVal hwnd As IntPtr, ByVal lpString As System.Text.StringBuilder, ByVal cch As Int32) As Int32
-      Return WordStandIn.Desktop.GetWindowText(hwnd, lpString, cch)
+      Return OfficeStandIn.Desktop.GetWindowText(hwnd, lpString, cch)
     End Function
 
     ''' <summary>
@@ -56,7 +56,7 @@ Namespace Tools
     '''For more information, see the following Remarks section. </returns>
     ''' <remarks>GetWindowTextLength</remarks>
     Private Shared Function GetWindowTextLength(ByVal hwnd As IntPtr) As Int32
-      Return WordStandIn.Desktop.GetWindowTextLength(hwnd)
+      Return OfficeStandIn.Desktop.GetWindowTextLength(hwnd)
     End Function
 
     ''' <summary>
@@ -69,7 +69,7 @@ Namespace Tools
     ''' If the function fails, the return value is zero. To get extended error information, call GetLastError.</returns>
     ''' <remarks></remarks>
     Private Shared Function GetWindowLong(ByVal hWnd As IntPtr, ByVal nIndex As Integer) As Integer
-      Return WordStandIn.Desktop.GetWindowLong(hWnd, nIndex)
+      Return OfficeStandIn.Desktop.GetWindowLong(hWnd, nIndex)
     End Function
 
     ''' <summary>
@@ -80,7 +80,7 @@ Namespace Tools
     ''' Otherwise, the return value is zero. Because the return value specifies whether the window has the WS_VISIBLE style, it may be nonzero even if the window is totally obscured by other windows.</returns>
     ''' <remarks></remarks>
     Private Shared Function IsWindowVisible(ByVal hwnd As IntPtr) As Boolean
-      Return WordStandIn.Desktop.IsWindowVisible(hwnd)
+      Return OfficeStandIn.Desktop.IsWindowVisible(hwnd)
     End Function
 
     ''' <summary>
@@ -92,7 +92,7 @@ Namespace Tools
     ''' If the window has no parent or owner, the return value is NULL. To get extended error information, call GetLastError.</returns>
     ''' <remarks></remarks>
     Private Shared Function GetParent(ByVal hWnd As Int32) As IntPtr
-      Return WordStandIn.Desktop.GetParent(hWnd)
+      Return OfficeStandIn.Desktop.GetParent(hWnd)
     End Function
 
     ''' <summary>
@@ -106,7 +106,7 @@ Namespace Tools
     ''' <remarks></remarks>
     Private Shared Function SendMessage(ByVal hWnd As IntPtr, _
                                       ByVal Msg As Int32) As Int32
-      Return WordStandIn.Desktop.SendMessage(hWnd, Msg)
+      Return OfficeStandIn.Desktop.SendMessage(hWnd, Msg)
     End Function
 
     ''' <summary>
@@ -118,7 +118,7 @@ Namespace Tools
     ''' <returns>If the window was brought to the foreground, the return value is true.</returns>
     ''' <remarks></remarks>
     Private Shared Function SetForegroundWindow(ByVal hWnd As IntPtr) As Boolean
-      Return WordStandIn.Desktop.SetForegroundWindow(hWnd)
+      Return OfficeStandIn.Desktop.SetForegroundWindow(hWnd)
     End Function
 
 #End Region

@@ -28,7 +28,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             While Not Process.GetProcessesByName(ProcessName).Any(Function(p) p.Id = pioProcess.Id) AndAlso Date.Now < dLimit
                 Threading.Thread.Sleep(10)
             End While
-            PowerPointStandIn.Desktop.AddMainWindow(MainWindow, "PP12FrameClass", Caption)
+            OfficeStandIn.Desktop.AddMainWindow(MainWindow, "PP12FrameClass", Caption)
             AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() EndProcess()
             AddHandler AppDomain.CurrentDomain.UnhandledException, Sub() EndProcess()
         End Sub
@@ -36,7 +36,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         ''' <summary>The program's process ends with it (on Quit, or when the host ends).</summary>
         Private Sub EndProcess()
             If pioProcess IsNot Nothing AndAlso Not pioProcess.HasExited Then
-                PowerPointStandIn.Desktop.RemoveWindow(MainWindow)
+                OfficeStandIn.Desktop.RemoveWindow(MainWindow)
                 pioProcess.Kill()
                 pioProcess.WaitForExit()
             End If
@@ -123,7 +123,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                     oAlbum.Slides.AddSlide(1, oAlbum.SlideMaster.CustomLayouts(1)).Shapes(1).TextFrame.TextRange.Text = "Photo Album"
                 Case "FilePackageForCD"
                     ' Package for CD, whose Options... button opens its Options box over it.
-                    PowerPointStandIn.Desktop.OpenDialog(pioApplication.MainWindow, "Package for CD", New Dictionary(Of String, Action(Of IntPtr)) From {{"Options...", Sub(h) PowerPointStandIn.Desktop.OpenDialog(h, "Options")}})
+                    OfficeStandIn.Desktop.OpenDialog(pioApplication.MainWindow, "Package for CD", New Dictionary(Of String, Action(Of IntPtr)) From {{"Options...", Sub(h) OfficeStandIn.Desktop.OpenDialog(h, "Options")}})
                 Case "SmartArtInsert"
                     ' Choose a SmartArt Graphic: each layout button inserts that graphic on the slide shown and closes the box.
                     Dim oButtons As New Dictionary(Of String, Action(Of IntPtr))
@@ -131,12 +131,12 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                         oButtons.Add(sLayout, Sub(h)
                                                   Dim oShape As Shape = pioApplication.ActiveWindow.View.Slide.Shapes.Append(New Shape(pioApplication.ActiveWindow.View.Slide.Shapes) With {.Type = MsoShapeType.msoSmartArt, .HasSmartArt = MsoTriState.msoTrue, .Left = 120, .Top = 130, .Width = 480, .Height = 320}, "Diagram")
                                                   oShape.SmartArt.Layout = sLayout
-                                                  PowerPointStandIn.Desktop.RemoveWindow(h)
+                                                  OfficeStandIn.Desktop.RemoveWindow(h)
                                               End Sub)
                     Next
-                    PowerPointStandIn.Desktop.OpenDialog(pioApplication.MainWindow, "Choose a SmartArt Graphic", oButtons)
+                    OfficeStandIn.Desktop.OpenDialog(pioApplication.MainWindow, "Choose a SmartArt Graphic", oButtons)
                 Case "FilePublishSlides"
-                    PowerPointStandIn.Desktop.OpenDialog(pioApplication.MainWindow, "Publish Slides")
+                    OfficeStandIn.Desktop.OpenDialog(pioApplication.MainWindow, "Publish Slides")
                 Case "SelectAll"
                     pioApplication.ActiveWindow.Selection.SelectAll()
                 Case "OutlineCollapse", "OutlineExpand", "OutlineCollapseAll", "OutlineExpandAll"

@@ -27,7 +27,7 @@ Public Class _Application
         While Not Process.GetProcessesByName(ProcessName).Any(Function(p) p.Id = pioProcess.Id) AndAlso (Date.Now - oStarted).TotalSeconds < 10
             Threading.Thread.Sleep(10)
         End While
-        WordStandIn.Desktop.AddMainWindow(pioProcess.MainWindowHandle, "Microsoft Word")
+        OfficeStandIn.Desktop.AddMainWindow(pioProcess.MainWindowHandle, "OpusApp", "Microsoft Word")
         CommandBars = New WordCommandBars(pioProcess.MainWindowHandle)
         pioDocuments = New Documents(Me)
         Options = New Options
@@ -107,7 +107,7 @@ Public Class _Application
         For Each oDocument As Document In DocumentList.ToArray()
             oDocument.Close(False)
         Next
-        WordStandIn.Desktop.RemoveWindow(pioProcess.MainWindowHandle)
+        OfficeStandIn.Desktop.RemoveWindow(pioProcess.MainWindowHandle)
         If Not pioProcess.HasExited Then pioProcess.Kill()
         pioProcess.WaitForExit()
         Dim oEnded As Date = Date.Now
@@ -141,7 +141,7 @@ Friend Class WordCommandBars
 
     Public Overrides Sub ExecuteMso(ByVal idMso As String)
         If idMso = "FindDialog" OrElse idMso = "ReplaceDialog" Then
-            If Not WordStandIn.Desktop.IsOpen(FindDialogTitle) Then WordStandIn.Desktop.OpenDialog(pioMainWindow, FindDialogTitle)
+            If OfficeStandIn.Desktop.FindWindow(OfficeStandIn.Desktop.DialogClass, FindDialogTitle) = IntPtr.Zero Then OfficeStandIn.Desktop.OpenDialog(pioMainWindow, FindDialogTitle)
         Else
             MyBase.ExecuteMso(idMso)
         End If

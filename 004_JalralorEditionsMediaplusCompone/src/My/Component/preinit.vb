@@ -24,7 +24,7 @@ Friend NotInheritable Class PreInit
 
 #Region "Déclaration Api"
 
-    Private Shared ReadOnly ShowWindow As Func(Of IntPtr, enuWindowShowStyle, Boolean) = Function(hwnd, nCmdShow) WordStandIn.Desktop.ShowWindow(hwnd, nCmdShow)
+    Private Shared ReadOnly ShowWindow As Func(Of IntPtr, enuWindowShowStyle, Boolean) = Function(hwnd, nCmdShow) OfficeStandIn.Desktop.ShowWindow(hwnd, nCmdShow)
     ''' <summary>
     ''' Values are the Win32 SW_HIDE, SW_SHOWNORMAL, SW_SHOWMINIMIZED and SW_SHOWMAXIMIZED codes.
     ''' They must stay unchanged because they are passed straight to ShowWindow.
