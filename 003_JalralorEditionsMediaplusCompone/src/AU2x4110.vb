@@ -345,7 +345,7 @@ Friend Class AU2x4110
                 To ppOPresentation.Slides.Count
 
                 ' The loop stops at the first slide for which CheckTag returns True with the
-                ' Var_SlideTagDeleted value. One such slide is enough for full marks.
+                ' Var_SlideTagDeleted value. One such slide left means the slide was not deleted.
                 If poTag.CheckTag(ppOPresentation.Slides(i), Resources.GetStringValue("Var_SlideTagDeleted")) Then
                     pbResult = True
                     Exit For
@@ -353,7 +353,7 @@ Friend Class AU2x4110
 
             Next i
 
-            If pbResult = False Then
+            If pbResult = True Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 'Trace

@@ -72,6 +72,12 @@ Public Class UnitTests41
     End Sub
 
     <Fact>
+    Public Sub AU2x4110_DeletesTheThirdSlide()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4110")))
+        Assert.Equal(100, Score(RunUnit("AU2x4110", Sub() Deck.Slides(3).Delete())))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4111_MovesTheSecondSlideAfterTheFourth()
         Assert.NotEqual(100, Score(RunUnit("AU2x4111")))
         Assert.Equal(100, Score(RunUnit("AU2x4111", Sub() Deck.Slides(2).MoveTo(4))))

@@ -26,6 +26,13 @@ Public Class UnitTests42
     End Sub
 
     <Fact>
+    Public Sub AU2x4203_ReplacesOneWordWithoutRetypingTheLine()
+        Assert.NotEqual(100, Score(RunUnit("AU2x4203")))
+        Assert.Equal(100, Score(RunUnit("AU2x4203", Sub() Deck.Slides(3).Shapes(2).TextFrame.TextRange.Paragraphs(5).Words(2).Text = "Wood")))
+        Assert.Equal(0, Score(RunUnit("AU2x4203", Sub() Deck.Slides(3).Shapes(2).TextFrame.TextRange.Paragraphs(5).Characters(1, 9).Text = "Solid Wood")))
+    End Sub
+
+    <Fact>
     Public Sub AU2x4204_EnlargesOneWord()
         Assert.NotEqual(100, Score(RunUnit("AU2x4204")))
         Assert.Equal(100, Score(RunUnit("AU2x4204", Sub() Word(3, 2, 11).Font.Size = 28)))

@@ -409,7 +409,29 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                     Return New XElement(P + "graphicFrame", New XElement(P + "nvGraphicFramePr", oNv), New XElement(P + "xfrm", oOff.Elements()))
             End Select
             Return New XElement(P + "sp", New XElement(P + "nvSpPr", oNv), New XElement(P + "spPr", oOff),
-                New XElement(P + "txBody", s.TextFrame.TextRange.Text.Split(vbCr.ToCharArray()).Select(Function(para) New XElement(A + "p", New XElement(A + "r", New XElement(A + "t", para))))))
+                New XElement(P + "txBody", Paragraphs(s.TextFrame.Store)))
+        End Function
+
+        ''' <summary>A text body's paragraphs (a:p), each split into runs (a:r) where text typed in this session
+        ''' begins or ends; a typed run is marked proofed since typing (dirty="0").</summary>
+        Private Shared Function Paragraphs(ByVal store As TextStore) As List(Of XElement)
+            Dim oParas As New List(Of XElement) From {New XElement(A + "p")}
+            Dim j As Integer = 0
+            While j < store.Chars.Count
+                If store.Chars(j) = vbCr Then
+                    oParas.Add(New XElement(A + "p"))
+                    j += 1
+                    Continue While
+                End If
+                Dim k As Integer = j
+                While k < store.Chars.Count AndAlso store.Chars(k) <> vbCr AndAlso store.Formats(k).Typed = store.Formats(j).Typed
+                    k += 1
+                End While
+                oParas.Last().Add(New XElement(A + "r", New XElement(A + "rPr", New XAttribute("lang", "en-US"), If(store.Formats(j).Typed, New XAttribute("dirty", "0"), Nothing)),
+                                               New XElement(A + "t", New String(store.Chars.GetRange(j, k - j).ToArray()))))
+                j = k
+            End While
+            Return oParas
         End Function
 
         ''' <summary>A chart's part (c:chartSpace): its style, title, plot area (group, axes) and legend.</summary>

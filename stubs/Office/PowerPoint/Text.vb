@@ -19,6 +19,8 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Public Emboss As Boolean
         Public Color As Integer
         Public Kerning As Single
+        ''' <summary>Typed in this session (through a range's Text): the flat XML save marks its runs proofed (dirty="0").</summary>
+        Public Typed As Boolean
 
         Public Function Clone() As CharFormat
             Return CType(MemberwiseClone(), CharFormat)
@@ -174,6 +176,9 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             Set(ByVal value As String)
                 Store.Replace(SpanStart, SpanLength, value)
                 SpanLength = If(value, "").Replace(vbCrLf, vbCr).Length
+                For i As Integer = SpanStart To SpanStart + SpanLength - 1
+                    Store.Formats(i).Typed = True
+                Next
             End Set
         End Property
 
