@@ -55,8 +55,10 @@ Namespace Global.Jalralor.Editions.Mediaplus.Client.Host
         End Function
 
         ''' <summary>Runs PreInit, Init, InitComplete, then what the learner does, then PreTest, Test and
-        ''' TestComplete, stopping at the first phase whose state is not Ok.</summary>
-        Public Shared Function RunPhases(ByVal unit As UnitManager, Optional ByVal learner As Action = Nothing, Optional ByVal output As TextWriter = Nothing) As UnitRun
+        ''' TestComplete, stopping at the first phase whose state is not Ok. Given the Manager, it also does the
+        ''' client's part around them: layout suspended from Init to InitComplete, the application shown and
+        ''' focused for the learner, hidden after TestComplete.</summary>
+        Public Shared Function RunPhases(ByVal unit As UnitManager, Optional ByVal learner As Action = Nothing, Optional ByVal output As TextWriter = Nothing, Optional ByVal manager As ComponentManager = Nothing) As UnitRun
             Dim oRun As New UnitRun
             Dim oResult As New Result
             Dim oPhases As New List(Of KeyValuePair(Of String, Func(Of ReadyState))) From {
@@ -70,6 +72,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Client.Host
                 New KeyValuePair(Of String, Func(Of ReadyState))("Test", Function() unit.Test(oResult)),
                 New KeyValuePair(Of String, Func(Of ReadyState))("TestComplete", AddressOf unit.TestComplete)}
             For Each oPhase In oPhases
+                If manager IsNot Nothing AndAlso oPhase.Key = "Init" Then manager.SuspendApplicationLayout()
                 Dim oState As ReadyState = oPhase.Value.Invoke()
                 oRun.States(oPhase.Key) = oState
                 If oPhase.Key = "Test" Then oRun.Result = oResult
@@ -79,14 +82,31 @@ Namespace Global.Jalralor.Editions.Mediaplus.Client.Host
                     If oPhase.Key = "Test" Then output.WriteLine("  score: " & oResult.Score & "  message: " & oResult.Message)
                 End If
                 If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit For
+                If manager Is Nothing Then Continue For
+                Select Case oPhase.Key
+                    Case "InitComplete"
+                        manager.ResumeApplicationLayout()
+                        manager.ShowApplication()
+                        manager.SetFocusApplication()
+                    Case "TestComplete"
+                        manager.HideApplication()
+                End Select
             Next
             Return oRun
         End Function
 
-        ''' <summary>The whole client's part for one unit; the Manager is disposed at the end.</summary>
+        ''' <summary>The whole client's part for one unit; as when the learner quits, the Manager is asked
+        ''' BeforeQuit, then disposed.</summary>
         Public Shared Function Run(ByVal part As Assembly, ByVal unitName As String, Optional ByVal learner As Action = Nothing, Optional ByVal output As TextWriter = Nothing) As UnitRun
             Using oManager As ComponentManager = LoadManager(part)
-                Return RunPhases(CreateUnit(oManager, unitName), learner, output)
+                Dim oRun As UnitRun = RunPhases(CreateUnit(oManager, unitName), learner, output, oManager)
+                Dim oBox As Plugin.Base.V1.Forms.MessageBoxContent = Nothing
+                Dim bQuit As Boolean = oManager.BeforeQuit(oBox)
+                If output IsNot Nothing Then
+                    output.WriteLine("BeforeQuit: " & bQuit.ToString())
+                    If oBox IsNot Nothing Then output.WriteLine("  box: " & oBox.Message)
+                End If
+                Return oRun
             End Using
         End Function
 
