@@ -41,6 +41,17 @@ Public Class UnitTests47
     End Sub
 
     <Fact>
+    Public Sub AU4x4713_GivesTheSameExerciseUnderADecimalComma()
+        Dim oCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("fr-FR")
+        Try
+            Assert.Equal(100, Score(RunUnit("AU4x4713", Sub() CType(Sheet().Scenarios(), Scenarios).Add("Best", Sheet().Range("D5"), 0.15).Show())))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = oCulture
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AU4x4709_TakesTheAbsoluteGap()
         Assert.Equal(100, Score(RunUnit("AU4x4709", Sub() Sheet().Range("H4").Formula = "=ABS(IF(F4>G4,F4-G4,G4-F4))")))
         Assert.Equal(0, Score(RunUnit("AU4x4709", Sub() Sheet().Range("H4").Formula = "=IF(F4>G4,F4-G4,G4-F4)")))
