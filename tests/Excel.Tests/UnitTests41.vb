@@ -165,7 +165,9 @@ Public Class UnitTests41
     <Fact>
     Public Sub AU4x4120_FramesTheTitleRowInRed()
         Assert.Equal(100, Score(RunUnit("AU4x4120", Sub() Sheet().Range("A1:F1").BorderAround(XlLineStyle.xlContinuous, XlBorderWeight.xlMedium, Color:=255))))
+        ' A wrong answer goes on to TestComplete, which closes the learner's workbook and empties its folder.
         Assert.Equal(0, Score(RunUnit("AU4x4120", Sub() Sheet().Range("A1:F1").Borders.LineStyle = XlLineStyle.xlContinuous)))
+        Assert.Empty(Directory.GetFiles(ExerciseFolder))
     End Sub
 
     <Fact>
