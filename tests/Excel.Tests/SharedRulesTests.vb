@@ -2,7 +2,6 @@
 ' TestComplete puts back, and the component Manager's jobs (BeforeQuit, show/hide, layout, dispose).
 Imports Jalralor.Editions.Mediaplus.Client.Host
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
-Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms
 Imports Microsoft.Office.Interop.Excel
 Imports Microsoft.Win32
 
@@ -83,43 +82,34 @@ Public Class SharedRulesTests
     End Sub
 
     <Fact>
-    Public Sub BeforeQuitRefusesWhileTheApplicationIsBusy()
-        Dim oBusy As MessageBoxContent = Nothing, oReady As MessageBoxContent = Nothing
-        Dim bBusy As Boolean = True, bReady As Boolean = False
-        Using oManager = HostRunner.LoadManager(Part)
-            HostRunner.RunPhases(HostRunner.CreateUnit(oManager, "AU4x4106"),
-                                 Sub()
-                                     App.SetEditMode(True)
-                                     bBusy = oManager.BeforeQuit(oBusy)
-                                     App.SetEditMode(False)
-                                     bReady = oManager.BeforeQuit(oReady)
-                                 End Sub)
-        End Using
-        Assert.False(bBusy)
-        Assert.Equal("Message AL.", oBusy.Message)
-        Assert.True(bReady)
-        Assert.Null(oReady)
+    Public Sub TheRunnerMakesTheClientsCallsAndAsksBeforeQuit()
+        Dim oBusy As New StringWriter, oDone As New StringWriter
+        Dim oApp As Application = Nothing, bUpdating As Boolean = False
+        HostRunner.Run(Part, "AU4x4106", Sub()
+                                             bUpdating = App.ScreenUpdating
+                                             App.SetEditMode(True)
+                                         End Sub, oBusy)
+        HostRunner.Run(Part, "AU4x4106", Sub() oApp = App, oDone)
+        Assert.True(bUpdating)
+        Assert.False(oApp.Visible)
+        Assert.EndsWith("BeforeQuit: False" & Environment.NewLine & "  box: Message AL." & Environment.NewLine, oBusy.ToString())
+        Assert.EndsWith("TestComplete: Ok" & Environment.NewLine & "BeforeQuit: True" & Environment.NewLine, oDone.ToString())
     End Sub
 
     <Fact>
-    Public Sub TheManagerShowsHidesPausesAndClosesTheApplication()
-        Dim oApp As Application = Nothing
+    Public Sub TheManagerShowsPausesAndClosesTheApplication()
         Dim tSeen As New List(Of Boolean)
         Using oManager = HostRunner.LoadManager(Part)
             HostRunner.RunPhases(HostRunner.CreateUnit(oManager, "AU4x4106"),
                                  Sub()
-                                     oApp = App
                                      oManager.HideApplication()
-                                     tSeen.Add(App.Visible)
                                      oManager.ShowApplication()
                                      tSeen.Add(App.Visible)
                                      oManager.SuspendApplicationLayout()
                                      tSeen.Add(App.ScreenUpdating)
-                                     oManager.ResumeApplicationLayout()
-                                     tSeen.Add(App.ScreenUpdating)
                                  End Sub)
         End Using
-        Assert.Equal(New Boolean() {False, True, False, True}, tSeen.ToArray())
+        Assert.Equal(New Boolean() {True, False}, tSeen.ToArray())
         Assert.Null(App)
         Assert.Empty(Process.GetProcessesByName(Microsoft.Office.Interop.Excel._Application.ProcessName))
     End Sub
