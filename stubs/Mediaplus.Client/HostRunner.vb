@@ -55,7 +55,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Client.Host
         End Function
 
         ''' <summary>Runs PreInit, Init, InitComplete, then what the learner does, then PreTest, Test and
-        ''' TestComplete, stopping at the first phase whose state is not Ok. Given the Manager, it also does the
+        ''' TestComplete, stopping at the first phase whose state is not Ok (but for a failed Test). Given the Manager, it also does the
         ''' client's part around them: layout suspended from Init to InitComplete, the application shown and
         ''' focused for the learner, hidden after TestComplete.</summary>
         Public Shared Function RunPhases(ByVal unit As UnitManager, Optional ByVal learner As Action = Nothing, Optional ByVal output As TextWriter = Nothing, Optional ByVal manager As ComponentManager = Nothing) As UnitRun
@@ -81,7 +81,8 @@ Namespace Global.Jalralor.Editions.Mediaplus.Client.Host
                     If oState.MessageBoxContent IsNot Nothing Then output.WriteLine("  box: " & oState.MessageBoxContent.Message)
                     If oPhase.Key = "Test" Then output.WriteLine("  score: " & oResult.Score & "  message: " & oResult.Message)
                 End If
-                If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit For
+                ' A unit's failed answer (None from Test) is graded like any other and goes on to TestComplete.
+                If oState.ReadyState <> ReadyState.EnuReadyState.Ok AndAlso Not (oPhase.Key = "Test" AndAlso oState.ReadyState = ReadyState.EnuReadyState.None) Then Exit For
                 If manager Is Nothing Then Continue For
                 Select Case oPhase.Key
                     Case "InitComplete"
