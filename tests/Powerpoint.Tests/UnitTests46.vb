@@ -48,9 +48,11 @@ Public Class UnitTests46
     End Sub
 
     <Fact>
-    Public Sub AU2x4606_SavesACopyForEarlierVersions()
+    Public Sub AU2x4606_SavesForEarlierVersions()
         Assert.NotEqual(100, Score(RunUnit("AU2x4606")))
         Assert.Equal(100, Score(RunUnit("AU2x4606", Sub() Deck.SaveCopyAs(Path.Combine(ExerciseFolder, "AU2x4606_2.ppt"), PpSaveAsFileType.ppSaveAsPresentation))))
+        ' Saved as, and kept open: the presentation is in compatibility mode at once.
+        Assert.Equal(100, Score(RunUnit("AU2x4606", Sub() Deck.SaveAs(Path.Combine(ExerciseFolder, "AU2x4606_2.ppt"), PpSaveAsFileType.ppSaveAsPresentation))))
     End Sub
 
     <Fact>

@@ -70,7 +70,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
     Public Class _Presentation
         Friend ReadOnly App As _Application
         Friend IsReadOnly As Boolean
-        ''' <summary>Opened from a file of the 97-2003 format: PowerPoint 2007 works on it in compatibility mode.</summary>
+        ''' <summary>Opened from, or saved as, a file of the 97-2003 format: PowerPoint 2007 works on it in compatibility mode.</summary>
         Friend CompatibilityMode As Boolean
         ''' <summary>Made by the ribbon's New Photo Album.</summary>
         Friend PhotoAlbum As Boolean
@@ -153,6 +153,9 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         Public Sub SaveAs(ByVal FileName As String, Optional ByVal FileFormat As PpSaveAsFileType = PpSaveAsFileType.ppSaveAsDefault, Optional ByVal EmbedTrueTypeFonts As MsoTriState = MsoTriState.msoFalse)
             Persist.Save(CType(Me, Presentation), FileName, FileFormat)
             FullName = IO.Path.GetFullPath(FileName)
+            ' Saved in the 97-2003 format, the presentation is in compatibility mode at once; saved in the 2007 format, it leaves it.
+            If FileFormat = PpSaveAsFileType.ppSaveAsPresentation OrElse FileFormat = PpSaveAsFileType.ppSaveAsTemplate Then CompatibilityMode = True
+            If FileFormat = PpSaveAsFileType.ppSaveAsOpenXMLPresentation OrElse FileFormat = PpSaveAsFileType.ppSaveAsOpenXMLTemplate OrElse FileFormat = PpSaveAsFileType.ppSaveAsXMLPresentation Then CompatibilityMode = False
             Saved = MsoTriState.msoTrue
         End Sub
 
