@@ -21,6 +21,13 @@ Public Class UnitTests44
     Public Sub AU2x4403_MakesTheChartA3DStackedColumn()
         Assert.NotEqual(100, Score(RunUnit("AU2x4403", Sub() Deck.Slides(4).Shapes(2).Chart.ChartType = 54)))
         Assert.Equal(100, Score(RunUnit("AU2x4403", Sub() Deck.Slides(4).Shapes(2).Chart.ChartType = 55)))
+        ' The right type, but a series fewer: the series check answers (B).
+        Dim oFewer = RunUnit("AU2x4403", Sub()
+                                             Deck.Slides(4).Shapes(2).Chart.ChartType = 55
+                                             Deck.Slides(4).Shapes(2).Chart.SeriesCollection(3).Delete()
+                                         End Sub)
+        Assert.Equal(0, Score(oFewer))
+        Assert.EndsWith("(B).", oFewer.Result.Message)
     End Sub
 
     <Fact>

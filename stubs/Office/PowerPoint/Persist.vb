@@ -87,6 +87,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 New XAttribute("progId", s.OLEFormat.ProgID),
                 New XAttribute("hasChart", s.HasChart = MsoTriState.msoTrue),
                 New XAttribute("chartType", s.Chart.ChartType),
+                New XAttribute("series", s.Chart.SeriesCount),
                 New XAttribute("hasSmartArt", s.HasSmartArt = MsoTriState.msoTrue),
                 If(s.HasSmartArt = MsoTriState.msoTrue, New XElement("smartArt", New XAttribute("layout", s.SmartArt.Layout), New XAttribute("color", s.SmartArt.Color), New XAttribute("style", s.SmartArt.QuickStyle),
                     s.SmartArt.AllNodes.Items.Select(Function(n) New XElement("node", New XAttribute("level", n.Level)))), Nothing),
@@ -300,6 +301,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
             If CBool(If(e.Attribute("hasChart")?.Value, CStr(s.Type = MsoShapeType.msoChart))) Then s.HasChart = MsoTriState.msoTrue
             If CBool(If(e.Attribute("hasSmartArt")?.Value, CStr(s.Type = MsoShapeType.msoSmartArt))) Then s.HasSmartArt = MsoTriState.msoTrue
             If e.Attribute("chartType") IsNot Nothing Then s.Chart.ChartType = CInt(e.Attribute("chartType"))
+            If e.Attribute("series") IsNot Nothing Then s.Chart.SeriesCount = CInt(e.Attribute("series"))
             Dim oSmartArt As XElement = e.Element("smartArt")
             If oSmartArt IsNot Nothing Then
                 s.SmartArt.Layout = If(oSmartArt.Attribute("layout")?.Value, s.SmartArt.Layout)

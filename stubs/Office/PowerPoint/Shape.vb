@@ -94,6 +94,7 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         ''' <summary>A new chart (of the given type, as the ribbon's chart gallery inserts it).</summary>
         Public Function AddChart(Optional ByVal Type As Integer = -1, Optional ByVal Left As Single = 100, Optional ByVal Top As Single = 100, Optional ByVal Width As Single = 480, Optional ByVal Height As Single = 320) As Shape
             Dim oShape As New Shape(Me) With {.Type = MsoShapeType.msoChart, .HasChart = MsoTriState.msoTrue, .Left = Left, .Top = Top, .Width = Width, .Height = Height}
+            If Type <> -1 Then oShape.Chart.ChartType = Type
             Return Append(oShape, "Chart")
         End Function
 
@@ -483,11 +484,18 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
     End Class
 
     ''' <summary>The chart of a chart shape: the style it is drawn with (1 to 48; 2 by default), its type (the
-    ''' object model's XlChartType numbers, clustered column 51 by default) and its series (a new chart has three).</summary>
+    ''' object model's XlChartType numbers, clustered column 51 by default) and its series (a new chart has three;
+    ''' a saved chart has those the file describes).</summary>
     Public Class Chart
         Public Property ChartStyle As Integer = 2
         Public Property ChartType As Integer = 51
         Friend SeriesCount As Integer = 3
+
+        ''' <summary>A series of the chart's data, by its place (from 1).</summary>
+        Public Function SeriesCollection(ByVal Index As Integer) As Series
+            If Index < 1 OrElse Index > SeriesCount Then Throw New System.Runtime.InteropServices.COMException("The chart has no such series.")
+            Return New Series With {.Chart = Me}
+        End Function
         Public Property HasTitle As Boolean
         Public Property HasLegend As Boolean = True
         Public ReadOnly Property Legend As New Legend
@@ -520,6 +528,15 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
                 pioAxes(Index1).Shown = value
             End Set
         End Property
+    End Class
+
+    Public Class Series
+        Friend Chart As Chart
+
+        ''' <summary>Takes the series off the chart's data.</summary>
+        Public Sub Delete()
+            Chart.SeriesCount -= 1
+        End Sub
     End Class
 
     Public Class Axis
