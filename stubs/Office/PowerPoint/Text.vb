@@ -1,6 +1,7 @@
 ' Stand-in for the PowerPoint 2007 interop assembly (Microsoft.Office.Interop.PowerPoint): the text of a
 ' shape (TextFrame, TextRange, Font, ParagraphFormat, Ruler) and its Office 2007 view (TextFrame2,
 ' TextRange2, Font2), both over one store of characters with their formats and paragraphs with theirs.
+Imports System.Text.RegularExpressions
 Imports Microsoft.Office.Core
 
 Namespace Global.Microsoft.Office.Interop.PowerPoint
@@ -515,15 +516,17 @@ Namespace Global.Microsoft.Office.Interop.PowerPoint
         End Property
 
         Public Function Find(ByVal FindWhat As String, Optional ByVal After As Integer = 0, Optional ByVal MatchCase As MsoTriState = MsoTriState.msoFalse, Optional ByVal WholeWords As MsoTriState = MsoTriState.msoFalse) As TextRange
-            Dim i As Integer = Text.IndexOf(FindWhat, After, StringComparison.CurrentCultureIgnoreCase)
-            If i < 0 Then Return Nothing
+            ' A whole word has no letter, digit or underscore just before or after it.
+            Dim oFind As New Regex(If(WholeWords = MsoTriState.msoFalse, "", "(?<!\w)") & Regex.Escape(FindWhat) & If(WholeWords = MsoTriState.msoFalse, "", "(?!\w)"), If(MatchCase = MsoTriState.msoFalse, RegexOptions.IgnoreCase, RegexOptions.None))
+            Dim oMatch As Match = oFind.Match(Text, After)
+            If Not oMatch.Success Then Return Nothing
             Dim oRange As New TextRange
-            oRange.SetSpan(Store, SpanStart + i, FindWhat.Length, 1)
+            oRange.SetSpan(Store, SpanStart + oMatch.Index, FindWhat.Length, 1)
             Return oRange
         End Function
 
         Public Function Replace(ByVal FindWhat As String, ByVal ReplaceWhat As String, Optional ByVal After As Integer = 0, Optional ByVal MatchCase As MsoTriState = MsoTriState.msoFalse, Optional ByVal WholeWords As MsoTriState = MsoTriState.msoFalse) As TextRange
-            Dim oFound As TextRange = Find(FindWhat, After)
+            Dim oFound As TextRange = Find(FindWhat, After, MatchCase, WholeWords)
             If oFound IsNot Nothing Then oFound.Text = ReplaceWhat
             Return oFound
         End Function
