@@ -112,17 +112,23 @@ Public Class SharedRulesTests
         Dim oUnit = HostRunner.CreateUnit(oManager, "AU2x4103")
         HostRunner.RunPhases(oUnit)
         Assert.True(oManager.BeforeQuit(oBox))
-        ' A dialog box of the program open: the client may not quit yet.
-        App.CommandBars.ExecuteMso("FilePublishSlides")
-        Assert.False(oManager.BeforeQuit(oBox))
-        Assert.Equal("PowerPoint is busy: close its dialog boxes first.", oBox.Message)
-        OfficeStandIn.Desktop.SendMessage(OfficeStandIn.Desktop.FindWindow("#32770", "Publish Slides"), &H10)
-        Assert.True(oManager.BeforeQuit(oBox))
         Assert.Single(Process.GetProcessesByName(Application.ProcessName))
-        oManager.SetFocusApplication()
-        Assert.Equal(PpWindowState.ppWindowMaximized, App.WindowState)
         oManager.Dispose()
         Assert.Empty(Process.GetProcessesByName(Application.ProcessName))
+    End Sub
+
+    <Fact>
+    Public Sub TheRunnerFocusesTheApplicationForTheLearnerAndAsksBeforeQuit()
+        OfficeStandIn.Installation.Ensure()
+        Dim oOutput As New StringWriter
+        Dim oLearner As Action = Sub()
+                                     ' Handed the exercise, the learner finds PowerPoint focused (its window maximized).
+                                     Assert.Equal(PpWindowState.ppWindowMaximized, App.WindowState)
+                                     ' A dialog box of the program left open: the client may not quit yet.
+                                     App.CommandBars.ExecuteMso("FilePublishSlides")
+                                 End Sub
+        HostRunner.Run(GetType(Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.Manager).Assembly, "AU2x4103", oLearner, oOutput)
+        Assert.Contains("BeforeQuit: False" & Environment.NewLine & "  box: " & Message("General_Message_AL"), oOutput.ToString())
     End Sub
 
 End Class
