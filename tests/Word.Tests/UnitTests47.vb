@@ -1,3 +1,4 @@
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports MsWord = Microsoft.Office.Interop.Word
 
 ''' <summary>Units 3x47xx (envelopes, mail merge, fields): the learner's work done through Word, graded by the unit's Test.</summary>
@@ -60,17 +61,32 @@ Public Class UnitTests47
                                     End Sub), 100)
     End Sub
 
-    <Fact>
-    Public Sub AU3x4704_AutoTextRemovedFromTemplateAndDocument()
-        AssertScore(Run("AU3x4704", Sub(w)
-                                        Dim oDocument = w.ActiveDocument
-                                        Dim oTemplate = w.Documents.Open(Path.Combine(Templates, "AU3x4704_2.dotx"))
-                                        CType(oTemplate.AttachedTemplate, MsWord.Template).BuildingBlockEntries(1).Delete()
-                                        oTemplate.Close()
-                                        oDocument.Paragraphs(2).Range.Delete()
-                                        oDocument.Save()
-                                        oDocument.Close()
-                                    End Sub), 100)
+    ''' <summary>The entry deleted from the open template counts once the template is saved (else C).</summary>
+    <Theory>
+    <InlineData(True, 100, "Well done")>
+    <InlineData(False, 0, "(C)")>
+    Public Sub AU3x4704_AutoTextRemovedFromTemplateAndDocument(ByVal saveTemplate As Boolean, ByVal score As Integer, ByVal message As String)
+        Dim oRun = Run("AU3x4704", Sub(w)
+                                       Dim oDocument = w.ActiveDocument
+                                       Dim oTemplate = w.Documents.Open(Path.Combine(Templates, "AU3x4704_2.dotx"))
+                                       CType(oTemplate.AttachedTemplate, MsWord.Template).BuildingBlockEntries(1).Delete()
+                                       oTemplate.Close(saveTemplate)
+                                       oDocument.Paragraphs(2).Range.Delete()
+                                       oDocument.Save()
+                                       oDocument.Close()
+                                   End Sub)
+        AssertScore(oRun, score)
+        Assert.Contains(message, oRun.Result.Message)
+    End Sub
+
+    ''' <summary>With a document of the learner's left open, TestComplete closes the unit's working files (1 to 3)
+    ''' and asks for the others to be closed.</summary>
+    <Theory>
+    <InlineData("AU3x4701"), InlineData("AU3x4704")>
+    Public Sub AU3x4701_AU3x4704_TestCompleteAsksToCloseADocumentLeftOpen(ByVal unit As String)
+        Dim oState = Run(unit, Sub(w) w.Documents.Add()).States("TestComplete")
+        Assert.Equal(ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, oState.ReadyState)
+        Assert.Equal("Please close the documents you opened.", oState.MessageBoxContent.Message)
     End Sub
 
     <Fact>

@@ -20,7 +20,7 @@ Public Class UnitTests48
     <Fact>
     Public Sub AU3x4805_OddAndEvenHeadersUnlinked()
         AssertScore(Run("AU3x4805", Sub(w)
-                                        w.ActiveDocument.PageSetup.OddAndEvenPagesHeaderFooter = -1
+                                        w.ActiveDocument.Sections(2).PageSetup.OddAndEvenPagesHeaderFooter = -1
                                         w.ActiveDocument.Sections(2).Headers(MsWord.WdHeaderFooterIndex.wdHeaderFooterEvenPages).LinkToPrevious = False
                                     End Sub), 100)
     End Sub

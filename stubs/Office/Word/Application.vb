@@ -8,6 +8,8 @@ Public Class _Application
 
     Friend ReadOnly DocumentList As New List(Of Document)
     Friend ActiveDoc As Document
+    ''' <summary>Templates (by file) whose building blocks changed since they were last saved.</summary>
+    Friend ReadOnly ChangedTemplates As New Dictionary(Of String, Document)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly pioProcess As Process
     Private ReadOnly pioDocuments As Documents
     Private ReadOnly pioTaskPanes As New Dictionary(Of WdTaskPanes, TaskPane)

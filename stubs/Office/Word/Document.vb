@@ -256,7 +256,7 @@ Public Class _Document
 
     Public ReadOnly Property PageSetup As PageSetup
         Get
-            Return Data.Sections(0).PageSetup
+            Return Sections(1).PageSetup
         End Get
     End Property
 
@@ -542,6 +542,7 @@ Friend Class DocData
     Public ShapeList As New List(Of Shape)
     Public InlineShapeList As New List(Of InlineShape)
     Public Sections As New List(Of Section) From {New Section}
+    Public OddAndEvenPages As Integer
     Public ContentControlList As New List(Of ContentControl)
     Public FormFieldList As New List(Of FormField)
     Public FootnoteList As New List(Of String)

@@ -638,6 +638,8 @@ End Class
 
 <Serializable>
 Public Class Section
+    ''' <summary>Where the section break that ends it stands in the main text (-1 for the last section).</summary>
+    Friend BreakAt As Integer = -1
     Friend ReadOnly HeaderList As New Dictionary(Of WdHeaderFooterIndex, HeaderFooter)
     Friend ReadOnly FooterList As New Dictionary(Of WdHeaderFooterIndex, HeaderFooter)
     Public ReadOnly Property PageSetup As New PageSetup
@@ -664,15 +666,17 @@ Public Class Sections
     End Sub
 
     Friend Overrides Function Items() As IList(Of Section)
+        For Each oSection In pioDocument.Data.Sections : oSection.PageSetup.Doc = pioDocument.Data : Next
         Return pioDocument.Data.Sections
     End Function
 
     ''' <summary>Ends the last section with a section break (a page break in the text) and starts a new one.</summary>
     Public Function Add(Optional ByRef Range As Object = Nothing, Optional ByRef Start As Object = Nothing) As Section
-        pioDocument.Content.InsertAfter(ChrW(12))
-        Dim oSection As New Section
-        pioDocument.Data.Sections.Add(oSection)
-        Return oSection
+        Dim oBreak As Range = pioDocument.Content
+        oBreak.InsertAfter(ChrW(12))
+        pioDocument.Data.Sections.Last().BreakAt = oBreak.End - 1
+        pioDocument.Data.Sections.Add(New Section)
+        Return Last
     End Function
 
     Public ReadOnly Property First As Section
@@ -770,8 +774,19 @@ End Class
 
 <Serializable>
 Public Class PageSetup
+    <NonSerialized> Friend Doc As DocData
     Public Property DifferentFirstPageHeaderFooter As Integer
+
+    ''' <summary>Different odd and even pages: one setting for the whole document, through any section's page setup.</summary>
     Public Property OddAndEvenPagesHeaderFooter As Integer
+        Get
+            Return Doc.OddAndEvenPages
+        End Get
+        Set(ByVal value As Integer)
+            Doc.OddAndEvenPages = value
+        End Set
+    End Property
+
     Public Property Orientation As WdOrientation = WdOrientation.wdOrientPortrait
     Public Property TopMargin As Single = 70.85F
     Public Property BottomMargin As Single = 70.85F
@@ -1158,6 +1173,7 @@ Public Class MailMerge
         Dim sMain As String = pioDocument.Data.Body.Text
         oMerged.Data.Body = New Story(String.Join(ChrW(12), Enumerable.Repeat(sMain.TrimEnd(vbCr(0)), Math.Max(1, iRecords))) & vbCr)
         For i As Integer = 2 To iRecords
+            oMerged.Data.Sections.Last().BreakAt = (i - 1) * sMain.TrimEnd(vbCr(0)).Length + i - 2
             oMerged.Data.Sections.Add(New Section)
         Next
         pioDocument.App.DocumentList.Add(oMerged)
@@ -1273,7 +1289,7 @@ Public Class BuildingBlock
         End Get
     End Property
 
-    ''' <summary>Removes the entry from its template (saved with the template).</summary>
+    ''' <summary>Removes the entry from its template (the file changes when the template is saved).</summary>
     Public Sub Delete()
         Owner.Remove(Me)
     End Sub
@@ -1314,39 +1330,45 @@ Public Class Template
         End Get
     End Property
 
-    ''' <summary>The open document of the template file, or the file's saved state.</summary>
-    Private Function Source() As DocData
+    ''' <summary>The open document of the template file, or the template Word holds with changes not saved yet,
+    ''' or the file's saved state.</summary>
+    Private Function Source() As Document
         Dim oOpen As Document = pioApplication.DocumentList.FirstOrDefault(Function(d) String.Equals(d.FullName, pioFile, StringComparison.OrdinalIgnoreCase))
-        If oOpen IsNot Nothing Then Return oOpen.Data
-        If IO.File.Exists(pioFile) Then Return Document.Load(pioApplication, pioFile).Data
-        Return New DocData
+        If oOpen IsNot Nothing OrElse pioApplication.ChangedTemplates.TryGetValue(pioFile, oOpen) Then Return oOpen
+        If IO.File.Exists(pioFile) Then Return Document.Load(pioApplication, pioFile)
+        Return New Document(pioApplication, New DocData)
     End Function
 
     Public ReadOnly Property BuildingBlockEntries As BuildingBlockEntries
         Get
-            Dim oBlocks As List(Of BuildingBlock) = Source().BuildingBlocks
+            Dim oBlocks As List(Of BuildingBlock) = Source().Data.BuildingBlocks
             For Each oBlock In oBlocks : oBlock.Owner = Me : Next
             Return New BuildingBlockEntries(Me, oBlocks)
         End Get
     End Property
 
-    Friend Sub Remove(ByVal block As BuildingBlock)
-        Dim oOpen As Document = pioApplication.DocumentList.FirstOrDefault(Function(d) String.Equals(d.FullName, pioFile, StringComparison.OrdinalIgnoreCase))
-        Dim oDocument As Document = If(oOpen, Document.Load(pioApplication, pioFile))
-        oDocument.Data.BuildingBlocks.RemoveAll(Function(b) b.Name = block.Name AndAlso b.CategoryName = block.CategoryName)
+    ''' <summary>A change to the template Word holds: the file changes when the template is saved.</summary>
+    Private Sub Change(ByVal edit As Action(Of List(Of BuildingBlock)))
+        Dim oDocument As Document = Source()
+        edit(oDocument.Data.BuildingBlocks)
         oDocument.FilePath = pioFile
-        oDocument.Save()
+        oDocument.Touch()
+        If Not pioApplication.DocumentList.Contains(oDocument) Then pioApplication.ChangedTemplates(pioFile) = oDocument
+    End Sub
+
+    Friend Sub Remove(ByVal block As BuildingBlock)
+        Change(Sub(l) l.RemoveAll(Function(b) b.Name = block.Name AndAlso b.CategoryName = block.CategoryName))
     End Sub
 
     Friend Sub Add(ByVal block As BuildingBlock)
-        Dim oOpen As Document = pioApplication.DocumentList.FirstOrDefault(Function(d) String.Equals(d.FullName, pioFile, StringComparison.OrdinalIgnoreCase))
-        Dim oDocument As Document = If(oOpen, If(IO.File.Exists(pioFile), Document.Load(pioApplication, pioFile), New Document(pioApplication, New DocData)))
-        oDocument.Data.BuildingBlocks.Add(block)
-        oDocument.FilePath = pioFile
-        oDocument.Save()
+        Change(Sub(l) l.Add(block))
     End Sub
 
     Public Sub Save()
+        Dim oDocument As Document = Source()
+        oDocument.FilePath = pioFile
+        oDocument.Save()
+        pioApplication.ChangedTemplates.Remove(pioFile)
     End Sub
 End Class
 
@@ -1364,7 +1386,7 @@ Public Class BuildingBlockEntries
         Return pioList
     End Function
 
-    ''' <summary>Adds an AutoText-like entry holding the range's text; the template file is saved with it.</summary>
+    ''' <summary>Adds an AutoText-like entry holding the range's text to the template (saved with it).</summary>
     Public Function Add(ByVal Name As String, ByVal Type As Integer, ByVal Category As String, ByVal Range As Range, Optional ByRef Description As Object = Nothing, Optional ByVal InsertOptions As WdBuildingBlockInsertOptions = WdBuildingBlockInsertOptions.wdInsertContent) As BuildingBlock
         Dim oBlock As New BuildingBlock With {.Name = Name, .CategoryName = Category, .Value = Range.Text, .InsertOptions = InsertOptions, .Owner = pioTemplate}
         pioTemplate.Add(oBlock)

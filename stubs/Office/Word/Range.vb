@@ -103,11 +103,12 @@ Public Class Range
         If Not text.Contains(ChrW(19)) Then Return text
         Dim oApplication As _Application = _Application.Current
         If oApplication IsNot Nothing AndAlso oApplication.ActiveDoc IsNot Nothing AndAlso oApplication.ActiveDoc.ActiveWindow.View.ShowFieldCodes Then Return text
-        Return System.Text.RegularExpressions.Regex.Replace(text, ChrW(19) & "([^" & ChrW(21) & "]*)" & ChrW(21), Function(m) FieldResult(m.Groups(1).Value))
+        Return System.Text.RegularExpressions.Regex.Replace(text, ChrW(19) & "([^" & ChrW(21) & "]*)" & ChrW(21), Function(m) FieldResult(m.Groups(1).Value, pioStart + m.Index))
     End Function
 
-    ''' <summary>A field's result: a page number, the sum of the numbers above a formula's cell, a merge field's name.</summary>
-    Private Function FieldResult(ByVal code As String) As String
+    ''' <summary>A field's result: the number of the page it stands on, the sum of the numbers above a formula's cell,
+    ''' a merge field's name.</summary>
+    Private Function FieldResult(ByVal code As String, ByVal position As Integer) As String
         Dim sCode As String = code.Trim()
         If sCode.StartsWith("=") AndAlso Cell IsNot Nothing AndAlso sCode.Replace(" ", "").ToUpperInvariant() = "=SUM(ABOVE)" Then
             Dim dSum As Double = 0
@@ -120,7 +121,7 @@ Public Class Range
             Next
             Return dSum.ToString(Globalization.CultureInfo.CurrentCulture)
         End If
-        If sCode.StartsWith("PAGE ", StringComparison.OrdinalIgnoreCase) OrElse sCode.Equals("PAGE", StringComparison.OrdinalIgnoreCase) Then Return "1"
+        If sCode.StartsWith("PAGE ", StringComparison.OrdinalIgnoreCase) OrElse sCode.Equals("PAGE", StringComparison.OrdinalIgnoreCase) Then Return If(Doc IsNot Nothing AndAlso Story Is Doc.Data.Body, Doc.PageOf(position), 1).ToString()
         ' A merge field shows its field's name between chevrons (the stand-in previews no record).
         If sCode.StartsWith("MERGEFIELD ", StringComparison.OrdinalIgnoreCase) Then Return ChrW(171) & sCode.Substring(11).Trim().Trim(""""c) & ChrW(187)
         Return ""
@@ -152,6 +153,9 @@ Public Class Range
             Next
             For Each oRevision As Revision In Doc.Data.RevisionList
                 oRevision.Start = Shift(oRevision.Start) : oRevision.End = Shift(oRevision.End)
+            Next
+            For Each oSection As Section In Doc.Data.Sections
+                oSection.BreakAt = Shift(oSection.BreakAt)
             Next
             If Doc.Data.TrackRevisions AndAlso value <> "" Then Doc.Data.RevisionList.Add(New Revision With {.Start = pioStart, .End = pioStart + value.Length, .Author = Doc.App.UserName, .Type = WdRevisionType.wdRevisionInsert})
         End If
@@ -297,7 +301,7 @@ Partial Public Class _Document
             Case WdInformation.wdNumberOfPagesInDocument
                 Return PageOf(Data.Body.Text.Length)
             Case WdInformation.wdActiveEndSectionNumber
-                Return 1
+                Return 1 + Data.Sections.Where(Function(s) s.BreakAt >= 0 AndAlso s.BreakAt < position).Count()
             Case WdInformation.wdVerticalPositionRelativeToPage
                 Dim iPageStart As Integer = PageStart(PageOf(position))
                 Return PageSetup.TopMargin + 14.0F * Data.Body.Text.Substring(iPageStart, Math.Max(0, position - iPageStart)).Count(Function(c) c = vbCr(0))
