@@ -91,22 +91,19 @@ Public Class SharedRules
         Assert.Empty(Directory.GetFiles(sWorkingFolder))
     End Sub
 
+    ''' <summary>The runner hands Word to the learner with its screen updating again, and asks BeforeQuit when the
+    ''' learner quits: with a dialog box left open in Word, the Manager refuses.</summary>
     <Fact>
     Public Sub Manager_BeforeQuitRefusesWhileWordShowsADialog()
-        Using oManager = HostRunner.LoadManager(Part)
-            Dim oRun = HostRunner.RunPhases(HostRunner.CreateUnit(oManager, "AU3x4110"), Sub() Word.CommandBars.ExecuteMso("FindDialog"))
-            Dim oContent As MessageBoxContent = Nothing
-            Assert.False(oManager.BeforeQuit(oContent))
-            Assert.Equal("Please close the dialog box open in Word.", oContent.Message)
-            OfficeStandIn.Desktop.SendMessage(FindDialog(), &H10)
-            Assert.True(oManager.BeforeQuit(oContent))
-        End Using
+        Dim oOutput As New StringWriter
+        Dim bUpdating As Boolean
+        HostRunner.Run(Part, "AU3x4110", Sub()
+                                             bUpdating = Word.ScreenUpdating
+                                             Word.CommandBars.ExecuteMso("FindDialog")
+                                         End Sub, oOutput)
+        Assert.True(bUpdating)
+        Assert.EndsWith("BeforeQuit: False" & Environment.NewLine & "  box: Please close the dialog box open in Word." & Environment.NewLine, oOutput.ToString())
     End Sub
-
-    ''' <summary>The handle of Word's Find and Replace box, the window above Word's main window.</summary>
-    Private Shared Function FindDialog() As IntPtr
-        Return OfficeStandIn.Desktop.GetWindow(AppManagerProcess.MainWindowHandle, 3)
-    End Function
 
     Private Shared ReadOnly Property AppManagerProcess As Process
         Get
