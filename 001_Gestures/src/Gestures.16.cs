@@ -1432,12 +1432,14 @@ namespace Gestures
                                                                                                                     Function.Call((Hash)0x262B14F48D29DE80, id, 10, outfitdraw10, 0, 0);
                                                                                                                     Function.Call((Hash)0x262B14F48D29DE80, id, 11, outfitdraw11, 0, 0);
                                                                                                                     Function.Call((Hash)0x262B14F48D29DE80, id, 12, outfitdraw12, 0, 0);
-                                                                                                                    // Every flag is cleared before the break, so the
-                                                                                                                    // outer stage loops all end and the method returns.
+                                                                                                                    // Every flag and Globals.progress are cleared and the
+                                                                                                                    // method returns: the wanted-level stage loops read no
+                                                                                                                    // flag, so a break would leave them running.
+                                                                                                                    Globals.progress = 0;
                                                                                                                     black = false;
                                                                                                                     black2 = false;
                                                                                                                     black3 = false;
-                                                                                                                    break;
+                                                                                                                    return;
                                                                                                                 }
                                                                                                             }
                                                                                                         }

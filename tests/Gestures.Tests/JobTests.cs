@@ -111,7 +111,10 @@ namespace Gestures.Tests
             }
         }
 
-        /// <summary>Paleto Bay: getaway van, suits, weapons, crew, bank; it ends with the crowd held and the crew gone, and pays nothing.</summary>
+        /// <summary>
+        /// Paleto Bay: getaway van, suits, weapons, crew, bank; it ends with the crowd held and the crew gone, pays
+        /// nothing, asks for no more deliveries, and the jobs can be started again.
+        /// </summary>
         [Fact]
         public void PaletoBayEndsAtTheBank()
         {
@@ -127,7 +130,12 @@ namespace Gestures.Tests
                 Dump(g);
                 Assert.True(over);
                 Assert.True(g.Shown("Looks like we're all ready to begin the heist."));
+                int end = GameOutput.Lines.Count;
+                g.RunUntil(() => false, null, 100);
+                Assert.DoesNotContain(GameOutput.Lines.Skip(end), l => l.StartsWith("subtitle: Deliver"));
                 Assert.Equal(Game.StartMoney, g.Player.Money);
+                g.Menu("Jobs & Heists");
+                Assert.True(g.Shown("menu opened: Jobs"));
             }
         }
 
