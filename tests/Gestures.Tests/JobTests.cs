@@ -139,21 +139,6 @@ namespace Gestures.Tests
             }
         }
 
-        /// <summary>The random job runs one of the jobs it draws from, to its end.</summary>
-        [Fact]
-        public void RandomJobRunsOneJobToItsEnd()
-        {
-            using (var g = new Game())
-            {
-                g.Me.Weapons.Give(WeaponHash.StickyBomb, 5, false, true);
-                g.Menu("Jobs & Heists", "Random Job");
-                bool over = g.RunUntil(() => g.JobOver, () => StockadeDrive(g), 6000);
-                Dump(g);
-                Assert.True(over);
-                Assert.True(g.Player.Money > Game.StartMoney);
-            }
-        }
-
         /// <summary>A job the player dies in ends: its blips go, nothing is paid, and the jobs can be started again.</summary>
         [Theory]
         [InlineData("Heist: Tug Boat")]
@@ -175,6 +160,37 @@ namespace Gestures.Tests
                 Assert.False(g.R.Blackout);
                 g.Menu("Jobs & Heists");
                 Assert.True(g.Shown("menu opened: Jobs"));
+            }
+        }
+
+        /// <summary>
+        /// The random job runs the job it draws to its end and pay, also after a casino heist the player dies in: each
+        /// round fails the heist and draws again, until a Series A job (four of the sixteen) has been drawn and paid.
+        /// </summary>
+        [Fact]
+        public void RandomJobRunsToItsEndAfterACasinoHeistThePlayerDiesIn()
+        {
+            using (var g = new Game())
+            {
+                g.Me.Weapons.Give(WeaponHash.StickyBomb, 5, false, true);
+                bool series = false;
+                for (int round = 0; round < 40 && !series; round++)
+                {
+                    g.Menu("Jobs & Heists", "Heist: Diamond Casino & Resort");
+                    g.Pick("Start Heist");
+                    Assert.True(g.RunUntil(() => g.R.Blips.Any(), null, 300));
+                    g.Me.Kill();
+                    Assert.True(g.RunUntil(() => !g.R.Blips.Any() && g.Me.IsAlive, null, 600));
+                    int money = g.Player.Money, from = GameOutput.Lines.Count;
+                    g.Menu("Jobs & Heists", "Random Job");
+                    bool paid = g.RunUntil(() => g.Player.Money > money, () => StockadeDrive(g), 6000);
+                    if (!paid) Dump(g);
+                    Assert.True(paid);
+                    series = GameOutput.Lines.Skip(from).Any(l => l.Contains("Trevor deposited"));
+                    // A job may keep the frame a while after it pays (the tug boat half a minute).
+                    g.RunUntil(() => false, null, 400);
+                }
+                Assert.True(series);
             }
         }
 
