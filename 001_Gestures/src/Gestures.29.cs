@@ -12,9 +12,10 @@ namespace Gestures
     {
         /// <summary>
         /// Runs once per tick. It syncs menu items with game state, applies toggles when their
-        /// checkbox changes, then handles the menu and gesture key combos.
+        /// checkbox changes, then handles the menu and gesture key combos. Outside a job OnTick runs
+        /// it with upToEmp, for the lines up to the EMP toggle only.
         /// </summary>
-        private void TickWhile()
+        private void TickWhile(bool upToEmp = false)
         {
             // The Contains checks keep the Vehicle item from being added twice or removed when
             // absent. The two opposite conditions make it follow IsInVehicle on every tick.
@@ -142,6 +143,7 @@ namespace Gestures
                 Function.Call(Hash.SET_PED_SEEING_RANGE, g32, 100000f);
                 Function.Call(Hash.SET_PED_SEEING_RANGE, g33, 100000f);
             }
+            if (upToEmp) return;
 
             // Enabling night vision unchecks thermal. Thermal's off branch runs below in this same
             // tick, so thermal shuts off before the tick ends.

@@ -215,14 +215,19 @@ namespace Gestures.Tests
             }
         }
 
-        /// <summary>The EMP checkbox blacks the city out while a job runs.</summary>
-        [Fact]
-        public void EmpBlacksOutDuringAJob()
+        /// <summary>The EMP checkbox blacks the city out until it is unticked, outside a job and while one runs.</summary>
+        [Theory]
+        [InlineData(null)]
+        [InlineData("Lester: Distract Cops")]
+        public void EmpBlacksOutUntilUnticked(string job)
         {
             using (var g = new Game())
             {
-                g.Menu("Jobs & Heists", "Lester: Distract Cops");
-                g.RunUntil(() => false, null, 50);
+                if (job != null)
+                {
+                    g.Menu("Jobs & Heists", job);
+                    g.RunUntil(() => false, null, 50);
+                }
                 g.Menu("EMP");
                 g.R.Tick();
                 Assert.True(g.R.Blackout);
