@@ -77,6 +77,9 @@ namespace GTA.Native
     static class Natives
     {
         const ulong GET_PED_TEXTURE_VARIATION = 0x04A355E041E004E6;
+        // Three of the natives a repossession prices a car by, named as the script names them: whether the player
+        // drives the vehicle, its speed, and its body health.
+        const ulong VEHICLE_DRIVEN_BY_PLAYER = 0x678B9BB8C3F58FEB, VEHICLE_SPEED = 0x8F17BC8BA08DA62B, VEHICLE_BODY_HEALTH = 0xC45D23BAF168AAB8;
         static readonly HashSet<string> Loaded = new HashSet<string>();
         static string _text = "";
         static int _soundId, _sceneId;
@@ -112,6 +115,9 @@ namespace GTA.Native
                 case (ulong)Hash.SET_PED_ARMOUR: E<Ped>(a[0]).Armor = I(a[1]); return null;
                 case (ulong)Hash.SET_ENTITY_ALPHA: E<Entity>(a[0]).Alpha = I(a[1]); return null;
                 case (ulong)Hash.IS_VEHICLE_DRIVEABLE: return E<Vehicle>(a[0])?.IsDriveable ?? false;
+                case VEHICLE_DRIVEN_BY_PLAYER: return E<Vehicle>(a[0]) is Vehicle v && v.Driver == Game.Player.Character;
+                case VEHICLE_SPEED: return E<Vehicle>(a[0])?.Speed ?? 0f;
+                case VEHICLE_BODY_HEALTH: return (float)(E<Vehicle>(a[0])?.Health ?? 0);
                 case (ulong)Hash.ADD_BLIP_FOR_RADIUS: return new Blip(new Vector3(F(a[0]), F(a[1]), F(a[2])), null);
                 case (ulong)Hash.GET_CLOSEST_OBJECT_OF_TYPE:
                     var at = new Vector3(F(a[0]), F(a[1]), F(a[2]));

@@ -13,7 +13,6 @@ namespace Gestures.Tests
 
         /// <summary>Jobs a player ends by clearing the marked enemies, taking what is marked and delivering it.</summary>
         [Theory]
-        [InlineData("Simeon: Car Repossessions")]
         [InlineData("Simeon: Bike Repossessions")]
         [InlineData("Mr Spoke: Bicycle Repossessions")]
         [InlineData("Lester: High Priority Case")]
@@ -46,6 +45,39 @@ namespace Gestures.Tests
                 foreach (var v in g.R.Entities.OfType<Vehicle>()) _out.WriteLine($"{v.Describe()} at {v.Position}");
                 Assert.True(over);
                 Assert.True(g.Player.Money > Game.StartMoney);
+            }
+        }
+
+        /// <summary>
+        /// Simeon's car repossession: the VALUE bar follows the car taken, falling when it is damaged and again when it
+        /// is driven fast, and the value it has at the dealership is paid.
+        /// </summary>
+        [Fact]
+        public void RepoValueFollowsTheCar()
+        {
+            using (var g = new Game())
+            {
+                int Value()
+                {
+                    g.R.Tick(); g.R.Tick();
+                    var bar = GameOutput.Lines.Last(l => l.StartsWith("timer bars: VALUE:"));
+                    return int.Parse(System.Text.RegularExpressions.Regex.Match(bar, @"\$(-?\d+)").Groups[1].Value);
+                }
+                g.Menu("Jobs & Heists", "Simeon: Car Repossessions");
+                Assert.True(g.RunUntil(() => g.Shown("timer bars: VALUE:"), () => g.Autopilot(), 6000));
+                var car = g.Me.CurrentVehicle;
+                int whole = Value();
+                car.Health = 600;
+                int damaged = Value();
+                car.Speed = 30;
+                int fast = Value();
+                car.Speed = 0;
+                bool paid = g.RunUntil(() => g.JobOver, () => g.Autopilot(), 6000);
+                Dump(g);
+                Assert.True(damaged < whole, $"{damaged} < {whole}");
+                Assert.True(fast < damaged, $"{fast} < {damaged}");
+                Assert.True(paid);
+                Assert.Equal(Game.StartMoney + damaged, g.Player.Money);
             }
         }
 
