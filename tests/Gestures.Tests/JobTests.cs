@@ -13,7 +13,6 @@ namespace Gestures.Tests
 
         /// <summary>Jobs a player ends by clearing the marked enemies, taking what is marked and delivering it.</summary>
         [Theory]
-        [InlineData("Simeon: Car Repossessions")]
         [InlineData("Simeon: Bike Repossessions")]
         [InlineData("Mr Spoke: Bicycle Repossessions")]
         [InlineData("Lester: High Priority Case")]
@@ -46,6 +45,39 @@ namespace Gestures.Tests
                 foreach (var v in g.R.Entities.OfType<Vehicle>()) _out.WriteLine($"{v.Describe()} at {v.Position}");
                 Assert.True(over);
                 Assert.True(g.Player.Money > Game.StartMoney);
+            }
+        }
+
+        /// <summary>
+        /// Simeon's car repossession: the VALUE bar follows the car taken, falling when it is damaged and again when it
+        /// is driven fast, and the value it has at the dealership is paid.
+        /// </summary>
+        [Fact]
+        public void RepoValueFollowsTheCar()
+        {
+            using (var g = new Game())
+            {
+                int Value()
+                {
+                    g.R.Tick(); g.R.Tick();
+                    var bar = GameOutput.Lines.Last(l => l.StartsWith("timer bars: VALUE:"));
+                    return int.Parse(System.Text.RegularExpressions.Regex.Match(bar, @"\$(-?\d+)").Groups[1].Value);
+                }
+                g.Menu("Jobs & Heists", "Simeon: Car Repossessions");
+                Assert.True(g.RunUntil(() => g.Shown("timer bars: VALUE:"), () => g.Autopilot(), 6000));
+                var car = g.Me.CurrentVehicle;
+                int whole = Value();
+                car.Health = 600;
+                int damaged = Value();
+                car.Speed = 30;
+                int fast = Value();
+                car.Speed = 0;
+                bool paid = g.RunUntil(() => g.JobOver, () => g.Autopilot(), 6000);
+                Dump(g);
+                Assert.True(damaged < whole, $"{damaged} < {whole}");
+                Assert.True(fast < damaged, $"{fast} < {damaged}");
+                Assert.True(paid);
+                Assert.Equal(Game.StartMoney + damaged, g.Player.Money);
             }
         }
 
@@ -111,7 +143,10 @@ namespace Gestures.Tests
             }
         }
 
-        /// <summary>Paleto Bay: getaway van, suits, weapons, crew, bank; it ends with the crowd held and the crew gone, and pays nothing.</summary>
+        /// <summary>
+        /// Paleto Bay: getaway van, suits, weapons, crew, bank; it ends with the crowd held and the crew gone, pays
+        /// nothing, asks for no more deliveries, and the jobs can be started again.
+        /// </summary>
         [Fact]
         public void PaletoBayEndsAtTheBank()
         {
@@ -127,22 +162,12 @@ namespace Gestures.Tests
                 Dump(g);
                 Assert.True(over);
                 Assert.True(g.Shown("Looks like we're all ready to begin the heist."));
+                int end = GameOutput.Lines.Count;
+                g.RunUntil(() => false, null, 100);
+                Assert.DoesNotContain(GameOutput.Lines.Skip(end), l => l.StartsWith("subtitle: Deliver"));
                 Assert.Equal(Game.StartMoney, g.Player.Money);
-            }
-        }
-
-        /// <summary>The random job runs one of the jobs it draws from, to its end.</summary>
-        [Fact]
-        public void RandomJobRunsOneJobToItsEnd()
-        {
-            using (var g = new Game())
-            {
-                g.Me.Weapons.Give(WeaponHash.StickyBomb, 5, false, true);
-                g.Menu("Jobs & Heists", "Random Job");
-                bool over = g.RunUntil(() => g.JobOver, () => StockadeDrive(g), 6000);
-                Dump(g);
-                Assert.True(over);
-                Assert.True(g.Player.Money > Game.StartMoney);
+                g.Menu("Jobs & Heists");
+                Assert.True(g.Shown("menu opened: Jobs"));
             }
         }
 
@@ -167,6 +192,37 @@ namespace Gestures.Tests
                 Assert.False(g.R.Blackout);
                 g.Menu("Jobs & Heists");
                 Assert.True(g.Shown("menu opened: Jobs"));
+            }
+        }
+
+        /// <summary>
+        /// The random job runs the job it draws to its end and pay, also after a casino heist the player dies in: each
+        /// round fails the heist and draws again, until a Series A job (four of the sixteen) has been drawn and paid.
+        /// </summary>
+        [Fact]
+        public void RandomJobRunsToItsEndAfterACasinoHeistThePlayerDiesIn()
+        {
+            using (var g = new Game())
+            {
+                g.Me.Weapons.Give(WeaponHash.StickyBomb, 5, false, true);
+                bool series = false;
+                for (int round = 0; round < 40 && !series; round++)
+                {
+                    g.Menu("Jobs & Heists", "Heist: Diamond Casino & Resort");
+                    g.Pick("Start Heist");
+                    Assert.True(g.RunUntil(() => g.R.Blips.Any(), null, 300));
+                    g.Me.Kill();
+                    Assert.True(g.RunUntil(() => !g.R.Blips.Any() && g.Me.IsAlive, null, 600));
+                    int money = g.Player.Money, from = GameOutput.Lines.Count;
+                    g.Menu("Jobs & Heists", "Random Job");
+                    bool paid = g.RunUntil(() => g.Player.Money > money, () => StockadeDrive(g), 6000);
+                    if (!paid) Dump(g);
+                    Assert.True(paid);
+                    series = GameOutput.Lines.Skip(from).Any(l => l.Contains("Trevor deposited"));
+                    // A job may keep the frame a while after it pays (the tug boat half a minute).
+                    g.RunUntil(() => false, null, 400);
+                }
+                Assert.True(series);
             }
         }
 
