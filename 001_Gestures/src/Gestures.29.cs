@@ -12,10 +12,9 @@ namespace Gestures
     {
         /// <summary>
         /// Runs once per tick. It syncs menu items with game state, applies toggles when their
-        /// checkbox changes, then handles the menu and gesture key combos. Outside a job OnTick runs
-        /// it with upToEmp, for the lines up to the EMP toggle only.
+        /// checkbox changes, then handles the menu and gesture key combos.
         /// </summary>
-        private void TickWhile(bool upToEmp = false)
+        private void TickWhile()
         {
             // The Contains checks keep the Vehicle item from being added twice or removed when
             // absent. The two opposite conditions make it follow IsInVehicle on every tick.
@@ -45,105 +44,7 @@ namespace Gestures
                 }
             }
 
-            // empenabled holds the state last applied. Comparing it with the checkbox makes the
-            // sound, blackout and sight-range calls run once per toggle, not on every tick.
-            if (emp.Checked == true && empenabled == false)
-            {
-                // black2 is only ever set to true here. The blackout voice line therefore plays on
-                // the first activation only, not on later ones.
-                if (black2 == false)
-                {
-                    PlaySound(@"scripts/AIOMenu/speech/casino/blackout.wav", 0.5f);
-
-                    black2 = true;
-                }
-
-                empenabled = true;
-
-                GTA.World.SetBlackout(true);
-
-                PlaySound(@"scripts/AIOMenu/emp/empon.wav", 0.5f);
-
-                // Sight ranges are set only at the moment of switching on. A ped assigned to one
-                // of g1..g33 after this point keeps its own range until the next toggle.
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g1, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g2, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g3, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g4, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g5, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g6, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g7, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g8, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g9, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g10, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g11, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g12, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g13, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g14, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g15, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g16, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g17, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g18, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g19, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g20, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g21, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g22, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g23, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g24, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g25, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g26, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g27, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g28, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g29, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g30, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g31, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g32, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g33, 15);
-            }
-            if (emp.Checked == false && empenabled == true)
-            {
-                PlaySound(@"scripts/AIOMenu/emp/empoff.wav", 0.5f);
-
-                empenabled = false;
-                GTA.World.SetBlackout(false);
-
-                // Switching off sets every listed ped to a fixed 100000. It does not restore
-                // whatever range each ped had before the blackout.
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g1, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g2, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g3, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g4, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g5, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g6, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g7, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g8, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g9, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g10, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g11, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g12, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g13, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g14, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g15, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g16, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g17, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g18, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g19, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g20, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g21, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g22, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g23, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g24, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g25, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g26, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g27, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g28, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g29, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g30, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g31, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g32, 100000f);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g33, 100000f);
-            }
-            if (upToEmp) return;
+            ApplyEmp();
 
             // Enabling night vision unchecks thermal. Thermal's off branch runs below in this same
             // tick, so thermal shuts off before the tick ends.
@@ -379,6 +280,109 @@ namespace Gestures
                         }
                     }
                 }
+            }
+        }
+
+        /// <summary>Applies the EMP checkbox: the blackout and the guards' short sight range, or their end.</summary>
+        private void ApplyEmp()
+        {
+            // empenabled holds the state last applied. Comparing it with the checkbox makes the
+            // sound, blackout and sight-range calls run once per toggle, not on every tick.
+            if (emp.Checked == true && empenabled == false)
+            {
+                // black2 is only ever set to true here. The blackout voice line therefore plays on
+                // the first activation only, not on later ones.
+                if (black2 == false)
+                {
+                    PlaySound(@"scripts/AIOMenu/speech/casino/blackout.wav", 0.5f);
+
+                    black2 = true;
+                }
+
+                empenabled = true;
+
+                GTA.World.SetBlackout(true);
+
+                PlaySound(@"scripts/AIOMenu/emp/empon.wav", 0.5f);
+
+                // Sight ranges are set only at the moment of switching on. A ped assigned to one
+                // of g1..g33 after this point keeps its own range until the next toggle.
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g1, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g2, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g3, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g4, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g5, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g6, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g7, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g8, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g9, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g10, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g11, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g12, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g13, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g14, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g15, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g16, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g17, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g18, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g19, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g20, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g21, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g22, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g23, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g24, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g25, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g26, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g27, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g28, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g29, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g30, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g31, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g32, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g33, 15);
+            }
+            if (emp.Checked == false && empenabled == true)
+            {
+                PlaySound(@"scripts/AIOMenu/emp/empoff.wav", 0.5f);
+
+                empenabled = false;
+                GTA.World.SetBlackout(false);
+
+                // Switching off sets every listed ped to a fixed 100000. It does not restore
+                // whatever range each ped had before the blackout.
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g1, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g2, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g3, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g4, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g5, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g6, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g7, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g8, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g9, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g10, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g11, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g12, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g13, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g14, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g15, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g16, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g17, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g18, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g19, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g20, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g21, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g22, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g23, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g24, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g25, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g26, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g27, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g28, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g29, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g30, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g31, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g32, 100000f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g33, 100000f);
             }
         }
     }

@@ -127,8 +127,8 @@ namespace Gestures
             // Any other value leaves the list unchanged.
             if (Globals.progress == 1 && mainMenu.MenuItems.Contains(startheist)) mainMenu.MenuItems.Remove(startheist);
             if (Globals.progress == 0 && !mainMenu.MenuItems.Contains(startheist)) mainMenu.AddItem(startheist);
-            // The EMP checkbox is applied by TickWhile's own lines, as inside a job.
-            TickWhile(true);
+            // The EMP checkbox is applied outside a job too, as TickWhile applies it inside one.
+            ApplyEmp();
             // nightenabled and thermalenabled hold the state last applied, so each effect and its
             // sound fire once per change of the checkbox rather than on every tick.
             if (night.Checked == true && nightenabled == false)
