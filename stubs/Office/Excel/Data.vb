@@ -4,13 +4,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
     ''' <summary>An object whose settings are its own named values (the stand-in's plain form of most data objects).</summary>
     Public MustInherit Class DataObject
-        Inherits StandInObject
-
-        Friend Overrides Sub SetP(ByVal key As String, ByVal value As Object)
-            MyBase.SetP(key, value)
-            Dim oBook = Up(Of _Workbook)()
-            If oBook IsNot Nothing Then oBook.Changed()
-        End Sub
+        Inherits WorkbookPart
 
         Public Property Name As String
             Get

@@ -50,13 +50,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
     ''' <summary>Base of the drawn objects: position and size in points, name.</summary>
     Public MustInherit Class DrawnObject
-        Inherits StandInObject
-
-        Friend Overrides Sub SetP(ByVal key As String, ByVal value As Object)
-            MyBase.SetP(key, value)
-            Dim oBook = Up(Of _Workbook)()
-            If oBook IsNot Nothing Then oBook.Changed()
-        End Sub
+        Inherits WorkbookPart
 
         Public Property Name As String
             Get
@@ -909,13 +903,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
     End Class
 
     Public Class Axis
-        Inherits StandInObject
-
-        Friend Overrides Sub SetP(ByVal key As String, ByVal value As Object)
-            MyBase.SetP(key, value)
-            Dim oBook = Up(Of _Workbook)()
-            If oBook IsNot Nothing Then oBook.Changed()
-        End Sub
+        Inherits WorkbookPart
 
         Public Property HasTitle As Boolean
             Get

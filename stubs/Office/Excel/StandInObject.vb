@@ -137,4 +137,15 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Function
     End Class
 
+    ''' <summary>An object of a workbook: each change of its values marks the workbook changed.</summary>
+    Public MustInherit Class WorkbookPart
+        Inherits StandInObject
+
+        Friend Overrides Sub SetP(ByVal key As String, ByVal value As Object)
+            MyBase.SetP(key, value)
+            Dim oBook = Up(Of _Workbook)()
+            If oBook IsNot Nothing Then oBook.Changed()
+        End Sub
+    End Class
+
 End Namespace
