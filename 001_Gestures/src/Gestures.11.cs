@@ -546,11 +546,11 @@ namespace Gestures
                                     // branches.
                                     if (Game.Player.IsDead)
                                     {
-                                        Function.Call(Hash.PREPARE_MUSIC_EVENT, "JHP1B_STOP");
+                                        Function.Call(Hash.PREPARE_MUSIC_EVENT, "AHP1_STOP");
                                         Wait(500);
-                                        Function.Call(Hash.TRIGGER_MUSIC_EVENT, "ASS1_STOP");
-                                        Function.Call(Hash.CANCEL_MUSIC_EVENT, "ASS1_START");
-                                        Function.Call(Hash.CANCEL_MUSIC_EVENT, "ASS1_STOP");
+                                        Function.Call(Hash.TRIGGER_MUSIC_EVENT, "AHP1_STOP");
+                                        Function.Call(Hash.CANCEL_MUSIC_EVENT, "AHP1_START");
+                                        Function.Call(Hash.CANCEL_MUSIC_EVENT, "AHP1_STOP");
                                         if (m1.CurrentBlip.Exists())
                                         {
                                             m1.CurrentBlip.Remove();
@@ -965,6 +965,15 @@ namespace Gestures
                             }
                         }
                     }
+                }
+                else
+                {
+                    if (blip.Exists())
+                    {
+                        blip.Remove();
+                    }
+                    Globals.progress = 0;
+                    black = false;
                 }
             }
         }
