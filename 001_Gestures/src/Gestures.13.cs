@@ -521,15 +521,18 @@ namespace Gestures
                         (InputArgument) (float) 0,
                         (InputArgument) (float) 0
                                             });
-                                            // Everything within 50 m of the dealer is deleted, and
+                                            // Everything within 50 m of the dealer except the
+                                            // player and the player's last vehicle is deleted, and
                                             // that includes the dealer and the car. The area
                                             // around the original boat spawn is cleared
                                             // afterwards.
                                             Ped[] nearbyPeds1 = World.GetNearbyPeds(dealerPos, 50f);
                                             for (int index = 0; index < nearbyPeds1.Length; ++index)
-                                                nearbyPeds1[index].Delete();
+                                                if (!nearbyPeds1[index].Equals(Game.Player.Character))
+                                                    nearbyPeds1[index].Delete();
                                             foreach (Entity entity in World.GetNearbyVehicles(dealerPos, 50f))
-                                                entity.Delete();
+                                                if (!entity.Equals(Game.Player.Character.LastVehicle))
+                                                    entity.Delete();
                                             Ped[] nearbyPeds2 = World.GetNearbyPeds(position, 50f);
                                             for (int index = 0; index < nearbyPeds2.Length; ++index)
                                                 nearbyPeds2[index].Delete();
@@ -747,9 +750,9 @@ namespace Gestures
                                         entity.Delete();
                                 }
                                 Wait(5);
-                                // This wanted check runs even in an iteration where the death
+                                // This wanted check is skipped in an iteration where the death
                                 // reset has just fired.
-                                if (Game.Player.WantedLevel < 1)
+                                if (black && Game.Player.WantedLevel < 1)
                                 {
                                     Model model = new Model(unchecked((VehicleHash)(-1743316013)));
                                     model.Request(10);
@@ -865,9 +868,11 @@ namespace Gestures
                                             });
                                             Ped[] nearbyPeds1 = World.GetNearbyPeds(dealerPos, 50f);
                                             for (int index = 0; index < nearbyPeds1.Length; ++index)
-                                                nearbyPeds1[index].Delete();
+                                                if (!nearbyPeds1[index].Equals(Game.Player.Character))
+                                                    nearbyPeds1[index].Delete();
                                             foreach (Entity entity in World.GetNearbyVehicles(dealerPos, 50f))
-                                                entity.Delete();
+                                                if (!entity.Equals(Game.Player.Character.LastVehicle))
+                                                    entity.Delete();
                                             Ped[] nearbyPeds2 = World.GetNearbyPeds(position, 50f);
                                             for (int index = 0; index < nearbyPeds2.Length; ++index)
                                                 nearbyPeds2[index].Delete();

@@ -101,6 +101,7 @@ namespace GTA
         public bool IsInvincible { get; set; }
         public bool IsDead => Character.IsDead;
         public bool IsAlive => !IsDead;
+        public Vehicle LastVehicle => Character.LastVehicle;
         public bool IsPlaying => true;
         public bool CanStartMission => true;
     }
@@ -173,7 +174,10 @@ namespace GTA
     public sealed class Ped : Entity
     {
         internal Ped(Model m, Vector3 p) : base(m, p, 200) { Task = new Tasks(this); Weapons = new WeaponCollection(this); }
-        internal Vehicle InVehicle;
+        Vehicle _inVehicle, _lastVehicle;
+        internal Vehicle InVehicle { get => _inVehicle; set { _inVehicle = value; if (value != null) _lastVehicle = value; } }
+        /// <summary>The vehicle this ped sat in last, while it exists.</summary>
+        public Vehicle LastVehicle => _lastVehicle != null && _lastVehicle.Exists() ? _lastVehicle : null;
         /// <summary>The task this ped was given last.</summary>
         public string LastTask { get; internal set; }
         internal readonly Dictionary<int, int[]> Components = new Dictionary<int, int[]>();
