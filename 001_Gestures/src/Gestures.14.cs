@@ -151,10 +151,9 @@ namespace Gestures
                     Wait(15);
                     while (black == true)
                     {
-                        // The death cleanup runs only while the player still counts as dead and is
-                        // already more than 130 units from the first guard. Until both hold, the
-                        // music is stopped and progress is zeroed, but the loop keeps running and
-                        // the guards stay.
+                        // On death the music is stopped and progress is zeroed, then the script
+                        // waits until the player is more than 130 units from the first guard
+                        // before the cleanup runs and the loop ends.
                         if (Game.Player.IsDead) //If Player Is Killed Stop The Music
                         {
                             Function.Call(Hash.PREPARE_MUSIC_EVENT, "FHPRA_STOP");
@@ -165,6 +164,12 @@ namespace Gestures
                             Globals.progress = 0;
                             tblip.Remove();
                             float Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
+                            while (Pdistance <= 130.0F)
+                            {
+                                TickWhile();
+                                Wait(5);
+                                Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
+                            }
                             if (Pdistance > 130.0F)
                             {
                                 black = false;
@@ -317,6 +322,12 @@ namespace Gestures
                             Globals.progress = 0;
                             Guard.CurrentBlip.Remove();
                             float Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
+                            while (Pdistance <= 30.0F)
+                            {
+                                TickWhile();
+                                Wait(5);
+                                Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
+                            }
                             // The threshold here is 30 units and the cleanup radius is 50, much
                             // tighter than the 130 and 150 the station variant uses.
                             if (Pdistance > 30.0F)
@@ -453,6 +464,12 @@ namespace Gestures
                             // Cleanup needs the player dead and more than 30 units from the
                             // officer's body.
                             float Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
+                            while (Pdistance <= 30.0F)
+                            {
+                                TickWhile();
+                                Wait(5);
+                                Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
+                            }
                             if (Pdistance > 30.0F)
                             {
                                 black = false;
@@ -576,6 +593,12 @@ namespace Gestures
                             // Death cleanup uses the same 30-unit threshold and 50-unit radius as
                             // the other officer variants.
                             float Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
+                            while (Pdistance <= 30.0F)
+                            {
+                                TickWhile();
+                                Wait(5);
+                                Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
+                            }
                             if (Pdistance > 30.0F)
                             {
                                 black = false;
@@ -699,6 +722,12 @@ namespace Gestures
                             // Cleanup needs the player dead and more than 30 units from the
                             // officer.
                             float Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
+                            while (Pdistance <= 30.0F)
+                            {
+                                TickWhile();
+                                Wait(5);
+                                Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
+                            }
                             if (Pdistance > 30.0F)
                             {
                                 black = false;
@@ -933,8 +962,8 @@ namespace Gestures
                     if (distance == true)
                     {
                         // Death handling runs only while the player is within 80 units of the
-                        // driver. The cleanup inside also needs more than 130 units, which cannot
-                        // hold while the player is within 80 of that same driver.
+                        // driver. The cleanup inside first waits until the player is more than
+                        // 130 units from that same driver.
                         if (Game.Player.IsDead) //If Player Is Killed Stop The Music
                         {
                             Function.Call(Hash.PREPARE_MUSIC_EVENT, "FHPRA_STOP");
@@ -945,6 +974,12 @@ namespace Gestures
                             Globals.progress = 0;
                             policeblip.Remove();
                             float Pdistance = Game.Player.Character.Position.DistanceTo(driver.Position);
+                            while (Pdistance <= 130.0F)
+                            {
+                                TickWhile();
+                                Wait(5);
+                                Pdistance = Game.Player.Character.Position.DistanceTo(driver.Position);
+                            }
                             if (Pdistance > 130.0F)
                             {
                                 black = false;
