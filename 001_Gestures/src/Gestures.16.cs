@@ -1005,9 +1005,8 @@ namespace Gestures
                                                                                     vehicle.FreezePosition = false;
                                                                                     vehicle.IsInvincible = false;
                                                                                     // The player is made invincible and ignored by
-                                                                                    // police for the crew and bank stages. The only code
-                                                                                    // in this method that touches these settings is this
-                                                                                    // code, which sets them.
+                                                                                    // police for the crew and bank stages. Both settings
+                                                                                    // are reset when the heist ends.
                                                                                     Game.Player.Character.IsInvincible = true;
                                                                                     Game.Player.IgnoredByPolice = true;
                                                                                     // The crew references are cleared first, so the null
@@ -1249,7 +1248,10 @@ namespace Gestures
                                                                                                         // Speed is set to 0 before everyone leaves the van,
                                                                                                         // so the leave tasks are not started from a moving
                                                                                                         // van.
-                                                                                                        Game.Player.Character.CurrentVehicle.Speed = 0;
+                                                                                                        if (Game.Player.Character.CurrentVehicle != null)
+                                                                                                        {
+                                                                                                            Game.Player.Character.CurrentVehicle.Speed = 0;
+                                                                                                        }
                                                                                                         if (blip2.Exists())
                                                                                                         {
                                                                                                             blip2.Remove();
@@ -1432,6 +1434,8 @@ namespace Gestures
                                                                                                                     Function.Call((Hash)0x262B14F48D29DE80, id, 10, outfitdraw10, 0, 0);
                                                                                                                     Function.Call((Hash)0x262B14F48D29DE80, id, 11, outfitdraw11, 0, 0);
                                                                                                                     Function.Call((Hash)0x262B14F48D29DE80, id, 12, outfitdraw12, 0, 0);
+                                                                                                                    Game.Player.Character.IsInvincible = false;
+                                                                                                                    Game.Player.IgnoredByPolice = false;
                                                                                                                     // Every flag and Globals.progress are cleared and the
                                                                                                                     // method returns: the wanted-level stage loops read no
                                                                                                                     // flag, so a break would leave them running.
