@@ -224,12 +224,12 @@ namespace Gestures
 						Ped[] nearbyPeds = GTA.World.GetNearbyPeds(location2, 20f);
 						for (int i = 0; i < nearbyPeds.Length; i++)
 						{
-							nearbyPeds[i].Delete();
+							if (nearbyPeds[i] != Game.Player.Character) nearbyPeds[i].Delete();
 						}
 						Vehicle[] nearbyVehicles = World.GetNearbyVehicles(location2, 20f);
 						foreach (Vehicle vehicle in nearbyVehicles)
 						{
-							vehicle.Delete();
+							if (vehicle != Game.Player.LastVehicle && !Game.Player.Character.IsInVehicle(vehicle)) vehicle.Delete();
 						}
 						break;
 					}
@@ -395,12 +395,12 @@ namespace Gestures
 						Ped[] nearbyPeds = GTA.World.GetNearbyPeds(location2, 20f);
 						for (int i = 0; i < nearbyPeds.Length; i++)
 						{
-							nearbyPeds[i].Delete();
+							if (nearbyPeds[i] != Game.Player.Character) nearbyPeds[i].Delete();
 						}
 						Vehicle[] nearbyVehicles = World.GetNearbyVehicles(location2, 20f);
 						foreach (Vehicle vehicle in nearbyVehicles)
 						{
-							vehicle.Delete();
+							if (vehicle != Game.Player.LastVehicle && !Game.Player.Character.IsInVehicle(vehicle)) vehicle.Delete();
 						}
 						break;
 					}
@@ -575,12 +575,12 @@ namespace Gestures
 						Ped[] nearbyPeds = GTA.World.GetNearbyPeds(location2, 20f);
 						for (int i = 0; i < nearbyPeds.Length; i++)
 						{
-							nearbyPeds[i].Delete();
+							if (nearbyPeds[i] != Game.Player.Character) nearbyPeds[i].Delete();
 						}
 						Vehicle[] nearbyVehicles = World.GetNearbyVehicles(location2, 20f);
 						foreach (Vehicle vehicle in nearbyVehicles)
 						{
-							vehicle.Delete();
+							if (vehicle != Game.Player.LastVehicle && !Game.Player.Character.IsInVehicle(vehicle)) vehicle.Delete();
 						}
 						break;
 					}
