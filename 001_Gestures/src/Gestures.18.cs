@@ -32,6 +32,7 @@ namespace Gestures
             // Next's upper bound is exclusive, so i is 1..30 and the branch for 31 is never taken.
             // Some indices repeat a location, which weights those spots twice.
             int i = r.Next(1, 31); 
+            while (i == 24 || i == 25) i = r.Next(1, 31);
             if (i == 1) { x = 693.9096f; y = -1524.931f; z = 9.687f; h = 176.9972f; }
             if (i == 2) { x = 519.114f; y = -2165.857f; z = 5.9867f; h = 169.6266f; };
             if (i == 3) { x = -1686.868f; y = -935.0292f; z = 7.6874f; h = 356.9374f; };
