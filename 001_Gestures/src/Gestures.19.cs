@@ -567,8 +567,9 @@ namespace Gestures
                     //CLEARAREAOFPEDS
                     Vector3 RemoveDispatchVehicles = gang1.GetOffsetInWorldCoords(new Vector3(0, 0, 0));
                     // The cleanup centres on gang1's current position, not on the hideout point. A
-                    // 40-unit radius can miss members who wandered up to 70 units away, and it
-                    // also catches any other ped or vehicle inside it.
+                    // 40-unit radius can miss members who wandered up to 70 units away, so the
+                    // members are then removed by name; it also catches any other ped or vehicle
+                    // inside it.
                     Ped[] RemovePed = World.GetNearbyPeds(RemoveDispatchVehicles, 40f);
 
 
@@ -585,6 +586,17 @@ namespace Gestures
 
                         veh.Delete();
 
+                    }
+                    foreach (Ped member in new Ped[] { gang1, gang2, gang3, gang4, gang5, gang6, gang7, gang8, gang9, gang10, gang11, gang12, gang13, gang14, gang15 })
+                    {
+                        if (member.Exists())
+                        {
+                            if (member.CurrentBlip.Exists())
+                            {
+                                member.CurrentBlip.Remove();
+                            }
+                            member.Delete();
+                        }
                     }
                     black = false;
                     black2 = false;
@@ -637,6 +649,17 @@ namespace Gestures
 
                             veh.Delete();
 
+                        }
+                        foreach (Ped member in new Ped[] { gang1, gang2, gang3, gang4, gang5, gang6, gang7, gang8, gang9, gang10, gang11, gang12, gang13, gang14, gang15 })
+                        {
+                            if (member.Exists())
+                            {
+                                if (member.CurrentBlip.Exists())
+                                {
+                                    member.CurrentBlip.Remove();
+                                }
+                                member.Delete();
+                            }
                         }
                         break;
                     }
