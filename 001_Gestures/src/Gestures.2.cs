@@ -468,8 +468,9 @@ namespace Gestures
 				}
 				num2++;
 				// If the scene phase is still exactly zero after more than 20 frames, the scene is
-				// treated as never started. The scene is then rebuilt with a null cart, so the
-				// retry plays no cart animation, spawns no pile and adds nothing to the take.
+				// treated as never started. When a cart was passed, the scene is then rebuilt once
+				// with a null cart, so the retry plays no cart animation, spawns no pile and adds
+				// nothing to the take.
 				bool flag7 = num2 > 20 && Function.Call<float>(unchecked((Hash)(-1971713855839374388L)), new InputArgument[]
 				{
 					num
@@ -485,7 +486,7 @@ namespace Gestures
 					break;
 				}
 			}
-			bool flag9 = flag2;
+			bool flag9 = flag2 && cart != null;
 			if (flag9)
 			{
 				// The retry runs before the cleanup below. The outer call still deletes the prop
@@ -670,7 +671,7 @@ namespace Gestures
 					break;
 				}
 			}
-			bool flag9 = flag2;
+			bool flag9 = flag2 && cart != null;
 			if (flag9)
 			{
 				this.CreateGoldBlockingGrabbingScene(ped, pos, type, null);
