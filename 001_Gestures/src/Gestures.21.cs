@@ -660,6 +660,42 @@ namespace Gestures
                             {
                                 TickWhile();
                                 Wait(5);
+                                if (died == true)
+                                {
+                                    Function.Call(Hash.PREPARE_MUSIC_EVENT, "MM3_STOP");
+                                    Wait(500);
+                                    Function.Call(Hash.TRIGGER_MUSIC_EVENT, "MM3_STOP");
+                                    Function.Call(Hash.CANCEL_MUSIC_EVENT, "MM3_START_STA");
+                                    Function.Call(Hash.CANCEL_MUSIC_EVENT, "MM3_STOP");
+                                    if (heistBlip.Exists())
+                                    {
+                                        heistBlip.Remove();
+                                    }
+                                    Function.Call(Hash.STOP_SOUND, Alarm_Sound2);
+                                    Function.Call(Hash.RELEASE_SOUND_ID, Alarm_Sound2);
+                                    Globals.progress = 0;
+                                    black2 = false;
+                                    black3 = false;
+                                    black = false;
+                                    Ped[] deckPeds = World.GetNearbyPeds(new Vector3(3057, -4719, 15), 150);
+                                    foreach (Ped ped in deckPeds)
+                                    {
+                                        ped.Kill();
+                                    }
+                                    foreach (Ped ped in deckPeds)
+                                    {
+                                        if (ped != Game.Player.Character)
+                                        {
+                                            ped.Delete();
+                                        }
+                                    }
+                                    //remove spawned vehicles
+                                    foreach (Vehicle veh in World.GetNearbyVehicles(new Vector3(3101, -4814, 15), 100))
+                                    {
+                                        veh.Delete();
+                                    }
+                                    continue;
+                                }
                                 // Counts as taking the jet only when the player's position is
                                 // within 1 unit of the jet's origin, which in practice means
                                 // sitting in it.
@@ -729,7 +765,7 @@ namespace Gestures
 
                                         // Zero stars means the police are lost. This branch then
                                         // runs a loop of its own until delivery or death.
-                                        if (Game.Player.WantedLevel < 1)
+                                        if (black3 && Game.Player.WantedLevel < 1)
                                         {
                                             //drop off blip
                                             Blip copBlip = World.CreateBlip(new Vector3(-978.2424f, -2995.977f, 13.9451f));
@@ -805,14 +841,17 @@ namespace Gestures
                                                     Wait(1000);
                                                     copBlip.Remove();
                                                     // An offset of 0,0,0 gives the jet's current world
-                                                    // position. The 10 unit sweep removes the jet, and
-                                                    // the player if they are still in it, wherever it
-                                                    // was delivered.
+                                                    // position. The 10 unit sweep removes the jet and
+                                                    // the peds near it, other than the player, wherever
+                                                    // it was delivered.
                                                     var pos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Aircraft, 0, 0, 0);
                                                     Ped[] nearbyPeds = World.GetNearbyPeds(pos, 10);
                                                     foreach (Ped ped in nearbyPeds)
                                                     {
-                                                        ped.Delete();
+                                                        if (ped != Game.Player.Character)
+                                                        {
+                                                            ped.Delete();
+                                                        }
                                                     }
                                                     foreach (Vehicle veh in World.GetNearbyVehicles(pos, 10))
                                                     {
