@@ -497,7 +497,7 @@ namespace Gestures
                             black = false;
                             black2 = false;
                             // The car is stopped so it doesn't roll on during the fade.
-                            Game.Player.Character.CurrentVehicle.Speed = 0;
+                            if (Game.Player.Character.CurrentVehicle != null) { Game.Player.Character.CurrentVehicle.Speed = 0; }
                             Wait(50);
                             Game.FadeScreenOut(1000);
                             Wait(1000);
