@@ -654,9 +654,11 @@ namespace Gestures
                             Globals.progress = 0;
                             black = false;
                             black2 = false;
-                            // CurrentVehicle is assumed not null here. Arriving on foot would make
-                            // this line throw.
-                            Game.Player.Character.CurrentVehicle.Speed = 0f;
+                            // CurrentVehicle is null when the player is on foot.
+                            if (Game.Player.Character.CurrentVehicle != null)
+                            {
+                                Game.Player.Character.CurrentVehicle.Speed = 0f;
+                            }
                             Wait(50);
                             // The screen fades out before any deletion, so the player never sees
                             // the bike and the rider vanish.
