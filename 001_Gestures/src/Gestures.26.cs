@@ -190,9 +190,9 @@ namespace Gestures
                                 time -= 1;
                                 timenote2 -= 1;
                             }
-                            // After the display reaches zero seconds it shows 59 next, so 4:00
+                            // After the display reaches zero seconds it shows 59 next, so 4:59
                             // follows 5:00, then 3:59 follows 4:00 the next time round, and so on.
-                            if (timenote2 == 0)
+                            if (timenote2 < 0)
                             {
                                 timenote2 = 59;
                             }
