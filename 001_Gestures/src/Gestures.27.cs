@@ -35,7 +35,7 @@ namespace Gestures
             
             if (r3 == 1)
             {
-                Random random4 = new Random();
+                Random random4 = random3;
                 // Picks one of the fixed spawn spots. Each branch below pairs a ped model hash
                 // with a world position and a heading in degrees. To add a spot, add a branch and
                 // widen this upper bound, because Next excludes its maximum.
@@ -465,7 +465,7 @@ namespace Gestures
                         int investigateHash = Function.Call<int>(Hash.GET_HASH_KEY, "AGGRESSIVE_INVESTIGATE");
                         Function.Call(Hash.SET_PED_COMBAT_ABILITY, Ped1, investigateHash);
                         
-                        Random random5 = new Random();
+                        Random random5 = random3;
                         // Next(1, 3) returns 1 or 2, so guards spawn on roughly half of the
                         // fixed-spot jobs. There are never guards in the van branch.
                         int r5 = random5.Next(1, 3);
