@@ -404,18 +404,18 @@ namespace Gestures
             // Only the five guards around the control tower get a 5 unit hearing range, so the
             // player can approach them without noise alerting them. The other guards keep default
             // senses.
-            Function.Call(Hash.SET_PED_HEARING_RANGE, p3, 5);
-                Function.Call(Hash.SET_PED_HEARING_RANGE, p4, 5);
-                Function.Call(Hash.SET_PED_HEARING_RANGE, bp, 5);
-                Function.Call(Hash.SET_PED_HEARING_RANGE, p2, 5);
-                Function.Call(Hash.SET_PED_HEARING_RANGE, p11, 5);
-            Function.Call(Hash.SET_PED_SEEING_RANGE, p3, 30);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, p4, 30);
+            Function.Call(Hash.SET_PED_HEARING_RANGE, p3, 5f);
+                Function.Call(Hash.SET_PED_HEARING_RANGE, p4, 5f);
+                Function.Call(Hash.SET_PED_HEARING_RANGE, bp, 5f);
+                Function.Call(Hash.SET_PED_HEARING_RANGE, p2, 5f);
+                Function.Call(Hash.SET_PED_HEARING_RANGE, p11, 5f);
+            Function.Call(Hash.SET_PED_SEEING_RANGE, p3, 30f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, p4, 30f);
                 // bp stands right beside the control point and sees 35 units, a little further
                 // than the other tower guards.
-                Function.Call(Hash.SET_PED_SEEING_RANGE, bp, 35);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, p2, 30);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, p11, 30);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, bp, 35f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, p2, 30f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, p11, 30f);
 
                 // Polls about every 5 ms. Everything here is recomputed each pass, so a subtitle
                 // or blip change shows up within a tick.

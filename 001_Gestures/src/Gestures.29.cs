@@ -72,14 +72,15 @@ namespace Gestures
                 Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "THERMAL_VISION_GOGGLES_ON_MASTER", 0, 1);
                 GTA.Game.ThermalVision = true;
             }
-            // Turning thermal off also clears night vision. Unchecking thermal therefore leaves
-            // neither mode active.
+            // Turning thermal off also clears night vision unless night is checked. Unchecking
+            // thermal alone therefore leaves neither mode active.
             if (thermal.Checked == false && thermalenabled == true)
             {
                 thermalenabled = false;
                 GTA.Game.ThermalVision = false;
                 Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "THERMAL_VISION_GOGGLES_OFF_MASTER", 0, 1);
-                Function.Call(GTA.Native.Hash.SET_NIGHTVISION, false);
+                if (night.Checked == false)
+                    Function.Call(GTA.Native.Hash.SET_NIGHTVISION, false);
             }
 
             // Removing the item only hides it. passive.Checked keeps its value, so an active
@@ -101,6 +102,7 @@ namespace Gestures
                 Game.Player.IsInvincible = false;
                 Game.Player.Character.Alpha = 500;
                 Game.Player.IgnoredByEveryone = false;
+                Game.Player.IgnoredByPolice = false;
                 Game.Player.Character.IsCollisionProof = false;
                 Game.Player.Character.IsMeleeProof = false;
                 Game.Player.Character.IsPersistent = false;
@@ -307,39 +309,39 @@ namespace Gestures
 
                 // Sight ranges are set only at the moment of switching on. A ped assigned to one
                 // of g1..g33 after this point keeps its own range until the next toggle.
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g1, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g2, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g3, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g4, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g5, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g6, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g7, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g8, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g9, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g10, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g11, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g12, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g13, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g14, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g15, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g16, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g17, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g18, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g19, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g20, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g21, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g22, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g23, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g24, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g25, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g26, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g27, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g28, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g29, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g30, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g31, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g32, 15);
-                Function.Call(Hash.SET_PED_SEEING_RANGE, g33, 15);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g1, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g2, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g3, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g4, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g5, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g6, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g7, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g8, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g9, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g10, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g11, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g12, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g13, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g14, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g15, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g16, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g17, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g18, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g19, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g20, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g21, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g22, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g23, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g24, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g25, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g26, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g27, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g28, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g29, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g30, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g31, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g32, 15f);
+                Function.Call(Hash.SET_PED_SEEING_RANGE, g33, 15f);
             }
             if (emp.Checked == false && empenabled == true)
             {

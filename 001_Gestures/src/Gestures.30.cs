@@ -134,7 +134,7 @@ namespace Gestures
             if (night.Checked == true && nightenabled == false)
             {
                 // Checking night vision unchecks thermal, so the thermal off-branch below also
-                // runs later in this same tick when thermal was on.
+                // runs later in this same tick when thermal was on, and leaves night vision on.
                 thermal.Checked = false;
                 nightenabled = true;
                 Function.Call((Hash)0x67C540AA08E4A6F5, -1, "THERMAL_VISION_GOGGLES_ON_MASTER", 0, 1);
@@ -163,7 +163,8 @@ namespace Gestures
                 thermalenabled = false;
                 Game.ThermalVision = false;
                 Function.Call((Hash)0x67C540AA08E4A6F5, -1, "THERMAL_VISION_GOGGLES_OFF_MASTER", 0, 1);
-                Function.Call(Hash.SET_NIGHTVISION, false);
+                if (night.Checked == false)
+                    Function.Call(Hash.SET_NIGHTVISION, false);
 
             }
             // Passive mode is offered only with no wanted level, and its entry is removed as soon
@@ -178,6 +179,7 @@ namespace Gestures
                 Game.Player.IsInvincible = false;
                 Game.Player.Character.Alpha = 500;
                 Game.Player.IgnoredByEveryone = false;
+                Game.Player.IgnoredByPolice = false;
                 Game.Player.Character.IsCollisionProof = false;
                 Game.Player.Character.IsMeleeProof = false;
                 Game.Player.Character.IsPersistent = false;
