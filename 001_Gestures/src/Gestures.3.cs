@@ -10,6 +10,8 @@ namespace Gestures
 {
     public partial class Gestures : Script
     {
+        private bool _cashGrabRetrying;
+
         /// <summary>
         /// Plays one blocking grab scene for the given clip type and returns only after it finishes
         /// or is abandoned; with a cart, each cash stack released in the animation adds 16780 to
@@ -83,7 +85,12 @@ namespace Gestures
             }
             // The retry passes no cart, so a failed cart scene is replayed without the cash stack
             // or take updates.
-            if (error) CreateCashTableBlockingGrabbingScene(ped, pos, type);
+            if (error && !_cashGrabRetrying)
+            {
+                _cashGrabRetrying = true;
+                CreateCashTableBlockingGrabbingScene(ped, pos, type);
+                _cashGrabRetrying = false;
+            }
             if (_thermiteProp != null) _thermiteProp.Delete();
 
             Function.Call(Hash.NETWORK_STOP_SYNCHRONISED_SCENE, netScene);

@@ -9,6 +9,8 @@ namespace Gestures
 {
     public partial class Gestures : Script
     {
+        private bool _hackRetrying;
+
         /// <summary>
         /// Puts all 33 guards into a group that does not attack on sight: the finale guard group
         /// for the "gruppe" heist and the investigating group for every other heist.
@@ -149,9 +151,13 @@ namespace Gestures
                 }
             }
 
-            // A failed start retries with the same name, and each retry creates a fresh scene;
-            // there is no cap on how many times this can happen.
-            if (resethack) CreateBlockingHackingScene(name);
+            // A failed start retries once with the same name, and the retry creates a fresh scene.
+            if (resethack && !_hackRetrying)
+            {
+                _hackRetrying = true;
+                CreateBlockingHackingScene(name);
+                _hackRetrying = false;
+            }
             // Reached both after a normal finish and after the retry returns, so every created
             // scene, including one abandoned on a failed start, has this call made on it.
             Function.Call(Hash.TAKE_OWNERSHIP_OF_SYNCHRONIZED_SCENE, scene);
