@@ -142,9 +142,9 @@ namespace Gestures
                 Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, 1432025498, 2076495324);
                 Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, 1432025498, 2890063729);
                 Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, 1432025498, 3820854852);
-                Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)2285355324, 1246324211);
-                Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)2285355324, 1709866683);
-                Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)2285355324, 3891161322);
+                Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)WeaponHash.SNSPistolMk2, 1246324211);
+                Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)WeaponHash.SNSPistolMk2, 1709866683);
+                Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)WeaponHash.SNSPistolMk2, 3891161322);
             }
             // "emp" and "explosives" both fall through to the "dumb" check below, which returns
             // for them. Only one loadout is ever applied per call.
@@ -162,9 +162,9 @@ namespace Gestures
                 Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, 1432025498, 2076495324);
                 Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, 1432025498, 2890063729);
                 Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, 1432025498, 3820854852);
-                Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)2285355324, 1246324211);
-                Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)2285355324, 1709866683);
-                Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)2285355324, 3891161322);
+                Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)WeaponHash.SNSPistolMk2, 1246324211);
+                Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)WeaponHash.SNSPistolMk2, 1709866683);
+                Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)WeaponHash.SNSPistolMk2, 3891161322);
             }
             // Any value other than "dumb" leaves here, so the loadout that follows applies only to
             // "dumb".
@@ -183,8 +183,8 @@ namespace Gestures
             Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)4208062921, 792221348);
             Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, 1432025498, 2076495324);
             Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, 1432025498, 3820854852);
-            Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)2285355324, 1246324211);
-            Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)2285355324, 3891161322);
+            Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)WeaponHash.SNSPistolMk2, 1246324211);
+            Function.Call(Hash.ADD_WEAPON_COMPONENT_TO_PED, (InputArgument)Game.Player.Character.Handle, (uint)WeaponHash.SNSPistolMk2, 3891161322);
         }
 
         /// <summary>
