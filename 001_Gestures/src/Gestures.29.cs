@@ -16,6 +16,7 @@ namespace Gestures
         /// </summary>
         private void TickWhile()
         {
+            if (!GTA.Game.Player.Character.IsInVehicle() && carmenu.Visible == true) carmenu.Visible = !carmenu.Visible;
             // The Contains checks keep the Vehicle item from being added twice or removed when
             // absent. The two opposite conditions make it follow IsInVehicle on every tick.
             if (!GTA.Game.Player.Character.IsInVehicle() && mainMenu.MenuItems.Contains(Vehicle))

@@ -18,7 +18,7 @@ namespace Gestures
             {
                 // The status notices and the purchase are independent checks. When funds are
                 // short, the player gets the notice and no charge is made.
-                if (Game.Player.Character.CurrentVehicle.Health > 930)
+                if (Game.Player.Character.CurrentVehicle != null && Game.Player.Character.CurrentVehicle.Health > 930)
                 {
                     Function.Call(Hash.PLAY_SOUND_FRONTEND, new InputArgument[] { -1, "On_Call_Player_Join", "DLC_HEISTS_GENERAL_FRONTEND_SOUNDS", 1 }); //dlc beep 
                     UI.Notify("Your vehicle doesn't need repairing.");
@@ -34,7 +34,7 @@ namespace Gestures
 
                 // A repair costs $15,000 and needs the vehicle health below 930. Health is then
                 // set to 1000 after Repair and Wash.
-                if (Game.Player.Money >= 15000 && Game.Player.Character.CurrentVehicle.Health < 930)
+                if (Game.Player.Money >= 15000 && Game.Player.Character.CurrentVehicle != null && Game.Player.Character.CurrentVehicle.Health < 930)
                 {
 
                     mainMenu.RefreshIndex();
