@@ -497,7 +497,8 @@ namespace Gestures
                     Wait(1000);
                     // Nearby vehicles, including the delivered rig, are deleted while the screen
                     // is dark, so the player never sees them vanish.
-                    foreach (Vehicle Bvan in World.GetNearbyVehicles(Van.Position, 20f))
+                    Vector3 deliveredVanPos = Van.Position;
+                    foreach (Vehicle Bvan in World.GetNearbyVehicles(deliveredVanPos, 20f))
                     {
                         Bvan.Delete();
                     }
@@ -554,13 +555,13 @@ namespace Gestures
                     Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "CHALLENGE_UNLOCKED", "HUD_AWARDS", 1);
                     UI.Notify("~w~Trevor deposited ~g~$" + moneyrandom + " ~w~in to your account.");
                     Game.Player.Money += moneyrandom;
-                    // A final area cleanup around the vehicle's last position, this time clearing
-                    // vehicles within 80 units instead of 60.
-                    foreach (Ped ped in World.GetNearbyPeds(Van.Position, 80f))
+                    // A final area cleanup around where the vehicle stood on delivery, this time
+                    // clearing vehicles within 80 units instead of 60, and peds other than the player.
+                    foreach (Ped ped in World.GetNearbyPeds(deliveredVanPos, 80f))
                     {
-                        ped.Delete();
+                        if (ped != Game.Player.Character) ped.Delete();
                     }
-                    foreach (Vehicle Bvan in World.GetNearbyVehicles(Van.Position, 80f))
+                    foreach (Vehicle Bvan in World.GetNearbyVehicles(deliveredVanPos, 80f))
                     {
                         Bvan.Delete();
                     }

@@ -946,7 +946,8 @@ namespace Gestures
                     // deleted, so the removal is not seen.
                     Game.FadeScreenOut((1000));
                     Wait(1000);
-                    foreach (Vehicle item3 in World.GetNearbyVehicles(Van.Position, (20)))
+                    Vector3 deliveredVanPos = Van.Position;
+                    foreach (Vehicle item3 in World.GetNearbyVehicles(deliveredVanPos, (20)))
                     {
                         item3.Delete();
                     }
@@ -1012,14 +1013,14 @@ namespace Gestures
                     UI.Notify("~w~Trevor deposited ~g~$" + money + " ~w~in to your account.");
                     // The reward is added to the player's existing money, not set as a new total.
                     Game.Player.Money = Game.Player.Money + money;
-                    // The final cleanup deletes peds and vehicles within 80 units of where the van
-                    // stands.
-                    Ped[] array3 = World.GetNearbyPeds(Van.Position, (80));
+                    // The final cleanup deletes peds other than the player and vehicles within 80
+                    // units of where the van stood on delivery.
+                    Ped[] array3 = World.GetNearbyPeds(deliveredVanPos, (80));
                     for (int k = 0; k < array3.Length; k++)
                     {
-                        array3[k].Delete();
+                        if (array3[k] != Game.Player.Character) array3[k].Delete();
                     }
-                    foreach (Vehicle item4 in World.GetNearbyVehicles(Van.Position, (80)))
+                    foreach (Vehicle item4 in World.GetNearbyVehicles(deliveredVanPos, (80)))
                     {
                         item4.Delete();
                     }
