@@ -81,6 +81,28 @@ namespace Gestures.Tests
             }
         }
 
+        /// <summary>A repossession is delivered and paid also when the player steps off at the dealership.</summary>
+        [Theory]
+        [InlineData("Simeon: Car Repossessions")]
+        [InlineData("Simeon: Bike Repossessions")]
+        public void RepoPaysWhenThePlayerStepsOffAtTheDealership(string job)
+        {
+            using (var g = new Game())
+            {
+                var drop = new GTA.Math.Vector3(-27f, -1083f, 26f);
+                g.Menu("Jobs & Heists", job);
+                bool over = g.RunUntil(() => g.JobOver, () =>
+                {
+                    g.Autopilot();
+                    if (g.Me.IsInVehicle() && g.Me.Position.DistanceTo(drop) < 3) g.Me.Task.LeaveVehicle();
+                }, 6000);
+                Dump(g);
+                Assert.All(g.R.Scripts, s => Assert.Null(s.Error));
+                Assert.True(over);
+                Assert.True(g.Player.Money > Game.StartMoney);
+            }
+        }
+
         /// <summary>Stockade: the player comes with sticky bombs, and they blow the van's back doors open.</summary>
         [Fact]
         public void StockadePaysForTheDiamonds()
@@ -166,6 +188,8 @@ namespace Gestures.Tests
                 g.RunUntil(() => false, null, 100);
                 Assert.DoesNotContain(GameOutput.Lines.Skip(end), l => l.StartsWith("subtitle: Deliver"));
                 Assert.Equal(Game.StartMoney, g.Player.Money);
+                Assert.False(g.Me.IsInvincible);
+                Assert.False(g.Player.IgnoredByPolice);
                 g.Menu("Jobs & Heists");
                 Assert.True(g.Shown("menu opened: Jobs"));
             }
@@ -177,12 +201,14 @@ namespace Gestures.Tests
         [InlineData("Gerald: Last Play")]
         [InlineData("Lamar: It's A G Thing")]
         [InlineData("Heist: Humane Labs Raid")]
-        public void JobEndsWhenThePlayerDies(string job)
+        [InlineData("Heist: Aircraft Carrier", "spl_stun_npc_master")]
+        public void JobEndsWhenThePlayerDies(string job, string dieAt = null)
         {
             using (var g = new Game())
             {
                 g.Menu("Jobs & Heists", job);
-                Assert.True(g.RunUntil(() => g.R.Blips.Any(), null, 300));
+                Assert.True(dieAt == null ? g.RunUntil(() => g.R.Blips.Any(), null, 300)
+                    : g.RunUntil(() => g.Shown(dieAt), () => g.Autopilot(), 3000));
                 g.Me.Kill();
                 bool ended = g.RunUntil(() => !g.R.Blips.Any(), null, 600);
                 g.RunUntil(() => false, null, 50);

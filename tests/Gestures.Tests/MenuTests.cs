@@ -94,10 +94,12 @@ namespace Gestures.Tests
                 Assert.True(g.Player.IsInvincible);
                 Assert.True(g.Player.IgnoredByEveryone);
                 Assert.Equal(170, g.Me.Alpha);
+                Assert.True(g.Player.IgnoredByPolice);
                 g.Pick("Passive Mode");
                 g.R.Tick();
                 Assert.False(g.Player.IsInvincible);
                 Assert.False(g.Player.IgnoredByEveryone);
+                Assert.False(g.Player.IgnoredByPolice);
             }
         }
 
