@@ -391,7 +391,6 @@ Friend Class AU4x4604
                 End If
             End If
 
-            'modification 8854 
             ' on teste le type d'operateur 
             If oWorkSheet.AutoFilter.Filters(2).Operator > 2 Then
 

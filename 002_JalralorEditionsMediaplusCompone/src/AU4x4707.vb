@@ -189,7 +189,6 @@ Friend Class AU4x4707
                 Return objReadyState
             End If
 
-            ' le 15 12 05 correction bug #3819
             objReadyState = My.Component.PreTest.GetWorkBook(Resources, objWorkbook, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
@@ -397,8 +396,6 @@ Friend Class AU4x4707
                 ' before returning; other non-Ok states return with those files left alone. If
                 ' that closing fails, its state is returned instead of the Nok.
                 If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
-
-                    ' le 7 12 05 correction bug #3681
 
                     Dim objCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
 

@@ -278,7 +278,7 @@ Friend Class AU4x4811
                 Return oReadyState
             End If
 
-            ' Vérifie que le workbook est actif (CF 17277)
+            ' Vérifie que le workbook est actif
             ' --------------------------------------------
             oReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, oWorkBook)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

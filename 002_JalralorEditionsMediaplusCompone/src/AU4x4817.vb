@@ -314,7 +314,7 @@ Friend Class AU4x4817
         Try
             ' Grading is all or nothing: 0 with Html_Response_A when the workbook is not marked
             ' final, otherwise 100 with the well-done message.
-            If Not moWorkingFile.Final Then '---#6290
+            If Not moWorkingFile.Final Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")

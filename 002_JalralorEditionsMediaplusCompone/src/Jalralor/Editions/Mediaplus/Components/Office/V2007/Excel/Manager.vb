@@ -28,7 +28,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel
 		Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
 			MyBase.Dispose(disposing)
 			' Runs after the base dispose, whatever the value of disposing.
-			AssignedUnits.My.Component.ApplicationManager.Dispose() '453949
+			AssignedUnits.My.Component.ApplicationManager.Dispose()
 		End Sub
 		Protected Overrides Sub HideApplication()
 			AssignedUnits.My.Component.ApplicationManager.HideApplication()
@@ -42,7 +42,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel
 		''' </summary>
 		Protected Overrides Function BeforeQuit(ByRef msgboxContent As Forms.MessageBoxContent) As Boolean
 			TraceHelp.DebutTrace(Me.GetType.ToString, "BeforeQuit")
-			If AssignedUnits.My.Component.ApplicationManager.IsApplicationAlive() = AssignedUnits.My.Component.ApplicationManager.EnuApplicationSate.IsBusy Then '453949
+			If AssignedUnits.My.Component.ApplicationManager.IsApplicationAlive() = AssignedUnits.My.Component.ApplicationManager.EnuApplicationSate.IsBusy Then
 				msgboxContent = New Forms.MessageBoxContent
 				With msgboxContent
 					.Buttons = MessageBoxButtons.OK
