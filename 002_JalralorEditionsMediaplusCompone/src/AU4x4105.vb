@@ -575,7 +575,7 @@ Friend Class AU4x4105
 
             CheckNumberFormat = True
             iLenCellNumberFormat = sCellNumberFormat.Length
-            iSeparatorPosition = sCellNumberFormat.IndexOf(CStr(sSeparator))
+            iSeparatorPosition = sCellNumberFormat.IndexOf(sSeparator)
 
             'On verifie que la longueur du parametre pour le jour et pour le mois
             Dim sTempValue As String = sCellNumberFormat.Replace(CType(Resources, V1.ResourceManager).GetStringValue("Var_DayParameter"), "")

@@ -381,7 +381,7 @@ End Enum
 
                     ' The comparison ignores case. For example, a sheet name of Data gives
                     ' "=data!$a$2:$e$2" on both sides.
-                    If xN.RefersTo.ToString.ToLower <> CStr("=" & Resources.GetStringValue("Name_Sheet_1") & "!$A$2:$E$2").ToLower Then
+                    If xN.RefersTo.ToString.ToLower <> ("=" & Resources.GetStringValue("Name_Sheet_1") & "!$A$2:$E$2").ToLower Then
                         result.Score = 0
                         result.Message = Resources.GetStringValue("Html_Response_A")
                         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")

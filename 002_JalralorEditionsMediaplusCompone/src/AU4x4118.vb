@@ -23,7 +23,7 @@ Friend Class AU4x4118
             Return CType(pioPaths, Component.Paths)
         End Get
         Set(ByVal Value As Component.Paths)
-            pioPaths = CType(Value, Component.Paths)
+            pioPaths = Value
         End Set
     End Property
 

@@ -565,10 +565,10 @@ Friend Class AU4x4120
             ' member name when the value matches an enum member and the plain decimal number
             ' otherwise, so Var_NumColor must hold the decimal colour. For example, a pure
             ' blue border, 0 + 0*256 + 255*65536, gives "16711680".
-            If CType(iBorderLeftColor, Microsoft.Office.Interop.Excel.XlColorIndex).ToString <> sBorderColorToTest _
-             Or CType(iBorderTopColor, Microsoft.Office.Interop.Excel.XlColorIndex).ToString <> sBorderColorToTest _
-             Or CType(iBorderBottomColor, Microsoft.Office.Interop.Excel.XlColorIndex).ToString <> sBorderColorToTest _
-            Or CType(iBorderRightColor, Microsoft.Office.Interop.Excel.XlColorIndex).ToString <> sBorderColorToTest Then
+            If iBorderLeftColor.ToString <> sBorderColorToTest _
+             Or iBorderTopColor.ToString <> sBorderColorToTest _
+             Or iBorderBottomColor.ToString <> sBorderColorToTest _
+            Or iBorderRightColor.ToString <> sBorderColorToTest Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "hasColorBordersCorrect", "False")
                 Return False
             End If

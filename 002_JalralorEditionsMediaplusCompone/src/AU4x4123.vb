@@ -40,7 +40,7 @@ Friend Class AU4x4123
         End Get
 
         Set(ByVal Value As Component.Paths)
-            Me.pioPaths = CType(Value, Component.Paths)
+            Me.pioPaths = Value
         End Set
     End Property
 #End Region

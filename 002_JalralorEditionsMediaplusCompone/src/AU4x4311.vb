@@ -313,7 +313,7 @@ Friend Class AU4x4311
             End If
 
             ' Verifier si la ligne 20 et 21 est cachée
-            If Not Me.HideRow(CType(Ws, ExcelInterop.Worksheet)) Then
+            If Not Me.HideRow(Ws) Then
                 ' Both row 20 and row 21 must be hidden. One visible row is enough to fail.
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
@@ -323,7 +323,7 @@ Friend Class AU4x4311
 
             ' Verifier si la ligne 20 et 21 sont imbriquées sous une autre
             '  ligne, sans etre cachée
-            If GroupRow(CType(Ws, ExcelInterop.Worksheet)) Then
+            If GroupRow(Ws) Then
                 ' Reached only when both rows are hidden, so this separates rows the learner
                 ' hid directly from rows hidden by collapsing a group. A collapsed group also
                 ' sets Hidden, so this check has to come after HideRow or a grouped answer
@@ -335,7 +335,7 @@ Friend Class AU4x4311
             End If
 
             ' Verifier si les lignes différent de 20 et 21 sont cachée
-            If HideOtherRow(CType(Ws, ExcelInterop.Worksheet)) Then
+            If HideOtherRow(Ws) Then
                 ' Hiding the target rows together with any neighbouring row is scored as
                 ' wrong, even if 20 and 21 are correctly hidden and not grouped.
                 result.Score = 0

@@ -65,7 +65,7 @@ Friend Class AU4x4406
       Dim ReadyStateObj = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreInit.IsValidApplication(Me.Resources)
       ' Stops before CommonTasks and SaveParamUser, so nothing is changed on a machine that
       ' failed the application check.
-      If CType(ReadyStateObj.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+      If ReadyStateObj.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
         Return ReadyStateObj
       End If
@@ -211,7 +211,7 @@ Friend Class AU4x4406
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.CommonTasks(Me.Resources)
       ' Every gate below returns the first state that is not 1. The order matters: files are
       ' closed and edit mode is checked before any workbook is read.
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> 1 Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
@@ -221,34 +221,34 @@ Friend Class AU4x4406
 
       'Application en mode Edition
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(Me.Resources)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> 1 Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Récupération du Document
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.GetWorkBook(Me.Resources, objWorkbook, System.IO.Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> 1 Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookHide(Me.Resources, Resources.GetStringValue("File_DestinationName_1"))
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> 1 Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Est ce qu'un document est actif ?
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookActive(Me.Resources, objWorkbook)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> 1 Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Est ce que le fichier n'a pas trop de feuille de calcul
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetNumberOK(Resources, objWorkbook)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> 1 Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
@@ -256,28 +256,28 @@ Friend Class AU4x4406
       ' IsSheetsNameOK takes 0 here while the later checks take 1. Keep each argument as it is
       ' when changing these calls.
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetsNameOK(Resources, objWorkbook, 0)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> 1 Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Vérification que le commentaire existe dans la cellule.
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsCommentOK(Me.Resources, objWorkbook, 1, "I9")
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> 1 Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Vérification du graphique de la feuille
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsChartOK(Me.Resources, objWorkbook, 1)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> 1 Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Vérification du nombre de séries
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.SeriesNb4OK(Me.Resources, objWorkbook, 1)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> 1 Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
@@ -422,10 +422,10 @@ Friend Class AU4x4406
       Dim objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CommonTasks(Me.Resources)
       ' When CommonTasks reports NotReady, the exercise folders are still closed before
       ' returning. A failure while closing takes precedence over the original state.
-      If CType(objReadyState.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-        If CType(objReadyState.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+        If objReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
           Dim objReadyState2 = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-          If CType(objReadyState2.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+          If objReadyState2.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
             Return objReadyState2
           End If
@@ -436,7 +436,7 @@ Friend Class AU4x4406
 
       'Vérifie qu'il ne reste aucune  cellule en mode éditions
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(Resources)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> 1 Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
         Return objReadyState
       End If
@@ -446,7 +446,7 @@ Friend Class AU4x4406
 
       'Fermeture de tous les classeurs actifs
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> 1 Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
         Return objReadyState
       End If
@@ -455,7 +455,7 @@ Friend Class AU4x4406
       Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, Me.pioUserParameters)
 
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> 1 Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
         Return objReadyState
       End If

@@ -86,7 +86,7 @@ Friend Class AU4x4604
             ' WindowsApplicationException carrying this class name and the PreInit number.
             Dim Exp_V2 As WindowsApplicationException = New WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType.ToString, Exp)
             Exp_V2.ErrorNumber = enuExceptionNumber.AU4x4604_PreInit_Error
-            Trace.TraceError("Error : " & DirectCast(Exp_V2, WindowsApplicationException).ToString)
+            Trace.TraceError("Error : " & Exp_V2.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
             Throw Exp_V2
         End Try
@@ -149,7 +149,7 @@ Friend Class AU4x4604
         Catch Exp As Exception
             Dim Exp_V2 As WindowsApplicationException = New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, Exp)
             Exp_V2.ErrorNumber = enuExceptionNumber.AU4x4604_Init_Error
-            Trace.TraceError("Error : " & DirectCast(Exp_V2, WindowsApplicationException).ToString)
+            Trace.TraceError("Error : " & Exp_V2.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "Init")
             Throw Exp_V2
         Finally
@@ -186,7 +186,7 @@ Friend Class AU4x4604
         Catch Exp As Exception
             Dim Exp_V2 As WindowsApplicationException = New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, Exp)
             Exp_V2.ErrorNumber = enuExceptionNumber.AU4x4604_InitComplete_Error
-            Trace.TraceError("Error : " & DirectCast(Exp_V2, WindowsApplicationException).ToString)
+            Trace.TraceError("Error : " & Exp_V2.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw Exp_V2
         End Try
@@ -277,7 +277,7 @@ Friend Class AU4x4604
         Catch Exp As Exception
             Dim Exp_V2 As WindowsApplicationException = New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType.ToString, Exp)
             Exp_V2.ErrorNumber = enuExceptionNumber.AU4x4604_PreTest_Error
-            Trace.TraceError("Error : " & DirectCast(Exp_V2, WindowsApplicationException).ToString)
+            Trace.TraceError("Error : " & Exp_V2.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Throw Exp_V2
         Finally
@@ -496,7 +496,7 @@ Friend Class AU4x4604
         Catch Exp As Exception
             Dim Exp_V2 As WindowsApplicationException = New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType.ToString, Exp)
             Exp_V2.ErrorNumber = enuExceptionNumber.AU4x4604_Test_Error
-            Trace.TraceError("Error : " & DirectCast(Exp_V2, WindowsApplicationException).ToString)
+            Trace.TraceError("Error : " & Exp_V2.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "Test")
             Throw Exp_V2
         Finally
@@ -571,7 +571,7 @@ Friend Class AU4x4604
         Catch Exp As Exception
             Dim Exp_V2 As WindowsApplicationException = New WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType.ToString, Exp)
             Exp_V2.ErrorNumber = enuExceptionNumber.AU4x4604_TestComplete_Error
-            Trace.TraceError("Error : " & DirectCast(Exp_V2, WindowsApplicationException).ToString)
+            Trace.TraceError("Error : " & Exp_V2.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Throw Exp_V2
         End Try

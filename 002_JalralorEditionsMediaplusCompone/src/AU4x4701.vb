@@ -229,7 +229,7 @@ Class AU4x4701
             End If
 
             'Le classeur de travail est récupéré.
-            nopReadyState = My.Component.PreTest.GetWorkBook(Resources, nopWorkBook, Path.GetFullPath(Path.Combine(CType(Paths(Resources), String), CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            nopReadyState = My.Component.PreTest.GetWorkBook(Resources, nopWorkBook, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If nopReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace fin de la méthode.
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")

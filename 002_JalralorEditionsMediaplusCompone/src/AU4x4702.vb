@@ -209,7 +209,7 @@ Friend Class AU4x4702
          End If
 
          'Récupère le classeur travail si existe
-         pioReadyState = My.Component.PreTest.GetWorkBook(Resources, pioExcelWkb, IO.Path.GetFullPath(IO.Path.Combine(CType(Paths(Resources), String), Resources.GetStringValue("File_DestinationName_1"))))
+         pioReadyState = My.Component.PreTest.GetWorkBook(Resources, pioExcelWkb, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
          ' GetWorkBook fills pioExcelWkb by reference. Every later check uses it, so this step
          ' must stay ahead of them.
          If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -736,7 +736,7 @@ Friend Class AU4x4810
 
                 ' Replace removes the prefix wherever it occurs in the name, not only at the
                 ' start.
-                strName = CType(oRef.Name.ToLower().Replace(CType(Resources.GetStringValue("Name_Sheet_2").ToLower() & "!", String), ""), String)
+                strName = oRef.Name.ToLower().Replace(Resources.GetStringValue("Name_Sheet_2").ToLower() & "!", "")
 
                 If strName = oQuery.Name.ToLower() Then
                     Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "RefNameOK", "True")
