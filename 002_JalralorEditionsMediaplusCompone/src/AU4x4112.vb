@@ -8,7 +8,7 @@ Imports xl = Microsoft.Office.Interop.Excel
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit
 Imports com = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.Component
-Imports enuReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports uutools = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
 
 Friend Class AU4x4112
@@ -56,14 +56,14 @@ Friend Class AU4x4112
     ''' <summary>
     ''' Pré-Initialisation du contexte de l'unité assignée. L'idée à ce niveau est de vérifier que l'unité assignée est exécutable.
     ''' </summary>
-    ''' <returns>Un enuReadyState indiquant si l'exécution de l'unité assignée peut démarrer ou non</returns>
+    ''' <returns>Un ReadyState indiquant si l'exécution de l'unité assignée peut démarrer ou non</returns>
     ''' <remarks>.</remarks>
-    Public Overrides Function PreInit() As enuReadyState
+    Public Overrides Function PreInit() As ReadyState
 
         uutools.TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
         Try
             'Verif que l'application OFFICE cible est compatible avec le système
-            Dim oReadyState As enuReadyState = My.Component.PreInit.IsValidApplication(Resources)
+            Dim oReadyState As ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Only ReadyState 1 lets a phase continue. Any other state goes back unchanged to
             ' the caller, and the trace is closed first on every exit path.
             If oReadyState.ReadyState <> 1 Then
@@ -94,9 +94,9 @@ Friend Class AU4x4112
     ''' <summary>
     ''' Initialisation du contexte de l'unité assignée. C'est ici que nous allons initialiser nos variables privées et les propriétés de notre classe.
     ''' </summary>
-    ''' <returns>Retourne un enuReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
+    ''' <returns>Retourne un ReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
     ''' <remarks></remarks>
-    Public Overrides Function Init() As enuReadyState
+    Public Overrides Function Init() As ReadyState
         Dim oDestination As FolderInfos = Nothing
         Dim ofile As FileInfos = Nothing
         Dim oWorkBook As xl.Workbook = Nothing
@@ -145,9 +145,9 @@ Friend Class AU4x4112
     ''' <summary>
     ''' Finalisation du contexte d'exécution de l'unité assignée
     ''' </summary>
-    ''' <returns>Retourne un enuReadyState indiquant si l'exécution de l'unité assignée doit être interrompue ou non</returns>
+    ''' <returns>Retourne un ReadyState indiquant si l'exécution de l'unité assignée doit être interrompue ou non</returns>
     ''' <remarks></remarks>
-    Public Overrides Function InitComplete() As enuReadyState
+    Public Overrides Function InitComplete() As ReadyState
         uutools.TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
         Try
             'Sauvegarde du classeur
@@ -171,11 +171,11 @@ Friend Class AU4x4112
     ''' <summary>
     ''' Pré-Test du contexte d'exécution de l'unité assignée
     ''' </summary>
-    ''' <returns>Retourne un enuReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
+    ''' <returns>Retourne un ReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
     ''' <remarks></remarks>
-    Public Overrides Function PreTest() As enuReadyState
+    Public Overrides Function PreTest() As ReadyState
         uutools.TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
-        Dim oReadyState As enuReadyState
+        Dim oReadyState As ReadyState
         Dim oWorkBook As xl.Workbook = Nothing
 
         Try
@@ -256,9 +256,9 @@ Friend Class AU4x4112
     ''' Test du contexte d'exécution de l'unité assignée
     ''' </summary>
     ''' <param name="result"></param>
-    ''' <returns>Retourne un enuReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
+    ''' <returns>Retourne un ReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
     ''' <remarks></remarks>
-    Public Overrides Function Test(ByRef result As Result) As enuReadyState
+    Public Overrides Function Test(ByRef result As Result) As ReadyState
         Dim oWorkBook As xl.Workbook = Nothing
         Dim oSheet As xl.Worksheet = Nothing
         ' The caller always receives a fresh Result, even when an exception is thrown later.
@@ -277,7 +277,7 @@ Friend Class AU4x4112
             uutools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "")
             uutools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
             'Début des vérification du contenu de E5
-            If Not CheckE5Content(result, oSheet) Then Return New enuReadyState(1)
+            If Not CheckE5Content(result, oSheet) Then Return New ReadyState(1)
             oApp = Nothing
             ' The score of 100 is reached only when every check in CheckE5Content has passed.
             result.Score = 100
@@ -296,25 +296,25 @@ Friend Class AU4x4112
             oSheet = Nothing
         End Try
         uutools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New enuReadyState(1)
+        Return New ReadyState(1)
     End Function
 
 
     ''' <summary>
     ''' Teste complete du contexte d'exécution de l'unité assignée
     ''' </summary>
-    ''' <returns>Retourne un enuReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
+    ''' <returns>Retourne un ReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
     ''' <remarks></remarks>
-    Public Overrides Function TestComplete() As enuReadyState
+    Public Overrides Function TestComplete() As ReadyState
         uutools.TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             'Cette étape reporte le test de résultat dans le bilan et ferme les documents liés si c'est nécessaire
-            Dim oReadyState As enuReadyState = My.Component.TestComplete.CommonTasks(Resources)
+            Dim oReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> 1 Then
                 ' When CommonTasks returns 0, the exercise files are closed before returning.
                 ' If that close fails, its state is returned instead of the CommonTasks state.
                 If oReadyState.ReadyState = 0 Then
-                    Dim oClose As enuReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
+                    Dim oClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If oClose.ReadyState <> 1 Then
                         uutools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oClose
