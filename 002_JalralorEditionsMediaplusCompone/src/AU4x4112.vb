@@ -64,9 +64,9 @@ Friend Class AU4x4112
         Try
             'Verif que l'application OFFICE cible est compatible avec le système
             Dim oReadyState As ReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            ' Only ReadyState 1 lets a phase continue. Any other state goes back unchanged to
+            ' Only Ok lets a phase continue. Any other state goes back unchanged to
             ' the caller, and the trace is closed first on every exit path.
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -182,56 +182,56 @@ Friend Class AU4x4112
             'Cette étape permet de charger les informations liées au bilan CDT en cours et de vérifier si certains
             'éléments sont toujours valides : processus installé ouvert, tests unitaires, activités
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             My.Component.ApplicationManager.Activate()
             'Vérification si le document est ouvert
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérification si le fichier cible est ouvert
             oReadyState = My.Component.PreTest.GetWorkBook(Resources, oWorkBook, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérification si le fichier n'est pas caché
             oReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérification si le fichier est actif
             oReadyState = My.Component.PreTest.IsWorkBookActive(Resources, oWorkBook)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérification si le nombre de feuille du fichier est le même que celui du corrigé
             oReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkBook)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérification si le nom des feuilles est le même que celui du corrigé
             oReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkBook, 0)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérification si le commentaire en D11 de la feuille 1 est le même que celui du corrigé
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 1, "D11")
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérification si le commentaire en D11 de la feuille 2 est le même que celui du corrigé
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 2, "D11")
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -277,7 +277,7 @@ Friend Class AU4x4112
             uutools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "")
             uutools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
             'Début des vérification du contenu de E5
-            If Not CheckE5Content(result, oSheet) Then Return New ReadyState(1)
+            If Not CheckE5Content(result, oSheet) Then Return New ReadyState(ReadyState.EnuReadyState.Ok)
             oApp = Nothing
             ' The score of 100 is reached only when every check in CheckE5Content has passed.
             result.Score = 100
@@ -296,7 +296,7 @@ Friend Class AU4x4112
             oSheet = Nothing
         End Try
         uutools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(1)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
 
@@ -310,12 +310,12 @@ Friend Class AU4x4112
         Try
             'Cette étape reporte le test de résultat dans le bilan et ferme les documents liés si c'est nécessaire
             Dim oReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> 1 Then
-                ' When CommonTasks returns 0, the exercise files are closed before returning.
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                ' When CommonTasks returns None, the exercise files are closed before returning.
                 ' If that close fails, its state is returned instead of the CommonTasks state.
-                If oReadyState.ReadyState = 0 Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If oClose.ReadyState <> 1 Then
+                    If oClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         uutools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oClose
                     End If
@@ -325,7 +325,7 @@ Friend Class AU4x4112
             End If
             'Vérification si le document est ouvert
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -335,7 +335,7 @@ Friend Class AU4x4112
 
             'Vérification des autres fichiers ouvert
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -344,7 +344,7 @@ Friend Class AU4x4112
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
 
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

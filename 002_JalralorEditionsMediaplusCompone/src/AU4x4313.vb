@@ -326,7 +326,7 @@ Friend Class AU4x4313
                 If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim ors As ReadyState
                     ors = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If ors.ReadyState <> 1 Then
+                    If ors.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return ors
                     End If
@@ -351,7 +351,7 @@ Friend Class AU4x4313
             ' above skips it, so the settings saved in PreInit are not restored on those paths.
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Resources)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If

@@ -209,9 +209,9 @@ Friend Class AU4x4406
 
       'Fermeture des fichiers dans le répertoire
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.CommonTasks(Me.Resources)
-      ' Every gate below returns the first state that is not 1. The order matters: files are
+      ' Every gate below returns the first state that is not Ok. The order matters: files are
       ' closed and edit mode is checked before any workbook is read.
-      If objReadyState.ReadyState <> 1 Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
@@ -221,34 +221,34 @@ Friend Class AU4x4406
 
       'Application en mode Edition
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(Me.Resources)
-      If objReadyState.ReadyState <> 1 Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Récupération du Document
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.GetWorkBook(Me.Resources, objWorkbook, System.IO.Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
-      If objReadyState.ReadyState <> 1 Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookHide(Me.Resources, Resources.GetStringValue("File_DestinationName_1"))
-      If objReadyState.ReadyState <> 1 Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Est ce qu'un document est actif ?
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookActive(Me.Resources, objWorkbook)
-      If objReadyState.ReadyState <> 1 Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Est ce que le fichier n'a pas trop de feuille de calcul
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetNumberOK(Resources, objWorkbook)
-      If objReadyState.ReadyState <> 1 Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
@@ -256,28 +256,28 @@ Friend Class AU4x4406
       ' IsSheetsNameOK takes 0 here while the later checks take 1. Keep each argument as it is
       ' when changing these calls.
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetsNameOK(Resources, objWorkbook, 0)
-      If objReadyState.ReadyState <> 1 Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Vérification que le commentaire existe dans la cellule.
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsCommentOK(Me.Resources, objWorkbook, 1, "I9")
-      If objReadyState.ReadyState <> 1 Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Vérification du graphique de la feuille
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsChartOK(Me.Resources, objWorkbook, 1)
-      If objReadyState.ReadyState <> 1 Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Vérification du nombre de séries
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.SeriesNb4OK(Me.Resources, objWorkbook, 1)
-      If objReadyState.ReadyState <> 1 Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
@@ -310,7 +310,7 @@ Friend Class AU4x4406
   End Function
 
   ''' <summary>
-  ''' Each failed check sets Score to 0 and a feedback message, then still returns ReadyState(1).
+  ''' Each failed check sets Score to 0 and a feedback message, then still returns Ok.
   ''' A wrong answer is a result, not a phase failure. The order of the checks decides which
   ''' message the learner sees.
   ''' </summary>
@@ -347,7 +347,7 @@ Friend Class AU4x4406
         result.Message = Resources.GetStringValue("Html_Response_D")
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_D")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(1)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
       End If
 
       objAxis = objChart.Axes(Microsoft.Office.Interop.Excel.XlAxisType.xlCategory, Microsoft.Office.Interop.Excel.XlAxisGroup.xlPrimary)
@@ -358,7 +358,7 @@ Friend Class AU4x4406
         result.Message = Resources.GetStringValue("Html_Response_A")
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(1)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
       End If
 
       ' The test is reversed on purpose: the axis labels pass only if their font differs from
@@ -368,7 +368,7 @@ Friend Class AU4x4406
         result.Message = Resources.GetStringValue("Html_Response_C")
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(1)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
       End If
 
       ' Same rule for the size: labels left at the chart's size fail with message B.
@@ -376,7 +376,7 @@ Friend Class AU4x4406
         result.Score = 0
         result.Message = Resources.GetStringValue("Html_Response_B")
 
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(1)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
       End If
 
       ' Reached only when every check has passed.
@@ -408,7 +408,7 @@ Friend Class AU4x4406
     End Try
 
     TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(1)
+    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
   End Function
 
@@ -436,7 +436,7 @@ Friend Class AU4x4406
 
       'Vérifie qu'il ne reste aucune  cellule en mode éditions
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(Resources)
-      If objReadyState.ReadyState <> 1 Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
         Return objReadyState
       End If
@@ -446,7 +446,7 @@ Friend Class AU4x4406
 
       'Fermeture de tous les classeurs actifs
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-      If objReadyState.ReadyState <> 1 Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
         Return objReadyState
       End If
@@ -455,7 +455,7 @@ Friend Class AU4x4406
       Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, Me.pioUserParameters)
 
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-      If objReadyState.ReadyState <> 1 Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
         Return objReadyState
       End If

@@ -72,9 +72,9 @@ Friend Class AU4x4801
             '***** Test si L'application est disponible ****************************
             Dim preInitState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
             preInitState = My.Component.PreInit.IsValidApplication(Resources)
-            ' Any state other than 1 goes back to the caller unchanged and the remaining steps are
+            ' Any state other than Ok goes back to the caller unchanged and the remaining steps are
             ' skipped. FinTrace is called before every exit so each DebutTrace is paired.
-            If preInitState.ReadyState <> 1 Then
+            If preInitState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return preInitState
             End If
@@ -267,9 +267,9 @@ Friend Class AU4x4801
             '***** Procedure commune ***********************************************
             Result = My.Component.PreTest.CommonTasks(Resources)
 
-            ' Each check ends the sequence at its first state other than 1 and returns that state,
+            ' Each check ends the sequence at its first state other than Ok and returns that state,
             ' so later checks are not run.
-            If Result.ReadyState <> 1 Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
@@ -279,7 +279,7 @@ Friend Class AU4x4801
 
             '***** Fichier ouvert et en modif **************************************
             Result = My.Component.PreTest.IsInEditMode(Resources)
-            If Result.ReadyState <> 1 Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
@@ -289,38 +289,38 @@ Friend Class AU4x4801
                      IO.Path.GetFullPath(IO.Path.Combine(paths.Item(Resources), Resources.GetStringValue(("File_DestinationName_1")))))
             ' oBook is Nothing until this call, and the checks below take oBook as an argument, so
             ' they must stay after GetWorkBook. The path matches the one Init opened.
-            If Result.ReadyState <> 1 Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
             '***** Pré - test sur la presence de la fenetre cachée ****************
             Result = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If Result.ReadyState <> 1 Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
             '***** Pre-test sur le classeur actif ***********************************
             Result = My.Component.PreTest.IsWorkBookActive(Resources, oBook)
-            If Result.ReadyState <> 1 Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
             '***** Test sur le nombre de feuille correcte ****************************
             Result = My.Component.PreTest.IsSheetNumberOK(Resources, oBook)
-            If Result.ReadyState <> 1 Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
 
             '***** Pré-test sur l'indice du nom de feuille *************************
             Result = My.Component.PreTest.IsSheetsNameOK(Resources, oBook, 0)
-            If Result.ReadyState <> 1 Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
             '***** Pré-test commentaire ********************************************
             Result = My.Component.PreTest.IsCommentOK(Resources, oBook, 1, "K50")
-            If Result.ReadyState <> 1 Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Result
             End If
@@ -403,12 +403,12 @@ Friend Class AU4x4801
                          MSExcel.XlSearchDirection.xlNext, _
                          False, , False).Activate()
 
-                ' The text is still present, so the work scores 0. ReadyState 1 is still returned,
+                ' The text is still present, so the work scores 0. Ok is still returned,
                 ' because a wrong answer is a completed test, not a failed step.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(1)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             Catch ex As Exception
                 'Rechercher si une cellule du range a était formater 
@@ -416,7 +416,7 @@ Friend Class AU4x4801
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(1)
+                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             End Try
 
@@ -450,7 +450,7 @@ Friend Class AU4x4801
 
         'Mise en place du TraceHelp
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(1)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 #End Region
@@ -470,13 +470,13 @@ Friend Class AU4x4801
             '***** Procedure commune ********************************
             Dim Result As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
             Result = My.Component.TestComplete.CommonTasks(Resources)
-            If Result.ReadyState <> 1 Then
-                ' When CommonTasks returns 0, files in the exercise folders are closed before
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                ' When CommonTasks returns None, files in the exercise folders are closed before
                 ' returning. Any other state except 1 is returned without closing anything.
-                If Result.ReadyState = 0 Then
+                If Result.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oResult As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
                     oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If oResult.ReadyState <> 1 Then
+                    If oResult.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'Mise en place du TraceHelp
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oResult
@@ -488,9 +488,9 @@ Friend Class AU4x4801
 
             '***** Fichier ouvert et en modif **************************************
             Result = My.Component.PreTest.IsInEditMode(Resources)
-            ' Checked before anything is closed, so a state other than 1 here leaves every file
+            ' Checked before anything is closed, so a state other than Ok here leaves every file
             ' open.
-            If Result.ReadyState <> 1 Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return Result
             End If
@@ -502,7 +502,7 @@ Friend Class AU4x4801
             ' Order: the working file is closed without saving, then the other files, then user
             ' parameters are restored, and the folders are closed last. The result of
             ' CloseWorkingFile is not checked.
-            If Result.ReadyState <> 1 Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Mise en place du TraceHelp
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return Result
@@ -513,7 +513,7 @@ Friend Class AU4x4801
 
             '***** Fermeture de tous les fichiers du répertoire *
             Result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-            If Result.ReadyState <> 1 Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Mise en place du TraceHelp
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return Result
