@@ -314,14 +314,12 @@ End Enum
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' This uses And/Or, not AndAlso/OrElse, so every operand is evaluated. Either of
-            ' two resource number formats is accepted. The Excel constants mean: horizontal 1
-            ' is xlGeneral, vertical -4107 is xlBottom, and orientation -4128 is xlHorizontal.
-            ' WrapText must not be True.
+            ' two resource number formats is accepted. WrapText must not be True.
             If (xRg.NumberFormat.ToString <> Resources.GetStringValue("Var_FormatA2") And xRg.NumberFormat.ToString <> Resources.GetStringValue("Var1_FormatA2")) Or
-                CInt(xRg.HorizontalAlignment) <> 1 Or
-                CInt(xRg.VerticalAlignment) <> -4107 Or
+                CInt(xRg.HorizontalAlignment) <> Microsoft.Office.Interop.Excel.XlHAlign.xlHAlignGeneral Or
+                CInt(xRg.VerticalAlignment) <> Microsoft.Office.Interop.Excel.XlVAlign.xlVAlignBottom Or
                 xRg.WrapText.Equals(True) Or
-                CInt(xRg.Orientation) <> -4128 Then
+                CInt(xRg.Orientation) <> Microsoft.Office.Interop.Excel.XlOrientation.xlHorizontal Then
 
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
@@ -339,10 +337,10 @@ End Enum
 
             'bordures
             xBS = xRg.Borders
-            ' All four edges must have LineStyle -4142 (xlLineStyleNone). A border on any side
+            ' All four edges must have LineStyle xlLineStyleNone. A border on any side
             ' fails.
-            If Convert.ToInt32(xBS.Item(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeLeft).LineStyle) <> -4142 Or Convert.ToInt32(xBS.Item(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeRight).LineStyle) <> -4142 _
-             Or Convert.ToInt32(xBS.Item(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeTop).LineStyle) <> -4142 Or Convert.ToInt32(xBS.Item(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeBottom).LineStyle) <> -4142 Then
+            If Convert.ToInt32(xBS.Item(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeLeft).LineStyle) <> Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone Or Convert.ToInt32(xBS.Item(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeRight).LineStyle) <> Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone _
+             Or Convert.ToInt32(xBS.Item(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeTop).LineStyle) <> Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone Or Convert.ToInt32(xBS.Item(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeBottom).LineStyle) <> Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone Then
 
 
                 result.Score = 0
@@ -352,11 +350,11 @@ End Enum
             End If
 
 
-            ' -4142 here means no fill colour, no pattern and no pattern colour. The cell must
-            ' also still be Locked and must not be FormulaHidden.
-            If Convert.ToInt32(xRg.Interior.ColorIndex) <> -4142 Or
-                Convert.ToInt32(xRg.Interior.Pattern) <> -4142 Or
-                Convert.ToInt32(xRg.Interior.PatternColorIndex) <> -4142 Or
+            ' No fill colour, no pattern and no pattern colour. The cell must also still be
+            ' Locked and must not be FormulaHidden.
+            If Convert.ToInt32(xRg.Interior.ColorIndex) <> Microsoft.Office.Interop.Excel.XlColorIndex.xlColorIndexNone Or
+                Convert.ToInt32(xRg.Interior.Pattern) <> Microsoft.Office.Interop.Excel.Constants.xlNone Or
+                Convert.ToInt32(xRg.Interior.PatternColorIndex) <> Microsoft.Office.Interop.Excel.XlColorIndex.xlColorIndexNone Or
                 xRg.Locked.Equals(False) Or
                  xRg.FormulaHidden.Equals(True) Then
 

@@ -270,10 +270,9 @@ Friend Class AU4x4118
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
-                ' -4108 is XlHAlign.xlCenter. CInt is only reached once the DBNull case has been
-                ' handled above, and any other uniform alignment, left or right included, scores
-                ' 0.
-                If CInt(lort.HorizontalAlignment) <> -4108 Then
+                ' CInt is only reached once the DBNull case has been handled above, and any other
+                ' uniform alignment, left or right included, scores 0.
+                If CInt(lort.HorizontalAlignment) <> Microsoft.Office.Interop.Excel.XlHAlign.xlHAlignCenter Then
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")

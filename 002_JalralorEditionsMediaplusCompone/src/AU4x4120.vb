@@ -447,13 +447,12 @@ Friend Class AU4x4120
 
             If oRange.Count = 1 Then
                 oRange_OffSet = CType(oRange.Item(1), Microsoft.Office.Interop.Excel.Range)
-                ' -4142 is Excel's xlLineStyleNone, so each test here means "this edge has no
-                ' line". A single cell passes only when all four edges have a line, and it
+                ' Each test here means "this edge has no line". A single cell passes only when all four edges have a line, and it
                 ' returns before the neighbouring cell is checked.
-                If CInt(oRange_OffSet.Borders(iBorderLeft).LineStyle) = -4142 Or _
-                 CInt(oRange_OffSet.Borders(iBorderRight).LineStyle) = -4142 Or _
-                 CInt(oRange_OffSet.Borders(iBorderTop).LineStyle) = -4142 Or _
-                 CInt(oRange_OffSet.Borders(iBorderBottom).LineStyle) = -4142 Then
+                If CInt(oRange_OffSet.Borders(iBorderLeft).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone Or _
+                 CInt(oRange_OffSet.Borders(iBorderRight).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone Or _
+                 CInt(oRange_OffSet.Borders(iBorderTop).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone Or _
+                 CInt(oRange_OffSet.Borders(iBorderBottom).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone Then
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "hasStyleBordersCorrect", "False, Cas : cellule unique")
                     Return False
                 Else
@@ -472,10 +471,10 @@ Friend Class AU4x4120
 
                     ' For the first cell a right line counts as a failure, because a line
                     ' there would split the box after its first cell.
-                    If (CInt(cell.Borders(iBorderLeft).LineStyle) = -4142 Or _
-                        Not ((CInt(cell.Borders(iBorderRight).LineStyle) = -4142)) Or _
-                        CInt(cell.Borders(iBorderTop).LineStyle) = -4142 Or _
-                        CInt(cell.Borders(iBorderBottom).LineStyle) = -4142) Then
+                    If (CInt(cell.Borders(iBorderLeft).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone Or _
+                        Not ((CInt(cell.Borders(iBorderRight).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone)) Or _
+                        CInt(cell.Borders(iBorderTop).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone Or _
+                        CInt(cell.Borders(iBorderBottom).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone) Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "hasStyleBordersCorrect", "False, Cas : plage de cellules")
                         Return False
                     Else
@@ -483,20 +482,20 @@ Friend Class AU4x4120
                     End If
 
                 ElseIf cell.Column = oRange_End.Column Then
-                    If (Not (CInt(cell.Borders(iBorderLeft).LineStyle) = -4142) Or _
-                        (CInt(cell.Borders(iBorderRight).LineStyle) = -4142) Or _
-                        CInt(cell.Borders(iBorderTop).LineStyle) = -4142 Or _
-                        CInt(cell.Borders(iBorderBottom).LineStyle) = -4142) Then
+                    If (Not (CInt(cell.Borders(iBorderLeft).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone) Or _
+                        (CInt(cell.Borders(iBorderRight).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone) Or _
+                        CInt(cell.Borders(iBorderTop).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone Or _
+                        CInt(cell.Borders(iBorderBottom).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone) Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "hasStyleBordersCorrect", "False, Test de la dernière celllule de la plage")
                         Return False
                     Else
                         Continue For
                     End If
                 Else
-                    If (Not (CInt(cell.Borders(iBorderLeft).LineStyle) = -4142) Or _
-                        Not (CInt(cell.Borders(iBorderRight).LineStyle) = -4142) Or _
-                        CInt(cell.Borders(iBorderTop).LineStyle) = -4142 Or _
-                        CInt(cell.Borders(iBorderBottom).LineStyle) = -4142) Then
+                    If (Not (CInt(cell.Borders(iBorderLeft).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone) Or _
+                        Not (CInt(cell.Borders(iBorderRight).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone) Or _
+                        CInt(cell.Borders(iBorderTop).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone Or _
+                        CInt(cell.Borders(iBorderBottom).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone) Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "hasStyleBordersCorrect", "False, Test des cellules internes")
                         Return False
                     End If
@@ -508,10 +507,10 @@ Friend Class AU4x4120
             ' Offset past the last column of the sheet raises an error, which is wrapped
             ' below.
             oRange_OffSet = oRange_End.Offset(0, 1)
-            If (CInt(oRange_OffSet.Borders(iBorderLeft).LineStyle) = -4142 Or _
-                Not (CInt(oRange_OffSet.Borders(iBorderRight).LineStyle) = -4142) Or _
-                Not (CInt(oRange_OffSet.Borders(iBorderTop).LineStyle) = -4142) Or _
-                Not (CInt(oRange_OffSet.Borders(iBorderBottom).LineStyle) = -4142)) Then
+            If (CInt(oRange_OffSet.Borders(iBorderLeft).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone Or _
+                Not (CInt(oRange_OffSet.Borders(iBorderRight).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone) Or _
+                Not (CInt(oRange_OffSet.Borders(iBorderTop).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone) Or _
+                Not (CInt(oRange_OffSet.Borders(iBorderBottom).LineStyle) = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone)) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "hasStyleBordersCorrect", "False, Test de la première cellule qui suit la plage")
                 Return False
             End If

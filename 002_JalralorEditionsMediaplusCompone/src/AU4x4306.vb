@@ -139,7 +139,7 @@ Friend Class AU4x4306
 
             If Not oExcel Is Nothing Then
                 'Maximize the application window
-                ApplicationManager.Application.ActiveWindow.WindowState = -4137                                 'xlMaximized  
+                ApplicationManager.Application.ActiveWindow.WindowState = XlWindowState.xlMaximized
             End If
 
             '------------------------------------------------------------------------------

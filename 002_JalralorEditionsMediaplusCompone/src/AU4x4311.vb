@@ -123,9 +123,9 @@ Friend Class AU4x4311
 
             ' Maximise la fenetre si workbook ouvert
             If Not wbJalralor Is Nothing Then
-                ' -4137 is the Excel value of XlWindowState.xlMaximized. It is applied to the
-                ' active window, which is the exercise workbook activated just above.
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = -4137
+                ' It is applied to the active window, which is the exercise workbook activated
+                ' just above.
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = ExcelInterop.XlWindowState.xlMaximized
             End If
 
             ' MAJ : 19/06/2008 - Activation du fichier de destination

@@ -134,9 +134,8 @@ Friend Class AU4x4404
 
             'Maximize the document
             If Not Workbook Is Nothing Then
-                ' -4137 is the value of XlWindowState.xlMaximized. ActiveWindow is the window of
-                ' the workbook activated just above.
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = -4137
+                ' ActiveWindow is the window of the workbook activated just above.
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = XlWindowState.xlMaximized
             End If
 
             'Final tasks : Save the users parameters, set new ones and Close all files opened in Excel

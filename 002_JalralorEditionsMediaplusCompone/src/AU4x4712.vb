@@ -274,16 +274,16 @@ Friend Class AU4x4712
             'Contrôle état bouton Tout afficher
             objControlFormatToutAfficher = objWorkSheet.Shapes.Item(Resources.GetStringValue("QCMOptionButton") + "3").ControlFormat
             intStatusOptionsToutAfficher = objControlFormatToutAfficher.Value
-            ' The option values are Excel check states: -4146 is xlOff and 1 is xlOn. If all
-            ' three buttons are off, the learner gets response A with score 0. If only button
-            ' 2 is on, the learner gets response B with score 0. Every other combination
-            ' scores 100, for example button 1 or button 3 on.
-            If intStatusOptionshider = -4146 And intStatusOptionsAfficher = -4146 And intStatusOptionsToutAfficher = -4146 Then
+            ' The option values are Excel check states. If all three buttons are off, the
+            ' learner gets response A with score 0. If only button 2 is on, the learner gets
+            ' response B with score 0. Every other combination scores 100, for example button
+            ' 1 or button 3 on.
+            If intStatusOptionshider = XlCheckBoxState.xlOff And intStatusOptionsAfficher = XlCheckBoxState.xlOff And intStatusOptionsToutAfficher = XlCheckBoxState.xlOff Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
-            ElseIf intStatusOptionshider = -4146 And intStatusOptionsAfficher = 1 And intStatusOptionsToutAfficher = -4146 Then
+            ElseIf intStatusOptionshider = XlCheckBoxState.xlOff And intStatusOptionsAfficher = XlCheckBoxState.xlOn And intStatusOptionsToutAfficher = XlCheckBoxState.xlOff Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
