@@ -102,27 +102,27 @@ End Enum
 
 
     Public Overloads Overrides Function Init() As Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim stPopo As FileInfos
-        Dim lstFoldo As FolderInfos
+        Dim oFileInfos As FileInfos
+        Dim oFolderInfos As FolderInfos
         Dim xWB As Microsoft.Office.Interop.Excel.Workbook = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
         Try
 
-            lstFoldo = New FolderInfos
-            lstFoldo.SourceFolder = Paths.SourceFilePath
-            lstFoldo.DestinationFolder = Paths.Item(Resources)
+            oFolderInfos = New FolderInfos
+            oFolderInfos.SourceFolder = Paths.SourceFilePath
+            oFolderInfos.DestinationFolder = Paths.Item(Resources)
             ' The destination name is read again in Init, PreTest and TestComplete. All of
             ' them must use the same resource key or they will look for different files.
-            stPopo = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
+            oFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
 
-            lstFoldo.FileInfosList.Add(stPopo)
+            oFolderInfos.FileInfosList.Add(oFileInfos)
 
             ' Copie du fichier Excel dans Mes Documents
-            FileSystem.FileCopy(lstFoldo)
+            FileSystem.FileCopy(oFolderInfos)
 
             ' The copy in the destination folder is opened, not the source, so the student's
             ' edits land in the copy that PreTest later looks up.
-            xWB = My.Component.ApplicationManager.Application.Workbooks.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(lstFoldo.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
+            xWB = My.Component.ApplicationManager.Application.Workbooks.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
             ' Activation makes ActiveWindow below, and ActiveWorkbook in InitComplete and
             ' Test, point at this workbook.
             xWB.Activate()
@@ -148,8 +148,8 @@ End Enum
         Finally
             ' Only the local references are dropped. The workbook stays open for the student.
             xWB = Nothing
-            stPopo = Nothing
-            lstFoldo = Nothing
+            oFileInfos = Nothing
+            oFolderInfos = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Init")
         Return MyBase.Init

@@ -490,14 +490,14 @@ Friend Class AU4x4406
   Private Function LabelOK(ByVal oAxis As Microsoft.Office.Interop.Excel.Axis) As Boolean
 
     Dim oTicks As Microsoft.Office.Interop.Excel.TickLabels = Nothing
-    Dim objArray1 As Object = Nothing
+    Dim oCategoryNames As Object = Nothing
 
     TraceHelp.DebutTrace(Me.GetType.ToString(), "LabelOK")
 
     Try
 
-      Dim str1 As String
-      Dim str2 As String
+      Dim sFirstCategory As String
+      Dim sSecondCategory As String
 
       ' Reading TickLabels can throw when the axis shows no labels. That case counts as a wrong
       ' answer, not as an error.
@@ -514,20 +514,20 @@ Friend Class AU4x4406
         Return False
       End If
 
-      objArray1 = oAxis.CategoryNames
+      oCategoryNames = oAxis.CategoryNames
       ' UBound must be exactly 2. Only elements 1 and 2 are read below, so the check expects two
       ' categories indexed from 1.
-      If UBound(CType(objArray1, System.Array)) <> 2 Then
+      If UBound(CType(oCategoryNames, System.Array)) <> 2 Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "LabelOK", "False")
         Return False
       End If
 
       ' An element that is Nothing makes ToString throw, and that ends as a LabelOK error rather
       ' than False.
-      str1 = CType(objArray1, System.Array).GetValue(1).ToString
-      str2 = CType(objArray1, System.Array).GetValue(2).ToString
+      sFirstCategory = CType(oCategoryNames, System.Array).GetValue(1).ToString
+      sSecondCategory = CType(oCategoryNames, System.Array).GetValue(2).ToString
       ' Both category labels must be non-blank.
-      If str1 = "" Or str2 = "" Then
+      If sFirstCategory = "" Or sSecondCategory = "" Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "LabelOK", "False")
         Return False
       End If
@@ -550,7 +550,7 @@ Friend Class AU4x4406
     Finally
 
       oTicks = Nothing
-      objArray1 = Nothing
+      oCategoryNames = Nothing
 
     End Try
 
