@@ -42,7 +42,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         ''' <summary>The rows under the header, without the totals row.</summary>
         Public ReadOnly Property DataBodyRange As Range
             Get
-                Dim a = Range.Areas1(0)
+                Dim a = Range.AreaList(0)
                 Return New Range(Sheet, New RangeArea(a.Row1 + 1, a.Col1, a.Row2 - If(ShowTotals, 1, 0), a.Col2))
             End Get
         End Property
@@ -53,7 +53,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Get
             Set(ByVal value As Boolean)
                 If value = ShowTotals Then Return
-                Dim a = Range.Areas1(0)
+                Dim a = Range.AreaList(0)
                 SetP("Range", RangeAddress.Format(New RangeArea(a.Row1, a.Col1, a.Row2 + If(value, 1, -1), a.Col2), False, False))
                 SetP("ShowTotals", value)
             End Set

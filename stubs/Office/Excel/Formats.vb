@@ -269,7 +269,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Case XlBordersIndex.xlEdgeTop : iRow = -1 : iOther = XlBordersIndex.xlEdgeBottom
                 Case Else : Return
             End Select
-            Dim a = oRange.Areas1(0)
+            Dim a = oRange.AreaList(0)
             If a.Row1 + iRow < 1 OrElse a.Col1 + iCol < 1 OrElse a.Row2 + iRow > RangeAddress.MaxRows OrElse a.Col2 + iCol > RangeAddress.MaxColumns Then Return
             Dim oNeighbour As New Range(oRange.Sheet, New RangeArea(a.Row1 + iRow, a.Col1 + iCol, a.Row2 + iRow, a.Col2 + iCol))
             For Each p In oNeighbour.CellPositions()
@@ -291,7 +291,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Default Public ReadOnly Property Item(ByVal Index As XlBordersIndex) As Border
             Get
                 Dim oRange As Range = pioRange
-                Dim a = oRange.Areas1(0)
+                Dim a = oRange.AreaList(0)
                 Select Case Index
                     Case XlBordersIndex.xlEdgeTop : oRange = New Range(oRange.Sheet, New RangeArea(a.Row1, a.Col1, a.Row1, a.Col2))
                     Case XlBordersIndex.xlEdgeBottom : oRange = New Range(oRange.Sheet, New RangeArea(a.Row2, a.Col1, a.Row2, a.Col2))
@@ -674,7 +674,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Private Function List() As List(Of FormatCondition)
             Return pioRange.Sheet.KidsOf(Of FormatCondition)().Where(Function(f)
                                                                          Dim a = RangeAddress.ParseArea(CStr(f.GetP("AppliesTo")))
-                                                                         Return pioRange.Areas1.Any(Function(x) a.Value.Contains(x.Row1, x.Col1))
+                                                                         Return pioRange.AreaList.Any(Function(x) a.Value.Contains(x.Row1, x.Col1))
                                                                      End Function).ToList()
         End Function
 

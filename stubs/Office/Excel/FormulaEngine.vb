@@ -257,7 +257,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Dim r As Range = TryCast(v, Range)
             If r Is Nothing Then Return v
             ' A range used as one value: its only cell, or the cell on the formula's row or column.
-            Dim a = r.Areas1(0)
+            Dim a = r.AreaList(0)
             If a.Count = 1 Then Return CellOf(r.Sheet, a.Row1, a.Col1)
             If a.Col1 = a.Col2 AndAlso piRow >= a.Row1 AndAlso piRow <= a.Row2 Then Return CellOf(r.Sheet, piRow, a.Col1)
             If a.Row1 = a.Row2 AndAlso piCol >= a.Col1 AndAlso piCol <= a.Col2 Then Return CellOf(r.Sheet, a.Row1, piCol)
@@ -434,7 +434,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Function
 
         Private Shared Function Lookup(ByVal vertical As Boolean, ByVal key As Object, ByVal table As Range, ByVal index As Integer, ByVal approximate As Boolean) As Object
-            Dim a = table.Areas1(0)
+            Dim a = table.AreaList(0)
             Dim iCount As Integer = If(vertical, a.Row2 - a.Row1 + 1, a.Col2 - a.Col1 + 1)
             Dim iFound As Integer = -1
             For i As Integer = 0 To iCount - 1
@@ -450,7 +450,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         ''' <summary>DSUM and its kin: the field's values in the database rows that meet one row of the criteria.</summary>
         Private Shared Function Database(ByVal name As String, ByVal db As Range, ByVal field As Object, ByVal criteria As Range) As Object
-            Dim a = db.Areas1(0), c = criteria.Areas1(0)
+            Dim a = db.AreaList(0), c = criteria.AreaList(0)
             Dim iField As Integer = -1
             For j As Integer = a.Col1 To a.Col2
                 If (IsNum(field) AndAlso j - a.Col1 + 1 = Num(field)) OrElse Str(CellOf(db.Sheet, a.Row1, j)).Equals(Str(field), StringComparison.OrdinalIgnoreCase) Then iField = j

@@ -16,7 +16,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Implements IEnumerable
 
         Friend ReadOnly Sheet As Worksheet
-        Friend ReadOnly Areas1 As New List(Of RangeArea)
+        Friend ReadOnly AreaList As New List(Of RangeArea)
         Friend Mode As RangeMode = RangeMode.Cells
 
         ''' <summary>The settings a cell has until one is written.</summary>
@@ -31,13 +31,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Friend Sub New(ByVal sheet As Worksheet, ByVal area As RangeArea)
             Me.Sheet = sheet
-            Areas1.Add(area)
+            AreaList.Add(area)
             Owner = sheet
         End Sub
 
         Friend Sub New(ByVal sheet As Worksheet, ByVal areas As IEnumerable(Of RangeArea))
             Me.Sheet = sheet
-            Areas1.AddRange(areas)
+            AreaList.AddRange(areas)
             Owner = sheet
         End Sub
 
@@ -56,21 +56,21 @@ Namespace Global.Microsoft.Office.Interop.Excel
             For Each sPart As String In s.Split(","c)
                 Dim a = RangeAddress.ParseArea(sPart)
                 If a.HasValue Then
-                    Areas1.Add(a.Value)
+                    AreaList.Add(a.Value)
                 Else
                     Dim oName As Name = sheet.Book.Names.Find(sPart.Trim())
                     If oName Is Nothing Then Throw New COMException("Exception from HRESULT: 0x800A03EC (no range '" & address & "')")
                     Dim oTarget As New Range(sheet, CStr(oName.RefersTo))
                     Me.Sheet = oTarget.Sheet
                     Owner = Me.Sheet
-                    Areas1.AddRange(oTarget.Areas1)
+                    AreaList.AddRange(oTarget.AreaList)
                 End If
             Next
         End Sub
 
         Private ReadOnly Property First As RangeArea
             Get
-                Return Areas1(0)
+                Return AreaList(0)
             End Get
         End Property
 
@@ -81,7 +81,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 iMaxRow = Math.Max(iMaxRow, oCell.Row)
                 iMaxCol = Math.Max(iMaxCol, oCell.Column)
             Next
-            For Each a In Areas1
+            For Each a In AreaList
                 Dim r2 As Integer = If(a.Row2 = RangeAddress.MaxRows, Math.Max(a.Row1, iMaxRow), a.Row2)
                 Dim c2 As Integer = If(a.Col2 = RangeAddress.MaxColumns, Math.Max(a.Col1, iMaxCol), a.Col2)
                 For r As Integer = a.Row1 To r2
@@ -93,12 +93,12 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Function
 
         Friend Function Contains(ByVal row As Integer, ByVal col As Integer) As Boolean
-            Return Areas1.Any(Function(a) a.Contains(row, col))
+            Return AreaList.Any(Function(a) a.Contains(row, col))
         End Function
 
         Private ReadOnly Property CellCount As Long
             Get
-                Return Areas1.Sum(Function(a) a.Count)
+                Return AreaList.Sum(Function(a) a.Count)
             End Get
         End Property
 
@@ -157,8 +157,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public ReadOnly Property Count As Integer
             Get
                 Select Case Mode
-                    Case RangeMode.Rows : Return Areas1.Sum(Function(a) a.Row2 - a.Row1 + 1)
-                    Case RangeMode.Columns : Return Areas1.Sum(Function(a) a.Col2 - a.Col1 + 1)
+                    Case RangeMode.Rows : Return AreaList.Sum(Function(a) a.Row2 - a.Row1 + 1)
+                    Case RangeMode.Columns : Return AreaList.Sum(Function(a) a.Col2 - a.Col1 + 1)
                 End Select
                 Return CInt(Math.Min(CellCount, Integer.MaxValue))
             End Get
@@ -186,7 +186,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Get
                 Dim bRow As Boolean = RowAbsolute Is Nothing OrElse CBool(RowAbsolute)
                 Dim bCol As Boolean = ColumnAbsolute Is Nothing OrElse CBool(ColumnAbsolute)
-                Return String.Join(",", Areas1.Select(Function(a) RangeAddress.Format(a, bRow, bCol)))
+                Return String.Join(",", AreaList.Select(Function(a) RangeAddress.Format(a, bRow, bCol)))
             End Get
         End Property
 
@@ -223,38 +223,38 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property Cells As Range
             Get
-                Return New Range(Sheet, Areas1)
+                Return New Range(Sheet, AreaList)
             End Get
         End Property
 
         Public ReadOnly Property Rows As Range
             Get
-                Return New Range(Sheet, Areas1) With {.Mode = RangeMode.Rows}
+                Return New Range(Sheet, AreaList) With {.Mode = RangeMode.Rows}
             End Get
         End Property
 
         Public ReadOnly Property Columns As Range
             Get
-                Return New Range(Sheet, Areas1) With {.Mode = RangeMode.Columns}
+                Return New Range(Sheet, AreaList) With {.Mode = RangeMode.Columns}
             End Get
         End Property
 
         Public ReadOnly Property EntireRow As Range
             Get
-                Return New Range(Sheet, Areas1.Select(Function(a) New RangeArea(a.Row1, 1, a.Row2, RangeAddress.MaxColumns))) With {.Mode = RangeMode.Rows}
+                Return New Range(Sheet, AreaList.Select(Function(a) New RangeArea(a.Row1, 1, a.Row2, RangeAddress.MaxColumns))) With {.Mode = RangeMode.Rows}
             End Get
         End Property
 
         Public ReadOnly Property EntireColumn As Range
             Get
-                Return New Range(Sheet, Areas1.Select(Function(a) New RangeArea(1, a.Col1, RangeAddress.MaxRows, a.Col2))) With {.Mode = RangeMode.Columns}
+                Return New Range(Sheet, AreaList.Select(Function(a) New RangeArea(1, a.Col1, RangeAddress.MaxRows, a.Col2))) With {.Mode = RangeMode.Columns}
             End Get
         End Property
 
         Public ReadOnly Property Offset(Optional ByVal RowOffset As Object = Nothing, Optional ByVal ColumnOffset As Object = Nothing) As Range
             Get
                 Dim r As Integer = If(RowOffset Is Nothing, 0, CInt(RowOffset)), c As Integer = If(ColumnOffset Is Nothing, 0, CInt(ColumnOffset))
-                Return New Range(Sheet, Areas1.Select(Function(a) New RangeArea(a.Row1 + r, a.Col1 + c, a.Row2 + r, a.Col2 + c)))
+                Return New Range(Sheet, AreaList.Select(Function(a) New RangeArea(a.Row1 + r, a.Col1 + c, a.Row2 + r, a.Col2 + c)))
             End Get
         End Property
 
@@ -268,7 +268,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property Areas As Object
             Get
-                Return Areas1.Select(Function(a) New Range(Sheet, a)).ToList()
+                Return AreaList.Select(Function(a) New Range(Sheet, a)).ToList()
             End Get
         End Property
 
@@ -283,7 +283,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public Property MergeCells As Object
             Get
                 Dim a = Sheet.MergeAreaOf(Row, Column)
-                Return a.HasValue AndAlso Areas1.All(Function(x) a.Value.Contains(x.Row1, x.Col1) AndAlso a.Value.Contains(x.Row2, x.Col2))
+                Return a.HasValue AndAlso AreaList.All(Function(x) a.Value.Contains(x.Row1, x.Col1) AndAlso a.Value.Contains(x.Row2, x.Col2))
             End Get
             Set(ByVal value As Object)
                 If CBool(value) Then Merge() Else UnMerge()
@@ -291,13 +291,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Property
 
         Public Sub Merge(Optional ByVal Across As Object = Nothing)
-            For Each a In Areas1
+            For Each a In AreaList
                 Sheet.Merge(a)
             Next
         End Sub
 
         Public Sub UnMerge()
-            For Each a In Areas1
+            For Each a In AreaList
                 Sheet.UnMerge(a)
             Next
         End Sub
@@ -598,7 +598,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         ''' relative references of formulas move with the cells, as a paste does.</summary>
         Public Sub Copy(Optional ByVal Destination As Object = Nothing)
             Dim oDest As Range = CType(Destination, Range)
-            Dim a = First, d = oDest.Areas1(0)
+            Dim a = First, d = oDest.AreaList(0)
             Dim iHeight As Integer = a.Row2 - a.Row1 + 1, iWidth As Integer = a.Col2 - a.Col1 + 1
             Dim iRows As Integer = Math.Max(1, (d.Row2 - d.Row1 + 1) \ iHeight), iCols As Integer = Math.Max(1, (d.Col2 - d.Col1 + 1) \ iWidth)
             Dim tSource = CellPositions().Select(Function(p) Tuple.Create(p, Sheet.GetCell(p.Item1, p.Item2, False))).ToList()
@@ -628,7 +628,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public Function Cut(Optional ByVal Destination As Object = Nothing) As Object
             If Destination Is Nothing Then Throw New System.Runtime.InteropServices.COMException("The stand-in cuts only to a destination.")
             Dim oDest As Range = CType(Destination, Range)
-            Dim a = First, d = oDest.Areas1(0)
+            Dim a = First, d = oDest.AreaList(0)
             Dim tSource = CellPositions().Select(Function(p) Tuple.Create(p, Sheet.GetCell(p.Item1, p.Item2, False))).
                 Select(Function(t) Tuple.Create(t.Item1, If(t.Item2 Is Nothing, Nothing, t.Item2.Props.Where(Function(kv) kv.Key <> "Ref").ToList()))).ToList()
             Clear()
@@ -671,10 +671,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Sheet.SetP("Consolidation.LeftColumn", CBool(If(LeftColumn, False)))
             Sheet.SetP("Consolidation.CreateLinks", CBool(If(CreateLinks, False)))
             Dim tRanges = tSources.Select(Function(s) New Range(Sheet, RangeAddress.FromR1C1(s, 1, 1))).ToList()
-            Dim a = tRanges(0).Areas1(0)
+            Dim a = tRanges(0).AreaList(0)
             For r As Integer = 0 To a.Row2 - a.Row1
                 For c As Integer = 0 To a.Col2 - a.Col1
-                    Dim tValues = tRanges.Select(Function(x) x.CellValue(x.Areas1(0).Row1 + r, x.Areas1(0).Col1 + c, False)).Where(AddressOf IsNumericValue).Select(Function(v) Convert.ToDouble(v)).ToList()
+                    Dim tValues = tRanges.Select(Function(x) x.CellValue(x.AreaList(0).Row1 + r, x.AreaList(0).Col1 + c, False)).Where(AddressOf IsNumericValue).Select(Function(v) Convert.ToDouble(v)).ToList()
                     Dim dResult As Double
                     Select Case CInt(If([Function], XlConsolidationFunction.xlSum))
                         Case XlConsolidationFunction.xlMax : dResult = tValues.DefaultIfEmpty(0).Max()
@@ -702,7 +702,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Sheet.SetP(sKey & "Criteria1", String.Join(ChrW(1), tCriteria.Select(Function(c) CStr(c))))
             Sheet.SetP(sKey & "Operator", CInt(If([Operator], If(TypeOf Criteria1 Is Array, XlAutoFilterOperator.xlFilterValues, XlAutoFilterOperator.xlAnd))))
             Sheet.SetP(sKey & "Criteria2", If(Criteria2 Is Nothing, Nothing, CObj(CStr(Criteria2))))
-            Dim a As RangeArea = New Range(Sheet, CStr(Sheet.GetP("AutoFilter.Range"))).Areas1(0)
+            Dim a As RangeArea = New Range(Sheet, CStr(Sheet.GetP("AutoFilter.Range"))).AreaList(0)
             Dim iCol As Integer = a.Col1 + CInt(Field) - 1
             For r As Integer = a.Row1 + 1 To a.Row2
                 Dim v As Object = CellValue(r, iCol, False)
@@ -922,7 +922,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Return Sheet.GetP("ColumnWidth." & Column, 8.43)
             End Get
             Set(ByVal value As Object)
-                For Each a In Areas1
+                For Each a In AreaList
                     For c As Integer = a.Col1 To Math.Min(a.Col2, a.Col1 + 999)
                         Sheet.SetP("ColumnWidth." & c, CDbl(value))
                     Next
@@ -935,7 +935,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Return Sheet.GetP("RowHeight." & Row, 15.0)
             End Get
             Set(ByVal value As Object)
-                For Each a In Areas1
+                For Each a In AreaList
                     For r As Integer = a.Row1 To Math.Min(a.Row2, a.Row1 + 9999)
                         Sheet.SetP("RowHeight." & r, CDbl(value))
                     Next
@@ -951,7 +951,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Get
             Set(ByVal value As Object)
                 Dim bColumns As Boolean = Mode = RangeMode.Columns OrElse (First.Row1 = 1 AndAlso First.Row2 = RangeAddress.MaxRows)
-                For Each a In Areas1
+                For Each a In AreaList
                     If bColumns Then
                         For c As Integer = a.Col1 To a.Col2
                             Sheet.SetP("ColumnHidden." & c, If(CBool(value), CObj(True), Nothing))
@@ -970,7 +970,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Return CInt(Sheet.GetP("OutlineLevel." & Row, 1))
             End Get
             Set(ByVal value As Object)
-                For Each a In Areas1
+                For Each a In AreaList
                     For r As Integer = a.Row1 To Math.Min(a.Row2, a.Row1 + 9999)
                         Sheet.SetP("OutlineLevel." & r, If(CInt(value) = 1, Nothing, CObj(CInt(value))))
                     Next
@@ -1060,13 +1060,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Dim tItems As New List(Of Range)
             Select Case Mode
                 Case RangeMode.Rows
-                    For Each a In Areas1
+                    For Each a In AreaList
                         For r As Integer = a.Row1 To Math.Min(a.Row2, a.Row1 + 9999)
                             tItems.Add(New Range(Sheet, New RangeArea(r, a.Col1, r, a.Col2)))
                         Next
                     Next
                 Case RangeMode.Columns
-                    For Each a In Areas1
+                    For Each a In AreaList
                         For c As Integer = a.Col1 To Math.Min(a.Col2, a.Col1 + 999)
                             tItems.Add(New Range(Sheet, New RangeArea(a.Row1, c, a.Row2, c)))
                         Next

@@ -137,8 +137,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Dim oFirst As Range = If(TypeOf Cell1 Is Range, CType(Cell1, Range), New Range(CType(Me, Worksheet), CStr(Cell1)))
                 If Cell2 Is Nothing Then Return oFirst
                 Dim oLast As Range = If(TypeOf Cell2 Is Range, CType(Cell2, Range), New Range(CType(Me, Worksheet), CStr(Cell2)))
-                Dim a = oFirst.Areas1(0)
-                Dim b = oLast.Areas1(oLast.Areas1.Count - 1)
+                Dim a = oFirst.AreaList(0)
+                Dim b = oLast.AreaList(oLast.AreaList.Count - 1)
                 Return New Range(CType(Me, Worksheet), New RangeArea(Math.Min(a.Row1, b.Row1), Math.Min(a.Col1, b.Col1), Math.Max(a.Row2, b.Row2), Math.Max(a.Col2, b.Col2)))
             End Get
         End Property
