@@ -8,7 +8,7 @@ Imports xl = Microsoft.Office.Interop.Excel
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit
 Imports com = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.Component
-Imports enuReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports uutools = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools
 
 Friend Class AU4x4112
@@ -56,17 +56,17 @@ Friend Class AU4x4112
     ''' <summary>
     ''' Pré-Initialisation du contexte de l'unité assignée. L'idée à ce niveau est de vérifier que l'unité assignée est exécutable.
     ''' </summary>
-    ''' <returns>Un enuReadyState indiquant si l'exécution de l'unité assignée peut démarrer ou non</returns>
+    ''' <returns>Un ReadyState indiquant si l'exécution de l'unité assignée peut démarrer ou non</returns>
     ''' <remarks>.</remarks>
-    Public Overrides Function PreInit() As enuReadyState
+    Public Overrides Function PreInit() As ReadyState
 
         uutools.TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
         Try
             'Verif que l'application OFFICE cible est compatible avec le système
-            Dim oReadyState As enuReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            ' Only ReadyState 1 lets a phase continue. Any other state goes back unchanged to
+            Dim oReadyState As ReadyState = My.Component.PreInit.IsValidApplication(Resources)
+            ' Only Ok lets a phase continue. Any other state goes back unchanged to
             ' the caller, and the trace is closed first on every exit path.
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -94,9 +94,9 @@ Friend Class AU4x4112
     ''' <summary>
     ''' Initialisation du contexte de l'unité assignée. C'est ici que nous allons initialiser nos variables privées et les propriétés de notre classe.
     ''' </summary>
-    ''' <returns>Retourne un enuReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
+    ''' <returns>Retourne un ReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
     ''' <remarks></remarks>
-    Public Overrides Function Init() As enuReadyState
+    Public Overrides Function Init() As ReadyState
         Dim oDestination As FolderInfos = Nothing
         Dim ofile As FileInfos = Nothing
         Dim oWorkBook As xl.Workbook = Nothing
@@ -145,9 +145,9 @@ Friend Class AU4x4112
     ''' <summary>
     ''' Finalisation du contexte d'exécution de l'unité assignée
     ''' </summary>
-    ''' <returns>Retourne un enuReadyState indiquant si l'exécution de l'unité assignée doit être interrompue ou non</returns>
+    ''' <returns>Retourne un ReadyState indiquant si l'exécution de l'unité assignée doit être interrompue ou non</returns>
     ''' <remarks></remarks>
-    Public Overrides Function InitComplete() As enuReadyState
+    Public Overrides Function InitComplete() As ReadyState
         uutools.TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
         Try
             'Sauvegarde du classeur
@@ -171,67 +171,67 @@ Friend Class AU4x4112
     ''' <summary>
     ''' Pré-Test du contexte d'exécution de l'unité assignée
     ''' </summary>
-    ''' <returns>Retourne un enuReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
+    ''' <returns>Retourne un ReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
     ''' <remarks></remarks>
-    Public Overrides Function PreTest() As enuReadyState
+    Public Overrides Function PreTest() As ReadyState
         uutools.TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
-        Dim oReadyState As enuReadyState
+        Dim oReadyState As ReadyState
         Dim oWorkBook As xl.Workbook = Nothing
 
         Try
             'Cette étape permet de charger les informations liées au bilan CDT en cours et de vérifier si certains
             'éléments sont toujours valides : processus installé ouvert, tests unitaires, activités
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             My.Component.ApplicationManager.Activate()
             'Vérification si le document est ouvert
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérification si le fichier cible est ouvert
             oReadyState = My.Component.PreTest.GetWorkBook(Resources, oWorkBook, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérification si le fichier n'est pas caché
             oReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérification si le fichier est actif
             oReadyState = My.Component.PreTest.IsWorkBookActive(Resources, oWorkBook)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérification si le nombre de feuille du fichier est le même que celui du corrigé
             oReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkBook)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérification si le nom des feuilles est le même que celui du corrigé
             oReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkBook, 0)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérification si le commentaire en D11 de la feuille 1 est le même que celui du corrigé
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 1, "D11")
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Vérification si le commentaire en D11 de la feuille 2 est le même que celui du corrigé
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 2, "D11")
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -256,9 +256,9 @@ Friend Class AU4x4112
     ''' Test du contexte d'exécution de l'unité assignée
     ''' </summary>
     ''' <param name="result"></param>
-    ''' <returns>Retourne un enuReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
+    ''' <returns>Retourne un ReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
     ''' <remarks></remarks>
-    Public Overrides Function Test(ByRef result As Result) As enuReadyState
+    Public Overrides Function Test(ByRef result As Result) As ReadyState
         Dim oWorkBook As xl.Workbook = Nothing
         Dim oSheet As xl.Worksheet = Nothing
         ' The caller always receives a fresh Result, even when an exception is thrown later.
@@ -277,7 +277,7 @@ Friend Class AU4x4112
             uutools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "")
             uutools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
             'Début des vérification du contenu de E5
-            If Not CheckE5Content(result, oSheet) Then Return New enuReadyState(1)
+            If Not CheckE5Content(result, oSheet) Then Return New ReadyState(ReadyState.EnuReadyState.Ok)
             oApp = Nothing
             ' The score of 100 is reached only when every check in CheckE5Content has passed.
             result.Score = 100
@@ -296,26 +296,26 @@ Friend Class AU4x4112
             oSheet = Nothing
         End Try
         uutools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New enuReadyState(1)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
 
     ''' <summary>
     ''' Teste complete du contexte d'exécution de l'unité assignée
     ''' </summary>
-    ''' <returns>Retourne un enuReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
+    ''' <returns>Retourne un ReadyState indiquant si l'exécution de l'unité assignée peut continuer ou non.</returns>
     ''' <remarks></remarks>
-    Public Overrides Function TestComplete() As enuReadyState
+    Public Overrides Function TestComplete() As ReadyState
         uutools.TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             'Cette étape reporte le test de résultat dans le bilan et ferme les documents liés si c'est nécessaire
-            Dim oReadyState As enuReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> 1 Then
-                ' When CommonTasks returns 0, the exercise files are closed before returning.
+            Dim oReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                ' When CommonTasks returns None, the exercise files are closed before returning.
                 ' If that close fails, its state is returned instead of the CommonTasks state.
-                If oReadyState.ReadyState = 0 Then
-                    Dim oClose As enuReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If oClose.ReadyState <> 1 Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
+                    Dim oClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
+                    If oClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         uutools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oClose
                     End If
@@ -325,7 +325,7 @@ Friend Class AU4x4112
             End If
             'Vérification si le document est ouvert
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -335,7 +335,7 @@ Friend Class AU4x4112
 
             'Vérification des autres fichiers ouvert
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -344,7 +344,7 @@ Friend Class AU4x4112
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
 
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 uutools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

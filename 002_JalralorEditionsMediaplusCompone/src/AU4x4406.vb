@@ -65,7 +65,7 @@ Friend Class AU4x4406
       Dim ReadyStateObj = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreInit.IsValidApplication(Me.Resources)
       ' Stops before CommonTasks and SaveParamUser, so nothing is changed on a machine that
       ' failed the application check.
-      If CType(ReadyStateObj.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+      If ReadyStateObj.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
         Return ReadyStateObj
       End If
@@ -209,9 +209,9 @@ Friend Class AU4x4406
 
       'Fermeture des fichiers dans le répertoire
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.CommonTasks(Me.Resources)
-      ' Every gate below returns the first state that is not 1. The order matters: files are
+      ' Every gate below returns the first state that is not Ok. The order matters: files are
       ' closed and edit mode is checked before any workbook is read.
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
@@ -221,34 +221,34 @@ Friend Class AU4x4406
 
       'Application en mode Edition
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(Me.Resources)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Récupération du Document
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.GetWorkBook(Me.Resources, objWorkbook, System.IO.Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookHide(Me.Resources, Resources.GetStringValue("File_DestinationName_1"))
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Est ce qu'un document est actif ?
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsWorkBookActive(Me.Resources, objWorkbook)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Est ce que le fichier n'a pas trop de feuille de calcul
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetNumberOK(Resources, objWorkbook)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
@@ -256,28 +256,28 @@ Friend Class AU4x4406
       ' IsSheetsNameOK takes 0 here while the later checks take 1. Keep each argument as it is
       ' when changing these calls.
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsSheetsNameOK(Resources, objWorkbook, 0)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Vérification que le commentaire existe dans la cellule.
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsCommentOK(Me.Resources, objWorkbook, 1, "I9")
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Vérification du graphique de la feuille
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsChartOK(Me.Resources, objWorkbook, 1)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
 
       'Vérification du nombre de séries
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.SeriesNb4OK(Me.Resources, objWorkbook, 1)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
         Return objReadyState
       End If
@@ -310,7 +310,7 @@ Friend Class AU4x4406
   End Function
 
   ''' <summary>
-  ''' Each failed check sets Score to 0 and a feedback message, then still returns ReadyState(1).
+  ''' Each failed check sets Score to 0 and a feedback message, then still returns Ok.
   ''' A wrong answer is a result, not a phase failure. The order of the checks decides which
   ''' message the learner sees.
   ''' </summary>
@@ -347,7 +347,7 @@ Friend Class AU4x4406
         result.Message = Resources.GetStringValue("Html_Response_D")
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_D")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(1)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
       End If
 
       objAxis = objChart.Axes(Microsoft.Office.Interop.Excel.XlAxisType.xlCategory, Microsoft.Office.Interop.Excel.XlAxisGroup.xlPrimary)
@@ -358,7 +358,7 @@ Friend Class AU4x4406
         result.Message = Resources.GetStringValue("Html_Response_A")
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(1)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
       End If
 
       ' The test is reversed on purpose: the axis labels pass only if their font differs from
@@ -368,7 +368,7 @@ Friend Class AU4x4406
         result.Message = Resources.GetStringValue("Html_Response_C")
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(1)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
       End If
 
       ' Same rule for the size: labels left at the chart's size fail with message B.
@@ -376,7 +376,7 @@ Friend Class AU4x4406
         result.Score = 0
         result.Message = Resources.GetStringValue("Html_Response_B")
 
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(1)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
       End If
 
       ' Reached only when every check has passed.
@@ -408,7 +408,7 @@ Friend Class AU4x4406
     End Try
 
     TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(1)
+    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
   End Function
 
@@ -422,10 +422,10 @@ Friend Class AU4x4406
       Dim objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CommonTasks(Me.Resources)
       ' When CommonTasks reports NotReady, the exercise folders are still closed before
       ' returning. A failure while closing takes precedence over the original state.
-      If CType(objReadyState.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-        If CType(objReadyState.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+        If objReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
           Dim objReadyState2 = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-          If CType(objReadyState2.ReadyState, Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState) <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+          If objReadyState2.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
             Return objReadyState2
           End If
@@ -436,7 +436,7 @@ Friend Class AU4x4406
 
       'Vérifie qu'il ne reste aucune  cellule en mode éditions
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.PreTest.IsInEditMode(Resources)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
         Return objReadyState
       End If
@@ -446,7 +446,7 @@ Friend Class AU4x4406
 
       'Fermeture de tous les classeurs actifs
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
         Return objReadyState
       End If
@@ -455,7 +455,7 @@ Friend Class AU4x4406
       Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, Me.pioUserParameters)
 
       objReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-      If (CBool(objReadyState.ReadyState <> 1)) Then
+      If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
         Return objReadyState
       End If
@@ -490,14 +490,14 @@ Friend Class AU4x4406
   Private Function LabelOK(ByVal oAxis As Microsoft.Office.Interop.Excel.Axis) As Boolean
 
     Dim oTicks As Microsoft.Office.Interop.Excel.TickLabels = Nothing
-    Dim objArray1 As Object = Nothing
+    Dim oCategoryNames As Object = Nothing
 
     TraceHelp.DebutTrace(Me.GetType.ToString(), "LabelOK")
 
     Try
 
-      Dim str1 As String
-      Dim str2 As String
+      Dim sFirstCategory As String
+      Dim sSecondCategory As String
 
       ' Reading TickLabels can throw when the axis shows no labels. That case counts as a wrong
       ' answer, not as an error.
@@ -514,20 +514,20 @@ Friend Class AU4x4406
         Return False
       End If
 
-      objArray1 = oAxis.CategoryNames
+      oCategoryNames = oAxis.CategoryNames
       ' UBound must be exactly 2. Only elements 1 and 2 are read below, so the check expects two
       ' categories indexed from 1.
-      If UBound(CType(objArray1, System.Array)) <> 2 Then
+      If UBound(CType(oCategoryNames, System.Array)) <> 2 Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "LabelOK", "False")
         Return False
       End If
 
       ' An element that is Nothing makes ToString throw, and that ends as a LabelOK error rather
       ' than False.
-      str1 = CType(objArray1, System.Array).GetValue(1).ToString
-      str2 = CType(objArray1, System.Array).GetValue(2).ToString
+      sFirstCategory = CType(oCategoryNames, System.Array).GetValue(1).ToString
+      sSecondCategory = CType(oCategoryNames, System.Array).GetValue(2).ToString
       ' Both category labels must be non-blank.
-      If str1 = "" Or str2 = "" Then
+      If sFirstCategory = "" Or sSecondCategory = "" Then
         TraceHelp.FinTrace(Me.GetType.ToString(), "LabelOK", "False")
         Return False
       End If
@@ -550,7 +550,7 @@ Friend Class AU4x4406
     Finally
 
       oTicks = Nothing
-      objArray1 = Nothing
+      oCategoryNames = Nothing
 
     End Try
 
