@@ -54,7 +54,7 @@ Class AU2x4108 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Assi
         Try
 
             ioReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If ioReadyState.ReadyState <> 1 Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ioReadyState
             End If
@@ -63,7 +63,7 @@ Class AU2x4108 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Assi
             Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.EmptyTheFolder(Me.Paths.FullTemplatePath(resources))
 
             ioReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If ioReadyState.ReadyState <> 1 Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ioReadyState
             End If
@@ -172,7 +172,7 @@ Class AU2x4108 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Assi
         Try
 
             ioReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If ioReadyState.ReadyState <> 1 Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -218,7 +218,7 @@ Class AU2x4108 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Assi
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(1)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 result.Score = 100
                 result.Message = Resources.HtmlWellDone
@@ -243,7 +243,7 @@ Class AU2x4108 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Assi
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(1)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -256,11 +256,11 @@ Class AU2x4108 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Assi
 
         Try
             ioReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If ioReadyState.ReadyState <> 1 Then
-                If ioReadyState.ReadyState = 0 Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ioReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
-                    If ioReadyState2.ReadyState <> 1 Then
+                    If ioReadyState2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ioReadyState2
                     End If
@@ -275,7 +275,7 @@ Class AU2x4108 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Assi
             My.Component.TestComplete.CloseWorkingFile(resources, 1)
 
             ioReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If ioReadyState.ReadyState <> 1 Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If
@@ -284,7 +284,7 @@ Class AU2x4108 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Assi
 
             'appel de la fonction "CloseAllFilesInJalralorFolders()"
             ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
-            If ioReadyState.ReadyState <> 1 Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If

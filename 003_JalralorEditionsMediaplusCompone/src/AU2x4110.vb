@@ -251,7 +251,7 @@ Friend Class AU2x4110
 
             ' Each check returns its non-ready result at once. MyBase.PreTest is reached only
             ' when all of them pass.
-            If result.ReadyState <> 1 Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return result
@@ -264,7 +264,7 @@ Friend Class AU2x4110
             '   Get the opened presentation
             '   ____________________________________________________________________________________________
             result = My.Component.PreTest.GetPresentation(Resources, ppOPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If result.ReadyState <> 1 Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return result
@@ -273,7 +273,7 @@ Friend Class AU2x4110
             '   Checks that the presentation is active
             '   ____________________________________________________________________________________________
             result = My.Component.PreTest.IsPresentationActive(Resources, ppOPresentation)
-            If result.ReadyState <> 1 Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return result
@@ -282,7 +282,7 @@ Friend Class AU2x4110
             '   Tag
             '   ____________________________________________________________________________________________
             result = My.Component.PreTest.TagOk(Resources, ppOPresentation)
-            If result.ReadyState <> 1 Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return result
@@ -358,9 +358,9 @@ Friend Class AU2x4110
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                ' A wrong answer is still a normal outcome. It returns the same ReadyState(1)
+                ' A wrong answer is still a normal outcome. It returns the same ReadyState(Ok)
                 ' as a correct one, and only Score and Message differ.
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(1)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -391,7 +391,7 @@ Friend Class AU2x4110
         'Trace
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
 
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(1)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -410,7 +410,7 @@ Friend Class AU2x4110
             '_____________________________________________________________________________
             Dim result As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' When the common tasks are not ready, none of the parameter restoring below runs.
-            If result.ReadyState <> 1 Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On FaultHandled the working folders are still emptied of open files before
                 ' returning. A failure while closing replaces the original result; otherwise
                 ' the original fault result is returned.
@@ -418,7 +418,7 @@ Friend Class AU2x4110
 
                     'Closes all the files
                     Dim closeResult As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If closeResult.ReadyState <> 1 Then
+                    If closeResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'Trace
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return closeResult
@@ -441,7 +441,7 @@ Friend Class AU2x4110
             '   Closes the other files
             '_____________________________________________________________________________
             result = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If result.ReadyState <> 1 Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return result
@@ -454,7 +454,7 @@ Friend Class AU2x4110
             '   Close all the files in the working folders
             '   ____________________________________________________________________
             result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If result.ReadyState <> 1 Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return result

@@ -66,7 +66,7 @@ Friend Class AU2x4510
             Dim rState As Client.Plugin.Base.AssignedUnit.ReadyState
             ' si la version de l'application n'est pas la bonne 
             rState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If rState.ReadyState <> 1 Then
+            If rState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return rState
             End If
@@ -77,7 +77,7 @@ Friend Class AU2x4510
 
             ' si la fenêtre de dialogue est ouverte
             rState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If rState.ReadyState <> 1 Then
+            If rState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return rState
             End If
@@ -243,7 +243,7 @@ Friend Class AU2x4510
             rState = My.Component.PreTest.CommonTasks(Resources)
             ' Any state other than 1 stops the phase and is handed back unchanged to the
             ' caller.
-            If rState.ReadyState <> 1 Then
+            If rState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rState
             End If
@@ -254,27 +254,27 @@ Friend Class AU2x4510
             ' This path must stay the same as the one Init opens: Paths(Resources) combined
             ' with File_DestinationName_1.
             rState = My.Component.PreTest.GetPresentation(Resources, lstrPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If rState.ReadyState <> 1 Then
+            If rState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rState
             End If
 
             rState = My.Component.PreTest.IsPresentationActive(Resources, lstrPresentation)
-            If rState.ReadyState <> 1 Then
+            If rState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rState
             End If
 
             ' Vérifier si les slide master n'ont pas changé
             rState = My.Component.PreTest.TagOk(Resources, lstrPresentation)
-            If rState.ReadyState <> 1 Then
+            If rState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rState
             End If
 
             ' on a à peu près tout vérifié, on peut checker les slides 
             rState = My.Component.PreTest.SlidesOk(Resources, lstrPresentation, 5)
-            If rState.ReadyState <> 1 Then
+            If rState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rState
             End If
@@ -421,14 +421,14 @@ Friend Class AU2x4510
 
             Dim rStatus As Client.Plugin.Base.AssignedUnit.ReadyState
             rStatus = My.Component.TestComplete.CommonTasks(Resources)
-            If rStatus.ReadyState <> 1 Then
+            If rStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only state 0 triggers the attempt to close files in the exercise folders.
                 ' Any other non-1 state is returned at once.
-                If rStatus.ReadyState = 0 Then ' cela veut dire qu'on peut utiliser ErrorProcedure
+                If rStatus.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then ' cela veut dire qu'on peut utiliser ErrorProcedure
                     ' The cleanup result replaces rStatus, so a failed cleanup is what gets
                     ' returned.
                     rStatus = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
-                    If rStatus.ReadyState <> 1 Then
+                    If rStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return rStatus
                     End If
@@ -444,7 +444,7 @@ Friend Class AU2x4510
 
             ' fermer tous les autres fichiers 
             rStatus = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If rStatus.ReadyState <> 1 Then
+            If rStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return rStatus
             End If
@@ -456,7 +456,7 @@ Friend Class AU2x4510
             ' essaye de fermer chaque fichier ouvert par l'application e la fin du répertoire distination
             rStatus = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
             ' A failure here skips QuitAppForHiddenPresentation.
-            If rStatus.ReadyState <> 1 Then
+            If rStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return rStatus
             End If
