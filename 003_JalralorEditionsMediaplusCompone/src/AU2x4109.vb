@@ -491,7 +491,7 @@ Class AU2x4109
         Try
 
             'Controle la disposition de la diapo 3.
-            If oPresentationActive.Slides(3).Layout <> 16 Then
+            If oPresentationActive.Slides(3).Layout <> PpSlideLayout.ppLayoutObject Then
 
                 'Mise à jour des informations dans le rapport XML
                 'Mise à jour des informations dans le rapport XML

@@ -346,7 +346,7 @@ Friend Class AU2x4512
             End If
 
             'vérification que l'objet taggé n'est pas un bouton d'action son
-            If oShape.Type = Microsoft.Office.Core.MsoShapeType.msoAutoShape AndAlso oShape.AutoShapeType = 135 Then
+            If oShape.Type = Microsoft.Office.Core.MsoShapeType.msoAutoShape AndAlso oShape.AutoShapeType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeActionButtonSound Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")

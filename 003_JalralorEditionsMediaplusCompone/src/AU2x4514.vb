@@ -592,10 +592,10 @@ Friend Class AU2x4514
             ' TitleIndex comes from the tag lookup above and is never 0 here, because a
             ' missing title already returned response B.
             With PresentationAVerifier.Slides(1).Shapes(TitleIndex).AnimationSettings
-                ' All six settings must match at once, and the entry effect must equal 3074
+                ' All six settings must match at once, and the entry effect must equal ppEffectBoxIn (3074)
                 ' exactly. And does not short-circuit, so SoundEffect is read even when an
                 ' earlier condition already fails.
-                If Not ((.EntryEffect = 3074) And _
+                If Not ((.EntryEffect = Microsoft.Office.Interop.PowerPoint.PpEntryEffect.ppEffectBoxIn) And _
                    (.TextLevelEffect = Microsoft.Office.Interop.PowerPoint.PpTextLevelEffect.ppAnimateByAllLevels) And _
                    (.AnimateTextInReverse = MsoTriState.msoFalse) And _
                    (.TextUnitEffect = Microsoft.Office.Interop.PowerPoint.PpTextUnitEffect.ppAnimateByParagraph) And _

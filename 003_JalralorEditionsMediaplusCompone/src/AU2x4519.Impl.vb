@@ -316,7 +316,7 @@ Partial Friend Class AU2x4519
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
-            If Not oppres.SlideShowSettings.RangeType = 1 Then ' cette valeur correspond à l'affichage de toutes les diapositives
+            If Not oppres.SlideShowSettings.RangeType = MP.PpSlideShowRangeType.ppShowAll Then ' cette valeur correspond à l'affichage de toutes les diapositives
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
