@@ -195,7 +195,7 @@ Friend Class AU2x4204
                 iShapeCount = oTag.TagDesignSM(oPresentation, 0)
                 ' Same lookup as in CheckLayout, so the layout tagged here is the one checked
                 ' later.
-                oCustomlayout = oCommon.GetMasterCustomLayout(CType(oPresentation.Slides(3), Slide).CustomLayout.Name, oPresentation)
+                oCustomlayout = oCommon.GetMasterCustomLayout(oPresentation.Slides(3).CustomLayout.Name, oPresentation)
                 oTag.TagSlideMasterLayout(oCustomlayout)
                 ' Saves the working file so the tags are written to disk with it.
                 My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
@@ -555,7 +555,7 @@ Friend Class AU2x4204
             ' ------------
             ' check the CustomLayout
             ' ------------
-            oCustomLayout = oCommon.GetMasterCustomLayout(CType(oPresentation.Slides(3), Slide).CustomLayout.Name, oPresentation)
+            oCustomLayout = oCommon.GetMasterCustomLayout(oPresentation.Slides(3).CustomLayout.Name, oPresentation)
             If oTag.CheckPresentationSlideMasterLayout(oCustomLayout) = False Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "CheckLayout", "False")
                 Return False

@@ -230,7 +230,7 @@ Friend Class AU2x4205
 
                 ' Slide 3 is the slide used here, in Test and in CheckLayout. Its layout is
                 ' looked up by name among the master's custom layouts before being tagged.
-                ocustomLayout = oCommon.GetMasterCustomLayout(CType(oPresentation.Slides(3), pp.Slide).CustomLayout.Name, oPresentation)
+                ocustomLayout = oCommon.GetMasterCustomLayout(oPresentation.Slides(3).CustomLayout.Name, oPresentation)
                 oTag.TagSlideMasterLayout(ocustomLayout)
 
                 ' The save writes the tags into the working file. PreTest reopens that file
@@ -390,7 +390,7 @@ Friend Class AU2x4205
 
             ' ShapeIndex comes from the CheckPresentationShape result on slide 3. It is used
             ' only after LessShape was False and the layout checks passed.
-            otext = CType(oPresentation.Slides(3), pp.Slide).Shapes.Item(oShape.ShapeIndex).TextFrame
+            otext = oPresentation.Slides(3).Shapes.Item(oShape.ShapeIndex).TextFrame
 
             ' On teste si le nombre de paragraphe de l'objet de contenu est bien égal à 9
             If oText.TextRange.Paragraphs.Count <> 9 Then
@@ -557,7 +557,7 @@ Friend Class AU2x4205
             ' The layout is assigned only after the master design check passes. When this
             ' function returns False at the first check, the ByRef layout is left as the
             ' caller passed it, and Test returns before reading it.
-            oCustomLayout = oCommon.GetMasterCustomLayout(CType(CType(oPresentation, pp.Presentation).Slides(3), pp.Slide).CustomLayout.Name, oPresentation)
+            oCustomLayout = oCommon.GetMasterCustomLayout(oPresentation.Slides(3).CustomLayout.Name, oPresentation)
 
             If oTag.CheckPresentationSlideMasterLayout(oCustomLayout) = False Then
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "CheckLayout", "False")
@@ -567,7 +567,7 @@ Friend Class AU2x4205
             ' Both the layout's second shape and the master body style must have exactly 5
             ' paragraphs. Test's alignment loop relies on this: it indexes the body style with
             ' the layout's paragraph index, so equal counts keep that index in range.
-            If (oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(-1, -1).Count <> 5) Or (CType(oPresentation, pp.Presentation).SlideMaster.TextStyles(Microsoft.Office.Interop.PowerPoint.PpTextStyleType.ppBodyStyle).TextFrame.TextRange.Paragraphs(-1, -1).Count <> 5) Then
+            If (oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(-1, -1).Count <> 5) Or (oPresentation.SlideMaster.TextStyles(Microsoft.Office.Interop.PowerPoint.PpTextStyleType.ppBodyStyle).TextFrame.TextRange.Paragraphs(-1, -1).Count <> 5) Then
                 tool.TraceHelp.FinTrace(Me.GetType.ToString, "CheckLayout", "False")
                 Return False
             End If

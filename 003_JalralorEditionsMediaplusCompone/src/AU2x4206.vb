@@ -187,7 +187,7 @@ Friend Class AU2x4206
             '_________________________________________________________
             '1. set file locations
             oFolderInfos = New FolderInfos()
-            oFolderInfos.SourceFolder = CStr(Paths.SourceFilePath)
+            oFolderInfos.SourceFolder = Paths.SourceFilePath
             ' The destination is the indexed Paths property for these Resources. PreTest
             ' builds the same folder to find the copied file.
             oFolderInfos.DestinationFolder = Paths(Resources)

@@ -172,7 +172,7 @@ Friend Class AU2x4301
             ' The Open arguments are ReadOnly false, Untitled false and WithWindow true. The copy
             ' stays editable under its own name, so FileSave in InitComplete writes back to it,
             ' and it gets a window, which the maximize step below needs.
-            oPresentation = My.Component.ApplicationManager.Application.Presentations.Open(GetFullPath(Combine(CType(objFileSystem.DestinationFolder, String), CType(Me.Resources.GetStringValue("File_DestinationName_1"), String))), MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue)
+            oPresentation = My.Component.ApplicationManager.Application.Presentations.Open(GetFullPath(Combine(objFileSystem.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))), MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue)
 
             ' If Open returned Nothing, the window is not maximized, but the preferences and final
             ' tasks still run.
@@ -300,7 +300,7 @@ Friend Class AU2x4301
             My.Component.ApplicationManager.Activate()
 
             'Tester que la présentation existe
-            objReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, GetFullPath(Combine(CType(Me.Paths(Me.Resources), String), CType(Me.Resources.GetStringValue("File_DestinationName_1"), String))))
+            objReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, GetFullPath(Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
 #Region "Fin de trace"
@@ -419,14 +419,14 @@ Friend Class AU2x4301
             If objShapeState.LessShape Then
                 'S'il n'y a pas de forme
                 result.Score = 0
-                result.Message = CType(Me.Resources.GetStringValue("Html_Response_A"), String)
+                result.Message = Me.Resources.GetStringValue("Html_Response_A")
 
                 'Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf objShapeState.ShapeLevel > 0 Then
                 result.Score = 0
-                result.Message = CType(Me.Resources.GetStringValue("Html_Response_Z"), String)
+                result.Message = Me.Resources.GetStringValue("Html_Response_Z")
 
                 'Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_Z")
@@ -435,14 +435,14 @@ Friend Class AU2x4301
                 'Tester si la dernière forme est bien sélectionnée
                 If My.Component.ApplicationManager.Application.ActiveWindow.Selection.Type <> Microsoft.Office.Interop.PowerPoint.PpSelectionType.ppSelectionShapes Then
                     result.Score = 0
-                    result.Message = CType(Me.Resources.GetStringValue("Html_Response_B"), String)
+                    result.Message = Me.Resources.GetStringValue("Html_Response_B")
 
                     'Trace
                     TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
                     Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 ElseIf My.Component.ApplicationManager.Application.ActiveWindow.Selection.ShapeRange.Count > 1 Then
                     result.Score = 0
-                    result.Message = CType(Me.Resources.GetStringValue("Html_Response_C"), String)
+                    result.Message = Me.Resources.GetStringValue("Html_Response_C")
 
                     'Trace
                     TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
@@ -453,7 +453,7 @@ Friend Class AU2x4301
                         result.Score = 0
                         ' This is the same message as the non-shape selection case, so the learner
                         ' sees one text for both mistakes.
-                        result.Message = CType(Me.Resources.GetStringValue("Html_Response_B"), String)
+                        result.Message = Me.Resources.GetStringValue("Html_Response_B")
 
                         'Trace
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")

@@ -366,7 +366,7 @@ Friend Class AU2x4409
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
-            pioTabJalralor = (CType(pioPresentation.Slides(2), PpInterop.Slide)).Shapes(pioShapeState.ShapeIndex).Table
+            pioTabJalralor = pioPresentation.Slides(2).Shapes(pioShapeState.ShapeIndex).Table
 
             ' The style is matched by its name. Without Option Compare, VB uses binary
             ' comparison, so case and spacing must match Var_StyleName exactly.

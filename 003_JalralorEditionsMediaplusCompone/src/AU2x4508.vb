@@ -301,7 +301,7 @@ Friend Class AU2x4508
             End If
 
             ' On verifie le layout de la premiere diapo
-            If CType(opptx.Slides(1), PowerPointInterop.Slide).Layout <> PowerPointInterop.PpSlideLayout.ppLayoutCustom Then
+            If opptx.Slides(1).Layout <> PowerPointInterop.PpSlideLayout.ppLayoutCustom Then
                 ' creation du resultat : 
                 Result.Score = 0
                 Result.Message = Me.Resources.GetStringValue("Html_Response_B")
@@ -312,7 +312,7 @@ Friend Class AU2x4508
             For i As Integer = 2 To 5
                 ' Slides 2 to 5 must all use the object layout. The first mismatch returns
                 ' message D.
-                If CType(opptx.Slides(i), PowerPointInterop.Slide).Layout <> PowerPointInterop.PpSlideLayout.ppLayoutObject Then
+                If opptx.Slides(i).Layout <> PowerPointInterop.PpSlideLayout.ppLayoutObject Then
                     ' creation du resultat : 
                     Result.Score = 0
                     Result.Message = Me.Resources.GetStringValue("Html_Response_D")

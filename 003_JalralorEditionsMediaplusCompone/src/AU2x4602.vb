@@ -194,7 +194,7 @@ Friend Class AU2x4602 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
                 ' Inserts the slide at position 1 of the presentation in the active window.
                 CType(ApplicationManager.Application.ActiveWindow.Presentation, Ppt.Presentation).Slides.AddSlide(1, oLayout)
                 ' Gives focus back to the window of the presentation read above.
-                CType(oPresentation, Ppt.Presentation).Windows(1).Activate()
+                oPresentation.Windows(1).Activate()
             End If
 
         Catch ex As WindowsApplicationException
@@ -297,8 +297,8 @@ Friend Class AU2x4602 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
                     ' A presentation without a window cannot be activated, so it is skipped.
                     ' GetEnabledMso reports on the active window, which is why the candidate
                     ' is activated before the query.
-                    If CType(oPresentation, Ppt.Presentation).Windows.Count > 0 Then
-                        CType(oPresentation, Ppt.Presentation).Windows(1).Activate()
+                    If oPresentation.Windows.Count > 0 Then
+                        oPresentation.Windows(1).Activate()
                         ' The loop stops at the first presentation where the command is
                         ' enabled and leaves that presentation active.
                         If (ApplicationManager.Application.CommandBars.GetEnabledMso("PhotoAlbumEdit") = True) Then
@@ -312,7 +312,7 @@ Friend Class AU2x4602 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             If (bVerifOK = False) Then
                 ' Only a failed check goes back to the presentation that was active before the
                 ' loop.
-                CType(oPresentationuserAction, Ppt.Presentation).Windows(1).Activate()
+                oPresentationuserAction.Windows(1).Activate()
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")

@@ -368,7 +368,7 @@ Namespace Tools
                             ' Each slide is read inside its own Try. A read that raises
                             ' ArgumentOutOfRangeException skips only that slide instead of failing
                             ' the whole count.
-                            If CType(oPresentation.Slides(nCpt), Slide).Tags("Identite").Substring(0, 8) = "JALRALOR" Then nTagCount += 1
+                            If oPresentation.Slides(nCpt).Tags("Identite").Substring(0, 8) = "JALRALOR" Then nTagCount += 1
                         Catch Exc As ArgumentOutOfRangeException
                             'rien
                         End Try
@@ -431,7 +431,7 @@ Namespace Tools
                         For nCpt = 1 To nSlidesCount
 
                             Try
-                                If CType(oPresentation.Slides(nCpt), Slide).Tags("Identite").Substring(0, 8) = "JALRALOR" Then nShapeCpt = nShapeCpt - 1
+                                If oPresentation.Slides(nCpt).Tags("Identite").Substring(0, 8) = "JALRALOR" Then nShapeCpt = nShapeCpt - 1
                             Catch Exc As ArgumentOutOfRangeException
                                 'rien
                             End Try
