@@ -359,8 +359,8 @@ Friend Class AU2x4201
 
         Dim oTag As New Tag
         Dim oTool As New Tools.Common
-        Dim RudState As Tag.ShapeState = Nothing
-        Dim RtsState As Tag.ShapeState = Nothing
+        Dim BodyShapeState As Tag.ShapeState = Nothing
+        Dim TitleShapeState As Tag.ShapeState = Nothing
         Dim oTextTitle As Microsoft.Office.Interop.PowerPoint.TextFrame = Nothing
         Dim oTextBody As Microsoft.Office.Interop.PowerPoint.TextFrame = Nothing
 
@@ -375,14 +375,14 @@ Friend Class AU2x4201
         Try
 
             ' -- Check if the first tagged shape exists on the slide
-            RudState = oTag.CheckPresentationShape(iPres, 3, "JALRALOR1", False)
+            BodyShapeState = oTag.CheckPresentationShape(iPres, 3, "JALRALOR1", False)
 
             ' -- Check if the second tagged shape exists on the slide
-            RtsState = oTag.CheckPresentationShape(iPres, 3, "JALRALOR2", False)
+            TitleShapeState = oTag.CheckPresentationShape(iPres, 3, "JALRALOR2", False)
 
             ' If either tagged shape is missing, the score is 0. The phase still returns
             ' TSTRS_OK, because a wrong answer is a graded result, not an error state.
-            If RudState.LessShape Or (RtsState.LessShape) Then
+            If BodyShapeState.LessShape Or (TitleShapeState.LessShape) Then
                 ' -- End Module with the result DENIED
                 result.Score = 0
                 result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_K")
@@ -391,8 +391,8 @@ Friend Class AU2x4201
             End If
 
             ' ShapeIndex is passed as Object so the Shapes collection treats it as an index.
-            oTextTitle = iPres.Slides(3).Shapes(CObj(RtsState.ShapeIndex)).TextFrame
-            oTextBody = iPres.Slides(3).Shapes(CObj(RudState.ShapeIndex)).TextFrame
+            oTextTitle = iPres.Slides(3).Shapes(CObj(TitleShapeState.ShapeIndex)).TextFrame
+            oTextBody = iPres.Slides(3).Shapes(CObj(BodyShapeState.ShapeIndex)).TextFrame
 
 
             ' check only one word are underline
@@ -505,8 +505,8 @@ Friend Class AU2x4201
             oTool = Nothing
             oTextTitle = Nothing
             oTextBody = Nothing
-            RudState = Nothing
-            RtsState = Nothing
+            BodyShapeState = Nothing
+            TitleShapeState = Nothing
         End Try
 
         ' The success path returns TSTRS_OK directly and does not call MyBase.Test.
