@@ -1072,18 +1072,18 @@ namespace Gestures
                                         // this runs on each pass.
                                         if (Game.Player.Character.Position.DistanceTo(new Vector3(1130f, -1302f, 34f)) < 40)
                                         {
-                                            Vector3 pos2;
-                                            Vector3 pos3 = Game.Player.Character.Position;
+                                            Vector3 markerPos;
+                                            Vector3 groundPos = Game.Player.Character.Position;
                                             // The marker's Z is set to the ground under the
                                             // player, found by subtracting HeightAboveGround from
                                             // the player's Z, so it sits on the surface instead of
                                             // at the fixed 34. For example, a player at Z 35.2 who
                                             // is 1.0 above the ground gets a marker at Z 34.2.
-                                            pos3.Z = Game.Player.Character.Position.Z - Game.Player.Character.HeightAboveGround;
-                                            // pos2 is a struct, so assigning all three fields
+                                            groundPos.Z = Game.Player.Character.Position.Z - Game.Player.Character.HeightAboveGround;
+                                            // markerPos is a struct, so assigning all three fields
                                             // before it is read satisfies definite assignment.
-                                            pos2.X = 1130f; pos2.Y = -1302f; pos2.Z = (float)pos3.Z;
-                                            World.DrawMarker(MarkerType.VerticalCylinder, pos2, new Vector3(0, 0, 0), new Vector3(0, 0, 0), new Vector3(0.5f, 0.5f, 0.5f), System.Drawing.Color.Yellow);
+                                            markerPos.X = 1130f; markerPos.Y = -1302f; markerPos.Z = (float)groundPos.Z;
+                                            World.DrawMarker(MarkerType.VerticalCylinder, markerPos, new Vector3(0, 0, 0), new Vector3(0, 0, 0), new Vector3(0.5f, 0.5f, 0.5f), System.Drawing.Color.Yellow);
                                         }
                                         // Outside the 3 m radius, the warehouse blip is recreated
                                         // if the wanted stage removed it, and the delivery hint is

@@ -222,10 +222,10 @@ namespace Gestures
                     SendPictureNotification($"After all that hard work crowd funding the business, it's time to make some money. Steal the Mule loaded with product.", "CHAR_TREVOR", 0, 1, "Trevor", $"");
                     Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "Text_Arrive_Tone", "Phone_SoundSet_Default");
                     Random rnd = new Random();
-                    // Random.Next excludes its upper bound, so wtvr is in 1..19 and each of the 19
+                    // Random.Next excludes its upper bound, so spot is in 1..19 and each of the 19
                     // spots below is chosen with equal chance.
-                    int wtvr = rnd.Next(1, 20);
-                    if (wtvr == 1)
+                    int spot = rnd.Next(1, 20);
+                    if (spot == 1)
                     {
                         // Each case stores the spawn position and a heading in the shared Globals.
                         // Only the escort vehicle uses the heading; the van is created without
@@ -235,126 +235,126 @@ namespace Gestures
                         Gestures.Globals.zpos = 5.9008F;
                         Gestures.Globals.heading = 87.711F;
                     }
-                    if (wtvr == 2)
+                    if (spot == 2)
                     {
                         Gestures.Globals.xpos = 279.8751F;
                         Gestures.Globals.ypos = -3080.424F;
                         Gestures.Globals.zpos = 5.7729F;
                         Gestures.Globals.heading = 313.3518F;
                     }
-                    if (wtvr == 3)
+                    if (spot == 3)
                     {
                         Gestures.Globals.xpos = 2595.6467F;
                         Gestures.Globals.ypos = -458.9767F;
                         Gestures.Globals.zpos = 85.9379F;
                         Gestures.Globals.heading = 185.4398F;
                     }
-                    if (wtvr == 4)
+                    if (spot == 4)
                     {
                         Gestures.Globals.xpos = 1592.8485F;
                         Gestures.Globals.ypos = 1281.5015F;
                         Gestures.Globals.zpos = 89.97003F;
                         Gestures.Globals.heading = 208.9571F;
                     }
-                    if (wtvr == 5)
+                    if (spot == 5)
                     {
                         Gestures.Globals.xpos = -2522.891F;
                         Gestures.Globals.ypos = 3650.927F;
                         Gestures.Globals.zpos = 12.9333F;
                         Gestures.Globals.heading = 320.3764F;
                     }
-                    if (wtvr == 6)
+                    if (spot == 6)
                     {
                         Gestures.Globals.xpos = 724.3615F;
                         Gestures.Globals.ypos = 2672.7573F;
                         Gestures.Globals.zpos = 41.5434F;
                         Gestures.Globals.heading = 283.7949F;
                     }
-                    if (wtvr == 7)
+                    if (spot == 7)
                     {
                         Gestures.Globals.xpos = -2296.691F;
                         Gestures.Globals.ypos = 488.7148F;
                         Gestures.Globals.zpos = 174.1027F;
                         Gestures.Globals.heading = 345.9786F;
                     }
-                    if (wtvr == 8)
+                    if (spot == 8)
                     {
                         Gestures.Globals.xpos = -1498.388F;
                         Gestures.Globals.ypos = 4958.6333F;
                         Gestures.Globals.zpos = 63.8576F;
                         Gestures.Globals.heading = 356.0392F;
                     }
-                    if (wtvr == 9)
+                    if (spot == 9)
                     {
                         Gestures.Globals.xpos = -348.2121F;
                         Gestures.Globals.ypos = 6158.4575F;
                         Gestures.Globals.zpos = 31.4903F;
                         Gestures.Globals.heading = 46.1728F;
                     }
-                    if (wtvr == 10)
+                    if (spot == 10)
                     {
                         Gestures.Globals.xpos = 506.3003F;
                         Gestures.Globals.ypos = -2983F;
                         Gestures.Globals.zpos = 6.0445F;
                         Gestures.Globals.heading = 267.2361F;
                     }
-                    if (wtvr == 11)
+                    if (spot == 11)
                     {
                         Gestures.Globals.xpos = -1198.284F;
                         Gestures.Globals.ypos = -2042.786F;
                         Gestures.Globals.zpos = 13.9248F;
                         Gestures.Globals.heading = 332.4871F;
                     }
-                    if (wtvr == 12)
+                    if (spot == 12)
                     {
                         Gestures.Globals.xpos = -987.1359F;
                         Gestures.Globals.ypos = -2087.561F;
                         Gestures.Globals.zpos = 10.7236F;
                         Gestures.Globals.heading = 132.744F;
                     }
-                    if (wtvr == 13)
+                    if (spot == 13)
                     {
                         Gestures.Globals.xpos = 584.9401F;
                         Gestures.Globals.ypos = -2235.764F;
                         Gestures.Globals.zpos = 5.9867F;
                         Gestures.Globals.heading = 355.5132F;
                     }
-                    if (wtvr == 14)
+                    if (spot == 14)
                     {
                         Gestures.Globals.xpos = -1484.3365F;
                         Gestures.Globals.ypos = 2696.9412F;
                         Gestures.Globals.zpos = 17.6436F;
                         Gestures.Globals.heading = 225.7466F;
                     }
-                    if (wtvr == 15)
+                    if (spot == 15)
                     {
                         Gestures.Globals.xpos = -786.8795F;
                         Gestures.Globals.ypos = -1286.716F;
                         Gestures.Globals.zpos = 5.0004F;
                         Gestures.Globals.heading = 251.8915F;
                     }
-                    if (wtvr == 16)
+                    if (spot == 16)
                     {
                         Gestures.Globals.xpos = 649.5881F;
                         Gestures.Globals.ypos = 614.3582F;
                         Gestures.Globals.zpos = 128.9111F;
                         Gestures.Globals.heading = 335.5367F;
                     }
-                    if (wtvr == 17)
+                    if (spot == 17)
                     {
                         Gestures.Globals.xpos = -394.7628F;
                         Gestures.Globals.ypos = 1180.2505F;
                         Gestures.Globals.zpos = 325.4862F;
                         Gestures.Globals.heading = 71.3593F;
                     }
-                    if (wtvr == 18)
+                    if (spot == 18)
                     {
                         Gestures.Globals.xpos = 1375.8246F;
                         Gestures.Globals.ypos = -740.6755F;
                         Gestures.Globals.zpos = 67.132F;
                         Gestures.Globals.heading = 76.1656F;
                     }
-                    if (wtvr == 19)
+                    if (spot == 19)
                     {
                         Gestures.Globals.xpos = 94.5546F;
                         Gestures.Globals.ypos = -1932.215F;
@@ -632,10 +632,10 @@ namespace Gestures
                     // The payout is drawn from 5000..9999, since Next excludes its upper bound.
                     // The same amount is shown in the notification and added to the player's
                     // money.
-                    int tt = t.Next(5000, 10000);
+                    int reward = t.Next(5000, 10000);
                     Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "CHALLENGE_UNLOCKED", "HUD_AWARDS", 1);
-                    GTA.UI.Notify("~w~Trevor deposited ~g~$" + tt.ToString() + " ~w~in to your account.");
-                    GTA.Game.Player.Money = GTA.Game.Player.Money + tt;
+                    GTA.UI.Notify("~w~Trevor deposited ~g~$" + reward.ToString() + " ~w~in to your account.");
+                    GTA.Game.Player.Money = GTA.Game.Player.Money + reward;
 
                     // The final sweep clears peds and vehicles within 80 units of Convoy's last
                     // position, wherever the escort ended up. Convoy is not checked for null here.

@@ -314,26 +314,26 @@ namespace Gestures
                     // Random.Next(1, 20) gives 1 through 19 with the upper bound excluded, so each
                     // of the nineteen spawn points below can be picked and no index falls through
                     // unset.
-                    int Random = r.Next(1, 20);
-                    if (Random == 1) { Globals.xpos = 1046.9235f; Globals.ypos = -2948.19f; Globals.zpos = 5.9008f; Globals.heading = 87.711f; }
-                    if (Random == 2) { Globals.xpos = 279.8751f; Globals.ypos = -3080.424f; Globals.zpos = 5.7729f; Globals.heading = 313.3518f; }
-                    if (Random == 3) { Globals.xpos = 2595.6467f; Globals.ypos = -458.9767f; Globals.zpos = 85.9379f; Globals.heading = 185.4398f; }
-                    if (Random == 4) { Globals.xpos = 1592.8485f; Globals.ypos = 1281.5015f; Globals.zpos = 89.97003f; Globals.heading = 208.9571f; }
-                    if (Random == 5) { Globals.xpos = -2522.891f; Globals.ypos = 3650.927f; Globals.zpos = 12.9333f; Globals.heading = 320.3764f; }
-                    if (Random == 6) { Globals.xpos = 724.3615f; Globals.ypos = 2672.7573f; Globals.zpos = 41.5434f; Globals.heading = 283.7949f; }
-                    if (Random == 7) { Globals.xpos = -2296.691f; Globals.ypos = 488.7148f; Globals.zpos = 174.1027f; Globals.heading = 345.9786f; }
-                    if (Random == 8) { Globals.xpos = -1498.388f; Globals.ypos = 4958.6333f; Globals.zpos = 63.8576f; Globals.heading = 356.0392f; }
-                    if (Random == 9) { Globals.xpos = -348.2121f; Globals.ypos = 6158.4575f; Globals.zpos = 31.4903f; Globals.heading = 46.1728f; }
-                    if (Random == 10) { Globals.xpos = 506.3003f; Globals.ypos = -2983f; Globals.zpos = 6.0445f; Globals.heading = 267.2361f; }
-                    if (Random == 11) { Globals.xpos = -1198.284f; Globals.ypos = -2042.786f; Globals.zpos = 13.9248f; Globals.heading = 332.4871f; }
-                    if (Random == 12) { Globals.xpos = -987.1359f; Globals.ypos = -2087.561f; Globals.zpos = 10.7236f; Globals.heading = 132.744f; }
-                    if (Random == 13) { Globals.xpos = 584.9401f; Globals.ypos = -2235.764f; Globals.zpos = 5.9867f; Globals.heading = 355.5132f; }
-                    if (Random == 14) { Globals.xpos = -1484.3365f; Globals.ypos = 2696.9412f; Globals.zpos = 17.6436f; Globals.heading = 225.7466f; }
-                    if (Random == 15) { Globals.xpos = -786.8795f; Globals.ypos = -1286.716f; Globals.zpos = 5.0004f; Globals.heading = 251.8915f; }
-                    if (Random == 16) { Globals.xpos = 649.5881f; Globals.ypos = 614.3582f; Globals.zpos = 128.9111f; Globals.heading = 335.5367f; }
-                    if (Random == 17) { Globals.xpos = -394.7628f; Globals.ypos = 1180.2505f; Globals.zpos = 325.4862f; Globals.heading = 71.3593f; }
-                    if (Random == 18) { Globals.xpos = 1375.8246f; Globals.ypos = -740.6755f; Globals.zpos = 67.132f; Globals.heading = 76.1656f; }
-                    if (Random == 19) { Globals.xpos = 94.5546f; Globals.ypos = -1932.215f; Globals.zpos = 20.7011f; Globals.heading = 46.3328f; }
+                    int spot = r.Next(1, 20);
+                    if (spot == 1) { Globals.xpos = 1046.9235f; Globals.ypos = -2948.19f; Globals.zpos = 5.9008f; Globals.heading = 87.711f; }
+                    if (spot == 2) { Globals.xpos = 279.8751f; Globals.ypos = -3080.424f; Globals.zpos = 5.7729f; Globals.heading = 313.3518f; }
+                    if (spot == 3) { Globals.xpos = 2595.6467f; Globals.ypos = -458.9767f; Globals.zpos = 85.9379f; Globals.heading = 185.4398f; }
+                    if (spot == 4) { Globals.xpos = 1592.8485f; Globals.ypos = 1281.5015f; Globals.zpos = 89.97003f; Globals.heading = 208.9571f; }
+                    if (spot == 5) { Globals.xpos = -2522.891f; Globals.ypos = 3650.927f; Globals.zpos = 12.9333f; Globals.heading = 320.3764f; }
+                    if (spot == 6) { Globals.xpos = 724.3615f; Globals.ypos = 2672.7573f; Globals.zpos = 41.5434f; Globals.heading = 283.7949f; }
+                    if (spot == 7) { Globals.xpos = -2296.691f; Globals.ypos = 488.7148f; Globals.zpos = 174.1027f; Globals.heading = 345.9786f; }
+                    if (spot == 8) { Globals.xpos = -1498.388f; Globals.ypos = 4958.6333f; Globals.zpos = 63.8576f; Globals.heading = 356.0392f; }
+                    if (spot == 9) { Globals.xpos = -348.2121f; Globals.ypos = 6158.4575f; Globals.zpos = 31.4903f; Globals.heading = 46.1728f; }
+                    if (spot == 10) { Globals.xpos = 506.3003f; Globals.ypos = -2983f; Globals.zpos = 6.0445f; Globals.heading = 267.2361f; }
+                    if (spot == 11) { Globals.xpos = -1198.284f; Globals.ypos = -2042.786f; Globals.zpos = 13.9248f; Globals.heading = 332.4871f; }
+                    if (spot == 12) { Globals.xpos = -987.1359f; Globals.ypos = -2087.561f; Globals.zpos = 10.7236f; Globals.heading = 132.744f; }
+                    if (spot == 13) { Globals.xpos = 584.9401f; Globals.ypos = -2235.764f; Globals.zpos = 5.9867f; Globals.heading = 355.5132f; }
+                    if (spot == 14) { Globals.xpos = -1484.3365f; Globals.ypos = 2696.9412f; Globals.zpos = 17.6436f; Globals.heading = 225.7466f; }
+                    if (spot == 15) { Globals.xpos = -786.8795f; Globals.ypos = -1286.716f; Globals.zpos = 5.0004f; Globals.heading = 251.8915f; }
+                    if (spot == 16) { Globals.xpos = 649.5881f; Globals.ypos = 614.3582f; Globals.zpos = 128.9111f; Globals.heading = 335.5367f; }
+                    if (spot == 17) { Globals.xpos = -394.7628f; Globals.ypos = 1180.2505f; Globals.zpos = 325.4862f; Globals.heading = 71.3593f; }
+                    if (spot == 18) { Globals.xpos = 1375.8246f; Globals.ypos = -740.6755f; Globals.zpos = 67.132f; Globals.heading = 76.1656f; }
+                    if (spot == 19) { Globals.xpos = 94.5546f; Globals.ypos = -1932.215f; Globals.zpos = 20.7011f; Globals.heading = 46.3328f; }
 
                     // The trailer is set back from the truck's spot by a fixed offset. For
                     // example, at point 1 it sits at (1043.2235, -2954.89) while the cab is at

@@ -234,12 +234,12 @@ namespace Gestures
 						// The distance is measured to the driver, not the van. If the driver
 						// leaves the van, the 80 m gate follows him instead. At exactly 80 m
 						// neither branch runs.
-						bool flag = Game.Player.Character.Position.DistanceTo(this.g1.Position) < 80f;
+						bool nearDriver = Game.Player.Character.Position.DistanceTo(this.g1.Position) < 80f;
 						if (Game.Player.Character.Position.DistanceTo(this.g1.Position) > 80f)
 						{
 							UI.ShowSubtitle("Catch up with the ~y~Stockade.", 5000);
 						}
-						if (flag)
+						if (nearDriver)
 						{
 							// With only one guard (guard == 1), aiming at the driver makes him
 							// surrender: he leaves the van, kneels and keeps that task. Police are
@@ -361,17 +361,17 @@ namespace Gestures
 								nearbyVehicles[i].Delete();
 							}
 							this.RemoveBag();
-							Model model2 = Game.Player.Character.Model;
-							model2.Request(10000);
-							Model model3 = new Model(-1404353274);
-							model3.Request(10000);
+							Model playerModel = Game.Player.Character.Model;
+							playerModel.Request(10000);
+							Model extraModel = new Model(-1404353274);
+							extraModel.Request(10000);
 							// Both the player model and the cutscene extra model must be loaded
 							// before any peds are created. Request alone does not block.
-							while (!model2.IsLoaded)
+							while (!playerModel.IsLoaded)
 							{
 								Script.Wait(50);
 							}
-							while (!model3.IsLoaded)
+							while (!extraModel.IsLoaded)
 							{
 								Script.Wait(50);
 							}
@@ -523,7 +523,7 @@ namespace Gestures
 						});
 						Random random3 = new Random();
 						// The reward is 5000 to 19999, because the upper bound is exclusive.
-						int num = random3.Next(5000, 20000);
+						int reward = random3.Next(5000, 20000);
 						Function.Call(Hash.PLAY_SOUND_FRONTEND, new InputArgument[]
 						{
 							-1,
@@ -540,8 +540,8 @@ namespace Gestures
 							"HUD_AWARDS",
 							1
 						});
-						UI.Notify("~g~$" + num + " ~w~has been deposited in to your account.", false);
-						Game.Player.Money += num;
+						UI.Notify("~g~$" + reward + " ~w~has been deposited in to your account.", false);
+						Game.Player.Money += reward;
 						Globals.progress = 0;
 						if (this.tblip != null && this.tblip.Exists())
 						{
@@ -552,22 +552,22 @@ namespace Gestures
 						this.black3 = false;
 						// The cleanup is centred on the van's current position. The van's handle
 						// is still used after the drop-off vehicles were deleted.
-						Vector3 vector = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[]
+						Vector3 vanPosition = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[]
 						{
 							this.pbus,
 							0,
 							0,
 							0
 						});
-						Ped[] nearbyPeds = World.GetNearbyPeds(vector, 50f);
+						Ped[] nearbyPeds = World.GetNearbyPeds(vanPosition, 50f);
 						for (int j = 0; j < nearbyPeds.Length; j++)
 						{
 							nearbyPeds[j].Delete();
 						}
-						Vehicle[] nearbyVehicles2 = World.GetNearbyVehicles(vector, 50f);
-						for (int k = 0; k < nearbyVehicles2.Length; k++)
+						Vehicle[] nearbyVehicles = World.GetNearbyVehicles(vanPosition, 50f);
+						for (int k = 0; k < nearbyVehicles.Length; k++)
 						{
-							nearbyVehicles2[k].Delete();
+							nearbyVehicles[k].Delete();
 						}
 					}
 				}
