@@ -1040,11 +1040,10 @@ namespace Gestures
                                         Script.Wait(1500);
                                         Game.FadeScreenIn(1000);
                                         Script.Wait(1500);
-                                        Random rand3 = new Random();
                                         // The upper bound is exclusive, so the reward ranges from
                                         // $2500 to $9999. It is drawn once here and used for both
                                         // the notification and the money added.
-                                        int reward = rand3.Next(2500, 10000);
+                                        int reward = new Random().Next(2500, 10000);
                                         Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "Mission_Pass_Notify", "DLC_HEISTS_GENERAL_FRONTEND_SOUNDS", 1);
                                         // The 3000 ms wait lets the pass shard show before the
                                         // payout notification and its sound arrive.

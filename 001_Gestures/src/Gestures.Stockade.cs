@@ -114,11 +114,10 @@ namespace Gestures
 								"Event_Start_Text",
 								"GTAO_FM_Events_Soundset"
 							});
-							Random random = new Random();
 							// Next(1, 9) returns 1 to 8. Some coordinates repeat, so those spots
 							// are weighted more heavily. The Globals position set here is not read
 							// inside this method.
-							int n = random.Next(1, 9);
+							int n = new Random().Next(1, 9);
 							if (n == 1)
 							{
 								Globals.xpos = 910.94f;
@@ -182,8 +181,7 @@ namespace Gestures
 								Globals.zpos = 40.41f;
 								Globals.heading = 277.98f;
 							}
-							Random random2 = new Random();
-							this.guard = random2.Next(1, 5);
+							this.guard = new Random().Next(1, 5);
 							Model model = new Model(VehicleHash.Stockade);
 							model.Request(10);
 							// The van spawns about 1500 m away in a random direction. After a 2 s
@@ -521,9 +519,8 @@ namespace Gestures
 						{
 							"JH1_STOP"
 						});
-						Random random3 = new Random();
 						// The reward is 5000 to 19999, because the upper bound is exclusive.
-						int reward = random3.Next(5000, 20000);
+						int reward = new Random().Next(5000, 20000);
 						Function.Call(Hash.PLAY_SOUND_FRONTEND, new InputArgument[]
 						{
 							-1,
