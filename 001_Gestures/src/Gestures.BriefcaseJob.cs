@@ -1081,7 +1081,7 @@ namespace Gestures
                                             groundPos.Z = Game.Player.Character.Position.Z - Game.Player.Character.HeightAboveGround;
                                             // markerPos is a struct, so assigning all three fields
                                             // before it is read satisfies definite assignment.
-                                            markerPos.X = 1130f; markerPos.Y = -1302f; markerPos.Z = (float)groundPos.Z;
+                                            markerPos.X = 1130f; markerPos.Y = -1302f; markerPos.Z = groundPos.Z;
                                             World.DrawMarker(MarkerType.VerticalCylinder, markerPos, new Vector3(0, 0, 0), new Vector3(0, 0, 0), new Vector3(0.5f, 0.5f, 0.5f), System.Drawing.Color.Yellow);
                                         }
                                         // Outside the 3 m radius, the warehouse blip is recreated
