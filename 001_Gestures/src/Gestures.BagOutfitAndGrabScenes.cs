@@ -10,8 +10,7 @@ namespace Gestures
 		{
 			// The three story characters carry the bag in component 9. Both freemode models use
 			// component 5, and any other model is left unchanged.
-			bool flag = Game.Player.Character.Model == PedHash.Franklin;
-			if (flag)
+			if (Game.Player.Character.Model == PedHash.Franklin)
 			{
 				Function.Call((Hash)2750315038012726912L, new InputArgument[]
 				{
@@ -22,8 +21,7 @@ namespace Gestures
 					2
 				});
 			}
-			bool flag2 = Game.Player.Character.Model == PedHash.Michael;
-			if (flag2)
+			if (Game.Player.Character.Model == PedHash.Michael)
 			{
 				Function.Call((Hash)2750315038012726912L, new InputArgument[]
 				{
@@ -34,8 +32,7 @@ namespace Gestures
 					2
 				});
 			}
-			bool flag3 = Game.Player.Character.Model == PedHash.Trevor;
-			if (flag3)
+			if (Game.Player.Character.Model == PedHash.Trevor)
 			{
 				Function.Call((Hash)2750315038012726912L, new InputArgument[]
 				{
@@ -46,8 +43,7 @@ namespace Gestures
 					2
 				});
 			}
-			bool flag4 = Game.Player.Character.Model == PedHash.FreemodeMale01;
-			if (flag4)
+			if (Game.Player.Character.Model == PedHash.FreemodeMale01)
 			{
 				Function.Call((Hash)2750315038012726912L, new InputArgument[]
 				{
@@ -58,8 +54,7 @@ namespace Gestures
 					2
 				});
 			}
-			bool flag5 = Game.Player.Character.Model == PedHash.FreemodeFemale01;
-			if (flag5)
+			if (Game.Player.Character.Model == PedHash.FreemodeFemale01)
 			{
 				Function.Call((Hash)2750315038012726912L, new InputArgument[]
 				{
@@ -312,7 +307,7 @@ namespace Gestures
 		/// </summary>
 		private void CreateCashCartBlockingGrabbingScene(Ped ped, PosInfo pos, string type, Prop cart = null)
 		{
-			int num = Function.Call<int>(unchecked((Hash)(-8351678148772176525L)), new InputArgument[]
+			int scene = Function.Call<int>(unchecked((Hash)(-8351678148772176525L)), new InputArgument[]
 			{
 				pos.Position.X,
 				pos.Position.Y,
@@ -325,7 +320,7 @@ namespace Gestures
 			Function.Call(unchecked((Hash)(-1249422255215503276L)), new InputArgument[]
 			{
 				ped,
-				num,
+				scene,
 				LoadDict("anim@heists@ornate_bank@grab_cash"),
 				type,
 				8f,
@@ -338,7 +333,7 @@ namespace Gestures
 			Function.Call(unchecked((Hash)(-4073751461268206970L)), new InputArgument[]
 			{
 				this._bagProp,
-				num,
+				scene,
 				"bag_" + type,
 				LoadDict("anim@heists@ornate_bank@grab_cash"),
 				8f,
@@ -348,8 +343,7 @@ namespace Gestures
 			});
 			// The pile prop and the cart animation only exist when a cart is passed. Without one,
 			// only the ped and the bag take part in the scene.
-			bool flag = cart != null;
-			if (flag)
+			if (cart != null)
 			{
 				Model model = new Model("hei_prop_heist_cash_pile");
 				// This waits up to 10000 ms for the model to load before the prop is created.
@@ -383,7 +377,7 @@ namespace Gestures
 				Function.Call(unchecked((Hash)(-4073751461268206970L)), new InputArgument[]
 				{
 					cart,
-					num,
+					scene,
 					"cart_cash_dissapear",
 					LoadDict("anim@heists@ornate_bank@grab_cash"),
 					8f,
@@ -396,51 +390,46 @@ namespace Gestures
 			{
 				this._bagProp
 			});
-			int num2 = 0;
-			bool flag2 = false;
+			int frames = 0;
+			bool stalled = false;
 			// This blocks the calling script, yielding one frame per pass, until the scene phase
 			// reaches 1. It only returns once the scene finishes or the stall check below fires.
 			while (Function.Call<float>(unchecked((Hash)(-1971713855839374388L)), new InputArgument[]
 			{
-				num
+				scene
 			}) < 1f)
 			{
 				Script.Yield();
-				bool flag3 = cart != null;
-				if (flag3)
+				if (cart != null)
 				{
-					bool flag4 = Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
+					if (Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
 					{
 						Game.Player.Character,
 						Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[]
 						{
 							"CASH_APPEAR"
 						})
-					});
-					if (flag4)
+					}))
 					{
-						bool flag5 = !this._thermiteProp.IsVisible;
-						if (flag5)
+						if (!this._thermiteProp.IsVisible)
 						{
 							this._thermiteProp.IsVisible = true;
 						}
 					}
-					bool flag6 = Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
+					if (Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
 					{
 						Game.Player.Character,
 						Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[]
 						{
 							"RELEASE_CASH_DESTROY"
 						})
-					});
-					if (flag6)
+					}))
 					{
 						// The visibility flag is what makes each grab count once. The pile is
 						// hidden as soon as it is counted and is only shown again on the next
 						// CASH_APPEAR event, so repeated RELEASE_CASH_DESTROY frames cannot add
 						// twice.
-						bool isVisible = this._thermiteProp.IsVisible;
-						if (isVisible)
+						if (this._thermiteProp.IsVisible)
 						{
 							this._thermiteProp.IsVisible = false;
 							// Each counted grab adds 12777. For example, three grabs raise a take
@@ -466,28 +455,25 @@ namespace Gestures
 						}
 					}
 				}
-				num2++;
+				frames++;
 				// If the scene phase is still exactly zero after more than 20 frames, the scene is
 				// treated as never started. When a cart was passed, the scene is then rebuilt once
 				// with a null cart, so the retry plays no cart animation, spawns no pile and adds
 				// nothing to the take.
-				bool flag7 = num2 > 20 && Function.Call<float>(unchecked((Hash)(-1971713855839374388L)), new InputArgument[]
+				if (frames > 20 && Function.Call<float>(unchecked((Hash)(-1971713855839374388L)), new InputArgument[]
 				{
-					num
-				}) == 0f;
-				if (flag7)
+					scene
+				}) == 0f)
 				{
-					bool flag8 = this._thermiteProp != null;
-					if (flag8)
+					if (this._thermiteProp != null)
 					{
 						this._thermiteProp.Delete();
 					}
-					flag2 = true;
+					stalled = true;
 					break;
 				}
 			}
-			bool flag9 = flag2 && cart != null;
-			if (flag9)
+			if (stalled && cart != null)
 			{
 				// The retry runs before the cleanup below. The outer call still deletes the prop
 				// and disposes its own scene after the retry returns.
@@ -495,14 +481,13 @@ namespace Gestures
 			}
 			// The _thermiteProp field is deleted on both the normal and the retry path. The field
 			// is not cleared afterwards, so it keeps referring to the deleted prop.
-			bool flag10 = this._thermiteProp != null;
-			if (flag10)
+			if (this._thermiteProp != null)
 			{
 				this._thermiteProp.Delete();
 			}
 			Function.Call(unchecked((Hash)(-3630807426080101777L)), new InputArgument[]
 			{
-				num
+				scene
 			});
 		}
 
@@ -512,7 +497,7 @@ namespace Gestures
 		/// </summary>
 		private void CreateGoldBlockingGrabbingScene(Ped ped, PosInfo pos, string type, Prop cart = null)
 		{
-			int num = Function.Call<int>(unchecked((Hash)(-8351678148772176525L)), new InputArgument[]
+			int scene = Function.Call<int>(unchecked((Hash)(-8351678148772176525L)), new InputArgument[]
 			{
 				pos.Position.X,
 				pos.Position.Y,
@@ -525,7 +510,7 @@ namespace Gestures
 			Function.Call(unchecked((Hash)(-1249422255215503276L)), new InputArgument[]
 			{
 				ped,
-				num,
+				scene,
 				LoadDict("anim@scripted@heist@ig1_table_grab@gold@male@"),
 				type,
 				8f,
@@ -538,7 +523,7 @@ namespace Gestures
 			Function.Call(unchecked((Hash)(-4073751461268206970L)), new InputArgument[]
 			{
 				this._bagProp,
-				num,
+				scene,
 				type + "_bag",
 				LoadDict("anim@scripted@heist@ig1_table_grab@gold@male@"),
 				8f,
@@ -546,8 +531,7 @@ namespace Gestures
 				0,
 				1148846080
 			});
-			bool flag = cart != null;
-			if (flag)
+			if (cart != null)
 			{
 				Model model = new Model("h4_prop_h4_gold_stack_01a");
 				model.Request(10000);
@@ -578,7 +562,7 @@ namespace Gestures
 				Function.Call(unchecked((Hash)(-4073751461268206970L)), new InputArgument[]
 				{
 					cart,
-					num,
+					scene,
 					"grab_gold",
 					LoadDict("anim@scripted@heist@ig1_table_grab@gold@male@"),
 					8f,
@@ -591,45 +575,40 @@ namespace Gestures
 			{
 				this._bagProp
 			});
-			int num2 = 0;
-			bool flag2 = false;
+			int frames = 0;
+			bool stalled = false;
 			while (Function.Call<float>(unchecked((Hash)(-1971713855839374388L)), new InputArgument[]
 			{
-				num
+				scene
 			}) < 1f)
 			{
 				Script.Yield();
-				bool flag3 = cart != null;
-				if (flag3)
+				if (cart != null)
 				{
-					bool flag4 = Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
+					if (Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
 					{
 						Game.Player.Character,
 						Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[]
 						{
 							"CASH_APPEAR"
 						})
-					});
-					if (flag4)
+					}))
 					{
-						bool flag5 = !this._thermiteProp.IsVisible;
-						if (flag5)
+						if (!this._thermiteProp.IsVisible)
 						{
 							this._thermiteProp.IsVisible = true;
 						}
 					}
-					bool flag6 = Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
+					if (Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
 					{
 						Game.Player.Character,
 						Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[]
 						{
 							"RELEASE_CASH_DESTROY"
 						})
-					});
-					if (flag6)
+					}))
 					{
-						bool isVisible = this._thermiteProp.IsVisible;
-						if (isVisible)
+						if (this._thermiteProp.IsVisible)
 						{
 							this._thermiteProp.IsVisible = false;
 							// Each counted gold grab adds 50200. For example, two grabs add 100400
@@ -653,37 +632,33 @@ namespace Gestures
 						}
 					}
 				}
-				num2++;
+				frames++;
 				// This is the same stall check as the cash scene: after 20 frames at phase zero,
 				// the scene is rebuilt once with no cart.
-				bool flag7 = num2 > 20 && Function.Call<float>(unchecked((Hash)(-1971713855839374388L)), new InputArgument[]
+				if (frames > 20 && Function.Call<float>(unchecked((Hash)(-1971713855839374388L)), new InputArgument[]
 				{
-					num
-				}) == 0f;
-				if (flag7)
+					scene
+				}) == 0f)
 				{
-					bool flag8 = this._thermiteProp != null;
-					if (flag8)
+					if (this._thermiteProp != null)
 					{
 						this._thermiteProp.Delete();
 					}
-					flag2 = true;
+					stalled = true;
 					break;
 				}
 			}
-			bool flag9 = flag2 && cart != null;
-			if (flag9)
+			if (stalled && cart != null)
 			{
 				this.CreateGoldBlockingGrabbingScene(ped, pos, type, null);
 			}
-			bool flag10 = this._thermiteProp != null;
-			if (flag10)
+			if (this._thermiteProp != null)
 			{
 				this._thermiteProp.Delete();
 			}
 			Function.Call(unchecked((Hash)(-3630807426080101777L)), new InputArgument[]
 			{
-				num
+				scene
 			});
 		}
 
@@ -693,7 +668,7 @@ namespace Gestures
 		/// </summary>
 		private int CreateDoorMeltingScene(Ped ped, PosInfo pos)
 		{
-			int num = Function.Call<int>(unchecked((Hash)(-8351678148772176525L)), new InputArgument[]
+			int scene = Function.Call<int>(unchecked((Hash)(-8351678148772176525L)), new InputArgument[]
 			{
 				pos.Position.X,
 				pos.Position.Y,
@@ -706,7 +681,7 @@ namespace Gestures
 			Function.Call(unchecked((Hash)(-1249422255215503276L)), new InputArgument[]
 			{
 				ped,
-				num,
+				scene,
 				LoadDict("anim@heists@ornate_bank@thermal_charge"),
 				"thermal_charge",
 				8f,
@@ -719,7 +694,7 @@ namespace Gestures
 			Function.Call(unchecked((Hash)(-4073751461268206970L)), new InputArgument[]
 			{
 				this._bagProp,
-				num,
+				scene,
 				"bag_thermal_charge",
 				LoadDict("anim@heists@ornate_bank@thermal_charge"),
 				8f,
@@ -731,7 +706,7 @@ namespace Gestures
 			{
 				this._bagProp
 			});
-			return num;
+			return scene;
 		}
 	}
 }
