@@ -40,11 +40,10 @@ namespace Gestures
             if (Globals.progress == 1)
             {
                 //Random Location
-                Random num = new Random();
                 // Next(1, 6) excludes the upper bound, so randomized is 1 to 5 and exactly one of
                 // the five location branches below runs. The value is drawn fresh on every call,
                 // so a restarted job may pick a different place.
-                int randomized = num.Next(1, 6);
+                int randomized = new Random().Next(1, 6);
                 // Police station variant. It is the only branch with a fixed-position blip and a
                 // crowd of guards; the other four track a single officer's blip.
                 if (randomized == 1)
@@ -1217,8 +1216,7 @@ namespace Gestures
                                 Function.Call(Hash.CANCEL_MUSIC_EVENT, "FHPRA_STOP");
                                 // Next(1000, 10000) excludes the upper bound, so the reward is
                                 // 1000 to 9999; for example, a draw of 4321 pays $4321.
-                                Random num2 = new Random();
-                                int money = num2.Next(1000, 10000);
+                                int money = new Random().Next(1000, 10000);
                                 Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "Mission_Pass_Notify", "DLC_HEISTS_GENERAL_FRONTEND_SOUNDS", 1);
                                 NativeUI.BigMessageThread.MessageInstance.ShowColoredShard("JOB PASSED", "", NativeUI.HudColor.HUD_COLOUR_BLACK, NativeUI.HudColor.HUD_COLOUR_YELLOW, 5000);
                                 // The three-second yield lets the pass shard show before the
