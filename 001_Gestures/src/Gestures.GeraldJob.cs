@@ -850,11 +850,10 @@ namespace Gestures
                                         cutscene3.Delete();
                                         Wait(1500);
 
-                                        Random random3 = new Random();
                                         // The pay is 2500 to 9999, because Random.Next excludes
                                         // 10000. For example, a roll of 6400 shows "$6400" and
                                         // adds 6400 to the player's money.
-                                        int pay = random3.Next(2500, 10000);
+                                        int pay = new Random().Next(2500, 10000);
                                         Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "Mission_Pass_Notify", "DLC_HEISTS_GENERAL_FRONTEND_SOUNDS", 1);
 
                                         BigMessageThread.MessageInstance.ShowColoredShard("JOB PASSED", "", HudColor.HUD_COLOUR_BLACK, HudColor.HUD_COLOUR_YELLOW, 5000);
