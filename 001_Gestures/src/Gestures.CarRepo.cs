@@ -508,15 +508,15 @@ namespace Gestures
                             // The extra second after deletion lets the screen stay black while the
                             // cutscene assets begin loading.
                             Wait(1000);
-                            Model model2 = Game.Player.Character.Model;
+                            Model playerModel = Game.Player.Character.Model;
                             // The cutscene needs both the player's model and the extras' model
                             // loaded. Each is requested with a 10-second limit, and the loops
                             // below wait until both report loaded.
-                            model2.Request(10000);
-                            Model model3 = -1404353274;
-                            model3.Request(10000);
-                            while (model2.IsLoaded != true) { Script.Wait(50); }
-                            while (model3.IsLoaded != true) { Script.Wait(50); }
+                            playerModel.Request(10000);
+                            Model extraModel = -1404353274;
+                            extraModel.Request(10000);
+                            while (playerModel.IsLoaded != true) { Script.Wait(50); }
+                            while (extraModel.IsLoaded != true) { Script.Wait(50); }
                             // The player's outfit is saved here because the cutscene can change
                             // how the player looks. It is put back right after the cutscene
                             // starts.
