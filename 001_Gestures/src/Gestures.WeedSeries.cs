@@ -218,10 +218,10 @@ namespace Gestures
                         black = false;
                         // Failure cleanup centres on the spawn point chosen in stage 0. It deletes
                         // peds within 80 units and vehicles within 60 units of that point.
-                        Ped[] array20 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), (80));
-                        for (int i = 0; i < array20.Length; i++)
+                        Ped[] nearbyPeds = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), (80));
+                        for (int i = 0; i < nearbyPeds.Length; i++)
                         {
-                            array20[i].Delete();
+                            nearbyPeds[i].Delete();
                         }
                         foreach (Vehicle item in World.GetNearbyVehicles(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), (60)))
                         {
@@ -627,10 +627,10 @@ namespace Gestures
                     Globals.progress = (0);
                     black2 = false;
                     black = false;
-                    Ped[] array9 = World.GetNearbyPeds(Van.Position, (80));
-                    for (int j = 0; j < array9.Length; j++)
+                    Ped[] nearbyPeds = World.GetNearbyPeds(Van.Position, (80));
+                    for (int j = 0; j < nearbyPeds.Length; j++)
                     {
-                        array9[j].Delete();
+                        nearbyPeds[j].Delete();
                     }
                     foreach (Vehicle item2 in World.GetNearbyVehicles(Van.Position, (60)))
                     {
@@ -1015,10 +1015,10 @@ namespace Gestures
                     Game.Player.Money = Game.Player.Money + money;
                     // The final cleanup deletes peds other than the player and vehicles within 80
                     // units of where the van stood on delivery.
-                    Ped[] array3 = World.GetNearbyPeds(deliveredVanPos, (80));
-                    for (int k = 0; k < array3.Length; k++)
+                    Ped[] nearbyPeds = World.GetNearbyPeds(deliveredVanPos, (80));
+                    for (int k = 0; k < nearbyPeds.Length; k++)
                     {
-                        if (array3[k] != Game.Player.Character) array3[k].Delete();
+                        if (nearbyPeds[k] != Game.Player.Character) nearbyPeds[k].Delete();
                     }
                     foreach (Vehicle item4 in World.GetNearbyVehicles(deliveredVanPos, (80)))
                     {
