@@ -880,10 +880,10 @@ namespace Gestures
                                                     // The upper bound is exclusive, so the reward is
                                                     // 250000 to 749999. For example, a roll of 500000
                                                     // adds exactly that to the player's cash.
-                                                    var num = rnd.Next(250000, 750000);
+                                                    var reward = rnd.Next(250000, 750000);
                                                     Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "Mission_Pass_Notify", "DLC_HEISTS_GENERAL_FRONTEND_SOUNDS", 1);
                                                     NativeUI.BigMessageThread.MessageInstance.ShowColoredShard("HEIST PASSED", "", HudColor.HUD_COLOUR_BLACK, HudColor.HUD_COLOUR_YELLOW, 5000);
-                                                    Game.Player.Money += num;
+                                                    Game.Player.Money += reward;
                                                     Wait(1000);
                                                     // Clearing all three flags ends the drop-off, police
                                                     // and steal loops and the outer boarding loop, which
