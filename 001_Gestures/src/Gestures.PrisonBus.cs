@@ -828,11 +828,10 @@ namespace Gestures
                 Wait(15);
                 Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "CHALLENGE_UNLOCKED", "HUD_AWARDS", 1); // SOUND ID -1 on FRONTEND STREAM!
                 GTA.UI.Notify("~b~Job: ~w~The Prison Bus has been marked on your map. Free the prisoners.");
-                Random fuk = new Random();
                 // Next(1, 10) gives 1 to 9. Cases 8 and 9 repeat the coordinates of cases 1 and 7,
                 // so those two spawn points come up twice as often: 2 in 9 each, against 1 in 9
                 // for the others.
-                int heist = fuk.Next(1, 10);
+                int heist = new Random().Next(1, 10);
                 if (heist == 1)
                 {
                     // Spawn coordinates are kept in Globals. Everything the bus stage spawns or
