@@ -244,7 +244,7 @@ Class AU3x4301
             If lioReadyState.ReadyState <> ReadyState.EnuReadyState.OK Then
                 ' On a 2 cas que vérifie la fermeture de tous les documents dans le cas où la méthode CommonTasks génère une erreur
                 ' Cas 1 : cas où tous les documents ne sont pas fermés 
-                ' Cas 2 : cas où un document impacté est malvenu dans Word et fermé de force (cas 951800)
+                ' Cas 2 : cas où un document impacté est malvenu dans Word et fermé de force
                 If lioReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim lioReadyStateClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     ' A failure while closing is reported in place of the original Failed

@@ -222,7 +222,6 @@ Partial Friend Class AU3x4913
             'sauvegarde des documents dans l'application
             If My.Component.ApplicationManager.Application().Documents.Count > 0 Then
 
-                '--UA2172690 -- Corrige Alerte du test : Un document est sauvegardé lors de l'initialisation.
                 My.Component.ApplicationManager.Application.ActiveDocument.Save()
 
             End If

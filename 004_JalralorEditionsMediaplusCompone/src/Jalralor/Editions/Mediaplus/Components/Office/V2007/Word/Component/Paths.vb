@@ -53,7 +53,6 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.Compon
         ''' <remarks></remarks>
         ReadOnly Property FullTemplatePath(ByVal oresource As Base.V1.AssignedUnit.ResourceManager) As String
             Get
-                ' MANTIS 0004338: [CORRECTIF N-9781_2 - Versions 2.5 et 2.5.2c1] - [WORD 2007] - Problème d'unités vierges
                 If TemplatePath.ToLower.IndexOf(CType(oresource, Base.V1.ResourceManager).GetStringValue("Templates_Folder").ToLower) = -1 Then
                     ' With Templates_Folder = T, a path P becomes P\T. A path already containing T
                     ' anywhere is kept as is, with case ignored.
