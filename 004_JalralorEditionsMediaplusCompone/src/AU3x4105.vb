@@ -64,7 +64,7 @@ Friend Class AU3x4105
 		Try
 			Dim ReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
 
-			If ReadyState.ReadyState <> 1 Then
+			If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
 				Return ReadyState
 			End If
@@ -221,7 +221,7 @@ Friend Class AU3x4105
 			Dim ReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
 			ReadyState = My.Component.PreTest.CommonTasks(Resources)
-			If ReadyState.ReadyState <> 1 Then
+			If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
 				Return ReadyState
 			End If
@@ -232,13 +232,13 @@ Friend Class AU3x4105
 			  Resources, oWordDocument, _
 			  System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), DirectCast(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
 
-			If ReadyState.ReadyState <> 1 Then
+			If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
 				Return ReadyState
 			End If
 
 			ReadyState = My.Component.PreTest.IsDocumentActive(Resources, oWordDocument)
-			If ReadyState.ReadyState <> 1 Then
+			If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
 				Return ReadyState
 			End If
@@ -247,7 +247,7 @@ Friend Class AU3x4105
 			' from IsBookmarkOK.
 			Dim listeBookMark() As String = {"e01"}
 			ReadyState = My.Component.PreTest.IsBookmarkOK(Resources, oWordDocument, listeBookMark)
-			If ReadyState.ReadyState <> 1 Then
+			If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Return ReadyState
 			End If
 
@@ -332,13 +332,13 @@ Friend Class AU3x4105
 
 			Dim ReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 			' Any state other than 1 stops the step and is passed back unchanged.
-			If ReadyState.ReadyState <> 1 Then
+			If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
 				' A state of 0 still closes the files in the working and template folders. A
 				' failure from that close is returned in place of the original state.
-				If ReadyState.ReadyState = 0 Then
+				If ReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 					Dim ReadyStateClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-					If ReadyStateClose.ReadyState <> 1 Then
+					If ReadyStateClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 						TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
 						Return ReadyStateClose
 					End If
@@ -355,7 +355,7 @@ Friend Class AU3x4105
 			My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
 			ReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-			If ReadyState.ReadyState <> 1 Then
+			If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
 				Return ReadyState
 			End If
@@ -365,7 +365,7 @@ Friend Class AU3x4105
 			My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
 			ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-			If ReadyState.ReadyState <> 1 Then
+			If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
 				Return ReadyState
 			End If

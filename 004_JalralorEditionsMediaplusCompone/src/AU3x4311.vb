@@ -116,7 +116,7 @@ Friend Class AU3x4311
             ' Any state other than 1 is returned as it stands. The template folder is then not
             ' emptied, no settings are saved and pioUserParameters stays Nothing, so the later
             ' phases must not run after this return.
-            If reState.ReadyState <> 1 Then
+            If reState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreInit")
                 Return reState
             End If
@@ -276,7 +276,7 @@ Friend Class AU3x4311
 
             ' The checks run in order and the first state other than 1 is returned. Later checks
             ' and the base PreTest are skipped in that case.
-            If reState.ReadyState <> 1 Then
+            If reState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return reState
             End If
@@ -287,14 +287,14 @@ Friend Class AU3x4311
 
             'Ouverture du document Word
             reState = My.Component.PreTest.GetDocument(Resources, doc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If reState.ReadyState <> 1 Then
+            If reState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return reState
             End If
 
             'Activation document Word
             reState = My.Component.PreTest.IsDocumentActive(Resources, doc)
-            If reState.ReadyState <> 1 Then
+            If reState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return reState
             End If
@@ -303,7 +303,7 @@ Friend Class AU3x4311
             reState = My.Component.PreTest.IsNumberparagraphOK(Resources, doc, pioUserParameters)
             ' The column check compares against the settings saved in PreInit, so
             ' pioUserParameters must not be Nothing here.
-            If reState.ReadyState <> 1 Then
+            If reState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return reState
             End If
@@ -311,7 +311,7 @@ Friend Class AU3x4311
             ' test de detection de la balise
             Dim mybokeys() As String = {"e01"}
             reState = My.Component.PreTest.IsBookmarkOK(Resources, doc, mybokeys)
-            If reState.ReadyState <> 1 Then
+            If reState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return reState
             End If
@@ -363,14 +363,14 @@ Friend Class AU3x4311
             ' Only a state other than 1 enters this branch. Files in the working and template
             ' folders are closed only when the state is 0. Any other state returns with those
             ' files left open.
-            If reState.ReadyState <> 1 Then
+            If reState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 'Ajout de la condition pour ne pas refermer les documents si la valeur de zero 
                 'provient de la fermeture du doc à la fin du test complet.
-                If reState.ReadyState = 0 Then
+                If reState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim reStateClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' When closing fails, its state is returned instead of the original one.
-                    If reStateClose.ReadyState <> 1 Then
+                    If reStateClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, "TestComplete")
                         Return reStateClose
                     End If
@@ -392,7 +392,7 @@ Friend Class AU3x4311
             ' Document settings were restored above while the working file was still open, and
             ' CloseWorkingFile ran after that. Application settings are restored only once the
             ' other files are closed.
-            If reState.ReadyState <> 1 Then
+            If reState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return reState
             End If
@@ -405,7 +405,7 @@ Friend Class AU3x4311
             reState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' Only the working and template folders are passed. Files in Paths.SourceFilePath are
             ' not closed here.
-            If reState.ReadyState <> 1 Then
+            If reState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return reState
             End If

@@ -48,7 +48,7 @@ Friend Class AU3x4604
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' Any state other than 1 ends the phase and is handed back to the caller unchanged.
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Finir la trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
@@ -178,7 +178,7 @@ Friend Class AU3x4604
                 ' The checks run in a fixed order, and the first state other than 1 is returned
                 ' without running the rest.
                 oReadyState = My.Component.PreTest.CommonTasks(Resources)
-                If oReadyState.ReadyState <> 1 Then
+                If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     ' Finir la trace
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return oReadyState
@@ -187,14 +187,14 @@ Friend Class AU3x4604
 
                 ' The later checks read oDocument, so they run only after GetDocument returns 1.
                 oReadyState = My.Component.PreTest.GetDocument(Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-                If oReadyState.ReadyState <> 1 Then
+                If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     ' Finir la trace
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return oReadyState
                 End If
 
                 oReadyState = My.Component.PreTest.IsDocumentActive(Resources, oDocument)
-                If oReadyState.ReadyState <> 1 Then
+                If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     ' Finir la trace
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return oReadyState
@@ -203,14 +203,14 @@ Friend Class AU3x4604
                 ' The bound given is 1, so the array holds two names.
                 aoBookmarkNames = New String(1) {"e01", "s01"}
                 oReadyState = My.Component.PreTest.IsBookmarkOK(Resources, oDocument, aoBookmarkNames)
-                If oReadyState.ReadyState <> 1 Then
+                If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     ' Finir la trace
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return oReadyState
                 End If
 
                 oReadyState = My.Component.PreTest.isShapesOk(Resources, oDocument)
-                If oReadyState.ReadyState <> 1 Then
+                If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     ' Finir la trace
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return oReadyState
@@ -218,7 +218,7 @@ Friend Class AU3x4604
 
                 ' The shape count is checked only after isShapesOk has passed.
                 oReadyState = isPreTest604Ok(oDocument)
-                If oReadyState.ReadyState <> 1 Then
+                If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     ' Finir la trace
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return oReadyState
@@ -227,7 +227,7 @@ Friend Class AU3x4604
                 ' The theme check comes last and reads the theme from the document that was
                 ' fetched.
                 oReadyState = My.Component.PreTest.isOfficeTheme(Resources, oDocument.DocumentTheme)
-                If oReadyState.ReadyState <> 1 Then
+                If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     ' Finir la trace
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                     Return oReadyState
@@ -269,12 +269,12 @@ Friend Class AU3x4604
                 TraceHelp.FinTrace(Me.GetType.ToString, "isPreTest604Ok", "ShowDialogAndStartAgain")
                 ' State 2 carries the warning text back to the caller, as the trace tag
                 ' ShowDialogAndStartAgain marks.
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(2, oMessageBoxContent)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndStartAgain, oMessageBoxContent)
             End If
 
             ' Finir la trace
             TraceHelp.FinTrace(Me.GetType.ToString, "isPreTest604Ok", "Ok")
-            Return New Client.Plugin.Base.AssignedUnit.ReadyState(1)
+            Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
         Catch ex As Common.Exceptions.WindowsApplicationException
             Throw
         Catch ex As Exception
@@ -347,14 +347,14 @@ Friend Class AU3x4604
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only state 0 clears the working folders before returning. Any other state other
                 ' than 1 leaves the files in place.
-                If oReadyState.ReadyState = 0 Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' When the cleanup fails, its state is returned in place of the one from
                     ' CommonTasks.
-                    If oCloseReadyState.ReadyState <> 1 Then
+                    If oCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         ' Finir la trace
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseReadyState
@@ -372,7 +372,7 @@ Friend Class AU3x4604
             ' If CloseOtherFiles fails, RestoreParamApplication and the folder cleanup are
             ' skipped.
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Finir la trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
@@ -383,7 +383,7 @@ Friend Class AU3x4604
             ' This runs last, after the working file is closed and both parameter sets are
             ' restored.
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If oReadyState.ReadyState <> 1 Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Finir la trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState

@@ -46,7 +46,7 @@ Friend Class AU3x4706
             Dim isAppOK As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' ReadyState 1 means ready; any other state is passed back unchanged and the remaining
             ' preparation is skipped.
-            If isAppOK.ReadyState <> 1 Then
+            If isAppOK.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return isAppOK
             End If
@@ -180,7 +180,7 @@ Friend Class AU3x4706
             '##################################
             Dim isOk As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
 
-            If isOk.ReadyState <> 1 Then
+            If isOk.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return isOk
             End If
@@ -194,7 +194,7 @@ Friend Class AU3x4706
             'Get working document
             '##################################
             isOk = My.Component.PreTest.GetDocument(Resources, docWorking, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If isOk.ReadyState <> 1 Then
+            If isOk.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return isOk
             End If
@@ -203,7 +203,7 @@ Friend Class AU3x4706
             'Check that working document is active
             '##################################
             isOk = My.Component.PreTest.IsDocumentActive(Resources, docWorking)
-            If isOk.ReadyState <> 1 Then
+            If isOk.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return isOk
             End If
@@ -211,7 +211,7 @@ Friend Class AU3x4706
             Dim strBookmark As String() = New String(0) {}
             strBookmark(0) = "e01"
             isOk = My.Component.PreTest.IsBookmarkOK(Resources, docWorking, strBookmark)
-            If isOk.ReadyState <> 1 Then
+            If isOk.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return isOk
             End If
@@ -387,12 +387,12 @@ Friend Class AU3x4706
         Try
             'Carry out common tasks
             Dim isOk As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If isOk.ReadyState <> 1 Then
+            If isOk.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only state 0 closes every file in the folders before returning; other non-ready
                 ' states return at once without closing.
-                If isOk.ReadyState = 0 Then
+                If isOk.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim isCloseOk As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If isCloseOk.ReadyState <> 1 Then
+                    If isCloseOk.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return isCloseOk
                     End If
@@ -411,7 +411,7 @@ Friend Class AU3x4706
 
             'Close other files
             isOk = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If isOk.ReadyState <> 1 Then
+            If isOk.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return isOk
             End If
@@ -422,7 +422,7 @@ Friend Class AU3x4706
 
             'Close all files in Jalralor folders: Source, Temp and FullTemplate
             isOk = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If isOk.ReadyState <> 1 Then
+            If isOk.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return isOk
             End If

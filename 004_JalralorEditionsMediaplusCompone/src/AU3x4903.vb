@@ -67,7 +67,7 @@ Friend Class AU3x4903
 
             Dim PreInitReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
             PreInitReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If PreInitReadyState.ReadyState <> 1 Then
+            If PreInitReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return PreInitReadyState
             End If
@@ -220,7 +220,7 @@ Friend Class AU3x4903
             Dim ReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
 
             ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If ReadyState.ReadyState <> 1 Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -230,14 +230,14 @@ Friend Class AU3x4903
 
             'Trying to open the document in sollution folder
             ReadyState = My.Component.PreTest.GetDocument(Me.Resources, myWordDoc, IO.Path.GetFullPath(IO.Path.Combine(Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If ReadyState.ReadyState <> 1 Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
 
             'Test if the doc is actually the active document
             ReadyState = My.Component.PreTest.IsDocumentActive(Me.Resources, myWordDoc)
-            If ReadyState.ReadyState <> 1 Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -245,7 +245,7 @@ Friend Class AU3x4903
             'Test if the pre-required bookmarks exists
             tabbm = {"e01"}
             ReadyState = My.Component.PreTest.IsBookmarkOK(Me.Resources, myWordDoc, tabbm)
-            If ReadyState.ReadyState <> 1 Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
             End If
@@ -303,7 +303,7 @@ Friend Class AU3x4903
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(1)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If tmpCnt > 1 Then
@@ -312,7 +312,7 @@ Friend Class AU3x4903
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 'Too many comments
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(1)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Word collections are 1-based, so Comments(1) is the only comment here.
@@ -322,7 +322,7 @@ Friend Class AU3x4903
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 'No comment
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(1)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' A comment holding a picture or other inline shape fails as not text-only, even when
@@ -332,7 +332,7 @@ Friend Class AU3x4903
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 'No comment
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(1)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Paragraph marks and non-breaking spaces are removed first, so a comment holding only
@@ -345,7 +345,7 @@ Friend Class AU3x4903
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 'No comment
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(1)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' The commented passage must match Var_CommentText exactly, including case. Only
             ' trailing whitespace such as the final paragraph mark is ignored.
@@ -353,7 +353,7 @@ Friend Class AU3x4903
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(1)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -372,7 +372,7 @@ Friend Class AU3x4903
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(1)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -392,15 +392,15 @@ Friend Class AU3x4903
             Dim ReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
 
             ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If ReadyState.ReadyState <> 1 Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a ready state of 0 gets a retry, by force-closing the files in both
                 ' exercise folders. Any other non-1 value is returned as is, and the user settings
                 ' are not restored.
-                If ReadyState.ReadyState = 0 Then
+                If ReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'warning, this is expected for the component ApplicationRecoveryManager only
                     'retrying by closing all files in the Jalralor folder (Sources & Template)
                     ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If ReadyState.ReadyState <> 1 Then
+                    If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ReadyState
                     End If
@@ -417,7 +417,7 @@ Friend Class AU3x4903
 
             'Close other files
             ReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If ReadyState.ReadyState <> 1 Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyState
             End If
@@ -425,7 +425,7 @@ Friend Class AU3x4903
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If ReadyState.ReadyState <> 1 Then
+            If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyState
             End If
