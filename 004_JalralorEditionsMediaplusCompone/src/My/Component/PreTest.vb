@@ -766,9 +766,9 @@ Friend NotInheritable Class PreTest
         Trace.WriteLine("DEBUT function isMergedDocument")
         Trace.Indent()
         Try
-            ' -1 is wdNotAMergeDocument. Any other main document type passes, whatever kind of
+            ' Any main document type but wdNotAMergeDocument passes, whatever kind of
             ' merge it is set up for.
-            If oDocument.MailMerge.MainDocumentType = -1 Then
+            If oDocument.MailMerge.MainDocumentType = App.WdMailMergeMainDocType.wdNotAMergeDocument Then
                 oMessageBoxContent = New Client.Plugin.Base.V1.Forms.MessageBoxContent
                 With oMessageBoxContent
                     .Message = resources.GetStringValue("General_Message_D")
