@@ -143,7 +143,7 @@ Class AU3x4103
                 For Each lodoc In My.Component.ApplicationManager.Application.Documents
                     lodoc.ActiveWindow.ActivePane.DisplayRulers = False
                 Next
-                CType(My.Component.ApplicationManager.Application.ActiveDocument, MsWord.Document).Save()
+                My.Component.ApplicationManager.Application.ActiveDocument.Save()
             End If
         Catch ex As WindowsApplicationException
             FinTrace(Me.GetType.ToString, "InitComplete")
@@ -229,13 +229,13 @@ Class AU3x4103
 
             ' The document can be open in the right folder but not active. That case gets its
             ' own message.
-            If CType(My.Component.ApplicationManager.Application.ActiveDocument, MsWord.Document).FullName.ToLower <> lsFilePath.ToLower Then
+            If My.Component.ApplicationManager.Application.ActiveDocument.FullName.ToLower <> lsFilePath.ToLower Then
                 result.Score = 0
                 result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
-            If Not (CType(My.Component.ApplicationManager.Application.ActiveDocument, MsWord.Document).Bookmarks.Exists("e01")) Then
+            If Not (My.Component.ApplicationManager.Application.ActiveDocument.Bookmarks.Exists("e01")) Then
                 result.Score = 0
                 result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_D")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")

@@ -94,7 +94,7 @@ Friend Class AU3x4107
             ' identifies the phase that failed.
             Dim owindowsApplicationException As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType.ToString, oEx)
             owindowsApplicationException.ErrorNumber = enuExceptionNumber.AU3x4107_PreInit_Error
-            System.Diagnostics.Trace.TraceError("Error : " & CStr(owindowsApplicationException.ToString))
+            System.Diagnostics.Trace.TraceError("Error : " & owindowsApplicationException.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
             Throw owindowsApplicationException
         End Try
@@ -175,7 +175,7 @@ Friend Class AU3x4107
         Catch oEx As Exception
             Dim owindowsApplicationException As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, oEx)
             owindowsApplicationException.ErrorNumber = enuExceptionNumber.AU3x4107_Init_Error
-            System.Diagnostics.Trace.TraceError("Error : " & CStr(owindowsApplicationException.ToString))
+            System.Diagnostics.Trace.TraceError("Error : " & owindowsApplicationException.ToString)
             Throw owindowsApplicationException
         Finally
             ' Setting these to Nothing drops only the .NET references. The document stays open
@@ -215,7 +215,7 @@ Friend Class AU3x4107
         Catch oEx As Exception
             Dim owindowsApplicationException As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, oEx)
             owindowsApplicationException.ErrorNumber = enuExceptionNumber.AU3x4107_InitComplete_Error
-            System.Diagnostics.Trace.TraceError("Error : " & CStr(owindowsApplicationException.ToString))
+            System.Diagnostics.Trace.TraceError("Error : " & owindowsApplicationException.ToString)
             Throw owindowsApplicationException
         End Try
 
@@ -292,7 +292,7 @@ Friend Class AU3x4107
         Catch oEx As Exception
             Dim owindowsApplicationException As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType.ToString, oEx)
             owindowsApplicationException.ErrorNumber = enuExceptionNumber.AU3x4107_PreTest_Error
-            System.Diagnostics.Trace.TraceError("Error " & CStr(owindowsApplicationException.ToString))
+            System.Diagnostics.Trace.TraceError("Error " & owindowsApplicationException.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Throw owindowsApplicationException
         Finally
@@ -365,7 +365,7 @@ Friend Class AU3x4107
         Catch oEx As Exception
             Dim owindowsApplicationException As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType.ToString, oEx)
             owindowsApplicationException.ErrorNumber = enuExceptionNumber.AU3x4107_TestComplete_Error
-            System.Diagnostics.Trace.TraceError("Error : " & CStr(owindowsApplicationException.ToString))
+            System.Diagnostics.Trace.TraceError("Error : " & owindowsApplicationException.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Throw owindowsApplicationException
         End Try
@@ -435,7 +435,7 @@ Friend Class AU3x4107
         Catch oEx As Exception
             Dim owindowsApplicationException As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la vérification des mots des signets s01 et s02", oEx)
             owindowsApplicationException.ErrorNumber = enuExceptionNumber.AU3x4107_HasCorrectWords_Error
-            System.Diagnostics.Trace.TraceError("Error : " & CStr(owindowsApplicationException.ToString))
+            System.Diagnostics.Trace.TraceError("Error : " & owindowsApplicationException.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "hasCorrectWords")
             Throw owindowsApplicationException
         End Try
@@ -491,7 +491,7 @@ Friend Class AU3x4107
         Catch oEx As Exception
             Dim owindowsApplicationException As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la vérification de la fonction correctBlueParagraphs du point : " & Me.GetType.ToString, oEx)
             owindowsApplicationException.ErrorNumber = enuExceptionNumber.AU3x4107_correctBlueParagraphs_Error
-            System.Diagnostics.Trace.TraceError("Error : " & CStr(owindowsApplicationException.ToString))
+            System.Diagnostics.Trace.TraceError("Error : " & owindowsApplicationException.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "correctBlueParagraphs")
             Throw owindowsApplicationException
         End Try

@@ -160,7 +160,7 @@ Friend Class AU3x4110
                 'Ouverture du fichier source pour la rédaction de cet exercice.
                 loWordDoc = My.Component.ApplicationManager.Application.Documents.Open( _
                            Path.GetFullPath(Path.Combine(folder.DestinationFolder, _
-                           CType(Resources.GetStringValue("File_DestinationName_1"), String))))
+                           Resources.GetStringValue("File_DestinationName_1"))))
                 ' Activate makes this document's window the active one, which is the window the
                 ' next step maximizes.
                 loWordDoc.Activate()

@@ -128,7 +128,7 @@ Friend Class AU3x4115
 			' Source and destination names come from resources. PreTest rebuilds the same path
 			' from Paths(Resources) and File_DestinationName_1, so both must stay in step with
 			' this copy.
-			unFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(CStr(Resources.GetStringValue("File_SourceName_1")), CStr(Resources.GetStringValue("File_DestinationName_1")))
+			unFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
 			unFolderInfos.FileInfosList.Add(unFileInfos)
 
 			Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(unFolderInfos)
@@ -143,7 +143,7 @@ Friend Class AU3x4115
 			Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(unFolderInfosData)
 
 			' ouvre le document
-			Doc = My.Component.ApplicationManager.Application.Documents.Open(FileName:=System.IO.Path.GetFullPath(System.IO.Path.Combine(unFolderInfos.DestinationFolder, CStr(Resources.GetStringValue("File_DestinationName_1")))))
+			Doc = My.Component.ApplicationManager.Application.Documents.Open(FileName:=System.IO.Path.GetFullPath(System.IO.Path.Combine(unFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
 			Doc.Activate()
 
 			If Not Doc Is Nothing Then
@@ -224,7 +224,7 @@ Friend Class AU3x4115
 			My.Component.ApplicationManager.Activate()
 
 			' Documents - Sélection du document manipulé
-			reState = My.Component.PreTest.GetDocument(Resources, Doc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), CStr(Resources.GetStringValue("File_DestinationName_1")))))
+			reState = My.Component.PreTest.GetDocument(Resources, Doc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 			If reState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
 				Return reState

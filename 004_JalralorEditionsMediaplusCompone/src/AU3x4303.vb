@@ -62,7 +62,7 @@ Friend Class AU3x4303
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
         Try
             Dim rs As ReadyState
-            rs = CType(My.Component.PreInit.isApplicationInstalled(Resources), ReadyState)
+            rs = My.Component.PreInit.isApplicationInstalled(Resources)
             ' If Word is missing, this returns before emptying the folder or saving settings,
             ' and the base PreInit is not called.
             If rs.ReadyState <> ReadyState.enuReadyState.Ok Then
@@ -217,7 +217,7 @@ Friend Class AU3x4303
         Try
             Dim RS As ReadyState
             'Vérification TaskPane
-            RS = CType(My.Component.PreTest.CommonTasks(Resources), ReadyState)
+            RS = My.Component.PreTest.CommonTasks(Resources)
             If RS.ReadyState <> ReadyState.enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RS
@@ -230,7 +230,7 @@ Friend Class AU3x4303
 
             ' Each check returns the first failure, so later checks run only once the earlier
             ' ones succeed.
-            RS = CType(My.Component.PreTest.GetDocument(Resources, DocTest, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1")))), ReadyState)
+            RS = My.Component.PreTest.GetDocument(Resources, DocTest, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))))
             If RS.ReadyState <> ReadyState.enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RS
@@ -238,7 +238,7 @@ Friend Class AU3x4303
             'Verification aplication
 
             'doc actif
-            RS = CType(My.Component.PreTest.IsDocumentActive(Resources, DocTest), ReadyState)
+            RS = My.Component.PreTest.IsDocumentActive(Resources, DocTest)
             If RS.ReadyState <> ReadyState.enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RS
@@ -246,7 +246,7 @@ Friend Class AU3x4303
             'doc actif
 
             'numerotation 
-            RS = CType(My.Component.PreTest.IsNumberparagraphOK(Resources, DocTest, pioUserParameters), ReadyState)
+            RS = My.Component.PreTest.IsNumberparagraphOK(Resources, DocTest, pioUserParameters)
 
             If RS.ReadyState <> ReadyState.enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -259,7 +259,7 @@ Friend Class AU3x4303
             ' grow the array.
             arrSignets(0) = "e01"
 
-            RS = CType(My.Component.PreTest.IsBookmarkOK(Resources, DocTest, arrSignets), ReadyState)
+            RS = My.Component.PreTest.IsBookmarkOK(Resources, DocTest, arrSignets)
             If RS.ReadyState <> ReadyState.enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RS

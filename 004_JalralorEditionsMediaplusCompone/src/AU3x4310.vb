@@ -952,7 +952,7 @@ Friend Class AU3x4310
                         ' name.
                         If IsNumeric(Sort(0)) Then
                             Sort(0) = CInt(Sort(0)).ToString
-                            reg.Name = CInt(intCompteur - 1).ToString & "_" & Sort(1)
+                            reg.Name = (intCompteur - 1).ToString & "_" & Sort(1)
                         End If
                 End Select
 

@@ -145,16 +145,16 @@ Friend Class AU3x4908
         Try
 
             oFiles = New FolderInfos
-            oFiles.SourceFolder = CStr(Paths.SourceFilePath)
-            oFiles.DestinationFolder = CStr(Paths(Resources))
-            oFileInfo = New FileInfos(CStr(Resources.GetStringValue("File_SourceName_1")), CStr(Resources.GetStringValue("File_DestinationName_1")))
+            oFiles.SourceFolder = Paths.SourceFilePath
+            oFiles.DestinationFolder = Paths(Resources)
+            oFileInfo = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFiles.FileInfosList.Add(oFileInfo)
 
             Plugin.Base.Component.FileSystem.FileCopy(oFiles)
 
             oFolderInfos = New FolderInfos
             ' Unlike the copy above, no file list is given for this copy to the template folder.
-            oFolderInfos.SourceFolder = CStr(Paths.SourceFilePath)
+            oFolderInfos.SourceFolder = Paths.SourceFilePath
             oFolderInfos.DestinationFolder = Paths.FullTemplatePath(Resources)
 
             Plugin.Base.Component.FileSystem.FileCopy(oFolderInfos)
@@ -162,7 +162,7 @@ Friend Class AU3x4908
             With My.Component.ApplicationManager.Application.Documents
                 ' The file is opened by the same folder and destination name used for the copy
                 ' above. PreTest looks it up with this same path, so both must stay in step.
-                oDocument = .Open(FileName:=Path.GetFullPath(Path.Combine(oFiles.DestinationFolder, CStr(Resources.GetStringValue("File_DestinationName_1")))))
+                oDocument = .Open(FileName:=Path.GetFullPath(Path.Combine(oFiles.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
             End With
 
             'Activer le document à la fin de l'importation
@@ -219,7 +219,7 @@ Friend Class AU3x4908
             ' Word raises an error on ActiveDocument when no document is open, hence the count
             ' check. This saves whichever document is active.
             If My.Component.ApplicationManager.Application.Documents.Count > 0 Then
-                CType(My.Component.ApplicationManager.Application.ActiveDocument, WordInterop.Document).Save()
+                My.Component.ApplicationManager.Application.ActiveDocument.Save()
             End If
 
         Catch ex As WindowsApplicationException
@@ -274,7 +274,7 @@ Friend Class AU3x4908
             My.Component.ApplicationManager.Activate()
 
             'Vérifier que le document est ouvert et attacher au document l'instance correspondant
-            enuReadyState = My.Component.PreTest.GetDocument(Resources, oDocument, Path.GetFullPath(Path.Combine(Paths(Resources), CStr(Resources.GetStringValue("File_DestinationName_1")))))
+            enuReadyState = My.Component.PreTest.GetDocument(Resources, oDocument, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
             ' The path must match the one Init opened, or the document is reported as not found.
             If enuReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -353,7 +353,7 @@ Friend Class AU3x4908
                 ' returns Ok in both cases, so the outcome is carried only by the score and
                 ' message.
                 result.Score = 0
-                result.Message = CStr(Resources.GetStringValue("Html_Response_A"))
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else

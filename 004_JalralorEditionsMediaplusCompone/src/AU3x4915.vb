@@ -61,7 +61,7 @@ Friend Class AU3x4915
     ''' </summary>
     Public Overrides ReadOnly Property Guid() As Guid
         Get
-            Return CType(New Guid("{BB554A1B-E861-451f-9DAC-E4851DA6B9E8}"), Guid)
+            Return New Guid("{BB554A1B-E861-451f-9DAC-E4851DA6B9E8}")
         End Get
     End Property
 
