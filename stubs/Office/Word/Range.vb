@@ -510,8 +510,7 @@ Public Class ParagraphFormat
     End Sub
 
     Friend Function Clone() As ParagraphFormat
-        Dim oFormat As ParagraphFormat = CType(MemberwiseClone(), ParagraphFormat)
-        Return oFormat
+        Return CType(MemberwiseClone(), ParagraphFormat)
     End Function
 
     Friend Sub CopyFrom(ByVal other As ParagraphFormat)
