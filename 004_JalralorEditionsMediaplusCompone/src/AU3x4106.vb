@@ -83,12 +83,12 @@ Friend Class AU3x4106
 
             'Vérifie que l'applicatif est installer sur la machine
             'Si ce n'est pas le cas prépare l'html adéquat
-            Dim HTMLPreInit As ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
+            Dim preInitState As ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             ' If the application is missing, its ReadyState goes back as is. The folder is not
             ' emptied and no user parameters are saved, so pioUserParameters stays unset.
-            If HTMLPreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then
+            If preInitState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
-                Return HTMLPreInit
+                Return preInitState
             End If
 
             'Vide le répertoire temporaire
@@ -230,13 +230,13 @@ Friend Class AU3x4106
         Try
 
             'Tache commune, utiliser a chaque PreTest de TU Office
-            Dim InfoHtmlReturn As ReadyState = My.Component.PreTest.CommonTasks(Resources)
+            Dim preTestState As ReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' The checks run in order, and the first state that is not Ready goes back
             ' unchanged, so the learner sees that check's message. Later checks assume the
             ' earlier ones passed.
-            If InfoHtmlReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
+            If preTestState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-                Return InfoHtmlReturn
+                Return preTestState
             End If
 
             'Passe l'application au premier plan
@@ -244,34 +244,34 @@ Friend Class AU3x4106
 
             'Ouverture du document au travers de l'application
             'Contient ou pas le nom du document qui va etre testé
-            InfoHtmlReturn = My.Component.PreTest.GetDocument(Resources, USERdocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            preTestState = My.Component.PreTest.GetDocument(Resources, USERdocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' After this call USERdocument refers to the exercise file at the working path.
             ' The checks below read it.
-            If InfoHtmlReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
+            If preTestState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-                Return InfoHtmlReturn
+                Return preTestState
             End If
 
             'Vérifie que le document est bien le document actif
-            InfoHtmlReturn = My.Component.PreTest.IsDocumentActive(Resources, USERdocument)
-            If InfoHtmlReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
+            preTestState = My.Component.PreTest.IsDocumentActive(Resources, USERdocument)
+            If preTestState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-                Return InfoHtmlReturn
+                Return preTestState
             End If
 
             ' Vérifie si la tâche est apte à être testée. 
-            InfoHtmlReturn = My.Component.PreTest.IsNumberparagraphOK(Resources, USERdocument, pioUserParameters)
-            If InfoHtmlReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
+            preTestState = My.Component.PreTest.IsNumberparagraphOK(Resources, USERdocument, pioUserParameters)
+            If preTestState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-                Return InfoHtmlReturn
+                Return preTestState
             End If
 
             ' Vérifie les signets présents dans le document
             Dim aBookmarkListMandatoryArray() As String = New String() {"e01"}
-            InfoHtmlReturn = My.Component.PreTest.IsBookmarkOK(Resources, USERdocument, aBookmarkListMandatoryArray)
-            If InfoHtmlReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
+            preTestState = My.Component.PreTest.IsBookmarkOK(Resources, USERdocument, aBookmarkListMandatoryArray)
+            If preTestState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-                Return InfoHtmlReturn
+                Return preTestState
             End If
 
 
@@ -410,23 +410,23 @@ Friend Class AU3x4106
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             'On appelle la méthode commonTask du MtuMachineAEtat contenant les tâches à effectuer durant toutes les phases du cycle de vie du module
-            Dim TestCompleteHtmlInfo As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
+            Dim testCompleteState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' When the common tasks fail, neither document nor application settings are
             ' restored in this call.
-            If TestCompleteHtmlInfo.ReadyState <> ReadyState.EnuReadyState.Ok Then
+            If testCompleteState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'S'il y a une erreur lors des CommonTasks le module n'a pas pu quitter le fichier.
-                If TestCompleteHtmlInfo.ReadyState = ReadyState.EnuReadyState.None Then
+                If testCompleteState.ReadyState = ReadyState.EnuReadyState.None Then
                     ' le  fichier n'a pas pu etre fermé du fais de la non sauvegarde de l'utilisateur et des quittances oubliés
                     'ON appel tout de même le manager pour qu'il ferme tous les documents et template
-                    Dim HTMLTC2 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If HTMLTC2.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                    Dim closeState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If closeState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         'on renvoie l'html si l'etape du close all files s'est mal déroulé
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return HTMLTC2
+                        Return closeState
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                Return TestCompleteHtmlInfo
+                Return testCompleteState
             End If
             'Restaure les paramètres utilisateurs du document
             My.Component.TestComplete.RestoreParamDocument(pioUserParameters)
@@ -434,19 +434,19 @@ Friend Class AU3x4106
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             'On ferme tous les fichiers qui aurraient pu reste ouvert
-            TestCompleteHtmlInfo = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If TestCompleteHtmlInfo.ReadyState <> ReadyState.EnuReadyState.Ok Then
+            testCompleteState = My.Component.TestComplete.CloseOtherFiles(Resources)
+            If testCompleteState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                Return TestCompleteHtmlInfo
+                Return testCompleteState
             End If
             'Restaures les parametres utilisateurs de l'application
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'On appel tout de meme le manager pour fermer tous les documents + template de la boite
-            TestCompleteHtmlInfo = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If TestCompleteHtmlInfo.ReadyState <> ReadyState.EnuReadyState.Ok Then
+            testCompleteState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            If testCompleteState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                Return TestCompleteHtmlInfo
+                Return testCompleteState
             End If
         Catch DoBaseExeption As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

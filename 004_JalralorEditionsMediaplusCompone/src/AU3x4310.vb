@@ -674,7 +674,7 @@ Friend Class AU3x4310
     ''' <remarks></remarks>
     Private Function HasWordsAdded(ByVal DicoFile As String, ByVal ParamArray Words() As String) As Boolean
         Dim ioRead As IO.StreamReader = Nothing
-        Dim Slicn As String = ""
+        Dim sLine As String = ""
         ' There is one flag per requested word. When no words are passed, the array is empty
         ' and TrueForAll returns True.
         Dim IsWord(Words.Length - 1) As Boolean
@@ -686,18 +686,18 @@ Friend Class AU3x4310
             ' StreamReader detects a byte order mark, so a UTF-16 dictionary file is read
             ' correctly. Each line must equal a word exactly, with case and spaces included.
             ioRead = New IO.StreamReader(DicoFile)
-            Slicn = ioRead.ReadLine
+            sLine = ioRead.ReadLine
             ' VB treats a Nothing string as equal to String.Empty, so reading stops at the end
             ' of the file or at the first empty line. Words after a blank line are not seen.
-            Do While Not Slicn = String.Empty
+            Do While Not sLine = String.Empty
                 For i = 0 To Words.Length - 1
-                    If Slicn = Words(i) Then
+                    If sLine = Words(i) Then
                         IsWord(i) = True
                         ' Each line can set at most one flag, the first word it matches.
                         Exit For
                     End If
                 Next
-                Slicn = ioRead.ReadLine
+                sLine = ioRead.ReadLine
             Loop
             ioRead.Close()
             'End trace

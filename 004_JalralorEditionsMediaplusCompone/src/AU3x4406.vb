@@ -337,11 +337,11 @@ Friend Class AU3x4406
 				If lisReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
 					'-Fermeture de tous les fichiers se trouvant dans les dossiers jalralor-*
-					Dim lisrobj As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-					If lisrobj.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+					Dim lioCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+					If lioCloseReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 						TraceHelp.FinTrace(Me.GetType().ToString(), System.Reflection.MethodInfo.GetCurrentMethod.Name)
 
-						Return lisrobj
+						Return lioCloseReadyState
 					End If
 				End If
 				TraceHelp.FinTrace(Me.GetType().ToString(), System.Reflection.MethodInfo.GetCurrentMethod.Name)

@@ -115,21 +115,21 @@ Partial Friend Class AU3x4602
         'declaration des variables
 
         Dim moDocument As Microsoft.Office.Interop.Word.Document = Nothing
-        Dim yikeCoco As FolderInfos
+        Dim oFolderInfos As FolderInfos
         Dim lesfichiers As FileInfos
         Dim dossier2 As FolderInfos
 
         Try
 
             'Copie du fichier docx dans le dossier FullTempTemplate
-            yikeCoco = New FolderInfos
-            yikeCoco.SourceFolder = Paths.SourceFilePath
-            yikeCoco.DestinationFolder = Paths(Resources)
+            oFolderInfos = New FolderInfos
+            oFolderInfos.SourceFolder = Paths.SourceFilePath
+            oFolderInfos.DestinationFolder = Paths(Resources)
             ' This copy lists one file and gives it a new name. The destination folder and name
             ' must match the path that PreTest passes to GetDocument.
             lesfichiers = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
-            yikeCoco.FileInfosList.Add(lesfichiers)
-            FileSystem.FileCopy(yikeCoco)
+            oFolderInfos.FileInfosList.Add(lesfichiers)
+            FileSystem.FileCopy(oFolderInfos)
 
             'copie des fichiers dans le dossier PathsTemp
             dossier2 = New FolderInfos
@@ -139,7 +139,7 @@ Partial Friend Class AU3x4602
             FileSystem.FileCopy(dossier2)
 
             'lancement du document
-            moDocument = My.Component.ApplicationManager.Application.Documents.Open(FileName:=IO.Path.GetFullPath(IO.Path.Combine(yikeCoco.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
+            moDocument = My.Component.ApplicationManager.Application.Documents.Open(FileName:=IO.Path.GetFullPath(IO.Path.Combine(oFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
             moDocument.Activate()
             If Not (moDocument Is Nothing) Then
                 ' Maximizes the window that holds the opened document.
@@ -164,7 +164,7 @@ Partial Friend Class AU3x4602
         Finally
 
             'libération de la mémoire
-            yikeCoco = Nothing
+            oFolderInfos = Nothing
             lesfichiers = Nothing
             dossier2 = Nothing
 

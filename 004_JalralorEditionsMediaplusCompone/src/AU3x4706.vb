@@ -82,20 +82,20 @@ Friend Class AU3x4706
         Dim docWorking As Microsoft.Office.Interop.Word.Document = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
         Dim fioSource As Client.Plugin.Base.Component.FileInfos
-        Dim fools As Client.Plugin.Base.Component.FolderInfos
+        Dim oFolderInfos As Client.Plugin.Base.Component.FolderInfos
         Dim fools2 As Client.Plugin.Base.Component.FolderInfos
         Try
 
-            fools = New Client.Plugin.Base.Component.FolderInfos
-            fools.SourceFolder = Paths.SourceFilePath
-            fools.DestinationFolder = Paths(Resources)
+            oFolderInfos = New Client.Plugin.Base.Component.FolderInfos
+            oFolderInfos.SourceFolder = Paths.SourceFilePath
+            oFolderInfos.DestinationFolder = Paths(Resources)
 
             ' The file is copied under the destination name; PreTest and the open below look it up
             ' by that same name.
             fioSource = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
-            fools.FileInfosList.Add(fioSource)
+            oFolderInfos.FileInfosList.Add(fioSource)
 
-            Client.Plugin.Base.Component.FileSystem.FileCopy(fools)
+            Client.Plugin.Base.Component.FileSystem.FileCopy(oFolderInfos)
             ' No file list is added to this second copy.
             fools2 = New Client.Plugin.Base.Component.FolderInfos
             fools2.SourceFolder = Paths.SourceFilePath
@@ -107,7 +107,7 @@ Friend Class AU3x4706
             With My.Component.ApplicationManager.Application.Documents
                 ' Opens the copy in the destination folder, not the source file, so the
                 ' candidate's changes never touch the source.
-                docWorking = .Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(fools.DestinationFolder, _
+                docWorking = .Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderInfos.DestinationFolder, _
                                                                Resources.GetStringValue("File_DestinationName_1"))))
             End With
 
@@ -134,7 +134,7 @@ Friend Class AU3x4706
             TraceHelp.FinTrace(Me.GetType.ToString, "Init")
             Throw oExWae
         Finally
-            fools = Nothing
+            oFolderInfos = Nothing
             fioSource = Nothing
             fools2 = Nothing
             docWorking = Nothing

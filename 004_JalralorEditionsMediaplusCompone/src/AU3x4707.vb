@@ -208,7 +208,7 @@ Class AU3x4707
         TraceHelp.DebutTrace(Me.GetType.ToString(), "PreTest")
         Try
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
-            Dim metaEADs(0) As String
+            Dim aBookmarkNames(0) As String
 
             'CommonTasks
             oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
@@ -234,10 +234,10 @@ Class AU3x4707
             End If
 
             ' Must match the bookmark name isCorrectMerge checks in Test.
-            metaEADs(0) = "e01"
+            aBookmarkNames(0) = "e01"
 
             'Test si les signets existent
-            oReadyState = My.Component.PreTest.IsBookmarkOK(Me.Resources, osDocuments, metaEADs)
+            oReadyState = My.Component.PreTest.IsBookmarkOK(Me.Resources, osDocuments, aBookmarkNames)
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.Fintrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState

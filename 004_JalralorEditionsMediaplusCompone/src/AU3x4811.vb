@@ -75,11 +75,11 @@ Friend Class AU3x4811
             Throw
         Catch ex As Exception
             ' Any other exception is wrapped with the phase number, logged, and rethrown.
-            Dim UserX As New Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & [GetType].ToString(), ex)
-            UserX.ErrorNumber = enuExceptionNumber.AU3x4811_PreInit_Error
-            Trace.TraceError("Error : " & UserX.ToString)
+            Dim oEx As New Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & [GetType].ToString(), ex)
+            oEx.ErrorNumber = enuExceptionNumber.AU3x4811_PreInit_Error
+            Trace.TraceError("Error : " & oEx.ToString)
             Tools.TraceHelp.FinTrace([GetType].ToString(), "PreInit")
-            Throw UserX
+            Throw oEx
         End Try
 
         Tools.TraceHelp.FinTrace([GetType].ToString(), "PreInit")
@@ -162,11 +162,11 @@ Friend Class AU3x4811
             Tools.TraceHelp.FinTrace([GetType].ToString(), "Init")
             Throw
         Catch ex As Exception
-            Dim UserX As New Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & [GetType].ToString(), ex)
-            UserX.ErrorNumber = enuExceptionNumber.AU3x4811_Init_Error
-            Trace.TraceError("Error : " & UserX.ToString)
+            Dim oEx As New Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & [GetType].ToString(), ex)
+            oEx.ErrorNumber = enuExceptionNumber.AU3x4811_Init_Error
+            Trace.TraceError("Error : " & oEx.ToString)
             Tools.TraceHelp.DebutTrace([GetType].ToString(), "Init")
-            Throw UserX
+            Throw oEx
         Finally
             '
             ' ------------------------------------------------------------------------
@@ -255,11 +255,11 @@ Friend Class AU3x4811
             Tools.TraceHelp.FinTrace([GetType].ToString(), "PreTest")
             Throw
         Catch ex As Exception
-            Dim UserX As New Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & [GetType].ToString(), ex)
-            UserX.ErrorNumber = enuExceptionNumber.AU3x4811_PreTest_Error
-            Trace.TraceError("Error : " & UserX.ToString)
+            Dim oEx As New Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & [GetType].ToString(), ex)
+            oEx.ErrorNumber = enuExceptionNumber.AU3x4811_PreTest_Error
+            Trace.TraceError("Error : " & oEx.ToString)
             Tools.TraceHelp.FinTrace([GetType].ToString(), "PreTest")
-            Throw UserX
+            Throw oEx
         Finally
             oDocument = Nothing
         End Try
@@ -362,11 +362,11 @@ Friend Class AU3x4811
             Tools.TraceHelp.FinTrace([GetType].ToString(), "Test")
             Throw
         Catch ex As Exception
-            Dim UserX As New Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & [GetType].ToString(), ex)
-            UserX.ErrorNumber = enuExceptionNumber.AU3x4811_Test_Error
-            Trace.TraceError("Error : " & UserX.ToString)
+            Dim oEx As New Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & [GetType].ToString(), ex)
+            oEx.ErrorNumber = enuExceptionNumber.AU3x4811_Test_Error
+            Trace.TraceError("Error : " & oEx.ToString)
             Tools.TraceHelp.FinTrace([GetType].ToString(), "Test")
-            Throw UserX
+            Throw oEx
         Finally
             oDocument = Nothing
         End Try
@@ -444,11 +444,11 @@ Friend Class AU3x4811
             Tools.TraceHelp.FinTrace([GetType].ToString(), "TestComplete")
             Throw
         Catch ex As Exception
-            Dim UserX As New Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & [GetType].ToString(), ex)
-            UserX.ErrorNumber = enuExceptionNumber.AU3x4811_TestComplete_Error
-            Trace.TraceError("Error : " & UserX.ToString)
+            Dim oEx As New Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & [GetType].ToString(), ex)
+            oEx.ErrorNumber = enuExceptionNumber.AU3x4811_TestComplete_Error
+            Trace.TraceError("Error : " & oEx.ToString)
             Tools.TraceHelp.FinTrace([GetType].ToString(), "TestComplete")
-            Throw UserX
+            Throw oEx
         End Try
 
         Tools.TraceHelp.FinTrace([GetType].ToString(), "TestComplete")
@@ -495,11 +495,11 @@ Friend Class AU3x4811
             Tools.TraceHelp.FinTrace([GetType].ToString(), "PlaceOk")
             Throw
         Catch ex As Exception
-            Dim UserX As New Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la vérification de la fonction PlaceOk du point : " & [GetType].ToString(), ex)
-            UserX.ErrorNumber = enuExceptionNumber.AU3x4811_PlaceOk_Error
-            Trace.TraceError("Error : " & UserX.ToString)
+            Dim oEx As New Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la vérification de la fonction PlaceOk du point : " & [GetType].ToString(), ex)
+            oEx.ErrorNumber = enuExceptionNumber.AU3x4811_PlaceOk_Error
+            Trace.TraceError("Error : " & oEx.ToString)
             Tools.TraceHelp.FinTrace([GetType].ToString(), "PlaceOk")
-            Throw UserX
+            Throw oEx
         End Try
     End Function
 #End Region

@@ -83,11 +83,11 @@ Friend Class AU3x4903
             Throw
         Catch ex As System.Exception
 
-            Dim Traceman As New WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType.ToString, ex)
-            Traceman.ErrorNumber = enuExceptionNumber.AU3x4903_PreInit_Error
-            Trace.TraceError("Error : " & Traceman.ToString)
+            Dim oEx As New WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType.ToString, ex)
+            oEx.ErrorNumber = enuExceptionNumber.AU3x4903_PreInit_Error
+            Trace.TraceError("Error : " & oEx.ToString)
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
-            Throw Traceman
+            Throw oEx
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
         Return MyBase.PreInit()
@@ -150,11 +150,11 @@ Friend Class AU3x4903
                 Throw
             Catch ex As System.Exception
 
-                Dim Traceman As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, ex)
-                Traceman.ErrorNumber = enuExceptionNumber.AU3x4903_Init_Error
-                Trace.TraceError("Error : " & Traceman.ToString)
+                Dim oEx As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, ex)
+                oEx.ErrorNumber = enuExceptionNumber.AU3x4903_Init_Error
+                Trace.TraceError("Error : " & oEx.ToString)
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Init")
-                Throw Traceman
+                Throw oEx
             End Try
 
         Finally
@@ -189,11 +189,11 @@ Friend Class AU3x4903
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw
         Catch ex As System.Exception
-            Dim Traceman As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, ex)
-            Traceman.ErrorNumber = enuExceptionNumber.AU3x4903_InitComplete_Error
-            Trace.TraceError("Error : " & Traceman.ToString)
+            Dim oEx As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, ex)
+            oEx.ErrorNumber = enuExceptionNumber.AU3x4903_InitComplete_Error
+            Trace.TraceError("Error : " & oEx.ToString)
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
-            Throw Traceman
+            Throw oEx
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
@@ -254,11 +254,11 @@ Friend Class AU3x4903
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Throw
         Catch ex As System.Exception
-            Dim Traceman As New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType.ToString, ex)
-            Traceman.ErrorNumber = enuExceptionNumber.AU3x4903_PreTest_Error
-            Trace.TraceError("Error : " & Traceman.ToString)
+            Dim oEx As New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType.ToString, ex)
+            oEx.ErrorNumber = enuExceptionNumber.AU3x4903_PreTest_Error
+            Trace.TraceError("Error : " & oEx.ToString)
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-            Throw Traceman
+            Throw oEx
         Finally
             myWordDoc = Nothing
         End Try
@@ -362,11 +362,11 @@ Friend Class AU3x4903
         Catch exp As WindowsApplicationException
             Throw
         Catch ex As System.Exception
-            Dim Traceman As New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType.ToString, ex)
-            Traceman.ErrorNumber = enuExceptionNumber.AU3x4903_Test_Error
-            Trace.TraceError("Error : " & Traceman.ToString)
+            Dim oEx As New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType.ToString, ex)
+            oEx.ErrorNumber = enuExceptionNumber.AU3x4903_Test_Error
+            Trace.TraceError("Error : " & oEx.ToString)
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-            Throw Traceman
+            Throw oEx
         Finally
             myWordDoc = Nothing
         End Try
@@ -434,11 +434,11 @@ Friend Class AU3x4903
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Throw
         Catch ex As System.Exception
-            Dim Traceman As New WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType.ToString, ex)
-            Traceman.ErrorNumber = enuExceptionNumber.AU3x4903_TestComplete_Error
-            Trace.TraceError("Error : " & Traceman.ToString)
+            Dim oEx As New WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType.ToString, ex)
+            oEx.ErrorNumber = enuExceptionNumber.AU3x4903_TestComplete_Error
+            Trace.TraceError("Error : " & oEx.ToString)
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-            Throw Traceman
+            Throw oEx
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -253,7 +253,7 @@ Partial Friend Class AU3x4912
     End Function
 
     Public Overrides Function Test(ByRef result As AssignedUnit.Result) As AssignedUnit.ReadyState
-        Dim mapdfpath As String = ""
+        Dim sFilePath As String = ""
 
         Tools.TraceHelp.DebutTrace(MyClass.GetType.ToString(), "Test")
 
@@ -262,11 +262,11 @@ Partial Friend Class AU3x4912
 
         Try
             'test présence adresse
-            mapdfpath = Paths(MyBase.Resources) & "\" & MyBase.Resources.GetStringValue("File_DestinationName_2")
+            sFilePath = Paths(MyBase.Resources) & "\" & MyBase.Resources.GetStringValue("File_DestinationName_2")
 
             ' A missing or unopenable file is a failed attempt, not an error. Score is 0 but the
             ' state is still Ok.
-            If Not File.Exists(mapdfpath) Then
+            If Not File.Exists(sFilePath) Then
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_A")
 
@@ -277,7 +277,7 @@ Partial Friend Class AU3x4912
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
-            If Not OpenDocument(mapdfpath) Then
+            If Not OpenDocument(sFilePath) Then
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_A")
 
