@@ -13,6 +13,22 @@ namespace Gestures
     public partial class Gestures : Script
     {
     /// <summary>
+    /// Runs frames until the (dead, then respawned) player is more than the given distance from
+    /// the entity, and returns that distance.
+    /// </summary>
+    private float WaitUntilPlayerIsFartherThan(Entity entity, float distance)
+    {
+        float Pdistance = Game.Player.Character.Position.DistanceTo(entity.Position);
+        while (Pdistance <= distance)
+        {
+            TickWhile();
+            Wait(5);
+            Pdistance = Game.Player.Character.Position.DistanceTo(entity.Position);
+        }
+        return Pdistance;
+    }
+
+    /// <summary>
     /// Runs the whole heist on the script fiber and blocks inside its own loops until the job ends.
     /// Globals.progress picks the stage: 1 means steal the schedule, 2 means intercept the bus. The
     /// stage-1 branches set progress to 2 and call this method again. Every way out of stage 2 sets
@@ -162,13 +178,7 @@ namespace Gestures
                             Function.Call(Hash.CANCEL_MUSIC_EVENT, "FHPRA_STOP");
                             Globals.progress = 0;
                             tblip.Remove();
-                            float Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
-                            while (Pdistance <= 130.0F)
-                            {
-                                TickWhile();
-                                Wait(5);
-                                Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
-                            }
+                            float Pdistance = WaitUntilPlayerIsFartherThan(Guard, 130.0F);
                             if (Pdistance > 130.0F)
                             {
                                 black = false;
@@ -320,13 +330,7 @@ namespace Gestures
                             Function.Call(Hash.CANCEL_MUSIC_EVENT, "FHPRA_STOP");
                             Globals.progress = 0;
                             Guard.CurrentBlip.Remove();
-                            float Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
-                            while (Pdistance <= 30.0F)
-                            {
-                                TickWhile();
-                                Wait(5);
-                                Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
-                            }
+                            float Pdistance = WaitUntilPlayerIsFartherThan(Guard, 30.0F);
                             // The threshold here is 30 units and the cleanup radius is 50, much
                             // tighter than the 130 and 150 the station variant uses.
                             if (Pdistance > 30.0F)
@@ -462,13 +466,7 @@ namespace Gestures
                             Guard.CurrentBlip.Remove();
                             // Cleanup needs the player dead and more than 30 units from the
                             // officer's body.
-                            float Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
-                            while (Pdistance <= 30.0F)
-                            {
-                                TickWhile();
-                                Wait(5);
-                                Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
-                            }
+                            float Pdistance = WaitUntilPlayerIsFartherThan(Guard, 30.0F);
                             if (Pdistance > 30.0F)
                             {
                                 black = false;
@@ -591,13 +589,7 @@ namespace Gestures
                             Guard.CurrentBlip.Remove();
                             // Death cleanup uses the same 30-unit threshold and 50-unit radius as
                             // the other officer variants.
-                            float Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
-                            while (Pdistance <= 30.0F)
-                            {
-                                TickWhile();
-                                Wait(5);
-                                Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
-                            }
+                            float Pdistance = WaitUntilPlayerIsFartherThan(Guard, 30.0F);
                             if (Pdistance > 30.0F)
                             {
                                 black = false;
@@ -720,13 +712,7 @@ namespace Gestures
                             Guard.CurrentBlip.Remove();
                             // Cleanup needs the player dead and more than 30 units from the
                             // officer.
-                            float Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
-                            while (Pdistance <= 30.0F)
-                            {
-                                TickWhile();
-                                Wait(5);
-                                Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
-                            }
+                            float Pdistance = WaitUntilPlayerIsFartherThan(Guard, 30.0F);
                             if (Pdistance > 30.0F)
                             {
                                 black = false;
@@ -971,13 +957,7 @@ namespace Gestures
                             Function.Call(Hash.CANCEL_MUSIC_EVENT, "FHPRA_STOP");
                             Globals.progress = 0;
                             policeblip.Remove();
-                            float Pdistance = Game.Player.Character.Position.DistanceTo(driver.Position);
-                            while (Pdistance <= 130.0F)
-                            {
-                                TickWhile();
-                                Wait(5);
-                                Pdistance = Game.Player.Character.Position.DistanceTo(driver.Position);
-                            }
+                            float Pdistance = WaitUntilPlayerIsFartherThan(driver, 130.0F);
                             if (Pdistance > 130.0F)
                             {
                                 black = false;
