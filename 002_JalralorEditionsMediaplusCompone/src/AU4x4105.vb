@@ -573,7 +573,7 @@ Friend Class AU4x4105
                 End If
             End If
 
-            CheckNumberFormat = True
+            CheckNumberFormat = False
             iLenCellNumberFormat = sCellNumberFormat.Length
             iSeparatorPosition = sCellNumberFormat.IndexOf(sSeparator)
 
