@@ -393,10 +393,10 @@ Friend Class AU4x4119 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
                 End If
             Next
 
-            ' Offset moves the whole block one row down and one column right. With a width of
-            ' 4, A1:D1 becomes B2:E2, and only those cells are checked for fill below the
+            ' Offset moves the whole block one row down. With a width of
+            ' 4, A1:D1 becomes A2:D2, and only those cells are checked for fill below the
             ' title.
-            oSelectedRange = oSelectedRange.Offset(1, 1)
+            oSelectedRange = oSelectedRange.Offset(1, 0)
 
             For Each oCell In oSelectedRange
                 If CInt(oCell.Interior.ColorIndex) <> Microsoft.Office.Interop.Excel.XlColorIndex.xlColorIndexNone Then
