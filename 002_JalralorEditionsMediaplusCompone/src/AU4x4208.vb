@@ -63,6 +63,7 @@ Friend Class AU4x4208
             Dim Result As AssignedUnit.ReadyState
             Result = My.Component.PreInit.IsValidApplication(Me.Resources)
             If Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return Result
             End If
 
