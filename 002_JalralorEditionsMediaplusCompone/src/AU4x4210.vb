@@ -442,7 +442,7 @@ Friend Class AU4x4210
                 oStyle = CType(oCell.Style, ExcelInterop.Style)
                 If Not (oCell.Address = "$H$12") And Not (oCell.Address = "$I$12") Then
                     If Not oStyle Is Nothing Then
-                        If oStyle.Name = Resources.GetStringValue("Var_StyleName") Then
+                        If oStyle.Name.ToLower = Resources.GetStringValue("Var_StyleName").ToLower Then
                             FinTrace(Me.GetType.ToString, "oRangeStyleCorrect", "False")
                             Return False
                         End If
