@@ -487,6 +487,7 @@ Friend Class AU4x4203
             ' class call.
             loRs = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
             If loRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return loRs
             End If
 

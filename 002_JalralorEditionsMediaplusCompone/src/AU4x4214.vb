@@ -210,6 +210,7 @@ Friend Class AU4x4214
             oReadyState = My.Component.PreTest.IsWorkBookHide(resources, resources.GetStringValue("File_DestinationName_1"))
 
             If oReadyState.ReadyState <> AB.ReadyState.EnuReadyState.Ok Then
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 

@@ -445,6 +445,7 @@ Friend Class AU4x4417
             'Supprime les fichiers du dossier à la fin de l'exercice
             retour = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
             If retour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return retour
             End If
 

@@ -426,6 +426,7 @@ Friend Class AU4x4708
 
             loRes = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             If loRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return loRes
             End If
 

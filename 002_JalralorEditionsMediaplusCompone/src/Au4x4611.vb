@@ -523,6 +523,7 @@ pioUserParameters = My.Component.PreInit.SaveParamUser(Resources, Paths.SourceFi
             '----------------------------------
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
+                Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
 
