@@ -151,7 +151,7 @@ Friend Class AU4x4215
     Public Overrides Function InitComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim oSheet As XlInterop.Worksheet = Nothing
 
-        Tools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
+        Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
         Try
             'Ajout d'une propriété personnalisée sur la première feuille
             If My.Component.ApplicationManager.Application.Workbooks.Count > 0 Then
