@@ -153,8 +153,6 @@ Friend Class AU4x4406
       fileInfo = Nothing
       folderInfo = Nothing
 
-      Trace.Unindent()
-
     End Try
 
     TraceHelp.FinTrace(Me.GetType.ToString(), "Init")

@@ -341,9 +341,6 @@ Friend Class AU4x4817
 
         Finally
             moWorkingFile = Nothing
-            ' This runs on every exit from the Try, including the early return and rethrown
-            ' exceptions.
-            Trace.Unindent()
 
         End Try
 
