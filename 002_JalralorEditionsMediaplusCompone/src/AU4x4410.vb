@@ -280,10 +280,9 @@ Friend Class AU4x4410
                 Return ResultState
             End If
 
-            ' This return does not call FinTrace, unlike the other early returns in this
-            ' method.
             ResultState = My.Component.PreTest.IsChartOK(Resources, XLWBExercice, 1)
             If ResultState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ResultState
             End If
 
