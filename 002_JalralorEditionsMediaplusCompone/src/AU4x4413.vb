@@ -257,6 +257,7 @@ Friend Class AU4x4413
             PreTest = My.Component.PreTest.CommonTasks(Resources)
 
             If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.OK Then
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return PreTest
             End If
 
