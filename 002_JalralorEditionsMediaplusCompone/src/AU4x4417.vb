@@ -372,7 +372,7 @@ Friend Class AU4x4417
 
         Catch ex As WindowsApplicationException
             'Trace
-            Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
+            Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test")
             Throw
         Catch ex As Exception
             Dim MediaplusException As New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType.ToString, ex)
