@@ -506,7 +506,7 @@ Friend Class AU4x4601
             ' are ignored, and Nothing is returned when none match.
             For Each objListObject In oSheet.ListObjects()
                 '' L'exercice attend le range $A$2:$D$89
-                If objListObject.DataBodyRange.Address() = "$A$2:$D$89" Then
+                If objListObject.DataBodyRange IsNot Nothing AndAlso objListObject.DataBodyRange.Address() = "$A$2:$D$89" Then
                     '' Fin des traces
                     Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "getListObject", "oListObject")
                     Return objListObject
