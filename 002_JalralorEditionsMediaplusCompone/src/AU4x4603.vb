@@ -323,7 +323,7 @@ Friend Class AU4x4603
             '   Si on a pas de code retour = ok pour un des commentaires, on en tire les conclusions
             If oRetourCommentaire1.ReadyState <> ReadyState.EnuReadyState.Ok And oRetourCommentaire2.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-                Return (oRetour)
+                Return (oRetourCommentaire1)
             End If
 
             ' ---------------------------------------------------------------------------------------------------------------
