@@ -309,16 +309,16 @@ Friend Class AU4x4604
         ' attempt.
         result = New Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result
 
-        oWorkBook = ApplicationManager.Application.ActiveWorkbook 'worbook
-        oWorkSheet_Name = CType(oWorkBook.Sheets(1), Microsoft.Office.Interop.Excel.Worksheet) 'Premiere worksheet
-        ' The learner's active cell is recorded so each exit can select it again after the
-        ' checks move the selection to A1.
-        sCellAddress = ApplicationManager.Application.ActiveCell.Address
-        oWorkSheet_Name.Range("A1").Select()
-
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
 
         Try
+            oWorkBook = ApplicationManager.Application.ActiveWorkbook 'worbook
+            oWorkSheet_Name = CType(oWorkBook.Sheets(1), Microsoft.Office.Interop.Excel.Worksheet) 'Premiere worksheet
+            ' The learner's active cell is recorded so each exit can select it again after the
+            ' checks move the selection to A1.
+            sCellAddress = ApplicationManager.Application.ActiveCell.Address
+            oWorkSheet_Name.Range("A1").Select()
+
             'la feuille du document a un Filtre ? 
             If oWorkSheet_Name.FilterMode = False Then
                 oWorkSheet_Name.Range(sCellAddress).Select()
