@@ -630,6 +630,11 @@ Friend Class AU4x4608
             '\\////////////////////////////////////////////////
             '\\ Contrôle de la réponse D 
             '\\////////////////////////////////////////////////
+            'Retient le modele de la premiere cellule pour toute la plage
+            Dim oExpected() As String = oText1
+            oCommentcell = ocell4.Cells(1)
+            If oCommentcell.Text.ToString <> oText1(0) Then oExpected = oText2
+
             For i = 1 To 12 'Parcourt la plage de réponse 
                 ' Cells(i) with a single index walks the range row by row. For H6:I11, i = 1
                 ' is H6, 2 is I6, 3 is H7 and 12 is I11. Even array indexes (0, 2, ...)
@@ -638,8 +643,8 @@ Friend Class AU4x4608
                 ' oText2.
                 oCommentcell = ocell4.Cells(i)
 
-                'Si la cellule n'est ni egale a la reponse modele 1 ni a l'autre modele
-                If (oCommentcell.Text.ToString <> oText1(i - 1) And oCommentcell.Text.ToString <> oText2(i - 1)) Then
+                'Si la cellule n'est pas egale au modele retenu pour toute la plage
+                If (oCommentcell.Text.ToString <> oExpected(i - 1)) Then
 
                     If oCommentcell.Text.ToString = "" Then
                         result.Score = 0
