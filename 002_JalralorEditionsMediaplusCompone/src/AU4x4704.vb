@@ -406,10 +406,11 @@ Friend Class AU4x4704
         ' True only when all cells pass, and leaves result unchanged in that case.
         Dim oCell As Microsoft.Office.Interop.Excel.Range = Nothing
 
-        ' These hold the town names in lower case. They are set only when a part names a town,
-        ' so they keep their last values across parts and cells within the same call.
-        Dim sVille1 As String = ""
-        Dim sVille2 As String = ""
+        ' These hold the town names in lower case. They start from the two resource values and are
+        ' swapped only when a part names a town, so they keep their last values across parts and
+        ' cells within the same call.
+        Dim sVille1 As String = DirectCast(Resources, V1.ResourceManager).GetStringValue("Var_Town1").ToLower
+        Dim sVille2 As String = DirectCast(Resources, V1.ResourceManager).GetStringValue("Var_Town2").ToLower
         Dim sSeparatorIf() As String = New String() {DirectCast(Resources, V1.ResourceManager).GetStringValue("Var_CharIf")}
         Dim sSeparatorOR() As String = New String() {DirectCast(Resources, V1.ResourceManager).GetStringValue("Var_CharOr")}
         Dim sSeparatorAND() As String = New String() {DirectCast(Resources, V1.ResourceManager).GetStringValue("Var_CharAnd")}
@@ -573,7 +574,7 @@ Friend Class AU4x4704
                         ' followed by a quoted town name, compared in lower case. Either town
                         ' is accepted in either part, so the swap above does not change what
                         ' passes.
-                        If sFormats(i).ToLower <> ("C" & oCell.Row.ToString & "=" & """" & sVille1 & """").ToLower And sFormats(i).ToLower <> ("C" & oCell.Row.ToString & "=" & """" & sVille2 & """").ToLower Then
+                        If (sFormats(i).ToLower <> ("C" & oCell.Row.ToString & "=" & """" & sVille1 & """").ToLower And sFormats(i).ToLower <> ("C" & oCell.Row.ToString & "=" & """" & sVille2 & """").ToLower) OrElse (i = 1 AndAlso sFormats(1).ToLower = sFormats(0).ToLower) Then
                             result.Score = 0
                             result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_F")
                             TraceHelp.FinTrace(Me.GetType.ToString, "CheckRangeContent", "Html_Response_F")
@@ -617,6 +618,7 @@ Friend Class AU4x4704
 
                 If countCriteria(oCell.Formula.ToString, sSeparatorIf) = 2 Then
 
+                    Dim sFirstTest As String = ""
                     For i As Integer = 1 To 2
 
                         'Nombre
@@ -639,12 +641,13 @@ Friend Class AU4x4704
                                     sVille1 = DirectCast(Resources, V1.ResourceManager).GetStringValue("Var_Town2").ToLower
                                 End If
 
-                                If sFormats(j).ToLower <> ("C" & oCell.Row.ToString & "=" & """" & sVille1 & """").ToLower And sFormats(j).ToLower <> ("C" & oCell.Row.ToString & "=" & """" & sVille2 & """").ToLower Then
+                                If (sFormats(j).ToLower <> ("C" & oCell.Row.ToString & "=" & """" & sVille1 & """").ToLower And sFormats(j).ToLower <> ("C" & oCell.Row.ToString & "=" & """" & sVille2 & """").ToLower) OrElse (i = 2 AndAlso sFormats(j).ToLower = sFirstTest) Then
                                     result.Score = 0
                                     result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_F")
                                     TraceHelp.FinTrace(Me.GetType.ToString, "CheckRangeContent", "Html_Response_F")
                                     Return False
                                 End If
+                                If i = 1 Then sFirstTest = sFormats(j).ToLower
 
                             End If
 
@@ -688,7 +691,7 @@ Friend Class AU4x4704
 
             Next
         Catch ex As WindowsApplicationException
-            TraceHelp.DebutTrace(Me.GetType.ToString, "CheckRangeContent")
+            TraceHelp.FinTrace(Me.GetType.ToString, "CheckRangeContent")
             Throw
         Catch ex As Exception
             Dim oWindowsApplicationException As New WindowsApplicationException("Une erreur est survenue durant la vérification du contenu de la cellule C3" & Me.GetType.ToString, ex)
