@@ -622,7 +622,7 @@ Friend Class AU4x4705
                 For I As Integer = 0 To UBound(Etendue)
                     ' Prefix match, so the cell reference must follow the comma directly, as with
                     ' the quoted text above.
-                    If sFormule.StartsWith(sSumRange & Etendue(I)) Or sFormule.StartsWith(sSumArea & Etendue(I)) Then
+                    If sFormule.StartsWith(sSumRange & Etendue(I).ToLower) Or sFormule.StartsWith(sSumArea & Etendue(I).ToLower) Then
                         bOK = True
                         Exit For
                     End If
