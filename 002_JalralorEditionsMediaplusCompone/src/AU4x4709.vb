@@ -219,6 +219,7 @@ Friend Class AU4x4709
             'Are the name of sheet ok?
             oRes = My.Component.PreTest.IsSheetsNameOK(Me.Resources, oWorkbook, 0)
             If oRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRes
             End If
 
@@ -294,28 +295,28 @@ Friend Class AU4x4709
             End If
 
             'Test if function is correct
-            If strUserFormula.Substring(iIndex, 3) <> Me.Resources.GetStringValue("Var_FunctionName") Then
+            If Mid(strUserFormula, iIndex + 1, 3) <> Me.Resources.GetStringValue("Var_FunctionName") Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             'Test if cells is correct
-            If strUserFormula.Substring(iIndex + 4, 2) <> Me.Resources.GetStringValue("Var_FirstCondition1") Then
+            If Mid(strUserFormula, iIndex + 5, 2) <> Me.Resources.GetStringValue("Var_FirstCondition1") Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             'Test if cells is correct
-            If strUserFormula.Substring(iIndex + 6, 4) <> Me.Resources.GetStringValue("Var_FirstCondition2") Then
+            If Mid(strUserFormula, iIndex + 7, 4) <> Me.Resources.GetStringValue("Var_FirstCondition2") Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_F")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             'Test if condition is not correct
-            If strUserFormula.Substring(iIndex + 10, 3) <> Me.Resources.GetStringValue("Var_SecondCondition") Then
+            If Mid(strUserFormula, iIndex + 11, 3) <> Me.Resources.GetStringValue("Var_SecondCondition") Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_G")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
