@@ -230,6 +230,7 @@ Friend Class AU4x4712
                 "Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType.ToString, e)
             WindowsApplicationException.ErrorNumber = enuExceptionNumber.AU4x4712_PreTest_Error
             Trace.TraceError("Error : " + WindowsApplicationException.ToString)
+            Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
             Throw WindowsApplicationException
         Finally
             objWorkbook = Nothing
