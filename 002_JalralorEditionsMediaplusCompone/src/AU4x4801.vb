@@ -396,7 +396,7 @@ Friend Class AU4x4801
                 ' ignoring case.
                 oWorkSheet.Range("A1:Z100").Find( _
                          Resources.GetStringValue("Var_FindText"), _
-                         My.Component.ApplicationManager.Application.ActiveCell, _
+                         Type.Missing, _
                          MSExcel.XlFindLookIn.xlFormulas, _
                          MSExcel.XlLookAt.xlPart, _
                          MSExcel.XlSearchOrder.xlByRows, _
@@ -410,7 +410,7 @@ Friend Class AU4x4801
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
-            Catch ex As Exception
+            Catch ex As NullReferenceException
                 'Rechercher si une cellule du range a était formater 
                 If EmptyReplace(oWorkSheet) = True Then
                     result.Score = 0
