@@ -228,7 +228,6 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
                 GetDicRegistryValues(objKey)
                 ClearDicRegistryValues(objKey)
                 SetNewDicRegistryValues(objKey)
-                objKey.Close()
             End If
 
         Catch ex As WindowsApplicationException
@@ -240,6 +239,10 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             Trace.TraceError("Error : " & objWindowsAppEx.ToString)
             FinTrace(Me.GetType.ToString, "InitComplete")
             Throw objWindowsAppEx
+        Finally
+            If Not objKey Is Nothing Then
+                objKey.Close()
+            End If
         End Try
 
         FinTrace(Me.GetType.ToString, "InitComplete")
@@ -333,14 +336,14 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
 
         Try
             oWsh = oWb.Sheets(1)
-            ' An empty cell makes Value2 Nothing. The ToString call then throws, and this
-            ' surfaces as AU4x4802_Test_Error instead of a score of 0.
+            ' An empty cell makes Value2 Nothing. It is then read as an empty string, which
+            ' gives a score of 0.
             oRange = oWsh.Range("D11")
             ' A cell passes only when it contains the expected correction and no longer
             ' contains the error text. Both are substring checks with String.IndexOf, which
             ' compares with the current culture and is case-sensitive. Because "Or" evaluates
             ' both sides, both searches always run.
-            If oRange.Value2.ToString.IndexOf(Resources.GetStringValue("Var_Correction1")) = -1 Or oRange.Value2.ToString.IndexOf(Resources.GetStringValue("Var_Error1")) <> -1 Then
+            If Convert.ToString(oRange.Value2).IndexOf(Resources.GetStringValue("Var_Correction1")) = -1 Or Convert.ToString(oRange.Value2).IndexOf(Resources.GetStringValue("Var_Error1")) <> -1 Then
                 ' Scoring is all or nothing. The first failing cell gives 0 with
                 ' Html_Response_A, and the cells after it are not read. IsReady is still
                 ' returned, because the outcome is carried by result.Score.
@@ -351,7 +354,7 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             End If
 
             oRange = oWsh.Range("D13")
-            If oRange.Value2.ToString.IndexOf(Resources.GetStringValue("Var_Correction2")) = -1 Or oRange.Value2.ToString.IndexOf(Resources.GetStringValue("Var_Error2")) <> -1 Then
+            If Convert.ToString(oRange.Value2).IndexOf(Resources.GetStringValue("Var_Correction2")) = -1 Or Convert.ToString(oRange.Value2).IndexOf(Resources.GetStringValue("Var_Error2")) <> -1 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
@@ -359,7 +362,7 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             End If
 
             oRange = oWsh.Range("C31")
-            If oRange.Value2.ToString.IndexOf(Resources.GetStringValue("Var_Correction3")) = -1 Or oRange.Value2.ToString.IndexOf(Resources.GetStringValue("Var_Error3")) <> -1 Then
+            If Convert.ToString(oRange.Value2).IndexOf(Resources.GetStringValue("Var_Correction3")) = -1 Or Convert.ToString(oRange.Value2).IndexOf(Resources.GetStringValue("Var_Error3")) <> -1 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
@@ -484,7 +487,6 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             If Not objKey Is Nothing Then
                 ClearDicRegistryValues(objKey)
                 RestoreDicRegistryValues(objKey)
-                objKey.Close()
             End If
 
         Catch ex As WindowsApplicationException
@@ -496,6 +498,10 @@ Friend Class AU4x4802 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             Trace.TraceError("Error : " & oWindowsAppEx.ToString)
             FinTrace(Me.GetType.ToString, "ResetRegistry")
             Throw oWindowsAppEx
+        Finally
+            If Not objKey Is Nothing Then
+                objKey.Close()
+            End If
         End Try
     End Sub
 
