@@ -605,7 +605,7 @@ Friend Class AU4x4810
 
             End If
 
-            oelvLO = DirectCast(DirectCast(oWorkbook.ActiveSheet, XL.Worksheet).QueryTables.Item(1), XL.QueryTable)
+            oelvLO = DirectCast(owsh.QueryTables.Item(1), XL.QueryTable)
 
             If oelvLO.Name <> Resources.GetStringValue("Var_NameTxt") Then
 
