@@ -52,11 +52,12 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.Compo
             ' Without UserTemplates, the Templates value is taken as relative to
             ' AppData\Microsoft. For example, "Templates" gives %APPDATA%\Microsoft\Templates.
             If okey.GetValue("UserTemplates") Is Nothing Then
-                sCheminRelatifModeles = okey.GetValue("Templates", 0).ToString()
+                sCheminRelatifModeles = okey.GetValue("Templates", "Templates").ToString()
                 pisModeles = System.IO.Path.GetFullPath(IO.Path.Combine(System.IO.Path.GetFullPath(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString(), "Microsoft")).ToString(), sCheminRelatifModeles)).ToString()
             Else
                 pisModeles = okey.GetValue("UserTemplates").ToString
             End If
+            okey.Close()
 
             Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "ReturnTemplatePath")
         End Sub
