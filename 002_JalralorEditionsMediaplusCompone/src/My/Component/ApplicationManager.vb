@@ -33,7 +33,8 @@ Namespace My.Component
 
 #Region "Champ"
         ''' <summary>
-        ''' Set only by CreateNewApplication and cleared by CloseApplication. pioProcess is assigned
+        ''' Set only by CreateNewApplication and cleared by CloseApplication, or by CreateNewApplication
+        ''' when it fails. pioProcess is assigned
         ''' alongside it and is never cleared.
         ''' </summary>
         Private Shared pioApplication As Microsoft.Office.Interop.Excel.Application
@@ -244,6 +245,13 @@ Namespace My.Component
                 ' as CreateNewApplication_Error.
                 pioProcess = System.Diagnostics.Process.GetProcessById(iProcessClientID)
             Catch ex As Exception
+                If Object.Equals(pioApplication, Nothing) = False Then
+                    Try
+                        pioApplication.Quit()
+                    Catch
+                    End Try
+                    pioApplication = Nothing
+                End If
                 Dim ouncatchedException As New WindowsApplicationException("Une erreur est survenue durant l'initialisation de l'application interactive", ex)
                 ouncatchedException.ErrorNumber = enuExceptionNumber.ApplicationManager_CreateNewApplication_Error
                 System.Diagnostics.Trace.TraceError("Error : " & ouncatchedException.ToString())
