@@ -37,6 +37,7 @@ Namespace My.Component
                 ApplicationManager.Application.Run(resources.GetStringValue("File_Macro") & "!" & resources.GetStringValue("ModuleName_Macro") & ".ChangeRep", sPathPersonalFolder)
 
                 ioBookMacroODC.Close()
+                ioBookMacroODC = Nothing
 
                 ' Opened writable. If the key is absent this step is skipped, and ScreenTipScheme
                 ' is only set to 0 when it already exists.
@@ -62,6 +63,12 @@ Namespace My.Component
                 Throw ouncatchedException
 
             Finally
+                If ioBookMacroODC IsNot Nothing Then
+                    Try
+                        ioBookMacroODC.Close(False)
+                    Catch
+                    End Try
+                End If
                 ioBookMacroODC = Nothing
                 oReg = Nothing
             End Try
