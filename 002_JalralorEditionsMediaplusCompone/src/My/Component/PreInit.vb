@@ -90,6 +90,8 @@ Namespace My.Component
 
             End Try
 
+            TraceHelp.FinTrace("PreInit", "CommonTasks")
+
         End Sub
 
         ''' <summary>
@@ -121,6 +123,7 @@ Namespace My.Component
 
                 ' Closed only after the macro result has been read into OldFilePath.
                 workBook.Close()
+                workBook = Nothing
 
                 ' Lecture dans la BDR de la valeur de la clé toolstipsScheme
                 userPath = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\12.0\Common\Toolbars")
@@ -167,6 +170,9 @@ Namespace My.Component
             Finally
 
                 ' Libération des objets
+                If workBook IsNot Nothing Then
+                    workBook.Close(False)
+                End If
                 workBook = Nothing
                 userPath = Nothing
 
