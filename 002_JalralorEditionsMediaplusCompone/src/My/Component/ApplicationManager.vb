@@ -183,8 +183,10 @@ Namespace My.Component
         Private Shared Sub CloseWorkbooks()
             Tools.TraceHelp.DebutTrace("ApplicationManager", "CloseWorkbooks")
             Dim ioWorkbook As Microsoft.Office.Interop.Excel.Workbook = Nothing
+            Dim i As Integer
             Try
-                For Each ioWorkbook In pioApplication.Workbooks
+                For i = pioApplication.Workbooks.Count To 1 Step -1
+                    ioWorkbook = pioApplication.Workbooks.Item(i)
                     ioWorkbook.Close(False)
                     ioWorkbook = Nothing
                 Next

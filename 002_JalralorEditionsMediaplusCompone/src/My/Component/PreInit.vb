@@ -38,6 +38,7 @@ Namespace My.Component
             Dim state As ApplicationManager.EnuApplicationSate
 
             Dim currentWorkbook As OExcel.Workbook = Nothing
+            Dim i As Integer
 
             TraceHelp.DebutTrace("PreInit", "CommonTasks")
 
@@ -54,7 +55,8 @@ Namespace My.Component
                 End If
 
                 ' On ferme tous les classeurs excels s'ils étaient déja ouverts
-                For Each currentWorkbook In CType(ApplicationManager.Application, OExcel._Application).Workbooks
+                For i = CType(ApplicationManager.Application, OExcel._Application).Workbooks.Count To 1 Step -1
+                    currentWorkbook = CType(ApplicationManager.Application, OExcel._Application).Workbooks.Item(i)
                     ' Every workbook open in the attached instance is closed, so the exercise
                     ' starts with none left from earlier work.
                     currentWorkbook.Close()

@@ -120,10 +120,12 @@ Namespace My.Component
 
         Friend Shared Sub CloseNewFiles()
             Dim wrkBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
+            Dim i As Integer
             Call TraceHelp.DebutTrace("TestComplete", "CloseNewFiles")
             Try
                 Try
-                    For Each wrkBook In ApplicationManager.Application.Workbooks
+                    For i = ApplicationManager.Application.Workbooks.Count To 1 Step -1
+                        wrkBook = ApplicationManager.Application.Workbooks.Item(i)
                         ' An empty Path means the workbook has never been saved to disk. Any
                         ' workbook that has been saved, including a user's own files, is left
                         ' open.
