@@ -26,7 +26,7 @@ Namespace Tools
 
                 ' The formula text is wrapped in the resource's function name for Evaluate. For
                 ' example, "=A1/B1" is evaluated as name(A1/B1).
-                sFormula = Replace(oRange.FormulaLocal.ToString, "=", "")
+                sFormula = Replace(oRange.FormulaLocal.ToString, "=", "", 1, 1)
 
                 ' A result that is not Boolean, such as an error code from Evaluate, is treated as
                 ' no error. When it is Boolean, Evaluate runs a second time to fetch it.
@@ -55,12 +55,17 @@ Namespace Tools
             TraceHelp.DebutTrace(Me.GetType.ToString, "isErrorValue")
 
             Try
-                ' The function returns True only when reading Value raises an exception.
+                ' The function returns True when reading Value raises an exception or yields an error code.
                 oValue = oRange.Value
             Catch ex As Exception
                 TraceHelp.FinTrace(Me.GetType.ToString, "isErrorValue", "True")
                 Return True
             End Try
+
+            If TypeOf oValue Is Integer Then
+                TraceHelp.FinTrace(Me.GetType.ToString, "isErrorValue", "True")
+                Return True
+            End If
 
             TraceHelp.FinTrace(Me.GetType.ToString, "isErrorValue", "False")
             Return False
