@@ -216,7 +216,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
 
     Dim oPres As Presentation = Nothing
 
-    TraceHelp.FinTrace(Me.GetType().ToString(), "InitComplete")
+    TraceHelp.DebutTrace(Me.GetType().ToString(), "InitComplete")
 
     Try
 
@@ -265,7 +265,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
 
     Dim oPres As Presentation = Nothing
 
-    TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
+    TraceHelp.DebutTrace(Me.GetType().ToString(), "PreTest")
 
     Try
 

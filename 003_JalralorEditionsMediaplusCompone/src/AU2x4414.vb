@@ -559,6 +559,8 @@ Friend Class AU2x4414
         Dim oTag As Tag = New Tag
         Dim iCount As Integer = 0
 
+        TraceHelp.DebutTrace(Me.GetType().ToString, "IsDiagramInitial")
+
         Try
 
             oSlide = oPresentation.Slides(3)
