@@ -565,8 +565,8 @@ Class AU2x4112
             If oTextFrame.TextRange.Lines(2, 1).Text.Substring(oTextFrame.TextRange.Lines(2, 1).Text.Length - 2) = " " & vbCr Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "IsTextValid", "False")
                 Return False
-            ElseIf oTextFrame.TextRange.Lines(2, 1).Text.Substring(oTextFrame.TextRange.Lines(2, 1).Text.Length - 4) = vbTab & vbCr & vbLf Or _
-                    oTextFrame.TextRange.Lines(2, 1).Text.Substring(oTextFrame.TextRange.Lines(2, 1).Text.Length - 4) = " " & vbCr & vbLf Then
+            ElseIf Right$(oTextFrame.TextRange.Lines(2, 1).Text, 4) = vbTab & vbCr & vbLf Or _
+                    Right$(oTextFrame.TextRange.Lines(2, 1).Text, 4) = " " & vbCr & vbLf Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "IsTextValid", "False")
                 Return False
             End If
