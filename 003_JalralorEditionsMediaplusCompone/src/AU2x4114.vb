@@ -347,10 +347,10 @@ Friend Class AU2x4114
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
-            ' Response B applies only once both wrong words are gone but Var_CorrectWord1 is
-            ' not found, for example when the words were removed without the correct one being
-            ' kept.
-            If correctWord1Number = 0 Then
+            ' Response B applies only once both wrong words are gone but Var_CorrectWord1 or
+            ' Var_CorrectWord2 is not found, for example when the words were removed without
+            ' the correct one being kept.
+            If correctWord1Number = 0 Or correctWord2Number = 0 Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
@@ -485,6 +485,7 @@ Friend Class AU2x4114
             TraceHelp.FinTrace(Me.GetType.ToString(), "RestoreDictionnaries")
             Throw oException
         Finally
+            If oRegistryKey IsNot Nothing Then oRegistryKey.Close()
             oRegistryKey = Nothing
             oRegistryValueList = Nothing
         End Try
