@@ -234,9 +234,7 @@ Friend Class AU2x4116
             objWindowsApplicationException.ErrorNumber = enuExceptionNumber.AU2x4116_IsParagraphsCorrect_Error
             Trace.TraceError("Error : " & objWindowsApplicationException.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "IsParagraphsCorrect")
-            ' The original exception is rethrown as is, not as a WindowsApplicationException, so
-            ' Test's general handler wraps it as AU2x4116_Test_Error.
-            Throw objException
+            Throw objWindowsApplicationException
         End Try
     End Function
 #End Region

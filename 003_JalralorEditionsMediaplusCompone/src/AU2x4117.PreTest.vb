@@ -43,7 +43,7 @@ Partial Friend Class AU2x4117
             Trace.TraceError("Error : " & oAppEx.ToString)
 
             FinTrace(Me.GetType.ToString, "SlideShowOK")
-            Throw ex
+            Throw oAppEx
 
         End Try
 
