@@ -479,14 +479,14 @@ Friend Class AU2x4119
             ReDim vTabPreviewSlide(iPreviewCount)
 
             ' The outer loop runs once per caption that CheckPreviewMode found, ignoring the
-            ' spare trailing slot. The inner scan does not use i, so each window whose range
-            ' is ppPrintAll is recorded once per outer pass. With 2 preview captions and 1
-            ' such window, the result count is 2.
+            ' spare trailing slot. The inner scan only records windows whose caption equals
+            ' vTabWindows(i) and whose range is ppPrintAll.
             For i = 0 To vTabWindows.Length - 2
                 For iIndexWindowsPowerPoint As Integer = 1 To oAppPowerPoint.Windows.Count
-                    ' Any window counts here, whatever its caption or view type, as long as
+                    ' Only the preview window found for this caption counts, and only when
                     ' its print range covers all slides.
-                    If oAppPowerPoint.Windows(iIndexWindowsPowerPoint).View.PrintOptions.RangeType = Microsoft.Office.Interop.PowerPoint.PpPrintRangeType.ppPrintAll Then
+                    If oAppPowerPoint.Windows(iIndexWindowsPowerPoint).Caption = vTabWindows(i) AndAlso _
+                    oAppPowerPoint.Windows(iIndexWindowsPowerPoint).View.PrintOptions.RangeType = Microsoft.Office.Interop.PowerPoint.PpPrintRangeType.ppPrintAll Then
                         vTabPreviewSlide(iPreviewCount) = oAppPowerPoint.Windows(iIndexWindowsPowerPoint).Caption
                         ' As in CheckPreviewMode, activation only changes which window is in
                         ' front.
