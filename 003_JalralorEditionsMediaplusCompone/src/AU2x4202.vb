@@ -128,10 +128,10 @@ Friend Class AU2x4202
             ' Copy file
             pioInitialFolderInfos = New FolderInfos()
             pioInitialFolderInfos.SourceFolder = Paths.SourceFilePath
-            pioInitialFolderInfos.DestinationFolder = Paths(Resources)
+            pioInitialFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
 
             ' The destination name also builds the path opened below and the path PreTest looks up
-            ' under Paths.DestinationFolder(Resources), so these must all name the same file.
+            ' under Paths(Resources), so these must all name the same file.
             pioFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             pioInitialFolderInfos.FileInfosList.Add(pioFileInfos)
 
