@@ -158,7 +158,7 @@ Friend Class AU2x4207
             My.Component.Init.FinalTasks(Resources, Paths, pioUserParameters)
 
         Catch ExcepApp As WindowsApplicationException
-            TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
+            TraceHelp.FinTrace(Me.GetType.ToString, "Init")
             Throw
 
         Catch e As System.Exception

@@ -52,7 +52,7 @@ Partial Class AU2x4318
             Dim objException As Exceptions.WindowsApplicationException = New Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, ex)
             objException.ErrorNumber = enuExceptionNumber.AU2x1318_InitComplete_Error
             Trace.TraceError("Error : " & objException.ToString)
-            TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
+            TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw objException
         End Try
         Return MyBase.InitComplete

@@ -146,7 +146,7 @@ Friend Class AU2x4319
             oFolderInfos2 = Nothing
             oPresentation = Nothing
         End Try
-        TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
+        TraceHelp.FinTrace(Me.GetType.ToString, "Init")
         Return MyBase.Init()
     End Function
 
@@ -169,7 +169,7 @@ Friend Class AU2x4319
             End If
 
         Catch oLocalWindowsApplicationException As WindowsApplicationException
-            TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
+            TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw
         Catch oException As System.Exception
             Dim oLocalException As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, oException)
@@ -178,7 +178,7 @@ Friend Class AU2x4319
             TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw oLocalException
         End Try
-        TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
+        TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
         Return MyBase.InitComplete()
     End Function
 
@@ -243,7 +243,7 @@ Friend Class AU2x4319
             'libération des ressources
             oPresentation = Nothing
         End Try
-        TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
+        TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
         Return MyBase.PreTest()
     End Function
 
