@@ -497,6 +497,12 @@ Friend Class AU2x4210
             End If
 
             poShapeStateJALRALOR1 = pioTag.CheckPresentationShape(pioPresentationATester, 2, "JALRALOR1", False)
+            If poShapeStateJALRALOR1.LessShape = True Then
+                result.Score = 0
+                result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
+                TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
+            End If
 
             ' The JALRALOR1 shape on slide 2 must have no ruler tab stops either, and failing that
             ' also gives response I.
