@@ -710,7 +710,12 @@ Friend Class AU2x4213
             oSelectRange.Select()
 
             If bChangeView Then
-                My.Component.ApplicationManager.Application.ActiveWindow.Panes.Item(iIndexPane).Activate()
+                For iPane As Integer = 1 To My.Component.ApplicationManager.Application.ActiveWindow.Panes.Count
+                    If My.Component.ApplicationManager.Application.ActiveWindow.Panes.Item(iPane).ViewType = CType(iIndexPane, PpViewType) Then
+                        My.Component.ApplicationManager.Application.ActiveWindow.Panes.Item(iPane).Activate()
+                        Exit For
+                    End If
+                Next
 
             End If
 
