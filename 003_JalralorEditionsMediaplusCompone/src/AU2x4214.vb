@@ -806,7 +806,12 @@ Class AU2x4214
 
         ' Réactivation du panneau d'origine
         If bChangeView Then
-            My.Component.ApplicationManager.Application.ActiveWindow.Panes(iIndexPane).Activate()
+            For iPane As Integer = 1 To My.Component.ApplicationManager.Application.ActiveWindow.Panes.Count
+                If My.Component.ApplicationManager.Application.ActiveWindow.Panes(iPane).ViewType = iIndexPane Then
+                    My.Component.ApplicationManager.Application.ActiveWindow.Panes(iPane).Activate()
+                    Exit For
+                End If
+            Next
         End If
 
     End Sub
