@@ -464,6 +464,7 @@ Friend Class AU2x4305
                         Return lrsResult1
                     End If
                 End If
+                TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return lrsResult
             End If
 
