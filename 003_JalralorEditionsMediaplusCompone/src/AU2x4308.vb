@@ -411,6 +411,7 @@ Friend Class AU2x4308
                         Return TestCompleteResultCloseFile
                     End If
                 End If
+                Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return TestCompleteResult
             End If
 
