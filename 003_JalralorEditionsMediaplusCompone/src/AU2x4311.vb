@@ -175,7 +175,7 @@ Friend Class AU2x4311
             Dim oWindowsApplicationException As New WindowsApplicationException(String.Concat("Une erreur est survenue durant la phase d'initialisation de la classe : ", Me.GetType().ToString()), oException)
             oWindowsApplicationException.ErrorNumber = enuExceptionNumber.AU2x1311_Init_Error
             Trace.TraceError(String.Concat("Error : ", oWindowsApplicationException.ToString()))
-            Call TraceHelp.DebutTrace(Me.GetType().ToString(), "Init")
+            Call TraceHelp.FinTrace(Me.GetType().ToString(), "Init")
             Throw oWindowsApplicationException
         Finally
             oFolderInfos = Nothing
@@ -246,7 +246,7 @@ Friend Class AU2x4311
 
         Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
-        Call TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
+        Call TraceHelp.DebutTrace(Me.GetType().ToString(), "PreTest")
 
         Try
 
@@ -479,7 +479,7 @@ Friend Class AU2x4311
             Dim oWindowsApplicationException As New WindowsApplicationException(String.Concat("Une erreur est survenue durant la phase du testcomplete de la classe : ", Me.GetType().ToString()), oException)
             oWindowsApplicationException.ErrorNumber = enuExceptionNumber.AU2x1311_TestComplete_Error
             Trace.TraceError(String.Concat("Error : ", oWindowsApplicationException.ToString()))
-            Call TraceHelp.DebutTrace(Me.GetType().ToString(), "TestComplete")
+            Call TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
             Throw oWindowsApplicationException
         End Try
 
@@ -528,6 +528,7 @@ Friend Class AU2x4311
                                 oWordArt = CType(oPresentation, Microsoft.Office.Interop.PowerPoint._Presentation).Slides(1).Shapes(iIndex).TextEffect
                             Catch ex As Exception
                                 oResult.WordArtExist = False
+                                Continue For
                             End Try
                             oResult.WordArtExist = True
                             oResult.WordArtText = oWordArt.Text
