@@ -465,7 +465,7 @@ Friend Class AU2x4313
 							Return New AssignedUnit.ReadyState(EnuReadyState.Ok)
 
 						Else
-							If (objPPTShape.TextFrame2.TextRange.Font.Shadow.Style <> MsoShadowStyle.msoShadowStyleOuterShadow) Or (Math.Round(CType(objPPTShape.TextFrame2.TextRange.Font.Shadow.OffsetX, Double), 4) <> Convert.ToDouble(oCommon.convertDecimalSeparator(CType(Resources, V1.ResourceManager).GetStringValue("Var_ShadowX")))) Or (Math.Round(CType(objPPTShape.TextFrame2.TextRange.Font.Shadow.OffsetY, Double), 5) <> Convert.ToDouble(oCommon.convertDecimalSeparator(CType(Resources, V1.ResourceManager).GetStringValue("Var_ShadowY")))) Then
+							If (objPPTShape.TextFrame2.TextRange.Font.Shadow.Style <> MsoShadowStyle.msoShadowStyleOuterShadow) Or (Math.Round(CType(objPPTShape.TextFrame2.TextRange.Font.Shadow.OffsetX, Double), 4) <> Convert.ToDouble(oCommon.convertDecimalSeparator(CType(Resources, V1.ResourceManager).GetStringValue("Var_ShadowX")))) Or (Math.Round(CType(objPPTShape.TextFrame2.TextRange.Font.Shadow.OffsetY, Double), 4) <> Convert.ToDouble(oCommon.convertDecimalSeparator(CType(Resources, V1.ResourceManager).GetStringValue("Var_ShadowY")))) Then
 								result.Score = 0
 								result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_D")
 								TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
