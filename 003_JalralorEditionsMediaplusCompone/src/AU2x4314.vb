@@ -343,6 +343,10 @@ Friend Class AU2x4314
             If Not objRS.ReadyState = enuReadyState.Ok Then
                 ' Each check returns on its first state other than Ok. Later checks assume the
                 ' earlier ones passed, so the order matters.
+
+                'Fin Trace
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
+
                 Return objRS
             End If
 
