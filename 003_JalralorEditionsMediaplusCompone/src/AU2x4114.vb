@@ -392,10 +392,10 @@ Friend Class AU2x4114
                 ' On AU_Nok, files in the working folder are still closed. If that close
                 ' fails, its state is returned instead of the original one.
                 If oReadyState.readyState = AssignedUnit.ReadyState.EnuReadyState.None Then
-                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    Dim oReadyStateClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    If oReadyStateClose.readyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
-                        Return oReadyState
+                        Return oReadyStateClose
                     End If
                 End If
 

@@ -429,13 +429,13 @@ Friend Class AU2x4115
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On OpeningError, all files in the working folders are closed. If that close
-                ' succeeds, its NoError replaces OpeningError and is returned below, and the
-                ' restore steps that follow are skipped.
+                ' succeeds, OpeningError is still returned below, and the restore steps that
+                ' follow are skipped.
                 If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
-                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    Dim oReadyStateClose As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    If oReadyStateClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return oReadyState
+                        Return oReadyStateClose
                     End If
                 End If
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

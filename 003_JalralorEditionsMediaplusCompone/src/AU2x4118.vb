@@ -345,10 +345,10 @@ Friend Class AU2x4118
                 ' state first closes the files in both folders. If that close fails, its state is
                 ' returned in place of the original one.
                 If pioReadyState.ReadyState <> ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction Then
-                    pioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                    Dim pioReadyStateClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If pioReadyStateClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString(), "TestComplete")
-                        Return pioReadyState
+                        Return pioReadyStateClose
                     End If
 
                 End If

@@ -543,13 +543,13 @@ Friend Class AU2x4207
                 ' on ne fait rien, sinon c'est une erreur qui bloque l'application
                 If ReadyState.ReadyState = ReadyState.enuReadyState.None Then
                     'Fermer tous les fichiers du dossier jalralor et du dossier Template
-                    ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    ' Once files are closed in the hidden-presentation case, the IsReady state
-                    ' is what gets returned below. The restore and close steps that follow are
+                    Dim ReadyStateClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    ' Once files are closed in the hidden-presentation case, the common tasks'
+                    ' state is still returned below. The restore and close steps that follow are
                     ' then skipped.
-                    If ReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
+                    If ReadyStateClose.ReadyState <> ReadyState.enuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return (ReadyState)
+                        Return (ReadyStateClose)
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -385,11 +385,11 @@ Friend Class AU2x4215
                 ' Any other non-Ok state returns without that cleanup.
                 If oReadyStateTemp.ReadyState = ReadyState.EnuReadyState.None Then
                     'purge les fichiers dans le working dir et dans le template dir
-                    oReadyStateTemp = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim oReadyStateTempClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' If the purge fails, its state is returned in place of Stop.
-                    If oReadyStateTemp.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                    If oReadyStateTempClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
-                        Return oReadyStateTemp
+                        Return oReadyStateTempClose
                     End If
                 End If
 

@@ -369,10 +369,10 @@ Friend Class AU2x4315
                 ' The original state is returned only if that close succeeds; otherwise the
                 ' close state replaces it.
                 If iocState.ReadyState = ReadyState.EnuReadyState.None Then
-                    iocState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If iocState.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                    Dim iocCloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    If iocCloseState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
-                        Return iocState
+                        Return iocCloseState
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")

@@ -396,10 +396,10 @@ Friend Class AU2x4317
                 ' then returned unless that closing fails. Any other non-Ok state is returned
                 ' without closing anything.
                 If lcoReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
-                    lcoReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If Not lcoReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    Dim lcoReadyStateClose As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If Not lcoReadyStateClose.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
-                        Return lcoReadyState
+                        Return lcoReadyStateClose
                     End If
                 End If
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")

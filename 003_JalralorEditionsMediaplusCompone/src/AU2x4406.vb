@@ -316,10 +316,10 @@ Friend Class AU2x4406
                 ' succeeds, the original NotReady state is still returned. Other non-Ready states
                 ' return without closing anything.
                 If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
-                    ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
+                    Dim ReadyStateClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If (ReadyStateClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return ReadyState
+                        Return ReadyStateClose
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

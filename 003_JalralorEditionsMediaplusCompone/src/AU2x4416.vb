@@ -419,10 +419,10 @@ Friend Class AU2x4416
             ' first has the working folders closed, and a failure there is returned instead.
             If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                 If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction Then
-                    TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
+                    Dim TestCompleteClose As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    If TestCompleteClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
-                        Return TestComplete
+                        Return TestCompleteClose
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")

@@ -496,10 +496,10 @@ Friend Class AU2x4506
             ' state that is returned.
             If erTestComplete.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If erTestComplete.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction Then
-                    erTestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If erTestComplete.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    Dim erTestCompleteClose As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If erTestCompleteClose.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Puis.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return erTestComplete
+                        Return erTestCompleteClose
                     End If
                 End If
                 Puis.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -425,12 +425,11 @@ Friend Class AU2x4510
                 ' Only state 0 triggers the attempt to close files in the exercise folders.
                 ' Any other non-1 state is returned at once.
                 If rStatus.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then ' cela veut dire qu'on peut utiliser ErrorProcedure
-                    ' The cleanup result replaces rStatus, so a failed cleanup is what gets
-                    ' returned.
-                    rStatus = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
-                    If rStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    ' A failed cleanup's state is returned in place of rStatus.
+                    Dim rStatusClose As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
+                    If rStatusClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return rStatus
+                        Return rStatusClose
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

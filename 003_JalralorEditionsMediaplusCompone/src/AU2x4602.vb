@@ -356,10 +356,10 @@ Friend Class AU2x4602 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             ' that close is not Ready, its own state is returned instead.
             If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
-                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullTemplatePath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    Dim oReadyStateClose As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullTemplatePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If oReadyStateClose.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return oReadyState
+                        Return oReadyStateClose
                     End If
                 End If
 
