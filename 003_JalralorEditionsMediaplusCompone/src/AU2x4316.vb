@@ -568,7 +568,7 @@ Friend Class AU2x4316
                 Return False
             End If
 
-            If CDbl(Math.Round(oShape.Height, 3)) <> System.Convert.ToDouble(objCommon.convertDecimalSeparator(Resources.GetStringValue("Var_SideSquare"))) Then
+            If (CDbl(Math.Round(oShape.Height, 3)) <> System.Convert.ToDouble(objCommon.convertDecimalSeparator(Resources.GetStringValue("Var_SideSquare")))) Or (CDbl(Math.Round(oShape.Width, 3)) <> System.Convert.ToDouble(objCommon.convertDecimalSeparator(Resources.GetStringValue("Var_SideSquare")))) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, METHOD_NAME, "False")
                 Return False
             End If
