@@ -574,8 +574,8 @@ Friend Class AU2x4403
 
 			Tools.TraceHelp.FinTrace(Me.GetType.ToString, "GetGraphInformation")
 
-			' This exception is not wrapped and carries no AU2x4403 error number.
-			Throw ex
+			' This exception is wrapped and carries the AU2x4403 error number.
+			Throw jalralorNewException
 
 		Finally
 			xmlDoc = Nothing
