@@ -223,7 +223,7 @@ Class AU2x4404
      Dim oEx As New Common.Exceptions.WindowsApplicationException( _
            "Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, eException) With {.ErrorNumber = enuExceptionNumber.AU2x4404_InitComplete_Error}
      Diagnostics.Trace.TraceError("Error : " & oEx.ToString)
-     VBTools.TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
+     VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
      Throw oEx
    End Try
    VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
@@ -544,9 +544,10 @@ Class AU2x4404
          oSerAxis = oChartNodes.Current.SelectSingleNode("c:plotArea/c:serAx", oNamespaceManager)
          ' Category and value axes must not carry a c:delete element, while the series axis must
          ' carry one. Only the element's presence counts, never its val attribute.
-         If (oCatAxis.SelectSingleNode("c:delete", oNamespaceManager) IsNot Nothing) _
-           Or (oValueAxis.SelectSingleNode("c:delete", oNamespaceManager) IsNot Nothing) _
-           Or (oSerAxis.SelectSingleNode("c:delete", oNamespaceManager) Is Nothing) Then
+         If oCatAxis Is Nothing OrElse oValueAxis Is Nothing OrElse oSerAxis Is Nothing _
+           OrElse (oCatAxis.SelectSingleNode("c:delete", oNamespaceManager) IsNot Nothing) _
+           OrElse (oValueAxis.SelectSingleNode("c:delete", oNamespaceManager) IsNot Nothing) _
+           OrElse (oSerAxis.SelectSingleNode("c:delete", oNamespaceManager) Is Nothing) Then
 
            Diagnostics.Trace.TraceInformation("Retour : False -> c:delete")
            VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "GetGraphInformation", "False")
@@ -612,8 +613,8 @@ Class AU2x4404
      Dim oEx As New Common.Exceptions.WindowsApplicationException( _
          "Une erreur est survenue durant la phase d'analyse du fichier XML", eException) With {.ErrorNumber = enuExceptionNumber.AU2x4404_GetGraphInformation_Error}
      Diagnostics.Trace.TraceError("Error : " & oEx.ToString)
-     VBTools.TraceHelp.DebutTrace(Me.GetType.ToString, "GetGraphInformation")
-     Throw eException
+     VBTools.TraceHelp.FinTrace(Me.GetType.ToString, "GetGraphInformation")
+     Throw oEx
    Finally
      oXmlDocument = Nothing
      oNamespaceManager = Nothing
