@@ -518,10 +518,10 @@ Friend Class AU2x4403
 			' Crée un navigateur utilisé pour les requêtes XPath
 			xpNav = xmlDoc.CreateNavigator
 
-			' Only the part named /ppt/charts/chart1.xml is read. If it or its plotArea is
-			' missing, the structure comes back with default fields: no type, no subtype, zero
-			' series.
-			xpNodeIter = xpNav.Select("/pkg:package/pkg:part[@pkg:name='/ppt/charts/chart1.xml']/pkg:xmlData", oNS)
+			' The first part named /ppt/charts/chartN.xml is read, whatever its number. If there is
+			' none or it has no plotArea, the structure comes back with default fields: no type, no
+			' subtype, zero series.
+			xpNodeIter = xpNav.Select("/pkg:package/pkg:part[starts-with(@pkg:name,'/ppt/charts/chart')]/pkg:xmlData", oNS)
 			If xpNodeIter.MoveNext Then
 				' This moves to the first element inside pkg:xmlData, the root of the chart
 				' part. The "c" prefix is then resolved from the namespaces in scope there, so

@@ -509,9 +509,9 @@ Class AU2x4404
      oNamespaceManager.AddNamespace("pkg", oXmlDocument.DocumentElement.NamespaceURI)
      oDocNavigator = oXmlDocument.CreateNavigator()
 
-     ' Only the part named /ppt/charts/chart1.xml is examined. If it is absent, or it holds no
-     ' c:chart, none of the checks run and the method returns True.
-     oNodes = oDocNavigator.Select("/pkg:package/pkg:part[@pkg:name='/ppt/charts/chart1.xml']/pkg:xmlData", oNamespaceManager)
+     ' The first part named /ppt/charts/chartN.xml is examined, whatever its number. If there is
+     ' none, or it holds no c:chart, none of the checks run and the method returns True.
+     oNodes = oDocNavigator.Select("/pkg:package/pkg:part[starts-with(@pkg:name,'/ppt/charts/chart')]/pkg:xmlData", oNamespaceManager)
      If oNodes.MoveNext Then
        ' Moves Current from pkg:xmlData to its first element child, the root of the chart part,
        ' so the prefix lookup and c:chart query start there.

@@ -309,9 +309,10 @@ Friend Class AU2x4405
             oXMLNamespaceManager.AddNamespace("pkg", oXDoc.DocumentElement.NamespaceURI)
 
             oXPathNav = oXDoc.CreateNavigator
-            ' Only the part named /ppt/charts/chart1.xml is read, so the style check looks at
-            ' that one chart part; Test calls this only after counting exactly one chart.
-            oXPathIter = oXPathNav.Select("/pkg:package/pkg:part[@pkg:name='/ppt/charts/chart1.xml']/pkg:xmlData", oXMLNamespaceManager)
+            ' The first part named /ppt/charts/chartN.xml is read, whatever its number, so the
+            ' style check looks at that one chart part; Test calls this only after counting
+            ' exactly one chart.
+            oXPathIter = oXPathNav.Select("/pkg:package/pkg:part[starts-with(@pkg:name,'/ppt/charts/chart')]/pkg:xmlData", oXMLNamespaceManager)
 
             If oXPathIter.MoveNext Then
                 ' Moves from pkg:xmlData to its first element child, the root element of the
