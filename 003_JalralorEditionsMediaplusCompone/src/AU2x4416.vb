@@ -460,7 +460,7 @@ Friend Class AU2x4416
             Dim oEx As New WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType.ToString(), ex)
             oEx.ErrorNumber = enuExceptionNumber.AU2x4416_TestComplete_Error
             Trace.TraceError("Error : " & oEx.ToString())
-            TraceHelp.DebutTrace(Me.GetType.ToString(), "TestComplete")
+            TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
             Throw oEx
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
