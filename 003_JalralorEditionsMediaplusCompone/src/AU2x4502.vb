@@ -370,7 +370,7 @@ Friend Class AU2x4502
                                 ex)
             appEx.ErrorNumber = CType(enuExceptionNumber.AU2x4502_Test_Error, Integer)
             Trace.TraceError("Error : " & appEx.ToString)
-            TraceHelp.DebutTrace(Me.GetType().ToString(), "Test")
+            TraceHelp.FinTrace(Me.GetType().ToString(), "Test")
             Throw appEx
         Finally
             objPresentation = Nothing
