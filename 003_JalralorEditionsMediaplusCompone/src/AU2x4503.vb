@@ -321,7 +321,12 @@ Friend Class AU2x4503
             ' order: file present (A), master names (F), theme applies (B), colours (C), fonts
             ' (D). Only the first failure is reported, and scoring is all or nothing, 0 or
             ' 100.
-            Theme(ooPres.SlideMaster.Theme, bColorTheme, bFontTheme)
+            Try
+                Theme(ooPres.SlideMaster.Theme, bColorTheme, bFontTheme)
+            Catch
+                ooPres.Close()
+                Throw
+            End Try
             If Not bColorTheme Then
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
