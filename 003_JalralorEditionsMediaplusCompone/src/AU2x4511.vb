@@ -340,10 +340,8 @@ Friend Class AU2x4511
                 If My.Component.ApplicationManager.Application.Presentations(i).Windows.Count <> 0 Then
                     NomPres = Resources.GetStringValue("File_DestinationName_2")
                     ' A presentation counts as file 2 when its name equals the destination
-                    ' name, or when it equals its own first (NomPres.Length - 4) characters as
-                    ' returned by safeSubstring. For example, a 12-character destination name
-                    ' gives a prefix length of 8.
-                    If My.Component.ApplicationManager.Application.Presentations(i).Name = NomPres Or My.Component.ApplicationManager.Application.Presentations(i).Name = OComm.safeSubstring(My.Component.ApplicationManager.Application.Presentations(i).Name, 0, NomPres.Length - 4) Then
+                    ' name, or that name without its AppExt extension.
+                    If My.Component.ApplicationManager.Application.Presentations(i).Name = NomPres Or My.Component.ApplicationManager.Application.Presentations(i).Name = OComm.safeSubstring(NomPres, 0, NomPres.Length - Resources.GetStringValue("AppExt").Length) Then
                         result.Score = 0
                         result.Message = Me.Resources.GetStringValue("Html_Response_D")
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_D")
