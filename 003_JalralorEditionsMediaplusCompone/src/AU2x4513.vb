@@ -329,6 +329,7 @@ Friend Class AU2x4513
             ElseIf ioShpObj.ActionSettings(Microsoft.Office.Interop.PowerPoint.PpMouseActivation.ppMouseOver).SoundEffect.Name <> CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_2") Then
                 result.Score = 0
                 result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_F")
+                Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf ioShpObj.ActionSettings(Microsoft.Office.Interop.PowerPoint.PpMouseActivation.ppMouseOver).Action <> Microsoft.Office.Interop.PowerPoint.PpActionType.ppActionNone Then
                 result.Score = 0
