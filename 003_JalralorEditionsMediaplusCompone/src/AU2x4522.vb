@@ -275,9 +275,9 @@ Class AU2x4522
                     bPointerColorError = True
                 End If
             Catch exCom As Runtime.InteropServices.COMException
-                ' An unreadable pointer colour is handled the same as a changed one, so it
-                ' scores 100 below.
-                bPointerColorError = True
+                ' An unreadable pointer colour is not scored. The error goes to the outer
+                ' handler below.
+                Throw
             End Try
 
             ' The flag is False only when the colour still equals the preset, meaning the
