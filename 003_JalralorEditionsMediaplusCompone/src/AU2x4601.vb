@@ -427,11 +427,10 @@ Friend Class AU2x4601
             End If
 
             'Check if the number of slides equals 1
-            If oPresentation.Slides.Count > 1 Then
+            If oPresentation.Slides.Count <> 1 Then
                 result.Score = 0
                 ' #1 is replaced by the actual slide count, for example 3. A presentation with
-                ' zero slides passes this check, and Item(1) below then throws, which surfaces as
-                ' AU2x4601_Test_Error instead of a score.
+                ' zero slides also fails this check, so Item(1) below always has a slide to read.
                 result.Message = Resources.GetStringValue("Html_Response_D").Replace("#1", oPresentation.Slides.Count.ToString())
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
