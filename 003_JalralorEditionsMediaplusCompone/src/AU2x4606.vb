@@ -345,7 +345,7 @@ Class AU2x4606
             End If
 
             '3- Vérifie le titre de la présentation à l'écran
-            slideCount = CType(ApplicationManager.Application.Presentations.Item(myPresentationName), Microsoft.Office.Interop.PowerPoint._Presentation).Tags.Count
+            slideCount = CType(ApplicationManager.Application.Presentations.Item(myPresentationName), Microsoft.Office.Interop.PowerPoint._Presentation).Slides.Count
             ' The caption of its first window is read here, before the presentation may be
             ' closed below.
             fileName = CType(ApplicationManager.Application.Presentations.Item(myPresentationName), Microsoft.Office.Interop.PowerPoint._Presentation).Windows.Item(1).Caption
@@ -358,9 +358,9 @@ Class AU2x4606
                 CType(ApplicationManager.Application.Presentations.Item(myPresentationCaption), Microsoft.Office.Interop.PowerPoint._Presentation).Windows.Item(1).Activate()
             End If
 
-            ' A score of 100 needs at least one tag and a caption equal to one of the two
-            ' accepted resource strings. For example, three tags and a caption equal to
-            ' Var_Presentation2003_2 pass, while zero tags fail even with the right caption.
+            ' A score of 100 needs at least one slide and a caption equal to one of the two
+            ' accepted resource strings. For example, three slides and a caption equal to
+            ' Var_Presentation2003_2 pass, while zero slides fail even with the right caption.
             ' Or and And evaluate both sides, so both resource lookups always run.
             If slideCount = 0 Or ((Not fileName = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Presentation2003_1")) And (Not fileName = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Presentation2003_2"))) Then
                 result.Score = 0
