@@ -28,7 +28,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.
         Public Property TemplatePath() As String
             Get
                 ' The getter reloads from the registry on every read, so a value set earlier is
-                ' overwritten whenever the Office 12.0 General key exists.
+                ' overwritten whenever the Office 12.0 General key supplies a path.
                 ReturnTemplatePath()
                 Return pisModeles
             End Get
@@ -110,20 +110,27 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.
 
 
             ' With no Office 12.0 Common\General key, pisModeles keeps its current value.
-            If oRegistryKey Is Nothing OrElse oRegistryKey.OpenSubKey("General") Is Nothing Then Exit Sub
+            If oRegistryKey Is Nothing Then Exit Sub
+            Dim oCommonKey As RegistryKey = oRegistryKey
+            oRegistryKey = oCommonKey.OpenSubKey("General", False)
+            oCommonKey.Close()
+            If oRegistryKey Is Nothing Then Exit Sub
 
-            oRegistryKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\12.0\Common\General", False)
+            Try
+                ' UserTemplates wins when present. Otherwise the Templates value is taken relative to
+                ' the roaming AppData Microsoft folder. With neither, pisModeles keeps its current value.
+                If oRegistryKey.GetValue("UserTemplates") Is Nothing Then
+                    If oRegistryKey.GetValue("Templates") Is Nothing Then Exit Sub
+                    ssubkey = oRegistryKey.GetValue("Templates").ToString
 
-            ' UserTemplates wins when present. Otherwise the Templates value is taken relative to
-            ' the roaming AppData Microsoft folder.
-            If oRegistryKey.GetValue("UserTemplates") Is Nothing Then
-                ssubkey = oRegistryKey.GetValue("Templates", 0).ToString
-
-                ProgramDataDir = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString, "Microsoft").ToString
-                pisModeles = Path.Combine(ProgramDataDir, ssubkey).ToString
-            Else
-                pisModeles = oRegistryKey.GetValue("UserTemplates").ToString
-            End If
+                    ProgramDataDir = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString, "Microsoft").ToString
+                    pisModeles = Path.Combine(ProgramDataDir, ssubkey).ToString
+                Else
+                    pisModeles = oRegistryKey.GetValue("UserTemplates").ToString
+                End If
+            Finally
+                oRegistryKey.Close()
+            End Try
         End Sub
 #End Region
 
