@@ -118,6 +118,7 @@ Namespace My.Component
                 Trace.TraceError("Error : " & myEx.ToString)
                 Throw myEx
             Finally
+                If RegKey IsNot Nothing Then RegKey.Close()
                 RegKey = Nothing
                 Trace.Unindent()
                 Trace.WriteLine("FIN function FinalTasks")
