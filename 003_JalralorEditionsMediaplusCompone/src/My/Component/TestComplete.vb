@@ -67,7 +67,7 @@ Namespace My.Component
                     If userParameters.OldDefaultPath <> "" Then
                         regKey.SetValue("Default", userParameters.OldDefaultPath)
                     Else
-                        regKey.DeleteValue("Default")
+                        regKey.DeleteValue("Default", False)
                     End If
                     If userParameters.OldSoundPath <> "" Then
                         ' SoundDir is written as ExpandString so that environment variables in the
@@ -101,8 +101,8 @@ Namespace My.Component
                     ' never creates it. It is written as a DWord.
                     If regKey.GetValue("ScreenTipScheme") IsNot Nothing Then
                         regKey.SetValue("ScreenTipScheme", userParameters.DisplayToolTips, RegistryValueKind.DWord)
-                        regKey.Close()
                     End If
+                    regKey.Close()
                 End If
 
             Catch ex As WindowsApplicationException
@@ -355,6 +355,9 @@ Namespace My.Component
             Finally
                 'Vider l'objet de la mémoire
                 oDialogBox = Nothing
+                If regKey IsNot Nothing Then
+                    regKey.Close()
+                End If
                 Trace.Unindent()
                 Trace.WriteLine("FIN function CommonTasks du TestComplete")
             End Try
