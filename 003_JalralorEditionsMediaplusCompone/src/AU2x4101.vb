@@ -80,6 +80,7 @@ Friend Class AU2x4101
             ' The application settings are saved only when PreInit reaches this point. Init
             ' and TestComplete rely on them.
             pioUserParameters = My.Component.PreInit.SaveParamApplication(Resources)
+            Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
             Return MyBase.PreInit()
 
         Catch ex As WindowsApplicationException

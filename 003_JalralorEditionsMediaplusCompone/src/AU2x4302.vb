@@ -583,6 +583,7 @@ Friend Class AU2x4302
                 End If
 
                 'Quitte la fonction si aucun fichier n'est ouvert
+                FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return MyReadyState
             End If
 

@@ -356,6 +356,7 @@ Friend Class AU2x4303
                         Return objReadyStateFolders
                     End If
                 End If
+                Call TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objReadyState
             End If
 

@@ -377,6 +377,7 @@ Friend Class AU2x4304
                         Return oCloseReadyState
                     End If
                 End If
+                TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
             ' Presentation settings are restored before the working file is closed. Application

@@ -467,6 +467,7 @@ Public Overrides Function TestComplete() As ReadyState
             End If
 
             'on sort de la fonction
+            TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Return ppReadyState
         End If
 

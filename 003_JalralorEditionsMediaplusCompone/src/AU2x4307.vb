@@ -567,6 +567,7 @@ Friend Class AU2x4307
                         Return oReadyState2
                     End If
                 End If
+                TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
 

@@ -484,6 +484,7 @@ Friend Class AU2x4309
 
                 End If
 
+                Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ouiReadyState
 
             End If

@@ -121,6 +121,7 @@ Friend Class AU2x4310
         End Try
 
         ' The base PreInit is reached only when both checks returned Ok.
+        TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
         Return MyBase.PreInit()
 
     End Function

@@ -55,6 +55,7 @@ Partial Class AU2x4318
             TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw objException
         End Try
+        TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
         Return MyBase.InitComplete
     End Function
 

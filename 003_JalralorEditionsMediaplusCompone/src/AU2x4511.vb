@@ -228,6 +228,7 @@ Friend Class AU2x4511
         Finally
             oFolderInfos = Nothing
         End Try
+        Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "InitComplete")
         Return MyBase.InitComplete()
     End Function
 #End Region

@@ -348,6 +348,7 @@ Friend Class AU2x4518
 
                 End If
 
+                TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodInfo.GetCurrentMethod().Name)
                 Return My.Component.TestComplete.CommonTasks(Resources)
             End If
 

@@ -397,6 +397,7 @@ Friend Class AU2x4608
                         Return oReadyState1
                     End If
                 End If
+                TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
             ' Restore the presentation parameters
