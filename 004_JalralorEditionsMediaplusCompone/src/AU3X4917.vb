@@ -230,6 +230,7 @@ Friend Class AU3x4917
                 oEx)
             myException.ErrorNumber = enuExceptionNumber.AU3x4917_InitComplete_Error
             Trace.TraceError("Error : " & myException.ToString)
+            Tools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw myException
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
