@@ -345,11 +345,12 @@ Class AU3x4103
         Dim lodoc As MsWord.Document = Nothing
         DebutTrace(Me.GetType.ToString, "getDocument")
         Try
-            For Each lodoc In My.Component.ApplicationManager.Application.Documents
+            For Each lodocItem As MsWord.Document In My.Component.ApplicationManager.Application.Documents
                 ' This is a loose suffix match on the name only. Test then compares the full
                 ' path separately, so a same-named file in another folder reaches
                 ' Html_Response_B rather than A.
-                If lodoc.Name.ToLower.EndsWith(CType(Me.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1").ToLower) Then
+                If lodocItem.Name.ToLower.EndsWith(CType(Me.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1").ToLower) Then
+                    lodoc = lodocItem
                     Exit For
                 End If
             Next
