@@ -418,10 +418,6 @@ Friend Class AU3x4105
 			' captured value.
 			My.Component.ApplicationManager.Application.ActiveWindow.View.ShowAll = bShowAllMarks
 
-			If blnDocumentCreated Then
-				oWordDocument.Close(Microsoft.Office.Interop.Word.WdSaveOptions.wdDoNotSaveChanges)
-			End If
-
 		Catch ex As WindowsApplicationException
 			TraceHelp.FinTrace(Me.GetType.ToString(), "RestoreUser105")
 			Throw
@@ -432,6 +428,9 @@ Friend Class AU3x4105
 			TraceHelp.FinTrace(Me.GetType.ToString(), "RestoreUser105")
 			Throw ex_
 		Finally
+			If blnDocumentCreated Then
+				oWordDocument.Close(Microsoft.Office.Interop.Word.WdSaveOptions.wdDoNotSaveChanges)
+			End If
 			oWordDocument = Nothing
 		End Try
 	End Sub
