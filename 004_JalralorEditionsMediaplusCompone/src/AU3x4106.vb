@@ -174,7 +174,7 @@ Friend Class AU3x4106
             'Taches a effectuer à la fin de l'init
             My.Component.Init.FinalTasks(Resources, Paths)
         Catch DoBaseExeption As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
-            TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
+            TraceHelp.FinTrace(Me.GetType.ToString, "Init")
             Throw 'attention pas de log sont déjà logés
         Catch Exp As System.Exception
             Dim DoBaseExeption As WindowsApplicationException
