@@ -214,14 +214,14 @@ Friend Class AU3x4111
             ' ---- Tâches communes ----
             piApiReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' Any state other than Ok ends the step before any settings are restored. On
-            ' Warning, files in the Jalralor folders are closed first, and the state from that
-            ' call is returned instead of the Warning.
+            ' Warning, files in the Jalralor folders are closed first; the Warning is returned
+            ' unless that close fails.
             If piApiReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If piApiReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
-                    piApiReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If piApiReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    Dim piApiCloseState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If piApiCloseState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, SZ_PRG_NAME)
-                        Return piApiReadyState
+                        Return piApiCloseState
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, SZ_PRG_NAME)

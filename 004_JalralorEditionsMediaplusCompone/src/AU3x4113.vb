@@ -305,11 +305,11 @@ Friend Class AU3x4113
                 ' the original one.
                 If oState.ReadyState = ReadyState.EnuReadyState.None Then
                     'Close all files in jalralor folders
-                    oState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                    Dim oCloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    If oCloseState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         'Trace
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
-                        Return oState
+                        Return oCloseState
                     End If
                 End If
                 'Trace

@@ -303,9 +303,9 @@ Friend Class AU3x4117
                 ' The resource text goes through convertDecimalSeparator before CSng, because
                 ' CSng parses with the current culture's decimal separator. Any unit other
                 ' than centimeters takes the inch value.
-                p_iSizeMargin = CSng(p_oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_SizeMarginCm")))
+                p_iSizeMargin = ApplicationManager.Application.CentimetersToPoints(CSng(p_oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_SizeMarginCm"))))
             Else
-                p_iSizeMargin = CSng(p_oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_SizeMarginPouce")))
+                p_iSizeMargin = ApplicationManager.Application.InchesToPoints(CSng(p_oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_SizeMarginPouce"))))
             End If
             '   Verifier l'orientation de la feuille.
             If (p_oDocument.PageSetup.Orientation <> Microsoft.Office.Interop.Word.WdOrientation.wdOrientLandscape) Then
@@ -318,9 +318,10 @@ Friend Class AU3x4117
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             '   Verifier Marge Haute de la feuille.
-            If (p_oDocument.Sections.Item(1).PageSetup.TopMargin <> p_iSizeMargin) Then
-                ' Only the first section's top margin is read, and it is compared for exact
-                ' equality with the resource value.
+            If (Math.Abs(p_oDocument.Sections.Item(1).PageSetup.TopMargin - p_iSizeMargin) > 0.05F) Then
+                ' Only the first section's top margin is read, and it is compared in points
+                ' with the resource value converted to points, to within the twentieth of a
+                ' point Word keeps (2.5 cm reads back as 70.85).
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
@@ -366,10 +367,10 @@ Friend Class AU3x4117
                 If (p_oReadyState.ReadyState = ReadyState.EnuReadyState.None) Then
                     ' This close runs only for Failed; other non-OK states return with files
                     ' left open.
-                    p_oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If (p_oReadyState.ReadyState <> ReadyState.EnuReadyState.OK) Then
+                    Dim p_oCloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    If (p_oCloseState.ReadyState <> ReadyState.EnuReadyState.OK) Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return p_oReadyState
+                        Return p_oCloseState
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

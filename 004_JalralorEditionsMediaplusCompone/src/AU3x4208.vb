@@ -322,10 +322,10 @@ Friend Class AU3x4208
                 ' fails, its own state is returned in place of the original one. Other states
                 ' that are not Ready are returned without cleanup.
                 If OReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
-                    OReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If OReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    Dim OCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If OCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return OReadyState
+                        Return OCloseReadyState
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -275,10 +275,10 @@ Friend Class AU3x4211
 				' Only NotReady triggers closing the files in the folders first. Any other
 				' non-Ready state is returned straight away.
 				If enuReturn.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
-					enuReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-					If enuReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+					Dim enuCloseReturn As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+					If enuCloseReturn.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 						FinTrace(Me.GetType.ToString(), "TestComplete")
-						Return enuReturn
+						Return enuCloseReturn
 					End If
 				End If
 				FinTrace(Me.GetType.ToString(), "TestComplete")

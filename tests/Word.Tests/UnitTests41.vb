@@ -55,7 +55,7 @@ Public Class UnitTests41
     Public Sub AU3x4117_LandscapeWithTopMargin()
         AssertScore(Run("AU3x4117", Sub(w)
                                         w.ActiveDocument.PageSetup.Orientation = MsWord.WdOrientation.wdOrientLandscape
-                                        w.ActiveDocument.Sections(1).PageSetup.TopMargin = 2.5F
+                                        w.ActiveDocument.Sections(1).PageSetup.TopMargin = w.CentimetersToPoints(2.5F)
                                     End Sub), 100)
     End Sub
 

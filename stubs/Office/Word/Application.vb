@@ -99,6 +99,15 @@ Public Class _Application
         End Get
     End Property
 
+    ''' <summary>A length in centimeters, in points (72 to the inch of 2.54 cm).</summary>
+    Public Function CentimetersToPoints(ByVal Centimeters As Single) As Single
+        Return Centimeters * 72.0F / 2.54F
+    End Function
+
+    Public Function InchesToPoints(ByVal Inches As Single) As Single
+        Return Inches * 72.0F
+    End Function
+
     Public Sub ChangeFileOpenDirectory(ByVal path As String)
         OpenDirectory = path
         Options.DefaultFilePath(WdDefaultFilePath.wdCurrentFolderPath) = path
