@@ -420,13 +420,13 @@ Friend Class AU3x4118
 			End If
 
 		Catch oEx As WindowsApplicationException
-			TraceHelp.DebutTrace(Me.GetType.ToString, NameOf(TestComplete))
+			TraceHelp.FinTrace(Me.GetType.ToString, NameOf(TestComplete))
 			Throw
 		Catch oEx As Exception
 			Dim oNewEx As New WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType.ToString, oEx)
 			oNewEx.ErrorNumber = enuExceptionNumber.AU3x4118_TestComplete_Error
 			Trace.TraceError("Error : " & oNewEx.ToString)
-			TraceHelp.DebutTrace(Me.GetType.ToString, NameOf(TestComplete))
+			TraceHelp.FinTrace(Me.GetType.ToString, NameOf(TestComplete))
 			Throw oNewEx
 		End Try
 		TraceHelp.FinTrace(Me.GetType.ToString, NameOf(TestComplete))
