@@ -210,7 +210,7 @@ Friend Class AU3x4306
             poExceptionWA.ErrorNumber = enuExceptionNumber.AU3x4306_Init_Error    'numéro d'erreur propre a la methode générant l'erreur   
             Trace.TraceError("Error : " + poExceptionWA.ToString())
             'Logger la trace
-            TraceHelp.DebutTrace(Me.[GetType]().ToString(), "Init")
+            TraceHelp.FinTrace(Me.[GetType]().ToString(), "Init") 'Pour la fin de fonction
 
             Throw poExceptionWA 'On remonte l'erreur
 
@@ -221,6 +221,9 @@ Friend Class AU3x4306
             poFolderInfosTemplate = Nothing
             poModelDocument = Nothing
         End Try
+
+        'Logger la trace
+        TraceHelp.FinTrace(Me.[GetType]().ToString(), "Init")
 
         'Passer au composant suivant
         Return MyBase.Init
