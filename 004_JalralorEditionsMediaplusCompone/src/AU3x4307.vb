@@ -339,10 +339,10 @@ Partial Friend Class AU3x4307 : Inherits Jalralor.Editions.Mediaplus.Client.Plug
             rpeTestResultt = My.Component.TestComplete.CommonTasks(Resources)
             If rpeTestResultt.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 If rpeTestResultt.ReadyState = ReadyState.EnuReadyState.None Then
-                    rpeTestResultt = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If rpeTestResultt.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                    Dim rpeCloseResult As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If rpeCloseResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return rpeTestResultt
+                        Return rpeCloseResult
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
