@@ -181,7 +181,7 @@ Friend Class AU3x4309
 #Region " Init "
     Public Overrides Function Init() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim ioApplication As Microsoft.Office.Interop.Word.Document = Nothing
-        Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Init")
+        Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
 
         '--> Capture de toutes les erreurs et exceptions de type Try...Catch...
         Dim ioFolderInfos As Client.Plugin.Base.Component.FolderInfos
@@ -277,13 +277,22 @@ Friend Class AU3x4309
                 ' The lists are created again on each run, so values kept from an earlier run
                 ' are discarded.
                 pioRegistryNewDictionnaries = New List(Of RegistryValue)
-                ' Récupère la liste des dictionnaires et les stocke dans deux listes
-                GetDicRegistryValues(ioRegKeyCustomDicus)
-                ' Efface les valeurs des dictionnaires enregistrées dans le registre
-                ClearDicRegistryValues(ioRegKeyCustomDicus)
-                ' Insère le dictionnaire JALRALOR en tête de liste puis renumérote les dictionnaires originaux
-                SetNewDicRegistryValues(ioRegKeyCustomDicus)
-                ioRegKeyCustomDicus.Close()
+                Try
+                    ' Récupère la liste des dictionnaires et les stocke dans deux listes
+                    GetDicRegistryValues(ioRegKeyCustomDicus)
+                    ' Efface les valeurs des dictionnaires enregistrées dans le registre
+                    ClearDicRegistryValues(ioRegKeyCustomDicus)
+                    ' Insère le dictionnaire JALRALOR en tête de liste puis renumérote les dictionnaires originaux
+                    Try
+                        SetNewDicRegistryValues(ioRegKeyCustomDicus)
+                    Catch
+                        ClearDicRegistryValues(ioRegKeyCustomDicus)
+                        RestoreDicRegistryValues(ioRegKeyCustomDicus)
+                        Throw
+                    End Try
+                Finally
+                    ioRegKeyCustomDicus.Close()
+                End Try
             End If
 
             ' Active la vérification de grammaire et d'orthographe
@@ -395,7 +404,7 @@ Friend Class AU3x4309
 
         Dim ioTemp As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim ioTempClose As Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim ioRegKeyCustomDicus As Microsoft.Win32.RegistryKey
+        Dim ioRegKeyCustomDicus As Microsoft.Win32.RegistryKey = Nothing
 
         Try
             '--> Common tasks
@@ -466,11 +475,12 @@ Friend Class AU3x4309
             Dim jalralorEx As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " + Me.GetType.ToString, ex)
             jalralorEx.ErrorNumber = enuExceptionNumber.AU3x4309_TestComplete_Error
             Trace.TraceError("Error : " & jalralorEx.ToString)
-            Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
+            Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Throw jalralorEx
         Finally
-            ' When the key existed it was already closed above; this line only drops the
-            ' reference.
+            ' The key is closed here as well, in case an error left it open, and the
+            ' reference is dropped.
+            If Not (ioRegKeyCustomDicus Is Nothing) Then ioRegKeyCustomDicus.Close()
             ioRegKeyCustomDicus = Nothing
         End Try
 

@@ -291,15 +291,24 @@ Friend Class AU3x4310
                 pioRegistryOldDictionnaries = New List(Of RegistryValue)
                 pioRegistryNewDictionnaries = New List(Of RegistryValue)
 
-                'recover and clear the dictionnaries keys in the registry
-                GetDicRegistryValues(regKey)
+                Try
+                    'recover and clear the dictionnaries keys in the registry
+                    GetDicRegistryValues(regKey)
 
-                ClearDicRegistryValues(regKey)
+                    ClearDicRegistryValues(regKey)
 
 
-                'set the new key in the registry
-                SetNewDicRegistryValues(regKey, True)
-                regKey.Close()
+                    'set the new key in the registry
+                    Try
+                        SetNewDicRegistryValues(regKey, True)
+                    Catch
+                        ClearDicRegistryValues(regKey)
+                        RestoreDicRegistryValues(regKey)
+                        Throw
+                    End Try
+                Finally
+                    regKey.Close()
+                End Try
             End If
 
 
@@ -588,6 +597,7 @@ Friend Class AU3x4310
             TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
             Throw oEx
         Finally
+            If Not RegKey Is Nothing Then RegKey.Close()
             RegKey = Nothing
         End Try
 
