@@ -642,14 +642,15 @@ Friend Class AU3x4310
             sDico = ioRead.ReadToEnd
             ioRead.Close()
 
-            sDico.Replace(vbLf, "")
+            Dim sLines As New List(Of String)(sDico.Split(New String() {vbCrLf}, StringSplitOptions.None))
 
-            ' Each word is removed together with the carriage return that follows it. Replace
-            ' is case-sensitive, and an entry on the last line with no line break after it is
-            ' not matched.
+            ' Each line equal to a word is removed together with its line break. The
+            ' comparison is case-sensitive and applies to whole lines only.
             For i = 0 To WordsToDelete.Length - 1
-                sDico = sDico.Replace(WordsToDelete(i) + vbCr, "")
+                While sLines.Remove(WordsToDelete(i))
+                End While
             Next
+            sDico = String.Join(vbCrLf, sLines.ToArray())
 
             ' Passing False overwrites the whole file with the edited text.
             ioWrite = New IO.StreamWriter(FileDico, False, System.Text.Encoding.Unicode)
