@@ -344,6 +344,7 @@ Friend Class AU3x4105
 					End If
 				End If
 
+				TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
 				Return ReadyState
 			End If
 

@@ -432,6 +432,7 @@ Friend Class AU3x4110
                 End If
                 ' Any other non-Ok state returns without restoring document or application
                 ' settings.
+                Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return loReadyState
             Else
                 'RESTAURATION DES PARAMETRES DOCUMENT

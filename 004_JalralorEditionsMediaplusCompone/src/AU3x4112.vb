@@ -392,6 +392,7 @@ Friend Class AU3x4112
         End If
         ' Any state other than Ok is returned as is, including PartialOk after a successful
         ' folder cleanup. The restore steps below are then skipped.
+        Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
         Return ReadyState
       End If
 

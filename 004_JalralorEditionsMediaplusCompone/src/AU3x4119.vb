@@ -378,6 +378,7 @@ Friend Class AU3x4119
                     End If
                 End If
 
+                FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return oResponse
             End If
 

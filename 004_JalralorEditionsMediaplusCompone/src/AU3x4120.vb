@@ -300,6 +300,7 @@ Friend Class AU3x4120
                 End If
                 ' Returned even when the folder files were closed successfully, so the caller
                 ' still sees the partial state.
+                TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oRdy
             End If
 

@@ -378,6 +378,7 @@ Friend Class AU3x4311
 
                 ' Here closing succeeded or was not attempted, and the state from CommonTasks is
                 ' returned.
+                FinTrace(Me.GetType.ToString, "TestComplete")
                 Return reState
             End If
 

@@ -378,6 +378,7 @@ Friend Class AU3x4314
 						Return lioCloseReadyState
 					End If
 				End If
+				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 				Return lioReadyState
 			End If
 

@@ -252,6 +252,7 @@ Friend Class AU3x4612
                         Return lioReadyState
                     End If
                 End If
+                TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lioTestComplete
             End If
 
