@@ -504,6 +504,7 @@ Friend Class AU3x4410
             ' so the caller carries on.
             TraceHelp.FinTrace(Me.GetType.ToString, "DeleteRecentDocument", "Exception")
         Finally
+            If RegistryKey IsNot Nothing Then RegistryKey.Close()
             RegistryKey = Nothing
         End Try
 
