@@ -389,6 +389,7 @@ Friend Class AU3x4411
             tools.TraceHelp.FinTrace(Me.GetType.ToString, "DeleteRecentDocument", "Error Suppression clée fichier récent")
             Trace.TraceWarning("Error Suppression clée fichier récent")
         Finally
+            If objSetting IsNot Nothing Then objSetting.Close()
             objSetting = Nothing
         End Try
 
