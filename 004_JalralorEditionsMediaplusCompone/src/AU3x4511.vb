@@ -314,10 +314,10 @@ Class AU3x4511
                 For j = 1 To 6
 
                     ' Word ends each cell's Range.Text with the end-of-cell marker, so an empty
-                    ' cell gives only two characters and Substring(0, 5) throws. That exception
-                    ' comes out as AU3x4511_Test_Error, not as a score of 0. Only the first five
+                    ' cell gives only two characters. A shorter text is kept whole and then
+                    ' scored as a mismatch. Only the first five
                     ' characters are compared; any text after them is ignored.
-                    TabTextTable(compt) = oOpenedDocument.Tables.Item(1).Columns(i).Cells(j).Range.Text.Substring(0, 5)
+                    TabTextTable(compt) = Microsoft.VisualBasic.Strings.Left(oOpenedDocument.Tables.Item(1).Columns(i).Cells(j).Range.Text, 5)
                     compt += 1
                 Next
             Next
