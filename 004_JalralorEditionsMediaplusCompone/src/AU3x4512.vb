@@ -430,6 +430,7 @@ Friend Class AU3x4512
     Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As Client.Plugin.Base.AssignedUnit.ReadyState
         ' Déclaration des variables locales
         Dim blnBoolean As Boolean
+        Dim blnFieldCodesSaved As Boolean = False
         Dim intNumber1 As Int32 = 0
         Dim intNumber2 As Int32 = 0
         Dim oDocumentWord As Microsoft.Office.Interop.Word.Document = Nothing
@@ -451,6 +452,7 @@ Friend Class AU3x4512
 
             ' Vérification des affichages de codes champs
             blnBoolean = My.Component.ApplicationManager.Application.ActiveWindow.View.ShowFieldCodes
+            blnFieldCodesSaved = True
             ' With field codes shown, the cell's text includes the field code, so the "=" search
             ' below can find a formula field.
             My.Component.ApplicationManager.Application.ActiveWindow.View.ShowFieldCodes = True
@@ -521,6 +523,11 @@ Friend Class AU3x4512
             Throw eAppEx
 
         Finally
+
+            ' Restauration de l'affichage des codes champs
+            If blnFieldCodesSaved Then
+                My.Component.ApplicationManager.Application.ActiveWindow.View.ShowFieldCodes = blnBoolean
+            End If
 
             ' Libération de l'objet document
             oDocumentWord = Nothing
