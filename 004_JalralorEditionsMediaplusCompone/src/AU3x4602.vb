@@ -415,9 +415,8 @@ Partial Friend Class AU3x4602
             monex.ErrorNumber = enuExceptionNumber.AU3x4602_ReturnSizeValues_Error
             Trace.TraceError("Error : " & monex.ToString)
             tracehelp.FinTrace(Me.GetType.ToString, "ReturnSizeValues")
-            ' The error is traced and the sub returns without throwing. The caller gets whatever
-            ' the arrays held at that point, with 0 in every slot not yet filled.
-            Exit Sub
+            ' The error is traced and thrown to the caller with this class's number.
+            Throw monex
         Finally
 
             oTools = Nothing
