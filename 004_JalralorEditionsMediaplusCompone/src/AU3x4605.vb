@@ -381,9 +381,7 @@ Partial Friend Class AU3x4605
             localReadyState = _
                 My.Component.TestComplete.CloseOtherFiles( _
                 Resources)
-            If localReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                FinTrace(Me.GetType.ToString, "TestComplete")
-            End If
+            FinTrace(Me.GetType.ToString, "TestComplete")
 
             ' The CloseOtherFiles result is returned whether it is Ok or not, and
             ' MyBase.TestComplete is not called on any path of this method.
