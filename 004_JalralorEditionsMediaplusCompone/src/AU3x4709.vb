@@ -418,7 +418,7 @@ Friend Class AU3x4709
             ' Trace de débug de l'erreur
             System.Diagnostics.Trace.TraceError("Error : " & WAEx.ToString())
             ' Suivi de la classe
-            Tools.TraceHelp.DebutTrace(Me.GetType().ToString, "Test")
+            Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test")
             Throw WAEx
 
         Finally
