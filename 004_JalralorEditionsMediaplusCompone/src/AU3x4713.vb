@@ -224,6 +224,7 @@ Friend Class AU3x4713
             Dim oex As New Common.Exceptions.WindowsApplicationException(String.Concat("Une erreur est survenue durant la phase de pré-test de la classe : ", Me.GetType.ToString), ex)
             oex.ErrorNumber = CInt(enuExceptionNumber.AU3x4713_PreTest_Error)
             Trace.TraceError(String.Concat("Error : ", oex.ToString))
+            Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Throw oex
         Finally
             ' oTmpDoc is only filled by GetDocument and is not used after it.
