@@ -416,7 +416,7 @@ Class AU3x4714
                                TraceHelp.FinTrace(Me.GetType.ToString(), "testMessageState","enuMessageState.MessageE")
                                Return enuMessageState.MessageE
                            End If
-                           If (sParamDataCode.Substring(2, sFriday.Length)).ToLower <> sFriday Then
+                           If (sParamDataCode.Substring(2, sFriday.Length)).ToLower <> sFriday.ToLower Then
                                TraceHelp.FinTrace(Me.GetType.ToString(), "testMessageState", "MessageE")
                                Return enuMessageState.MessageE
                            End If
