@@ -199,7 +199,7 @@ Friend Class AU3x4715
             Throw AppExcept2
         End Try
 
-        Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
+        Tools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
         Return MyBase.InitComplete
     End Function
 
@@ -413,7 +413,7 @@ Friend Class AU3x4715
                         Return eCloseReadyState
                     End If
                 End If
-                Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
+                Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return eReadyState
             End If
 
@@ -506,7 +506,7 @@ Friend Class AU3x4715
             exTest2 = New WindowsApplicationException("Une erreur est survenue durant l'appel de la méthode testTables dans le Pretest de l'AU 715", exTest)
             exTest2.ErrorNumber = enuExceptionNumber.AU3x4715_testTables_Error
             Trace.TraceError("Error : " & exTest2.ToString)
-            Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "testTables")
+            Tools.TraceHelp.FinTrace(Me.GetType.ToString, "testTables")
             Throw exTest2
         End Try
 

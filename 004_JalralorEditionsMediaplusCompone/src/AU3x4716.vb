@@ -100,7 +100,7 @@ Friend Class AU3x4716
             objWinException.ErrorNumber = enuExceptionNumber.AU3x4716_PreInit_Error
 
             Trace.TraceError("Error : " & objWinException.ToString)
-            TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
+            TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 
             Throw objWinException
         End Try
@@ -162,7 +162,7 @@ Friend Class AU3x4716
             objWinException.ErrorNumber = enuExceptionNumber.AU3x4716_Init_Error
 
             Trace.TraceError("Error : " & objWinException.ToString)
-            TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
+            TraceHelp.FinTrace(Me.GetType.ToString, "Init")
 
             Throw objWinException
         Finally
@@ -171,7 +171,7 @@ Friend Class AU3x4716
             inoFolderToCopyInTemplate = Nothing
             WordObject = Nothing
         End Try
-        TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
+        TraceHelp.FinTrace(Me.GetType.ToString, "Init")
         Return MyBase.Init
     End Function
 
@@ -186,14 +186,14 @@ Friend Class AU3x4716
                 My.Component.ApplicationManager.Application.ActiveDocument.Save()
             End If
         Catch ex As WindowsApplicationException
-            TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
+            TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw
         Catch ex As System.Exception
             Dim objWinException As New eCS.WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, ex)
             objWinException.ErrorNumber = enuExceptionNumber.AU3x4716_InitComplete_Error
 
             Trace.TraceError("Error : " & objWinException.ToString)
-            TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
+            TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
 
             Throw objWinException
         End Try

@@ -159,13 +159,12 @@ Friend Class AU3x4811
 
         Catch ex As Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException
             Tools.TraceHelp.FinTrace([GetType].ToString(), "Init")
-            Tools.TraceHelp.FinTrace([GetType].ToString(), "Init")
             Throw
         Catch ex As Exception
             Dim oEx As New Global.Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & [GetType].ToString(), ex)
             oEx.ErrorNumber = enuExceptionNumber.AU3x4811_Init_Error
             Trace.TraceError("Error : " & oEx.ToString)
-            Tools.TraceHelp.DebutTrace([GetType].ToString(), "Init")
+            Tools.TraceHelp.FinTrace([GetType].ToString(), "Init")
             Throw oEx
         Finally
             '
