@@ -245,6 +245,9 @@ Partial Class AU3x4803
             'Définition de la trace d'erreur.
             System.Diagnostics.Trace.TraceError(String.Concat("Error : ", BaseException.ToString))
 
+            'Trace.
+            AUT.TraceHelp.FinTrace(Me.GetType.ToString, "Init")
+
             'Levée de l'erreur.
             Throw BaseException
 
