@@ -72,6 +72,8 @@ Partial Friend Class AU3x4914
 
             Trace.TraceError("Error : " + waex.ToString())
 
+            TraceHelp.FinTrace(Me.GetType().ToString(), "Init")
+
             Throw waex
         Finally
             ' Only the local reference is dropped; the document stays open in Word for the
