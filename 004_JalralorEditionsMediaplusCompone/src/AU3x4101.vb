@@ -180,6 +180,7 @@ Friend Class AU3x4101
 
 
         Catch ex As WindowsApplicationException
+            FinTrace(Me.GetType.ToString, "InitComplete")
             Throw
         Catch ex As Exception
             Dim oEx As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, ex)

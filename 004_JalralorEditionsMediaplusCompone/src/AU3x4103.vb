@@ -319,6 +319,7 @@ Class AU3x4103
             End If
 
         Catch ex As WindowsApplicationException
+            FinTrace(Me.GetType.ToString, "TestComplete")
             Throw
         Catch ex As System.Exception
             Dim WAEx As WindowsApplicationException

@@ -176,6 +176,7 @@ Friend Class AU3x4107
             Dim owindowsApplicationException As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, oEx)
             owindowsApplicationException.ErrorNumber = enuExceptionNumber.AU3x4107_Init_Error
             System.Diagnostics.Trace.TraceError("Error : " & owindowsApplicationException.ToString)
+            TraceHelp.FinTrace(Me.GetType.ToString, "Init")
             Throw owindowsApplicationException
         Finally
             ' Setting these to Nothing drops only the .NET references. The document stays open
@@ -216,6 +217,7 @@ Friend Class AU3x4107
             Dim owindowsApplicationException As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, oEx)
             owindowsApplicationException.ErrorNumber = enuExceptionNumber.AU3x4107_InitComplete_Error
             System.Diagnostics.Trace.TraceError("Error : " & owindowsApplicationException.ToString)
+            TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw owindowsApplicationException
         End Try
 

@@ -189,6 +189,7 @@ Friend Class AU3x4109
 			My.Component.Init.FinalTasks(Resources, Paths)
 
 		Catch ex As Exceptions.WindowsApplicationException
+			TraceHelp.FinTrace(Me.GetType.ToString, "Init")
 			Throw
 
 		Catch ex As Exception
@@ -272,6 +273,7 @@ Friend Class AU3x4109
 			Dim oEx As New Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType.ToString, ex)
 			oEx.ErrorNumber = enuExceptionNumber.AU3x4109_PreTest_Error
 			Trace.TraceError("Error " & oEx.ToString)
+			TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 			Throw oEx
 		Finally
 			oDocument = Nothing

@@ -229,6 +229,7 @@ Friend Class AU3x4213
                 Dim lc_exApplication As New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType.ToString, ex)
                 lc_exApplication.ErrorNumber = enuExceptionNumber.AU3x4213_PreTest_Error
                 Trace.TraceError("Error : " & lc_exApplication.ToString)
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Throw lc_exApplication
             End Try
         Finally

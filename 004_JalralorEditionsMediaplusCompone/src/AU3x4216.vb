@@ -158,6 +158,7 @@ Friend Class AU3x4216
                                                        Me.GetType.ToString, ex)
             exWA.ErrorNumber = enuExceptionNumber.AU3x4216_Init_Error
             Trace.TraceError("Error : " + exWA.ToString)
+            TraceHelp.FinTrace(Me.GetType.ToString, "Init")
             Throw exWA
 
         Finally

@@ -224,6 +224,7 @@ Friend Class AU3x4218
                 Dim cwaeNew As New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType.ToString, ex)
                 cwaeNew.ErrorNumber = enuExceptionNumber.AU3x4218_PreTest_Error
                 Trace.TraceError("Error : " & cwaeNew.ToString)
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Throw cwaeNew
             End Try
         Finally

@@ -192,6 +192,7 @@ Friend Class AU3x4219
 
         Catch loEx As WindowsApplicationException
 
+            TraceHelp.FinTrace(Me.GetType.ToString, "Init")
             Throw
 
         Catch loEx As Exception

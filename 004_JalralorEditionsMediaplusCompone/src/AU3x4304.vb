@@ -196,6 +196,7 @@ Public Overrides Function InitComplete() As ReadyState
         Dim myNewException As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, ex)
         myNewException.ErrorNumber = CInt(enuExceptionNumber.AU3x4304_InitComplete_Error)
         Trace.TraceError("Error : " & myNewException.ToString)
+        TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
         Throw myNewException
     End Try
 

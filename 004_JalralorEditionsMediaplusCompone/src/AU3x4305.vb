@@ -163,6 +163,7 @@ Friend Class AU3x4305 : Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
             Dim WindowsApplicationException As New WindowsApplicationException(String.Concat("Une erreur est survenue durant la phase d'initialisation de la classe : ", Me.GetType.ToString), ex)
             WindowsApplicationException.ErrorNumber = enuExceptionNumber.AU3x4305_Init_Error
             Trace.TraceError(String.Concat("Error : ", WindowsApplicationException.ToString))
+            TraceHelp.FinTrace(Me.GetType.ToString, "Init")
             Throw WindowsApplicationException
 
         Finally

@@ -371,6 +371,7 @@ Partial Friend Class AU3x4307 : Inherits Jalralor.Editions.Mediaplus.Client.Plug
             End If
 
         Catch ex As WindowsApplicationException
+            TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Throw
         Catch ex As Exception
             Dim oEx As New WindowsApplicationException(("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType.ToString), ex)

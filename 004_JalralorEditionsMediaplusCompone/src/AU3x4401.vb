@@ -97,6 +97,7 @@ Class AU3x4401
             Dim myWindowsAppEx As WindowsApplicationException = New WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType.ToString, ex)
             myWindowsAppEx.ErrorNumber = CInt(enuExceptionNumber.AU3x4401_PreInit_Error)
             Trace.TraceError("Error : " & ex.ToString)
+            Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodInfo.GetCurrentMethod.Name)
             Throw myWindowsAppEx
 
         End Try

@@ -246,6 +246,7 @@ Friend Class AU3x4411
             NewExp = New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType.ToString, ex)
             NewExp.ErrorNumber = enuExceptionNumber.AU3x4411_PreTest_Error
             Trace.TraceError("Error : " & NewExp.ToString)
+            tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Throw NewExp
         Finally
             document = Nothing

@@ -313,6 +313,7 @@ Friend Class AU3x4502
 #Region "Debug"
             Trace.TraceError("Error : " & ioNewException.ToString)
 #End Region
+            FinTrace(Me.GetType.ToString, "Test")
             Throw ioNewException
         Finally
             ioWordDoc = Nothing

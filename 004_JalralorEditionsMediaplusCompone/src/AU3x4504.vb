@@ -508,6 +508,7 @@ Partial Friend Class AU3x4504
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "isTableOk504", "Ok")
             Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
         Catch ex As Exceptions.WindowsApplicationException
+            Tools.TraceHelp.FinTrace(Me.GetType.ToString, "isTableOk504")
             Throw
         Catch ex As Exception
             Dim oAppException As New Exceptions.WindowsApplicationException( _
@@ -558,6 +559,7 @@ Partial Friend Class AU3x4504
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "IsBookmarkOK504", "Ok")
             Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
         Catch ex As Exceptions.WindowsApplicationException
+            Tools.TraceHelp.FinTrace(Me.GetType.ToString, "IsBookmarkOK504")
             Throw
         Catch ex As Exception
             Dim oAppException As New Exceptions.WindowsApplicationException( _

@@ -234,6 +234,7 @@ Class AU3x4507
             Dim ExceptionToGenerate As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType().ToString(), ex)
             ExceptionToGenerate.ErrorNumber = enuExceptionNumber.AU3x4507_PreTest_Error
             Trace.TraceError("Error : " & ExceptionToGenerate.ToString)
+            Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
             Throw ExceptionToGenerate
         Finally
             oDocument = Nothing
@@ -314,6 +315,7 @@ Class AU3x4507
             Dim ExceptionToGenerate As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType().ToString(), ex)
             ExceptionToGenerate.ErrorNumber = enuExceptionNumber.AU3x4507_Test_Error
             Trace.TraceError("Error : " & ExceptionToGenerate.ToString)
+            Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test")
             Throw ExceptionToGenerate
         Finally
             oDocument = Nothing

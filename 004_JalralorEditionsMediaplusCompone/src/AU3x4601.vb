@@ -239,6 +239,7 @@ Partial Friend Class AU3x4601
             Dim AppEx As New Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " + Me.GetType().ToString(), Ex)
             AppEx.ErrorNumber = enuExceptionNumber.AU3x4601_InitComplete_Error
             Trace.TraceError("Error : " + AppEx.ToString())
+            TraceHelp.FinTrace(Me.GetType().ToString(), "InitComplete")
             Throw AppEx
 
         End Try

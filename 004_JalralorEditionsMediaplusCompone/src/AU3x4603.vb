@@ -159,6 +159,7 @@ Partial Friend Class AU3x4603
             Dim myex As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, ex)
             myex.ErrorNumber = enuExceptionNumber.AU3x4603_Init_Error
             Trace.TraceError("Error : " & myex.ToString)
+            TraceHelp.FinTrace(Me.GetType.ToString, "Init")
             Throw myex
         Finally
             poFolderInfos = Nothing

@@ -276,6 +276,7 @@ Friend Class AU3x4604
             TraceHelp.FinTrace(Me.GetType.ToString, "isPreTest604Ok", "Ok")
             Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
         Catch ex As Common.Exceptions.WindowsApplicationException
+            TraceHelp.FinTrace(Me.GetType.ToString, "isPreTest604Ok")
             Throw
         Catch ex As Exception
             Dim oWinAppEx As New Common.Exceptions.WindowsApplicationException(String.Concat(New String(0) {"Une erreur est survenue durant la vérification du nombre de shape"}), ex)

@@ -165,6 +165,7 @@ Class AU3x4801
             Dim lex As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, ex)
             lex.ErrorNumber = enuExceptionNumber.AU3x4801_Init_Error
             Trace.TraceError("Error : " & lex.ToString)
+            Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Init")
             Throw lex
         Finally
             ' This only drops the local references. The document stays open in Word for the

@@ -464,6 +464,7 @@ Partial Friend Class AU3x4804
             End If
 
         Catch ex As Exceptions.WindowsApplicationException
+            TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Throw
         Catch ex As Exception
             Dim oEx As Exceptions.WindowsApplicationException

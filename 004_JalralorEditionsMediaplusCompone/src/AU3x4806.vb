@@ -134,6 +134,7 @@ Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
 				My.Component.ApplicationManager.Application.ActiveDocument.Save()
 			End If
 		Catch ex As WindowsApplicationException
+			FinTrace(Me.GetType.ToString, "InitComplete")
 			Throw
 		Catch ex As Exception
 			Dim oEx As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, ex)

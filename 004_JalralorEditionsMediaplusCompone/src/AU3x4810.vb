@@ -286,6 +286,7 @@ Partial Class AU3x4810
 
                 Trace.TraceError("Error : " & objEx.ToString)
 
+                Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Init")
                 Throw objEx
 
             End Try

@@ -323,6 +323,7 @@ Partial Friend Class AU3x4814
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "LevelOk", "False")
             Return False
         Catch wexException As Common.Exceptions.WindowsApplicationException
+            Tools.TraceHelp.FinTrace(Me.GetType.ToString, "LevelOk")
             Throw
         Catch ex As Exception
             Dim erException As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la vérification de la fonction LevelOk du point : " & Me.GetType.ToString, ex)

@@ -360,6 +360,7 @@ Friend Class AU3x4903
             result.Message = Me.Resources.HtmlWellDone
 
         Catch exp As WindowsApplicationException
+            Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test")
             Throw
         Catch ex As System.Exception
             Dim oEx As New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType.ToString, ex)

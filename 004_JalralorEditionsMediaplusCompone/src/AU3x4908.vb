@@ -119,6 +119,7 @@ Friend Class AU3x4908
             e.ErrorNumber = enuExceptionNumber.AU3x4908_PreInit_Error
             Trace.TraceError("Error : " & e.ToString)
 
+            FinTrace(Me.GetType.ToString, "PreInit")
             Throw e
 
         End Try

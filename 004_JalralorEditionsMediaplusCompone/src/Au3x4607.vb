@@ -197,6 +197,8 @@ Partial Class AU3x4607
 
         Catch ex As WindowsApplicationException
 
+            TraceHelp.FinTrace(Me.GetType.ToString, "Init")
+
             Throw
 
         Catch ex As Exception
