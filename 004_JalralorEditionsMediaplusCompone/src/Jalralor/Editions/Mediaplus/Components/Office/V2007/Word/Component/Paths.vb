@@ -159,6 +159,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Word.Compon
             Else
                 pisModeles = CUserDossierModeles.GetValue("UserTemplates").ToString
             End If
+            CUserDossierModeles.Close()
         End Sub
 
     End Class
