@@ -247,11 +247,13 @@ Namespace My.Component
         ''' <remarks></remarks>
         Private Shared Sub CloseDocuments()
             Dim wioDocs As Document
+            Dim j As Integer
             Trace.WriteLine("DEBUT function CloseDocuments")
             Trace.Indent()
             Try
                 'Fermeture des documents
-                For Each wioDocs In pioApplication.Documents      ' parcourt de la collection de documents
+                For j = pioApplication.Documents.Count To 1 Step -1      ' parcourt de la collection de documents
+                    wioDocs = pioApplication.Documents.Item(j)
                     ' False closes the document without saving and without a prompt to the user.
                     wioDocs.Close(False)                    ' fermeture du document
                     wioDocs = Nothing

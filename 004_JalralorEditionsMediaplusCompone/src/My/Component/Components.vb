@@ -103,6 +103,7 @@ Namespace My.Component
                 NewWindowsException.ErrorNumber = enuExceptionNumber.TestComplete_RestoreParamApplication_Error
                 Throw NewWindowsException
             Finally
+                If Not oKey Is Nothing Then oKey.Close()
                 Trace.Unindent()
                 Trace.WriteLine("FIN function RestoreParamApplication")
             End Try
@@ -174,6 +175,7 @@ Namespace My.Component
             ' File_DestinationName_1 to File_DestinationName_iNbFile. Names are compared
             ' case-insensitively. An iNbFile of zero or less closes nothing.
             Dim i As Integer
+            Dim j As Integer
             Dim oDocument As MSWord.Document = Nothing
 
             Trace.WriteLine("DEBUT function CloseWorkingFile")
@@ -184,7 +186,8 @@ Namespace My.Component
                 For i = 1 To iNbFile
 
                     'Fermer le fichier avec le bon nom
-                    For Each oDocument In My.Component.ApplicationManager.Application.Documents
+                    For j = My.Component.ApplicationManager.Application.Documents.Count To 1 Step -1
+                        oDocument = My.Component.ApplicationManager.Application.Documents.Item(j)
 
                         ' For example, with i = 2 the name is looked up under
                         ' "File_DestinationName_2".
@@ -325,13 +328,15 @@ Namespace My.Component
         Friend Shared Sub CloseNewFiles()
 
             Dim oDocument As MSWord.Document = Nothing
+            Dim j As Integer
 
             Trace.WriteLine("DEBUT function CloseNewFiles")
             Trace.Indent()
 
             Try
 
-                For Each oDocument In My.Component.ApplicationManager.Application.Documents
+                For j = My.Component.ApplicationManager.Application.Documents.Count To 1 Step -1
+                    oDocument = My.Component.ApplicationManager.Application.Documents.Item(j)
                     ' An empty Path means the document has never been saved. Such documents are
                     ' closed, discarding their content.
                     If oDocument.Path = "" Then

@@ -58,6 +58,7 @@ Friend NotInheritable Class PreInit
 
         Dim newException As MDIRS.Exceptions.WindowsApplicationException
         Dim oldDocument As MsWord.Document
+        Dim j As Integer
         Dim appState As ApplicationManager.EnuApplicationSate
 
         Try
@@ -69,7 +70,8 @@ Friend NotInheritable Class PreInit
                 ApplicationManager.CreateNewApplication(processName)
             End If
 
-            For Each oldDocument In ApplicationManager.Application.Documents
+            For j = ApplicationManager.Application.Documents.Count To 1 Step -1
+                oldDocument = ApplicationManager.Application.Documents.Item(j)
                 oldDocument.Close()
                 oldDocument = Nothing
             Next
