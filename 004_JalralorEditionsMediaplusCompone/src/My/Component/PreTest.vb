@@ -487,7 +487,7 @@ Friend NotInheritable Class PreTest
                     ' column have mixed widths. The column is fetched only to provoke that error,
                     ' and the returned object is not used. With iCountColumn of 0 or less the loop
                     ' does not run at all.
-                    oColumn = oDocument.Tables(1).Columns(iLoopColumnCount)
+                    oColumn = oDocument.Tables(iIndexTable).Columns(iLoopColumnCount)
                 Next iLoopColumnCount
             Catch ex As Exception
                 With oMessageBoxContent
