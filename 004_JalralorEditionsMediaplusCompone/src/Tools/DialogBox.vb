@@ -105,7 +105,9 @@ Namespace Tools
     ''' <returns>The return value specifies the result of the message processing; it depends on the message sent.</returns>
     ''' <remarks></remarks>
     Private Shared Function SendMessage(ByVal hWnd As IntPtr, _
-                                      ByVal Msg As Int32) As Int32
+                                      ByVal Msg As Int32, _
+                                      ByVal wParam As IntPtr, _
+                                      ByVal lParam As IntPtr) As Int32
       Return OfficeStandIn.Desktop.SendMessage(hWnd, Msg)
     End Function
 
@@ -244,12 +246,13 @@ Namespace Tools
       ' Boucle sur les autres fenetres
       Do Until hwnd.ToInt32() = 0
         sTitle = GetText(hwnd)
+        Dim nextHwnd As IntPtr = GetWindow(hwnd, 3)
         If sTitle = getResources.GetStringValue("FindDialogBoxName") Then
           ' &H10 is WM_CLOSE. SendMessage blocks until the dialog's window procedure has handled
           ' it. The loop goes on, so every window with that title gets the message.
-          SendMessage(hwnd, &H10)
+          SendMessage(hwnd, &H10, IntPtr.Zero, IntPtr.Zero)
         End If
-        hwnd = GetWindow(hwnd, 3)
+        hwnd = nextHwnd
       Loop
 
     End Sub
@@ -283,10 +286,11 @@ Namespace Tools
         sTitle = GetText(hwnd)
         ' Only an exact title match is closed; a window whose title merely contains TitleWindow is
         ' left open.
+        Dim nextHwnd As IntPtr = GetWindow(hwnd, 3)
         If sTitle = TitleWindow Then
-          SendMessage(hwnd, &H10)
+          SendMessage(hwnd, &H10, IntPtr.Zero, IntPtr.Zero)
         End If
-        hwnd = GetWindow(hwnd, 3)
+        hwnd = nextHwnd
       Loop
 
     End Sub
