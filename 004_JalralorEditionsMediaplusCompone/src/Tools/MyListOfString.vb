@@ -62,11 +62,13 @@ Namespace Tools
       Else
         ' Controle chaque element de la liste
         'Controle que les listes soient les memes
+        Dim bUsed(maListe.Count - 1) As Boolean
         For i As Integer = 0 To Me.Count - 1
           For j As Integer = 0 To maListe.Count - 1
-            ' Counts each item of this list found anywhere in the other; the first hit ends the
-            ' inner search.
-            If Me(i) = maListe(j) Then
+            ' Counts each item of this list found anywhere in the other; the first hit on an item
+            ' not yet matched ends the inner search and marks that item as matched.
+            If Not bUsed(j) AndAlso Me(i) = maListe(j) Then
+              bUsed(j) = True
               iCountOK = iCountOK + 1
               Exit For
             End If
