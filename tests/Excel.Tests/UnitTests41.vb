@@ -160,6 +160,8 @@ Public Class UnitTests41
     Public Sub AU4x4119_FillsTheTitleRowWithAccentOne()
         Assert.Equal(100, Score(RunUnit("AU4x4119", Sub() Sheet().Range("A1:F1").Interior.ThemeColor = XlThemeColor.xlThemeColorAccent1)))
         Assert.Equal(0, Score(RunUnit("AU4x4119", Sub() Sheet().Range("A1:G1").Interior.ThemeColor = XlThemeColor.xlThemeColorAccent1)))
+        ' The fill runs down into A2, under the title's first cell.
+        Assert.Equal(0, Score(RunUnit("AU4x4119", Sub() Sheet().Range("A1:F1,A2").Interior.ThemeColor = XlThemeColor.xlThemeColorAccent1)))
     End Sub
 
     <Fact>

@@ -23,6 +23,8 @@ Public Class UnitTests46
     Public Sub AU4x4603_AddsTheTotalsRow()
         Assert.Equal(100, Score(RunUnit("AU4x4603", Sub() Sheet().ListObjects(1).ShowTotals = True)))
         Assert.Equal(0, Score(RunUnit("AU4x4603")))
+        ' Both exercise comments gone: PreTest stops before grading.
+        Assert.Null(RunUnit("AU4x4603", Sub() Sheet().Range("D90:D91").ClearComments()).Result)
     End Sub
 
     <Fact>
@@ -118,6 +120,14 @@ Public Class UnitTests46
         Assert.Equal(0, Score(RunUnit("AU4x4608", Sub()
                                                      Sheet().Range("H5").Value = "Town"
                                                      Sheet().Range("I5").Value = "Total"
+                                                 End Sub)))
+        ' Each row's town typed in both of its cells.
+        Assert.Equal(0, Score(RunUnit("AU4x4608", Sub()
+                                                     Sheet().Range("H5").Value = "Town"
+                                                     Sheet().Range("I5").Value = "Total"
+                                                     For r As Integer = 0 To 5
+                                                         Sheet().Range("H" & (6 + r) & ":I" & (6 + r)).Value = tAnswers(r, 0)
+                                                     Next
                                                  End Sub)))
     End Sub
 

@@ -55,6 +55,8 @@ Public Class UnitTests47
     Public Sub AU4x4709_TakesTheAbsoluteGap()
         Assert.Equal(100, Score(RunUnit("AU4x4709", Sub() Sheet().Range("H4").Formula = "=ABS(IF(F4>G4,F4-G4,G4-F4))")))
         Assert.Equal(0, Score(RunUnit("AU4x4709", Sub() Sheet().Range("H4").Formula = "=IF(F4>G4,F4-G4,G4-F4)")))
+        ' A formula shorter than the checked positions.
+        Assert.Equal(0, Score(RunUnit("AU4x4709", Sub() Sheet().Range("H4").Formula = "=F4")))
     End Sub
 
     <Fact>
@@ -76,6 +78,11 @@ Public Class UnitTests47
                                                        Sheet(2).Range("B82").Formula = "=SUMIF(C33:C77,""Lyon"",E33:E77)"
                                                    End Sub)))
         Assert.Equal(0, Score(RunUnit("AU4x4705", Sub() Sheet(2).Range("B81").Formula = "=COUNTIF(C33:C77,""Lyon"")")))
+        ' The sum's criterion given as a cell that holds the town.
+        Assert.Equal(100, Score(RunUnit("AU4x4705", Sub()
+                                                       Sheet(2).Range("B81").Formula = "=COUNTIF(C33:C77,""Lyon"")"
+                                                       Sheet(2).Range("B82").Formula = "=SUMIF(C33:C77,C42,E33:E77)"
+                                                   End Sub)))
     End Sub
 
     <Fact>
@@ -97,6 +104,14 @@ Public Class UnitTests47
                                                          Sheet(2).Range("F" & r).Formula = "=IF(AND(C" & r & "=""Lyon"",C" & r & "=""Paris""),""Yes"","""")"
                                                      Next
                                                  End Sub)))
+        ' One town and an empty text in the OR; one town in both nested IFs.
+        For Each sFormula As String In {"=IF(OR(C#="""",C#=""Lyon""),""Yes"","""")", "=IF(C#=""Lyon"",""Yes"",IF(C#=""Lyon"",""Yes"",""""))"}
+            Assert.Equal(0, Score(RunUnit("AU4x4704", Sub()
+                                                         For r As Integer = 33 To 77
+                                                             Sheet(2).Range("F" & r).Formula = sFormula.Replace("#", r.ToString())
+                                                         Next
+                                                     End Sub)))
+        Next
     End Sub
 
     <Fact>

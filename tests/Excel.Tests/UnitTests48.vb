@@ -12,6 +12,7 @@ Public Class UnitTests48
                                                        Sheet().Range("C31").Value = "Delivery address"
                                                    End Sub)))
         Assert.Equal(0, Score(RunUnit("AU4x4802", Sub() Sheet().Range("D11").Value = "The total")))
+        Assert.Equal(0, Score(RunUnit("AU4x4802", Sub() Sheet().Range("D11").ClearContents())))
     End Sub
 
     <Fact>
@@ -85,6 +86,11 @@ Public Class UnitTests48
     Public Sub AU4x4810_RefreshesTheImportedRates()
         Assert.Equal(100, Score(RunUnit("AU4x4810", Sub() Sheet(2).QueryTables(1).Refresh(False))))
         Assert.Equal(0, Score(RunUnit("AU4x4810")))
+        ' Refreshed, then the first sheet left active.
+        Assert.Equal(100, Score(RunUnit("AU4x4810", Sub()
+                                                       Sheet(2).QueryTables(1).Refresh(False)
+                                                       Sheet(1).Activate()
+                                                   End Sub)))
     End Sub
 
     <Fact>
