@@ -41,6 +41,8 @@ Public Class UnitTests48
     Public Sub AU4x4801_ReplacesTheTemporaryPrefix()
         Assert.Equal(100, Score(RunUnit("AU4x4801", Sub() Sheet().Cells.Replace("TMP-", "REF-"))))
         Assert.Equal(0, Score(RunUnit("AU4x4801", Sub() Sheet().Cells.Replace("TMP-", ""))))
+        ' Nothing replaced, the active cell left outside the searched A1:Z100.
+        Assert.Equal(0, Score(RunUnit("AU4x4801", Sub() Sheet().Range("AA200").Activate())))
     End Sub
 
     <Fact>

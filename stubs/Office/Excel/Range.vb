@@ -796,6 +796,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         ''' <summary>The first cell after After (or the range's start) whose value or formula contains (or is) What.</summary>
         Public Function Find(ByVal What As Object, Optional ByVal After As Object = Nothing, Optional ByVal LookIn As Object = Nothing, Optional ByVal LookAt As Object = Nothing, Optional ByVal SearchOrder As Object = Nothing, Optional ByVal SearchDirection As Object = Nothing, Optional ByVal MatchCase As Object = Nothing, Optional ByVal MatchByte As Object = Nothing, Optional ByVal SearchFormat As Object = Nothing) As Range
+            ' After, when given, must be a cell of the searched range, as in Excel.
+            If TypeOf After Is Range AndAlso Not Contains(CType(After, Range).Row, CType(After, Range).Column) Then Throw New System.Runtime.InteropServices.COMException("Type mismatch")
             Dim sWhat As String = CStr(What)
             Dim bWhole As Boolean = LookAt IsNot Nothing AndAlso CInt(LookAt) = XlLookAt.xlWhole
             Dim bCase As Boolean = MatchCase IsNot Nothing AndAlso CBool(MatchCase)
