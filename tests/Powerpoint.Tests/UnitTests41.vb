@@ -100,6 +100,12 @@ Public Class UnitTests41
                                                          oText.Replace("recieve", "receive")
                                                          oText.Replace("beleive", "believe")
                                                      End Sub)))
+        ' The second wrong word deleted rather than corrected.
+        Assert.Equal(0, Score(RunUnit("AU2x4114", Sub()
+                                                       Dim oText As TextRange = Deck.Slides(2).Shapes(2).TextFrame.TextRange
+                                                       oText.Replace("recieve", "receive")
+                                                       oText.Replace("beleive", "")
+                                                   End Sub)))
     End Sub
 
     <Fact>
@@ -128,6 +134,11 @@ Public Class UnitTests41
                                                          Deck.Slides(3).Layout = PpSlideLayout.ppLayoutObject
                                                          Deck.Slides(3).Shapes(2).TextFrame.TextRange.Text = "Slide 3 title" & vbCr & "Second line"
                                                      End Sub)))
+        ' A second line of two characters is graded wrong, not an error.
+        Assert.Equal(0, Score(RunUnit("AU2x4112", Sub()
+                                                       Deck.Slides(3).Layout = PpSlideLayout.ppLayoutObject
+                                                       Deck.Slides(3).Shapes(2).TextFrame.TextRange.Text = "Slide 3 title" & vbCr & "AB"
+                                                   End Sub)))
     End Sub
 
     <Fact>

@@ -90,6 +90,14 @@ Public Class UnitTests42
                                                          oText.Paragraphs(3).ParagraphFormat.IndentLevel = 2
                                                          oText.Paragraphs(3).ParagraphFormat.TabStops.Add(MsoTabStopType.msoTabStopLeft, 54)
                                                      End Sub)))
+        ' The same tab, but the slide's other tagged shape deleted.
+        Assert.Equal(0, Score(RunUnit("AU2x4210", Sub()
+                                                       Dim oText As Microsoft.Office.Core.TextRange2 = Deck.Slides(2).Shapes(2).TextFrame2.TextRange
+                                                       oText.Paragraphs(3).Text = "Break " & vbVerticalTab & vbTab & "coffee " & vbVerticalTab & vbTab & "lunch" & vbCr
+                                                       oText.Paragraphs(3).ParagraphFormat.IndentLevel = 2
+                                                       oText.Paragraphs(3).ParagraphFormat.TabStops.Add(MsoTabStopType.msoTabStopLeft, 54)
+                                                       Deck.Slides(2).Shapes(1).Delete()
+                                                   End Sub)))
     End Sub
 
     <Fact>

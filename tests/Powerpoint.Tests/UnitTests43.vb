@@ -148,6 +148,12 @@ Public Class UnitTests43
                                                          Shape1(2).Top = Shape1(3).Top
                                                          Shape1(4).Top = Shape1(3).Top
                                                      End Sub)))
+        ' Aligned, but a square widened into a rectangle.
+        Assert.Equal(0, Score(RunUnit("AU2x4316", Sub()
+                                                       Shape1(2).Top = Shape1(3).Top
+                                                       Shape1(4).Top = Shape1(3).Top
+                                                       Shape1(3).Width = 150
+                                                   End Sub)))
     End Sub
 
     <Fact>

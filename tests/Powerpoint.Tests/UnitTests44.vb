@@ -43,6 +43,11 @@ Public Class UnitTests44
                                             End Sub
         Assert.NotEqual(100, Score(RunUnit("AU2x4404", Sub() oLayout(3))))
         Assert.Equal(100, Score(RunUnit("AU2x4404", Sub() oLayout(-4142))))
+        ' The same layout on a 2-D column chart, which has no series axis.
+        Assert.Equal(0, Score(RunUnit("AU2x4404", Sub()
+                                                       Deck.Slides(4).Shapes(2).Chart.ChartType = 51
+                                                       oLayout(-4142)
+                                                   End Sub)))
     End Sub
 
     <Fact>

@@ -102,6 +102,14 @@ Public Class UnitTests45
     Public Sub AU2x4511_ReusesTwoSlidesOfTheOtherFile()
         Assert.NotEqual(100, Score(RunUnit("AU2x4511")))
         Assert.Equal(100, Score(RunUnit("AU2x4511", Sub() Deck.Slides.InsertFromFile(Path.Combine(ExerciseFolder, "AU2x4511_2.pptx"), 2, 1, 2))))
+        ' Another open presentation whose name is as long as file 2's name less its extension is not file 2
+        ' (TestComplete then asks the learner to close it).
+        Assert.Equal(100, RunUnit("AU2x4511", Sub()
+                                                   Dim oWork As Presentation = Deck
+                                                   oWork.Slides.InsertFromFile(Path.Combine(ExerciseFolder, "AU2x4511_2.pptx"), 2, 1, 2)
+                                                   App.Presentations.Add().SaveAs(Path.Combine(Path.GetTempPath(), "Budget.pptx"))
+                                                   oWork.Windows(1).Activate()
+                                               End Sub).Result.Score)
     End Sub
 
     <Fact>

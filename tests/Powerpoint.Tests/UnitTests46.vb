@@ -9,6 +9,11 @@ Public Class UnitTests46
     Public Sub AU2x4601_SavesThePresentationAsATemplate()
         Assert.NotEqual(100, Score(RunUnit("AU2x4601")))
         Assert.Equal(100, Score(RunUnit("AU2x4601", Sub() Deck.SaveAs(Path.Combine(TemplateFolder, "au2x4601.potx"), PpSaveAsFileType.ppSaveAsOpenXMLTemplate))))
+        ' A template with no slide.
+        Assert.Equal(0, Score(RunUnit("AU2x4601", Sub()
+                                                       Deck.Slides(1).Delete()
+                                                       Deck.SaveAs(Path.Combine(TemplateFolder, "au2x4601.potx"), PpSaveAsFileType.ppSaveAsOpenXMLTemplate)
+                                                   End Sub)))
     End Sub
 
     <Fact>
