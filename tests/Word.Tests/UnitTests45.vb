@@ -82,6 +82,11 @@ Public Class UnitTests45
     End Sub
 
     <Fact>
+    Public Sub AU3x4511_EmptyCellScoredWrong()
+        AssertScore(Run("AU3x4511", Sub(w) Table(w).Cell(1, 1).Range.Text = ""), 0)
+    End Sub
+
+    <Fact>
     Public Sub AU3x4512_TotalByFormula()
         AssertScore(Run("AU3x4512", Sub(w) Table(w).Cell(7, 2).Formula("=SUM(ABOVE)")), 100)
     End Sub
