@@ -15,6 +15,26 @@ Public Class UnitTests43
                                     End Sub), 100)
     End Sub
 
+    ''' <summary>A dictionary value that InitComplete cannot renumber fails the phase, and the user's
+    ''' dictionaries are written back as they were.</summary>
+    <Fact>
+    Public Sub AU3x4309_KeepsTheUsersDictionariesWhenOneCannotBeRenumbered()
+        Const sKey As String = "Software\Microsoft\Shared Tools\Proofing Tools\1.0\Custom Dictionaries"
+        Prepare()
+        Using oKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(sKey)
+            oKey.SetValue("1", "CUSTOM.DIC")
+            oKey.SetValue("Mine", "MINE.DIC")
+        End Using
+        Try
+            Assert.Throws(Of Jalralor.Editions.Common.Exceptions.WindowsApplicationException)(Sub() Run("AU3x4309"))
+            Using oKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(sKey)
+                Assert.Equal({"1=CUSTOM.DIC", "Mine=MINE.DIC"}, oKey.GetValueNames().OrderBy(Function(n) n).Select(Function(n) n & "=" & oKey.GetValue(n).ToString()).ToArray())
+            End Using
+        Finally
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(sKey)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AU3x4313_ResearchPaneShown()
         AssertScore(Run("AU3x4313", Sub(w) w.TaskPanes(MsWord.WdTaskPanes.wdTaskPaneResearch).Visible = True), 100)
