@@ -55,8 +55,9 @@ Public Class UnitTests41
     Public Sub AU3x4117_LandscapeWithTopMargin()
         AssertScore(Run("AU3x4117", Sub(w)
                                         w.ActiveDocument.PageSetup.Orientation = MsWord.WdOrientation.wdOrientLandscape
-                                        w.ActiveDocument.Sections(1).PageSetup.TopMargin = w.CentimetersToPoints(2.5F)
+                                        w.ActiveDocument.Sections(1).PageSetup.TopMargin = w.CentimetersToPoints(2)
                                     End Sub), 100)
+        AssertScore(Run("AU3x4117", Sub(w) w.ActiveDocument.PageSetup.Orientation = MsWord.WdOrientation.wdOrientLandscape), 0)
     End Sub
 
     <Fact>
