@@ -508,7 +508,7 @@ Friend Class AU4x4705
             If sFormule.EndsWith(Chr(34) & Me.Resources.GetStringValue("Var_Town").ToLower & Chr(34) & ")") Then bOK = True
 
             '******************
-            'Correction B76 du 12/03/2012 - problème avec la formule suivante = NB(B42:B62;C46)
+            'Problème avec la formule suivante = NB(B42:B62;C46)
 
             'On vérifie que la valeur Doussard est prise en compte dans la formule
             If bOK = False Then
@@ -527,7 +527,6 @@ Friend Class AU4x4705
                     End If
                 Next
             End If
-            'Fin correction B76
             '******************
 
             If bOK = False Then
@@ -614,7 +613,7 @@ Friend Class AU4x4705
             If sFormule.StartsWith(sSumRange & Chr(34) & Me.Resources.GetStringValue("Var_Town").ToLower & Chr(34)) Or sFormule.StartsWith(sSumArea & Chr(34) & Me.Resources.GetStringValue("Var_Town").ToLower & Chr(34)) Then bOK = True
 
             '******************
-            'Correction B76 du 12/03/2012 - problème avec la formule suivante = NB(B42:B62;C46)
+            'Problème avec la formule suivante = NB(B42:B62;C46)
 
             'On vérifie que la valeur Doussard est prise en compte dans la formule
             If bOK = False Then
@@ -628,7 +627,6 @@ Friend Class AU4x4705
                     End If
                 Next
             End If
-            'Fin correction B76
             '******************
 
             If bOK = False Then
@@ -639,7 +637,7 @@ Friend Class AU4x4705
             End If
 
             '******************
-            'Correction B77 du 12/03/2012 - problème avec la formule suivante = sOMME(B42:B62)
+            'Problème avec la formule suivante = sOMME(B42:B62)
             If sFormule.EndsWith("e33)") = False And sFormule.EndsWith("e33:e77)") = False And sFormule.EndsWith(Me.Resources.GetTypedStringValue("Var_SumArea").ToLower & ")") = False Then
                 ' Reached when the formula ends with none of "e33)", "e33:e77)" or the lowercased
                 ' Var_SumArea value followed by a bracket. The three tests are joined with And, so
@@ -649,7 +647,6 @@ Friend Class AU4x4705
                 Jalralor.Editions.Mediaplus.Components.Office.V2007.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "checkCellB82content", "Html_Response_J")
                 Return False
             End If
-            'Fin correction B77
             '******************
 
         Catch ioException As Exceptions.WindowsApplicationException
