@@ -393,9 +393,8 @@ Friend Class AU4x4119 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
                 End If
             Next
 
-            ' Offset moves the whole block one row down. With a width of
-            ' 4, A1:D1 becomes A2:D2, and only those cells are checked for fill below the
-            ' title.
+            ' Offset moves the whole block one row down. With a width of 4, A1:D1 becomes A2:D2,
+            ' and only those cells are checked for fill below the title.
             oSelectedRange = oSelectedRange.Offset(1, 0)
 
             For Each oCell In oSelectedRange

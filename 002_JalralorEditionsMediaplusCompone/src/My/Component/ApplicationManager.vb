@@ -34,8 +34,7 @@ Namespace My.Component
 #Region "Champ"
         ''' <summary>
         ''' Set only by CreateNewApplication and cleared by CloseApplication, or by CreateNewApplication
-        ''' when it fails. pioProcess is assigned
-        ''' alongside it and is never cleared.
+        ''' when it fails. pioProcess is assigned alongside it and is never cleared.
         ''' </summary>
         Private Shared pioApplication As Microsoft.Office.Interop.Excel.Application
         Private Shared pioProcess As System.Diagnostics.Process
