@@ -701,7 +701,7 @@ Friend Class AU2x4213
     End Function
 
     ' Réinitialise la Vue
-    Private Sub ReInitView(ByVal oSelectRange As SlideRange, ByVal bChangeView As Boolean, ByVal iIndexPane As Integer)
+    Private Sub ReInitView(ByVal oSelectRange As SlideRange, ByVal bChangeView As Boolean, ByVal iViewType As Integer)
 
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "ReInitView")
 
@@ -711,7 +711,7 @@ Friend Class AU2x4213
 
             If bChangeView Then
                 For iPane As Integer = 1 To My.Component.ApplicationManager.Application.ActiveWindow.Panes.Count
-                    If My.Component.ApplicationManager.Application.ActiveWindow.Panes.Item(iPane).ViewType = CType(iIndexPane, PpViewType) Then
+                    If My.Component.ApplicationManager.Application.ActiveWindow.Panes.Item(iPane).ViewType = iViewType Then
                         My.Component.ApplicationManager.Application.ActiveWindow.Panes.Item(iPane).Activate()
                         Exit For
                     End If

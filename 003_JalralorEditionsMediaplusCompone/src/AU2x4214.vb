@@ -796,7 +796,7 @@ Class AU2x4214
     End Function
 
     '-------------------------------------------------------------------------------------
-    Private Sub ReInitView(ByVal iNumSlide As Integer, ByVal bChangeView As Boolean, ByVal iIndexPane As Integer)
+    Private Sub ReInitView(ByVal iNumSlide As Integer, ByVal bChangeView As Boolean, ByVal iViewType As Integer)
 
         ' Retour sur la slide d'origine
         If iNumSlide = 2 Then
@@ -807,7 +807,7 @@ Class AU2x4214
         ' Réactivation du panneau d'origine
         If bChangeView Then
             For iPane As Integer = 1 To My.Component.ApplicationManager.Application.ActiveWindow.Panes.Count
-                If My.Component.ApplicationManager.Application.ActiveWindow.Panes(iPane).ViewType = iIndexPane Then
+                If My.Component.ApplicationManager.Application.ActiveWindow.Panes(iPane).ViewType = iViewType Then
                     My.Component.ApplicationManager.Application.ActiveWindow.Panes(iPane).Activate()
                     Exit For
                 End If
