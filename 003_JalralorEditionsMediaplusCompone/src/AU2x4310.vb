@@ -134,7 +134,6 @@ Friend Class AU2x4310
 
         Dim moPresentation As PPT.Presentation = Nothing
 
-        ' Bug 2880 : Trace
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
 
         Try
@@ -196,7 +195,6 @@ Friend Class AU2x4310
 
         End Try
 
-        ' Bug 2880 : Trace
         TraceHelp.FinTrace(Me.GetType.ToString, "Init")
 
         Return MyBase.Init()

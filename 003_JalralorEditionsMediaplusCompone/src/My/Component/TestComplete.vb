@@ -282,7 +282,7 @@ Namespace My.Component
                     Case ApplicationManager.EnuApplicationSate.Ok
                         'Le traitement pour l'AU s'effectue
                     Case ApplicationManager.EnuApplicationSate.IsBusy
-                        'Suite à l'incident n°47, ici on affiche un message à l'utilisateur l'informant que 
+                        'Ici on affiche un message à l'utilisateur l'informant que 
                         'l'application a déjà été lancée par l'application
                         mbcContent = New MessageBoxContent
                         With mbcContent
