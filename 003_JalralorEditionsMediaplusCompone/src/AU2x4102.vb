@@ -446,7 +446,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
           ' Si ce n'est pas la valeur par defaut
           If resultComplement.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
-            ' The cleanup result replaces the warning only when the cleanup itself is not Ready.
+            ' The cleanup result replaces the state only when the cleanup itself is not Ok.
             Return resultComplement
           End If
 

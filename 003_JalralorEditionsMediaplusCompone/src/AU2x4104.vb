@@ -368,7 +368,7 @@ Friend Class AU2x4104
 
             'Check is PowerPoint Running
             Dim ore As Client.Plugin.Base.AssignedUnit.ReadyState
-            ' On a not-ready state, nothing is restored. Only for NotReady are the files left in
+            ' On a state other than Ok, nothing is restored. Only for None are the files left in
             ' the working and template folders closed before the state is returned.
             ore = My.Component.TestComplete.CommonTasks(Resources)
             If ore.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

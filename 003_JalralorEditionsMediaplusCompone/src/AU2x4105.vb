@@ -229,7 +229,7 @@ Friend Class AU2x4105
         Try
             ' COMMON TASKS
             Dim ReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(MyBase.Resources)
-            ' Checks run in sequence, and the first state that is not ReadyOk is returned
+            ' Checks run in sequence, and the first state that is not Ok is returned
             ' unchanged. Later checks only run once the earlier ones pass.
             If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")

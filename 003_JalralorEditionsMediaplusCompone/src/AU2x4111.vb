@@ -333,8 +333,8 @@ Friend Class AU2x4111
             'Enchainement des tâches de la classe de base
             With My.Component.TestComplete.CommonTasks(Me.Resources)
                 If .ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
-                    ' On Warning, the files in the working and template folders are closed first.
-                    ' The Warning state is then still returned, unless that closing itself failed.
+                    ' On None, the files in the working and template folders are closed first.
+                    ' The None state is then still returned, unless that closing itself failed.
                     If .ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                         With My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                             If .ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then

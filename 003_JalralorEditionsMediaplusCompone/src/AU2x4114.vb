@@ -389,7 +389,7 @@ Friend Class AU2x4114
 
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' On AU_Nok, files in the working folder are still closed. If that close
+                ' On None, files in the working folder are still closed. If that close
                 ' fails, its state is returned instead of the original one.
                 If oReadyState.readyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyStateClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)

@@ -89,7 +89,7 @@ Friend Class AU2x4115
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
         Try
             Dim oReaRetour As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-            ' Any state other than NoError is returned at once, so the later steps and base
+            ' Any state other than Ok is returned at once, so the later steps and base
             ' PreInit do not run.
             oReaRetour = My.Component.PreInit.isApplicationInstalled(Me.Resources)
             If oReaRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -132,7 +132,7 @@ Friend Class AU2x4115
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
-        ' Base PreInit is reached only when every check above returned NoError.
+        ' Base PreInit is reached only when every check above returned Ok.
         Return MyBase.PreInit()
     End Function
 
@@ -388,7 +388,7 @@ Friend Class AU2x4115
             End If
 
             ' A score of 100 is reached only when every check above has passed. Each failed
-            ' check returns NoError with a score of 0; an error state comes only from an
+            ' check returns Ok with a score of 0; an error state comes only from an
             ' exception.
             result.Score = 100
             result.Message = Me.Resources.HtmlWellDone
@@ -428,8 +428,8 @@ Friend Class AU2x4115
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' On OpeningError, all files in the working folders are closed. If that close
-                ' succeeds, OpeningError is still returned below, and the restore steps that
+                ' On None, all files in the working folders are closed. If that close
+                ' succeeds, None is still returned below, and the restore steps that
                 ' follow are skipped.
                 If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyStateClose As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)

@@ -603,8 +603,8 @@ Friend Class AU2x4116
             Dim objReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
             If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only ReadyToQuit closes the files in the working folders before returning. Any
-                ' other state that is not ReadyToNext returns without cleanup.
+                ' Only None closes the files in the working folders before returning. Any
+                ' other state that is not Ok returns without cleanup.
                 If objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Purge de la class avant quitter l'application
                     ' Ferme tous les fichiers dans les répertoires de travail.

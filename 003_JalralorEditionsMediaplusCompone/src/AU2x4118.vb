@@ -341,9 +341,9 @@ Friend Class AU2x4118
 
             pioReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                ' A Warning from CommonTasks is returned as is, with no cleanup. Any other non-Ok
-                ' state first closes the files in both folders. If that close fails, its state is
-                ' returned in place of the original one.
+                ' A ShowDialogAndWaitForManualAction from CommonTasks is returned as is, with no
+                ' cleanup. Any other non-Ok state first closes the files in both folders. If that
+                ' close fails, its state is returned in place of the original one.
                 If pioReadyState.ReadyState <> ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction Then
                     Dim pioReadyStateClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If pioReadyStateClose.ReadyState <> ReadyState.EnuReadyState.Ok Then

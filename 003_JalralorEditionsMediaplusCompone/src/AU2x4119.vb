@@ -355,7 +355,7 @@ Friend Class AU2x4119
         Try
             oReadyState = My.Component.TestComplete.CommonTasks(MyBase.Resources)
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' On KoNeedReinit the unit's folders are closed before the original state is
+                ' On None the unit's folders are closed before the original state is
                 ' returned. If closing fails, the closing state is returned instead.
                 If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState

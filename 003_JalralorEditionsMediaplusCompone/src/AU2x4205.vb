@@ -478,7 +478,7 @@ Friend Class AU2x4205
 
             oReadyState = PptComponentTestComplete.CommonTasks(Resources)
 
-            ' Only an Error state triggers closing every file in the folders. If that closing
+            ' Only a None state triggers closing every file in the folders. If that closing
             ' itself fails, its state is returned in place of the original one. Other non-Ok
             ' states are returned without cleanup.
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

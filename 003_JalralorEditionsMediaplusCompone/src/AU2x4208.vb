@@ -397,8 +397,8 @@ End Enum
             loResult = My.Component.TestComplete.CommonTasks(Resources)
 
             If loResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' On a Warning the files in the working and template folders are closed by
-                ' force. The Warning itself is returned only if that close succeeds. Otherwise
+                ' On None the files in the working and template folders are closed by
+                ' force. The None itself is returned only if that close succeeds. Otherwise
                 ' the close result replaces it.
                 If loResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim lresultatfermetureforcee As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

@@ -381,12 +381,12 @@ Friend Class AU2x4215
             oReadyStateTemp = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyStateTemp.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                ' Only a Stop state purges the working and template folders before returning.
+                ' Only a None state purges the working and template folders before returning.
                 ' Any other non-Ok state returns without that cleanup.
                 If oReadyStateTemp.ReadyState = ReadyState.EnuReadyState.None Then
                     'purge les fichiers dans le working dir et dans le template dir
                     Dim oReadyStateTempClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    ' If the purge fails, its state is returned in place of Stop.
+                    ' If the purge fails, its state is returned in place of None.
                     If oReadyStateTempClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return oReadyStateTempClose

@@ -453,9 +453,9 @@ Friend Class AU2x4305
             lrsResult = My.Component.TestComplete.CommonTasks(Resources)
 
             If Not lrsResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' A Warning from CommonTasks gets one extra attempt to close the files in the
+                ' A None from CommonTasks gets one extra attempt to close the files in the
                 ' working and template folders. If that attempt is not Ok, its result replaces
-                ' the warning; otherwise the warning is returned. On any non-Ok result the
+                ' the None; otherwise the None is returned. On any non-Ok result the
                 ' restore and close steps below are skipped.
                 If lrsResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim lrsResult1 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

@@ -392,7 +392,7 @@ Friend Class AU2x4317
             'Ferme le fichier en enregistrant les modifications
             lcoReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If Not lcoReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only a No state triggers closing the files in the working folders, and No is
+                ' Only a None state triggers closing the files in the working folders, and None is
                 ' then returned unless that closing fails. Any other non-Ok state is returned
                 ' without closing anything.
                 If lcoReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then

@@ -193,7 +193,7 @@ Partial Class AU2x4318
         Try
                 Dim objReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
                 If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                    ' On NotReady, files in the working folders are still closed. A failure there
+                    ' On None, files in the working folders are still closed. A failure there
                     ' is reported in place of the original state.
                     If objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                         Dim objCloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

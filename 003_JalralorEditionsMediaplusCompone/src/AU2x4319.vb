@@ -424,8 +424,8 @@ Friend Class AU2x4319
         Try
             Dim OReturnReadyState As Handler.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If OReturnReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only a No state triggers closing the files in the working and template
-                ' folders before returning. Any other state that is not Yes is returned
+                ' Only a None state triggers closing the files in the working and template
+                ' folders before returning. Any other state that is not Ok is returned
                 ' unchanged.
                 If OReturnReadyState.ReadyState = Handler.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As Handler.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)

@@ -399,7 +399,7 @@ Friend Class AU2x4321
             'Nettoyage 
             Dim objReadyState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If Not objReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only an Error state triggers the sweep of the working folders. If that sweep
+                ' Only a None state triggers the sweep of the working folders. If that sweep
                 ' also fails, its state is returned instead of the original one. Any other
                 ' non-Ok state returns without closing anything.
                 If objReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then

@@ -448,8 +448,8 @@ Friend Class AU2x4405
 
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-                ' After a Warning, the files are closed. A failed close is returned, but after
-                ' a successful one the Warning is, without running the restore steps further
+                ' After a None, the files are closed. A failed close is returned, but after
+                ' a successful one the None is, without running the restore steps further
                 ' down.
                 If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 

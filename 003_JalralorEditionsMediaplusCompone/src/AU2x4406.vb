@@ -312,8 +312,8 @@ Friend Class AU2x4406
 
             ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
-                ' On NotReady, files in the working and template folders are closed first. If that
-                ' succeeds, the original NotReady state is still returned. Other non-Ready states
+                ' On None, files in the working and template folders are closed first. If that
+                ' succeeds, the original None state is still returned. Other non-Ok states
                 ' return without closing anything.
                 If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim ReadyStateClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

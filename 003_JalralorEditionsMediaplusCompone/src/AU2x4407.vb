@@ -363,13 +363,13 @@ Friend Class AU2x4407
 
         Try
 
-            ' Only a No state triggers closing the folder files before returning. Any other state
-            ' that is not Yes is returned with nothing closed. In both cases the user's settings
+            ' Only a None state triggers closing the folder files before returning. Any other state
+            ' that is not Ok is returned with nothing closed. In both cases the user's settings
             ' are not restored.
             Dim objReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If Not objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
-                    ' If the close fails, its state is returned in place of the No.
+                    ' If the close fails, its state is returned in place of the None.
                     Dim objReadyStateClose As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If Not objReadyStateClose.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")

@@ -415,8 +415,9 @@ Friend Class AU2x4416
         TraceHelp.DebutTrace(Me.GetType.ToString(), "TestComplete")
         Try
             TestComplete = My.Component.TestComplete.CommonTasks(Me.Resources)
-            ' When CommonTasks is not OK, InvalidForForm is returned as it is. Any other state
-            ' first has the working folders closed, and a failure there is returned instead.
+            ' When CommonTasks is not OK, ShowDialogAndWaitForManualAction is returned as it is.
+            ' Any other state first has the working folders closed, and a failure there is
+            ' returned instead.
             If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                 If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction Then
                     Dim TestCompleteClose As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)

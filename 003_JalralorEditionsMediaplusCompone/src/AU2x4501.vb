@@ -478,7 +478,7 @@ Friend Class AU2x4501
             'Lancement des tâches communes
             Dim ret_CommonTask = My.Component.TestComplete.CommonTasks(Resources)
             If ret_CommonTask.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' For RaasWithError, the files in the working and template folders are closed
+                ' For None, the files in the working and template folders are closed
                 ' without saving before the state is returned. A failure to close takes
                 ' priority and is returned instead. Any other non-Ok state returns at once,
                 ' with no file closed and no setting restored.

@@ -372,9 +372,9 @@ Friend Class AU2x4503
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' On a Warning, an attempt is made to close every file in the working and
+                ' On None, an attempt is made to close every file in the working and
                 ' template folders. If that cleanup itself fails, its state is returned;
-                ' otherwise the original warning is still returned and the restore steps below
+                ' otherwise the original None is still returned and the restore steps below
                 ' do not run.
                 If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyState2 As Client.Plugin.Base.AssignedUnit.ReadyState

@@ -245,7 +245,7 @@ Friend Class AU2x4506
         Try
             Dim erPreTest As Base.AssignedUnit.ReadyState
 
-            ' Each check returns the first state that is not Ready, and later checks are
+            ' Each check returns the first state that is not Ok, and later checks are
             ' skipped. The order decides which message the learner sees.
             erPreTest = My.Component.PreTest.CommonTasks(Resources)
             If erPreTest.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -491,9 +491,9 @@ Friend Class AU2x4506
             Dim erTestComplete As Base.AssignedUnit.ReadyState
 
             erTestComplete = My.Component.TestComplete.CommonTasks(Resources)
-            ' An Error state is returned right away. Any other state that is not Ready first
-            ' tries to close files in the exercise folders, and a failure there replaces the
-            ' state that is returned.
+            ' A ShowDialogAndWaitForManualAction state is returned right away. Any other state
+            ' that is not Ok first tries to close files in the exercise folders, and a failure
+            ' there replaces the state that is returned.
             If erTestComplete.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If erTestComplete.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction Then
                     Dim erTestCompleteClose As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

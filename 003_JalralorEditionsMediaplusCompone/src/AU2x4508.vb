@@ -348,7 +348,7 @@ Friend Class AU2x4508
             ' Taches communes
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only the Error state triggers the folder cleanup. If that cleanup fails too,
+                ' Only the None state triggers the folder cleanup. If that cleanup fails too,
                 ' its own state is returned instead of the original one.
                 If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim pReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)

@@ -343,10 +343,10 @@ Friend Class AU2x4509
 
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
 
-            ' If the common checks are not Ready, the user settings are not restored. When the
-            ' state is Blocking, closing the files in both folders is tried first. A failed
+            ' If the common checks are not Ok, the user settings are not restored. When the
+            ' state is None, closing the files in both folders is tried first. A failed
             ' close is returned instead; a successful close still returns the original
-            ' Blocking state.
+            ' None state.
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If Not oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then

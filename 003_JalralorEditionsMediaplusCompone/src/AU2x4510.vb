@@ -422,8 +422,8 @@ Friend Class AU2x4510
             Dim rStatus As Client.Plugin.Base.AssignedUnit.ReadyState
             rStatus = My.Component.TestComplete.CommonTasks(Resources)
             If rStatus.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only state 0 triggers the attempt to close files in the exercise folders.
-                ' Any other non-1 state is returned at once.
+                ' Only None triggers the attempt to close files in the exercise folders.
+                ' Any other state that is not Ok is returned at once.
                 If rStatus.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then ' cela veut dire qu'on peut utiliser ErrorProcedure
                     ' A failed cleanup's state is returned in place of rStatus.
                     Dim rStatusClose As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)

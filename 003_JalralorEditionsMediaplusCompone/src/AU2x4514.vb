@@ -745,7 +745,7 @@ Friend Class AU2x4514
             '1ERE ETAPE
             '*Vérifie s'il a pu y avoir une erreur à l'exécution
             Dim oReadyStat As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            ' Any non-Ok state ends this phase. Only the Error state also closes the files in
+            ' Any non-Ok state ends this phase. Only the None state also closes the files in
             ' the working and template folders first.
             If oReadyStat.ReadyState <> ReadyState.enuReadyState.Ok Then
                 'S'il y a eu une erreur pendant l'unité affectée, ferme les fichiers et désactive les forcecloses

@@ -457,7 +457,7 @@ Friend Class AU2x4515
         Try
             Dim pReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If Not pReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only NotReady closes the files in the working folders first, and other non-Ready
+                ' Only None closes the files in the working folders first, and other non-Ok
                 ' states return without closing. If that close fails, its state replaces the
                 ' original one.
                 If pReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then

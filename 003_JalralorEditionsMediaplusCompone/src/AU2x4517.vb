@@ -537,8 +537,8 @@ Class AU2x4517
                     'Vérification que seul le fichier créé inialement dans Jalralor AU est ouvert dans Powerpoint
 
                     Dim oReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    ' On Failure, files left open in the exercise folders are closed first; if
-                    ' that cleanup is not Ready its state is returned instead of the original
+                    ' On None, files left open in the exercise folders are closed first; if
+                    ' that cleanup is not Ok its state is returned instead of the original
                     ' failure.
                     If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -558,7 +558,7 @@ Class AU2x4517
 
             'Ferme les autres fichiers actifs
             TestComplete = My.Component.TestComplete.CloseOtherFiles(Resources)
-            ' If closing the other files is not Ready, the application settings are left
+            ' If closing the other files is not Ok, the application settings are left
             ' unrestored and the folder cleanup does not run.
             If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -336,7 +336,7 @@ Friend Class AU2x4518
         Try
             If My.Component.TestComplete.CommonTasks(Resources).ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-                ' Only a Failed state closes the files in the working and template folders
+                ' Only a None state closes the files in the working and template folders
                 ' before returning. Any other state that is not Ok is returned with those
                 ' files left open.
                 If My.Component.TestComplete.CommonTasks(Resources).ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then

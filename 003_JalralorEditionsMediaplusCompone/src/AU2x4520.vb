@@ -326,8 +326,8 @@ Friend Class AU2x4520
 #End Region
 #Region " TestComplete "
     ''' <summary>
-    ''' On a Warning from CommonTasks, it closes the files in both folders and returns that
-    ''' close state if it is not Ok. Otherwise it returns the Warning itself. On any non-Ok
+    ''' On None from CommonTasks, it closes the files in both folders and returns that
+    ''' close state if it is not Ok. Otherwise it returns the None itself. On any non-Ok
     ''' state the user's settings are not restored.
     ''' </summary>
     Public Overrides Function TestComplete() As ReadyState

@@ -351,9 +351,9 @@ Friend Class AU2x4602 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             'Effectue les opérations élémentaires suivantes : 
             '    - Si nécessaire, fermer les fichiers. 
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            ' If CommonTasks is not Ready, the state is returned as is, and no settings are
-            ' restored. Only Failed also closes the files in the template folder first. If
-            ' that close is not Ready, its own state is returned instead.
+            ' If CommonTasks is not Ok, the state is returned as is, and no settings are
+            ' restored. Only None also closes the files in the template folder first. If
+            ' that close is not Ok, its own state is returned instead.
             If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyStateClose As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullTemplatePath(Resources), Paths.FullTemplatePath(Resources), Resources)

@@ -388,7 +388,7 @@ Friend Class AU2x4608
 
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only a Canceled state closes the files in the working and template folders
+                ' Only a None state closes the files in the working and template folders
                 ' before returning. Any other non-success state is returned as it is.
                 If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyState1 As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
