@@ -280,7 +280,7 @@ Class AU2x4112
         Try
 
             PreTest = My.Component.PreTest.CommonTasks(Me.Resources)
-            ' PreTest checks run in order. The first non-Succeed result is returned, and the
+            ' PreTest checks run in order. The first non-Ok result is returned, and the
             ' base PreTest is skipped.
             If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -352,7 +352,7 @@ Class AU2x4112
         c_presentation = My.Component.ApplicationManager.Application.ActivePresentation
         Try
 
-            ' A wrong answer returns Succeed with score 0. Only exceptions signal that grading
+            ' A wrong answer returns Ok with score 0. Only exceptions signal that grading
             ' itself failed. The layout must be ppLayoutObject, or no further checks run.
             If c_presentation.Slides(3).Layout <> Microsoft.Office.Interop.PowerPoint.PpSlideLayout.ppLayoutObject Then
 

@@ -93,7 +93,7 @@ Friend Class AU2x4113
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 
-        ' Reached only when every check above returned Ready. Each check that fails exits with
+        ' Reached only when every check above returned Ok. Each check that fails exits with
         ' its own state instead.
         Return MyBase.PreInit
     End Function
@@ -284,7 +284,7 @@ Friend Class AU2x4113
         Try
             'Is there a comment on the third slide (which has to be deleted)
             If myPresentation.Slides(3).Comments.Count <> 0 Then
-                ' A failing grade still returns Ready, because the phase itself completed.
+                ' A failing grade still returns Ok, because the phase itself completed.
                 ' Only the score and the message carry the failure.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
@@ -388,7 +388,7 @@ Friend Class AU2x4113
 
 
             ' Closes every file left in the working and template folders. A state other than
-            ' Ready stops the phase before QuitAppForHiddenPresentation runs.
+            ' Ok stops the phase before QuitAppForHiddenPresentation runs.
             TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
             If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

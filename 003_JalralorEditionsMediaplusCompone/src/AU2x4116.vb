@@ -294,7 +294,7 @@ Friend Class AU2x4116
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
-        ' This is reached only when every check returned ReadyToNext. Any early return skips the
+        ' This is reached only when every check returned Ok. Any early return skips the
         ' base PreInit.
         Return MyBase.PreInit()
     End Function

@@ -212,7 +212,7 @@ Friend Class AU2x4201
     ''' </summary>
     ''' <returns>
     ''' <list type="bulleted">
-    ''' <item>Returns either PRERS_OK or ERROR depending on the outcome of the operations
+    ''' <item>Returns either Ok or ERROR depending on the outcome of the operations
     ''' performed.</item>
     ''' </list>
     ''' </returns>
@@ -270,7 +270,7 @@ Friend Class AU2x4201
 
         Try
 
-            ' Checks run in a fixed order and stop at the first state that is not PRERS_OK,
+            ' Checks run in a fixed order and stop at the first state that is not Ok,
             ' returning that state unchanged.
             rs = My.Component.PreTest.CommonTasks(Resources)
 
@@ -381,7 +381,7 @@ Friend Class AU2x4201
             TitleShapeState = oTag.CheckPresentationShape(iPres, 3, "JALRALOR2", False)
 
             ' If either tagged shape is missing, the score is 0. The phase still returns
-            ' TSTRS_OK, because a wrong answer is a graded result, not an error state.
+            ' Ok, because a wrong answer is a graded result, not an error state.
             If BodyShapeState.LessShape Or (TitleShapeState.LessShape) Then
                 ' -- End Module with the result DENIED
                 result.Score = 0
@@ -509,7 +509,7 @@ Friend Class AU2x4201
             TitleShapeState = Nothing
         End Try
 
-        ' The success path returns TSTRS_OK directly and does not call MyBase.Test.
+        ' The success path returns Ok directly and does not call MyBase.Test.
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
         Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 

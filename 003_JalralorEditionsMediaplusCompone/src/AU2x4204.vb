@@ -473,7 +473,7 @@ Friend Class AU2x4204
 
             oState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                ' On Failed, the working folders are closed before returning; any other non-Ok
+                ' On None, the working folders are closed before returning; any other non-Ok
                 ' state returns with the files left open. If closing fails, its state replaces
                 ' the original one.
                 If oState.ReadyState = ReadyState.EnuReadyState.None Then

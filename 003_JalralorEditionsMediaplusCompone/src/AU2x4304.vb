@@ -211,7 +211,7 @@ Friend Class AU2x4304
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Try
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            ' Each check stops the phase at the first state that is not Completed and returns that
+            ' Each check stops the phase at the first state that is not Ok and returns that
             ' state unchanged.
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -334,7 +334,7 @@ Friend Class AU2x4304
             End If
 
             ' The point is all or nothing: every failing branch gives a score of 0, and each one
-            ' still returns Completed so the run goes on to TestComplete.
+            ' still returns Ok so the run goes on to TestComplete.
             result.Score = 100
             result.Message = Resources.HtmlWellDone
 

@@ -290,7 +290,7 @@ Friend Class AU2x4308
     End Function
 
     ''' <summary>
-    ''' result is replaced by a new instance. Every scoring outcome returns Success: a wrong
+    ''' result is replaced by a new instance. Every scoring outcome returns Ok: a wrong
     ''' answer gives a score, not a phase error. The score is only ever 0 or 100.
     ''' </summary>
     Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState

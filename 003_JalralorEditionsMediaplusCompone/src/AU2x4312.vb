@@ -76,7 +76,7 @@ Friend Class AU2x4312
 
             ' Vérification si l'application est installée et active
             Dim ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            ' A non-Success state returns before the temp folder is emptied, processes are
+            ' A non-Ok state returns before the temp folder is emptied, processes are
             ' handled or settings are saved, so nothing is changed when the application is not
             ' ready.
             If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok _
@@ -115,7 +115,7 @@ Friend Class AU2x4312
 
         TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 
-        ' This is reached only when every check above returned Success. The base result then
+        ' This is reached only when every check above returned Ok. The base result then
         ' becomes the state of the unit.
         Return MyBase.PreInit()
 
@@ -233,7 +233,7 @@ Friend Class AU2x4312
 
             ' Taches communes
             Dim ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            ' Each check returns its own non-Success state at once. Later checks therefore run
+            ' Each check returns its own non-Ok state at once. Later checks therefore run
             ' only after earlier ones passed, for example TagOk and SlidesOk only once a
             ' presentation was found and is active.
             If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return ReadyState
@@ -299,7 +299,7 @@ Friend Class AU2x4312
             ' iShapeIndex is only used after LessShape has been checked. When shapes are
             ' missing, the method returns before any Shapes.Item lookup.
             iShapeIndex = oResult.ShapeIndex
-            ' A wrong answer is still a completed test. Score 0 is returned with a Success
+            ' A wrong answer is still a completed test. Score 0 is returned with an Ok
             ' state, and only exceptions report a failure of the unit itself.
             If oResult.LessShape = True Then
                 'Erreur- Manque des formes dans la diapositive
@@ -363,15 +363,15 @@ Friend Class AU2x4312
 
             ' Taches communes
             Dim ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            ' Only a Failure state closes the files in the Jalralor folders before returning.
-            ' Any other non-Success state returns without closing anything.
+            ' Only a None state closes the files in the Jalralor folders before returning.
+            ' Any other non-Ok state returns without closing anything.
             If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 If ReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' Fermeture de tous les fichiers (Et sauvegarde des données utilisateurs)
                     Dim returnState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    ' If closing fails, its state is returned instead of the Failure from
+                    ' If closing fails, its state is returned instead of the None from
                     ' CommonTasks.
                     If returnState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok _
                         Then TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return returnState
@@ -401,7 +401,7 @@ Friend Class AU2x4312
             ' On vérifie qu'aucun fichier de type presentation n'est ouvert dans un dossier Jalralor
             ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' The sweep of the Jalralor folders runs after the settings are restored. A
-            ' non-Success state here returns before QuitAppForHiddenPresentation runs.
+            ' non-Ok state here returns before QuitAppForHiddenPresentation runs.
             If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok _
                 Then TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return ReadyState
 

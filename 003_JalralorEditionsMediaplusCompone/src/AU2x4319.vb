@@ -221,7 +221,7 @@ Friend Class AU2x4319
                 Return oReadyState
             End If
 
-            ' Each check returns the first state that is not Yes, so later checks run only
+            ' Each check returns the first state that is not Ok, so later checks run only
             ' when earlier ones pass.
             oReadyState = My.Component.PreTest.SlidesOk(Me.Resources, oPresentation, 4)
             If oReadyState.ReadyState <> Handler.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -353,7 +353,7 @@ Friend Class AU2x4319
         Try
             'verifie si le nombre d'image dans la slide 4 est correct
             If oPresentation.Slides.Item(4).Shapes.Count = 0 Then
-                ' Every failing branch sets Score to 0 and still returns Yes. Yes means
+                ' Every failing branch sets Score to 0 and still returns Ok. Ok means
                 ' grading completed, and the score carries the outcome, which is only ever 0
                 ' or 100.
                 result.Score = 0

@@ -461,9 +461,9 @@ Friend Class AU2x4320
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' On teste si le test est prêt de se lancer .
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
-                ' A Warning triggers one attempt to close the files in the working folders. If
+                ' A None triggers one attempt to close the files in the working folders. If
                 ' that attempt is not OK, its state is returned; otherwise the original
-                ' warning is returned.
+                ' None is returned.
                 If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oMessageId As Client.Plugin.Base.AssignedUnit.ReadyState
                     oMessageId = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

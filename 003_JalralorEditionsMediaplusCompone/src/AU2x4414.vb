@@ -74,7 +74,7 @@ Friend Class AU2x4414
             Dim oResultPreInit As ReadyState
 
             ' The template folder is only emptied once the application is found installed. A
-            ' non-Complete state returns before anything on disk changes.
+            ' non-Ok state returns before anything on disk changes.
             oResultPreInit = My.Component.PreInit.isApplicationInstalled(Resources)
 
             If oResultPreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then
@@ -372,7 +372,7 @@ Friend Class AU2x4414
             'La Shape Diagramme est-elle toujours affiché ?
             If IsDiagramInitial(oPresentation, oShapeSmarArt) = False Then
 
-                ' A wrong answer still ends with Complete and a feedback message. Exceptions
+                ' A wrong answer still ends with Ok and a feedback message. Exceptions
                 ' are kept for failures of the check itself.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
@@ -465,7 +465,7 @@ Friend Class AU2x4414
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 ' Only IncompleteWithError leads to closing the files in the working folders
-                ' before returning. Any other non-Complete state returns as it is.
+                ' before returning. Any other non-Ok state returns as it is.
                 If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
 
                     'S'il reste un document JalralorWord ouvert on doit le fermer sans enregistrer
@@ -520,7 +520,7 @@ Friend Class AU2x4414
 
             End If
 
-            ' Runs only after every close above reported Complete.
+            ' Runs only after every close above reported Ok.
             My.Component.TestComplete.QuitAppForHiddenPresentation()
 
         Catch ex2 As WindowsApplicationException

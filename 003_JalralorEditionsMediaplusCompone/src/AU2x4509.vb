@@ -8,7 +8,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 
 ''' <summary>
 ''' Exercise step driven through the phases PreInit, Init, InitComplete, PreTest, Test and
-''' TestComplete. Each phase returns a non-Ready state to stop the flow, and only calls the base
+''' TestComplete. Each phase returns a non-Ok state to stop the flow, and only calls the base
 ''' phase when all of its own checks pass.
 ''' </summary>
 Friend Class AU2x4509
@@ -214,7 +214,7 @@ Friend Class AU2x4509
 
             Dim myReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
 
-            ' Each check below returns the first non-Ready state it gets; the base PreTest
+            ' Each check below returns the first non-Ok state it gets; the base PreTest
             ' runs only if all pass.
             myReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             If Not myReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -291,7 +291,7 @@ Friend Class AU2x4509
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
-                ' A wrong answer is still returned as Ready: it is a graded result, not a
+                ' A wrong answer is still returned as Ok: it is a graded result, not a
                 ' failure of the step.
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -382,7 +382,7 @@ Friend Class AU2x4509
                 Return oReadyState
             End If
 
-            ' Runs only after every close step above returned Ready.
+            ' Runs only after every close step above returned Ok.
             My.Component.TestComplete.QuitAppForHiddenPresentation()
 
         Catch ex As WindowsApplicationException

@@ -394,7 +394,7 @@ Friend Class AU2x4511
             reponse = My.Component.TestComplete.CommonTasks(Me.Resources)
             If reponse.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If reponse.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
-                    ' On Failed, the files in the working and template folders are closed
+                    ' On None, the files in the working and template folders are closed
                     ' anyway. If that cleanup also fails, its own response replaces the
                     ' original one.
                     Dim reponse1 As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)

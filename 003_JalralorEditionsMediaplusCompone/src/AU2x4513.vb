@@ -376,7 +376,7 @@ Friend Class AU2x4513
 
             If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-                ' On a Critical state, all files in the working folder are closed before
+                ' On a None state, all files in the working folder are closed before
                 ' returning. If that closing fails too, its state is returned instead of the
                 ' original one.
                 If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then

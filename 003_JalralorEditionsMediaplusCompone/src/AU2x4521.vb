@@ -389,15 +389,15 @@ Friend Class AU2x4521
             ' Tâches communes
             Dim iocReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If iocReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' On Ko, the practice files are closed before returning. Other non-Ok states
+                ' On None, the practice files are closed before returning. Other non-Ok states
                 ' return without closing anything. If closing fails, its state is returned instead
-                ' of Ko.
+                ' of None.
                 If iocReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' fermeture d'une éventuelle instance du TP de JALRALOR
                     ' dans 'KillTPs'/Dossiers JALRALOR
                     Dim iocCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    ' The close result replaces the Ko only when it is itself not Ok.
+                    ' The close result replaces the None only when it is itself not Ok.
                     If iocCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return iocCloseReadyState

@@ -9,7 +9,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.Component
 
 ''' <summary>
 ''' Exercise in which the learner saves the copied deck as a web page with a new title and only
-''' slides 2 and 3. Each phase returns a non-Ready state as soon as a check fails.
+''' slides 2 and 3. Each phase returns a non-Ok state as soon as a check fails.
 ''' </summary>
 Friend Class AU2x4604
     Inherits V1.AssignedUnit.Manager
@@ -142,7 +142,7 @@ Friend Class AU2x4604
         End Try
 
         Call Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
-        ' The base result is returned only when every check above reported Ready.
+        ' The base result is returned only when every check above reported Ok.
         Return MyBase.PreInit()
 
     End Function
@@ -472,7 +472,7 @@ Friend Class AU2x4604
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On a Nothing state, files left open in the work and template folders are closed
                 ' first. A failure there is returned instead of the original state. Any other
-                ' non-Ready state is returned with no cleanup.
+                ' non-Ok state is returned with no cleanup.
                 If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' On ferme les fichiers ouverts dans style Jalralor
                     Dim oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)

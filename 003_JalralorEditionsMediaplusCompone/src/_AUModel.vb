@@ -49,7 +49,7 @@ Class _AUModel
         Trace.WriteLine("DEBUT function " & Me.GetType.ToString & ".PreInit")
         Trace.Indent()
 
-        ' The folder is emptied before the dialog check, so a non-Ready return below still
+        ' The folder is emptied before the dialog check, so a non-Ok return below still
         ' leaves it empty. That return also skips SaveParamApplication and the base PreInit,
         ' so pioUserParameters is left unset.
         Try
@@ -83,7 +83,7 @@ Class _AUModel
 
         End Try
 
-        ' The base PreInit is reached only when every check above was Ready.
+        ' The base PreInit is reached only when every check above was Ok.
         Return MyBase.PreInit()
 
     End Function
@@ -206,7 +206,7 @@ Class _AUModel
 
             'Is dialog box closed
             _ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            ' Each check returns its own non-Ready state at once, so later checks and the base
+            ' Each check returns its own non-Ok state at once, so later checks and the base
             ' PreTest run only once the earlier ones pass.
             If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return _ReadyState
 
@@ -294,7 +294,7 @@ Class _AUModel
 
             Dim _ReadyState As AssignedUnit.ReadyState
             _ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            ' A non-Ready state here skips every restore and close step below.
+            ' A non-Ok state here skips every restore and close step below.
             If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return _ReadyState
 
             ' This runs before CloseWorkingFile, while the working presentation is still open.
@@ -304,7 +304,7 @@ Class _AUModel
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             'si il y a eu qq chose de bizarre, il y a peut être des présentations que le user a déjà bricolées et qui sont encore ouvertes
             _ReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            ' A non-Ready return here skips RestoreParamApplication, so the application
+            ' A non-Ok return here skips RestoreParamApplication, so the application
             ' settings saved in PreInit stay unrestored until this step succeeds.
             If _ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return _ReadyState
 
