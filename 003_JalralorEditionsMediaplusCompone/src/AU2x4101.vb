@@ -361,8 +361,8 @@ Friend Class AU2x4101
             ioReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
             If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' On KO, the files in the working folders are still closed. If that close also
-                ' fails, its state is returned instead of the KO.
+                ' On None, the files in the working folders are still closed. If that close also
+                ' fails, its state is returned instead of the None.
                 If ioReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim ioTempReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
                     ioTempReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

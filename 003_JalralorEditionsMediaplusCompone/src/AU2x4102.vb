@@ -97,7 +97,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
       ' Si ce n'est pas la valeur par defaut
       If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
         TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
-        ' The application settings are saved last, after every check has reported Ready.
+        ' The application settings are saved last, after every check has reported Ok.
         Return result
       End If
 
@@ -123,7 +123,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
 
     TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
 
-    ' The base PreInit runs only when every check above reported Ready.
+    ' The base PreInit runs only when every check above reported Ok.
     Return MyBase.PreInit()
 
   End Function
@@ -320,7 +320,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
       ' Si aucune presentation n'est ouvert 
       If Not My.Component.ApplicationManager.Application.Presentations.Count > 0 Then
         ' Missing presentations count as a wrong answer with score 0, not as an error. The phase
-        ' still returns Ready.
+        ' still returns Ok.
         result.Score = 0
         result.Message = Me.Resources.GetStringValue("Html_Response_A")
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
@@ -438,7 +438,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
       ' Pas OK Alors
       If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-        ' Si Warning 
+        ' Si None 
         If result.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
           ' Supprimons tous les fichiers présents dans les dossiers _Mediaplus.
@@ -453,7 +453,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
         End If
 
         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
-        ' Any non-Ready result ends here, Warning included, so neither presentation nor
+        ' Any non-Ok result ends here, None included, so neither presentation nor
         ' application settings are restored on this path.
         Return result
 
@@ -507,7 +507,7 @@ Friend Class AU2x4102 : INHERITS Client.Plugin.Base.V1.AssignedUnit.Manager
 
     TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
 
-    ' The base TestComplete runs only after every cleanup step reported Ready.
+    ' The base TestComplete runs only after every cleanup step reported Ok.
     Return MyBase.TestComplete()
 
   End Function

@@ -333,7 +333,7 @@ Friend Class AU2x4103
         Try
             structReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If structReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                ' Only a DoneWithSpecificMessage outcome closes the files in the working and
+                ' Only a None outcome closes the files in the working and
                 ' template folders before returning. Any other non-Ok state returns at once
                 ' and leaves those files open. If the close itself fails, its state is
                 ' returned in place of the original one.

@@ -330,7 +330,7 @@ Friend Class AU2x4104
                 result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
 
-                ' A wrong answer still returns Ready. Only the score and the message mark it as
+                ' A wrong answer still returns Ok. Only the score and the message mark it as
                 ' failed.
                 oRetour = New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 Return oRetour
@@ -398,7 +398,7 @@ Friend Class AU2x4104
                 Return ore
             End If
 
-            ' Reached only after CloseOtherFiles is Ready. Otherwise the application settings
+            ' Reached only after CloseOtherFiles is Ok. Otherwise the application settings
             ' saved in PreInit are left unrestored.
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 

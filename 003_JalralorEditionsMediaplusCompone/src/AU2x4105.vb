@@ -105,7 +105,7 @@ Friend Class AU2x4105
             Throw jalralorWAEx
         End Try
         TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
-        ' This is reached only when every check above returned ReadyOk.
+        ' This is reached only when every check above returned Ok.
         Return (MyBase.PreInit())
     End Function
 
@@ -318,7 +318,7 @@ Friend Class AU2x4105
             If bFound OrElse My.Component.ApplicationManager.Application.ActiveWindow.ViewType <> Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal Then
 
                 ' A wrong attempt is reported through the score and message. The phase itself
-                ' still returns ReadyOk, so only exceptions count as errors.
+                ' still returns Ok, so only exceptions count as errors.
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
@@ -398,7 +398,7 @@ Friend Class AU2x4105
             ' COMMON TASKS
             Dim ReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(MyBase.Resources)
             If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' On ErrorButWeContinue the files in the working and template folders are still
+                ' On None the files in the working and template folders are still
                 ' closed. The original state is returned unless closing fails, in which case the
                 ' close state is returned.
                 If ReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then

@@ -287,8 +287,8 @@ Friend Class AU2x4106
             Dim oResultState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If oResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If oResultState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
-                    ' On Cancel the files in the work and template folders are closed first;
-                    ' if that fails, its state is returned in place of Cancel. Other non-Ok
+                    ' On None the files in the work and template folders are closed first;
+                    ' if that fails, its state is returned in place of None. Other non-Ok
                     ' states return without closing anything.
                     Dim oCloseState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If oCloseState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

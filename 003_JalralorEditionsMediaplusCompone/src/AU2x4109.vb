@@ -798,9 +798,9 @@ Class AU2x4109
             'Vérifications de base pour l'ensemble des AU
             objReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only a Ko state closes every file in the working and template folders before
+                ' Only a None state closes every file in the working and template folders before
                 ' returning, and other non-Ok states return as they are. If that close itself
-                ' fails, its state replaces the Ko.
+                ' fails, its state replaces the None.
                 If objReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim objReadyStateClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 

@@ -411,7 +411,7 @@ Friend Class AU2x4110
             Dim result As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' When the common tasks are not ready, none of the parameter restoring below runs.
             If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' On FaultHandled the working folders are still emptied of open files before
+                ' On None the working folders are still emptied of open files before
                 ' returning. A failure while closing replaces the original result; otherwise
                 ' the original fault result is returned.
                 If result.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.None Then

@@ -344,7 +344,7 @@ Friend Class AU2x4111
                         End With
                     End If
                     Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                    ' Any state other than OK ends TestComplete here, after the Warning handling
+                    ' Any state other than OK ends TestComplete here, after the None handling
                     ' above, so no settings are restored in that case.
                     Return New Client.Plugin.Base.AssignedUnit.ReadyState(.ReadyState, .MessageBoxContent)
                 End If

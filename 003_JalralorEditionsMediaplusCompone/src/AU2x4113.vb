@@ -358,8 +358,8 @@ Friend Class AU2x4113
 
             TestComplete = My.Component.TestComplete.CommonTasks(Resources)
             If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' When the common tasks report Undone, the working folders are still closed.
-                ' The Undone state is returned unless the closing itself fails, in which case
+                ' When the common tasks report None, the working folders are still closed.
+                ' The None state is returned unless the closing itself fails, in which case
                 ' that state is returned instead.
                 If TestComplete.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim tmpState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)

@@ -279,7 +279,7 @@ Friend Class AU2x4114
                 Return oReadyState
             End If
 
-            ' Every check must return AU_Ok before Test runs, and the first failure is
+            ' Every check must return Ok before Test runs, and the first failure is
             ' returned as is.
             oReadyState = My.Component.PreTest.SlidesOk(Me.Resources, oPresentation, 5)
             If oReadyState.readyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

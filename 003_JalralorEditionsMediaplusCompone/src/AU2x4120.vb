@@ -295,7 +295,7 @@ Friend Class AU2x4120
 
         Try
 
-            ' When the state is Incomplete, files in the exercise folders are closed before
+            ' When the state is None, files in the exercise folders are closed before
             ' returning, and a failed close returns its own state instead. Any other non-Ok state
             ' returns at once, with nothing restored or closed.
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)

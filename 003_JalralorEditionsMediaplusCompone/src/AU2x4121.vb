@@ -303,7 +303,7 @@ Friend Class AU2x4121
             Dim oReadyState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On cancel, the files in the exercise folders are still closed. If closing
-                ' fails, its state is returned instead of IsCancel. Other non-Ok states return
+                ' fails, its state is returned instead of None. Other non-Ok states return
                 ' without closing anything.
                 If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)

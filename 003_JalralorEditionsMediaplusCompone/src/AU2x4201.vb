@@ -533,7 +533,7 @@ Friend Class AU2x4201
 
             Dim rs As ReadyState
 
-            ' A PRERS_WARNING from CommonTasks first closes any files left in the temporary
+            ' A None from CommonTasks first closes any files left in the temporary
             ' and template folders. If that close fails, its state is returned instead of the
             ' warning. Any other non-OK state is returned without cleanup.
             rs = My.Component.TestComplete.CommonTasks(Resources)

@@ -539,8 +539,8 @@ Friend Class AU2x4202
     End Function
 
     ''' <summary>
-    ''' A Ko from the common checks first closes every file in the destination and template folders.
-    ''' A failure there is returned; otherwise the Ko itself is returned. Other non-Ok states return
+    ''' A None from the common checks first closes every file in the destination and template folders.
+    ''' A failure there is returned; otherwise the None itself is returned. Other non-Ok states return
     ''' without cleanup.
     ''' </summary>
     Public Overloads Overrides Function TestComplete() As Plugin.Base.AssignedUnit.ReadyState

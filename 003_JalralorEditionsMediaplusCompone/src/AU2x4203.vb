@@ -669,7 +669,7 @@ Friend Class AU2x4203
             '
             If (oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
-                ' Only a Failure state triggers the folder cleanup; any other non-Ok state is
+                ' Only a None state triggers the folder cleanup; any other non-Ok state is
                 ' returned with the files left as they are. If the cleanup fails, its state is
                 ' returned instead of the original one.
                 If (oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None) Then

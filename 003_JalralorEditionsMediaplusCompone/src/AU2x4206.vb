@@ -678,7 +678,7 @@ Friend Class AU2x4206
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             Dim oCloseReadyState As AssignedUnit.ReadyState
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only a Critical state closes the files in the working and template folders
+                ' Only a None state closes the files in the working and template folders
                 ' before returning. If closing fails, its state is returned instead of the
                 ' original. Other non-Ok states return with files left as they are.
                 If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then

@@ -219,7 +219,7 @@ Friend Class AU2x4209
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
-            ' Runs only after both checks above return Ready.
+            ' Runs only after both checks above return Ok.
             My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)       'Tue les process et tue et relance le Launcher si non visible
 
             ' Captured after CommonTasks has killed and relaunched processes. Init and
@@ -240,7 +240,7 @@ Friend Class AU2x4209
 
 
         TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
-        ' Reached only when every check returned Ready.
+        ' Reached only when every check returned Ok.
         Return MyBase.PreInit
 
     End Function
@@ -383,7 +383,7 @@ Friend Class AU2x4209
 
         Try
             Dim oReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-            ' Each check below returns its state at the first non-Ready result. Later checks
+            ' Each check below returns its state at the first non-Ok result. Later checks
             ' assume the earlier ones passed.
             oReadyState = My.Component.PreTest.CommonTasks(Resources)      'Verifie que l'application est installée et lance si besoin
             If oReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
@@ -453,7 +453,7 @@ Friend Class AU2x4209
 
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
-        ' Each failed rule sets Score to 0 and returns Ready at once, so the message names
+        ' Each failed rule sets Score to 0 and returns Ok at once, so the message names
         ' only the earliest failing rule. Grading failures are never thrown.
         result = New Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result
         ' Read outside the Try, so a failure here escapes without being wrapped as
@@ -609,7 +609,7 @@ Friend Class AU2x4209
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> ReadyState.enuReadyState.Ok Then
                 ' On Halt, the working and template folders are still closed and emptied
-                ' before returning. Any other non-Ready state returns with no cleanup.
+                ' before returning. Any other non-Ok state returns with no cleanup.
                 If oReadyState.ReadyState = ReadyState.enuReadyState.None Then
                     'Ferme et supprime les fichiers dans Working et TemplateFolder
                     Dim oReadyStateClose As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState

@@ -589,8 +589,8 @@ Friend Class AU2x4210
 
             'Opérations communes à toutes les TestComplete
             TestComplete = My.Component.TestComplete.CommonTasks(Me.Resources)
-            ' On UserError the working folders are closed first. The closing state is returned
-            ' only if it is not Ok. Otherwise the UserError state from CommonTasks is returned.
+            ' On None the working folders are closed first. The closing state is returned
+            ' only if it is not Ok. Otherwise the None state from CommonTasks is returned.
             If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 If TestComplete.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim pioReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)

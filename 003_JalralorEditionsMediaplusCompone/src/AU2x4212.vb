@@ -295,7 +295,7 @@ Friend Class AU2x4212
 
             'Contrôle si le répertoire Template n'est pas vide
             oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            ' Each check returns its own non-Success state at once, and the checks after it
+            ' Each check returns its own non-Ok state at once, and the checks after it
             ' are skipped.
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace de la fin de la méthode
@@ -389,7 +389,7 @@ Friend Class AU2x4212
         Try
             ' The checks run in a fixed order, and the first one that fails sets the score to
             ' 0 and returns, so reordering them changes which message the learner sees. Every
-            ' graded outcome, pass or fail, returns Success; only exceptions report a fault.
+            ' graded outcome, pass or fail, returns Ok; only exceptions report a fault.
             If oPresentation.Slides(2).Layout <> Microsoft.Office.Interop.PowerPoint.PpSlideLayout.ppLayoutObject Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
@@ -557,8 +557,8 @@ Friend Class AU2x4212
 
             'Taches finales communes au module
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            ' Any non-Success state returns here, before settings are restored and files
-            ' closed. On Retry, the files in both folders are closed first, and if that close
+            ' Any non-Ok state returns here, before settings are restored and files
+            ' closed. On None, the files in both folders are closed first, and if that close
             ' fails, its state is returned instead.
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then

@@ -453,8 +453,8 @@ Friend Class AU2x4213
 
             Else
 
-                ' Only this path reaches the final Set return; every failure path above
-                ' returns Set as well, so Set here means the attempt was scored, not that it
+                ' Only this path reaches the final Ok return; every failure path above
+                ' returns Ok as well, so Ok here means the attempt was scored, not that it
                 ' passed.
                 result.Score = 100
                 result.Message = Resources.HtmlWellDone
@@ -499,14 +499,14 @@ Friend Class AU2x4213
 
             'Resource de l'UA pour appel de la methode CheckParamPresentation
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            ' Any state other than Set stops the normal cleanup. Only Unset triggers the
+            ' Any state other than Ok stops the normal cleanup. Only None triggers the
             ' forced folder cleanup below.
             If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 'S'il y a un probleme de password dans le dossier working lors du closeallFile , on suppose on annule l'operation.
                 If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
-                    ' When CommonTasks reports Unset, the working and template folders are
+                    ' When CommonTasks reports None, the working and template folders are
                     ' still cleaned. The original state is returned unless this cleanup itself
                     ' fails, in which case the cleanup's state is returned instead.
                     Dim oReadyState2 As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), resources)
@@ -552,7 +552,7 @@ Friend Class AU2x4213
             ' Suppression des fichiers dans les répertoires 
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), resources)
             ' The folders are emptied only after the application settings are restored. The
-            ' application is quit only if this cleanup returns Set.
+            ' application is quit only if this cleanup returns Ok.
             If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState

@@ -514,7 +514,7 @@ Friend Class AU2x4301
             myReadyState2 = My.Component.TestComplete.CommonTasks(Me.Resources)
             If myReadyState2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-                ' On HalfOk the working folders are still closed before returning. The HalfOk
+                ' On None the working folders are still closed before returning. The None
                 ' state is returned unless that closing fails. Any other non-Ok state returns at
                 ' once without closing anything.
                 If myReadyState2.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then

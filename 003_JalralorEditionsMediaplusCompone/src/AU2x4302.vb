@@ -186,8 +186,8 @@ Friend Class AU2x4302
         End Try
         'Fin de l'appel de la classe
         FinTrace(Me.GetType().ToString(), "PreInit")
-        ' The base PreInit is reached only when every step above finished with Complete. Each
-        ' early return hands back the non-Complete state instead.
+        ' The base PreInit is reached only when every step above finished with Ok. Each
+        ' early return hands back the non-Ok state instead.
         Return MyBase.PreInit()
 
     End Function
@@ -355,7 +355,7 @@ Friend Class AU2x4302
 #End Region
         Try
             ' The common tasks run first, and each later check is skipped as soon as one
-            ' reports anything but Complete.
+            ' reports anything but Ok.
             Dim YodReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
             If YodReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Quitte la fonction si une bote de dialogue est ouverte
@@ -409,7 +409,7 @@ Friend Class AU2x4302
 #Region "Fin (Code standard )"
         'Fin de l'appel de la classe
         FinTrace(Me.GetType().ToString(), "PreTest")
-        ' The base PreTest is reached only when all five checks above returned Complete.
+        ' The base PreTest is reached only when all five checks above returned Ok.
         Return MyBase.PreTest()
 #End Region
 
@@ -477,7 +477,7 @@ Friend Class AU2x4302
 
             ' The checks run in a fixed order and the first failure decides the message: no
             ' triangle (A), ShapeLevel above 0 (Z), size (B), left (C), then top (D). Every
-            ' failure scores 0 and still returns Complete, so a wrong answer ends as a
+            ' failure scores 0 and still returns Ok, so a wrong answer ends as a
             ' finished test rather than an error. The score is only ever 0 or 100.
             If MyActiveShapeState.LessShape Then
                 result.Score = 0
@@ -564,7 +564,7 @@ Friend Class AU2x4302
         Try
             Dim MyReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            ' When the common tasks do not finish with a Cancel state, every file in the
+            ' When the common tasks finish with a None state, every file in the
             ' working and template folders is closed first. If that close does not complete,
             ' its own state is returned; otherwise the original state is.
             If MyReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -345,8 +345,8 @@ Friend Class AU2x4303
 
             Dim objReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If (objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
-                ' On Continue the working and template folders are still closed. A failure
-                ' there wins; otherwise the original Continue state is returned. On any non-Ok
+                ' On None the working and template folders are still closed. A failure
+                ' there wins; otherwise the original None state is returned. On any non-Ok
                 ' state the settings saved in pioUserParameters are not restored by this
                 ' method.
                 If (objReadyState.ReadyState = ReadyState.EnuReadyState.None) Then

@@ -71,7 +71,7 @@ Public Overrides Function PreInit() As ReadyState
         'totalité du dossier « ... »
         Dim ppReadyState As ReadyState
 
-        ' Any state other than Valid returns before the template folder is emptied, so nothing
+        ' Any state other than Ok returns before the template folder is emptied, so nothing
         ' is deleted when this check fails.
         ppReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
         If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
@@ -272,7 +272,7 @@ Public Overrides Function PreTest() As ReadyState
         'vérifier que le nombre de présentations est conforme
         Dim ppReadyState As ReadyState
 
-        ' Each check returns its non-Valid state at once. Every later check can therefore
+        ' Each check returns its non-Ok state at once. Every later check can therefore
         ' assume the earlier ones passed.
         ppReadyState = My.Component.PreTest.CommonTasks(Resources)
         If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
@@ -410,7 +410,7 @@ Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Clien
 
         'si on arrive jusqu'ici, c'est que la reponse est bonne
         result.Score = 100
-        ' Every exit from Test returns Valid. The outcome is carried in result.Score, 0 or
+        ' Every exit from Test returns Ok. The outcome is carried in result.Score, 0 or
         ' 100, not in the ReadyState.
         result.Message = Resources.HtmlWellDone
 
@@ -450,9 +450,9 @@ Public Overrides Function TestComplete() As ReadyState
         ppReadyState = My.Component.TestComplete.CommonTasks(Resources)
         If ppReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-            ' Only ForceEnd closes the files in both folders before returning. Any other
-            ' non-Valid state returns without closing them. When that close succeeds, the
-            ' ForceEnd state itself is returned.
+            ' Only None closes the files in both folders before returning. Any other
+            ' non-Ok state returns without closing them. When that close succeeds, the
+            ' None state itself is returned.
             If ppReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                 Dim ppCloseReadyState As ReadyState
                 ppCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), _

@@ -460,7 +460,7 @@ Friend Class AU2x4309
 
             ouiReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            ' On CorrectError, every file in the working and template folders is closed before
+            ' On None, every file in the working and template folders is closed before
             ' returning. Any other non-Ok state returns with the files left as they are and the
             ' user settings not restored.
             If ouiReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -404,9 +404,9 @@ Friend Class AU2x4310
             ' Common tasks
             loResult = My.Component.TestComplete.CommonTasks(Me.Resources)
             If loResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                ' On Reboot, files in both folders are closed first because PowerPoint may
+                ' On None, files in both folders are closed first because PowerPoint may
                 ' hold one locked. If that close fails, its state is returned instead of
-                ' Reboot.
+                ' None.
                 If loResult.ReadyState = ReadyState.EnuReadyState.None Then
                     ' Close all file in jalralor folder because one of them locked by ppt
                     Dim loResult2 As ReadyState

@@ -391,7 +391,7 @@ Friend Class AU2x4311
             End If
 
             ' Full score only when every earlier check has passed. Every failure above scores
-            ' 0 and returns eReady rather than throwing.
+            ' 0 and returns Ok rather than throwing.
             result.Score = 100
             result.Message = Me.Resources.HtmlWellDone
 

@@ -528,7 +528,7 @@ Friend Class AU2x4313
 			' Fermer tous les fichiers du dossier Jalralor Editions
 			Dim oReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 			If oReadyState.ReadyState <> EnuReadyState.Ok Then
-				' With MessageOnly, the files in the Jalralor folders are still closed before
+				' With None, the files in the Jalralor folders are still closed before
 				' the message is returned. If that close fails, its state is returned instead.
 				' Any other non-Ok state returns with nothing closed.
 				If oReadyState.ReadyState = EnuReadyState.None Then

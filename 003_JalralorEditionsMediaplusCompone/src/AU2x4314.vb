@@ -551,7 +551,7 @@ Friend Class AU2x4314
 
             If Not objRS.ReadyState = enuReadyState.Ok Then
 
-                ' On a Critical state every file in the working and template folders is closed
+                ' On a None state every file in the working and template folders is closed
                 ' before the original state is returned. If that cleanup itself fails, its
                 ' state is returned instead.
                 If objRS.ReadyState = enuReadyState.None Then

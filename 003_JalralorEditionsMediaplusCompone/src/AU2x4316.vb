@@ -495,7 +495,7 @@ Friend Class AU2x4316
             Dim ReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If ReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
-                    ' On NotOk the working folders are still closed before returning, and the
+                    ' On None the working folders are still closed before returning, and the
                     ' original state is returned unless that close itself fails. Other non-Ok
                     ' states return without closing anything. No settings are restored on either
                     ' path.

@@ -60,7 +60,7 @@ Partial Class AU2x4318
     End Function
 
     ''' <summary>
-    ''' Returns whatever state the shared pre-test tasks report, so a non-Ready state stops the test
+    ''' Returns whatever state the shared pre-test tasks report, so a non-Ok state stops the test
     ''' here.
     ''' </summary>
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
@@ -89,7 +89,7 @@ Partial Class AU2x4318
     ''' <summary>
     ''' The checks run in a fixed order and the first failure decides the message. Missing cubes
     ''' give A, no group gives B, several groups give C, a wrong item count gives D, and untagged
-    ''' members give B. Every outcome, including a failure, returns Ready with a score of 0 or 100.
+    ''' members give B. Every outcome, including a failure, returns Ok with a score of 0 or 100.
     ''' </summary>
     Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
         Dim iCount As Integer = 0

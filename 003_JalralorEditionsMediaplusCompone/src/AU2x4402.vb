@@ -71,7 +71,7 @@ Class AU2x4402
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
 
-        ' Each check returns its non-Ready result at once, so later steps run only once the
+        ' Each check returns its non-Ok result at once, so later steps run only once the
         ' application is installed and no dialog box is open. pioUserParameters is filled only
         ' when every step succeeds, and Init and TestComplete pass it on, so they depend on
         ' PreInit having reached that point.
@@ -474,8 +474,8 @@ Class AU2x4402
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        ' Ready means the test ran; pass or fail is carried by result.Score, and the failure
-        ' branches above also return Ready.
+        ' Ok means the test ran; pass or fail is carried by result.Score, and the failure
+        ' branches above also return Ok.
         Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 

@@ -78,7 +78,7 @@ Friend Class AU2x4403
 
 			' Vérifie si les applications nécessaires à cette AU sont installés.
 			osrReady = My.Component.PreInit.isApplicationInstalled(Resources)
-			' Any state other than Ready is returned as is. MyBase.PreInit is then never
+			' Any state other than Ok is returned as is. MyBase.PreInit is then never
 			' called and the later steps are skipped.
 			If osrReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -348,7 +348,7 @@ Friend Class AU2x4403
 			oGraphInfo = GetGraphInformation(oPresentation)
 			' The checks run in a fixed order and the first failure decides the message with a
 			' score of 0. Only a presentation that passes all of them scores 100. Every
-			' outcome still returns Ready, because the verdict is carried by result.
+			' outcome still returns Ok, because the verdict is carried by result.
 			If oGraphInfo.GraphType <> Resources.GetStringValue("Var_GraphType") Then
 				result.Score = 0
 				result.Message = Resources.GetStringValue("Html_Response_C")

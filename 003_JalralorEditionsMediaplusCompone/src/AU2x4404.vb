@@ -338,7 +338,7 @@ Class AU2x4404
      ' un seul graphique dans la présentation 
      oGraphResults = oCommonTools.GetGraphCount(oActivePresentation, -1)
      ' Zero charts and several charts both score 0 with response A. A wrong answer still returns
-     ' Ready; only an exception means the test could not run.
+     ' Ok; only an exception means the test could not run.
      If oGraphResults.Count <> 1 Then
        result.Score = 0
        result.Message = Resources.GetStringValue("Html_Response_A")

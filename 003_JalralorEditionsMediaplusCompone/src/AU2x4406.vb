@@ -46,7 +46,7 @@ Friend Class AU2x4406
         Try
             Dim ReadyState As AssignedUnit.ReadyState
             ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            ' Any state other than Ready ends the phase early, and the base PreInit is then not
+            ' Any state other than Ok ends the phase early, and the base PreInit is then not
             ' called.
             If (ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -260,7 +260,7 @@ Friend Class AU2x4406
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                ' Every grading outcome returns Ready. A failed exercise is expressed by Score and
+                ' Every grading outcome returns Ok. A failed exercise is expressed by Score and
                 ' Message, not by the state.
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If

@@ -327,7 +327,7 @@ Friend Class AU2x4408
 			Dim objReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 			'Si ReadyState.enuReadyState.NoOk et ErrorCode.enuErrorCode.ActiveDialogFound alors il ne faut pas refermer les fichiers
 			If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
-				' Files are closed only on Ko. Any other non-Ok state, such as an open dialog,
+				' Files are closed only on None. Any other non-Ok state, such as an open dialog,
 				' leaves the exercise files open for the user.
 				If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.None Then
 					Dim objCloseState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)

@@ -79,7 +79,7 @@ Friend Class AU2x4410
     ''' <summary>
     ''' The order matters: the application must be installed, the FullTemplate folder is
     ''' emptied, and the dialog must be the only open window before the common tasks run. User
-    ''' parameters are saved last, only once every check has returned eReady.
+    ''' parameters are saved last, only once every check has returned Ok.
     ''' </summary>
     Public Overrides Function PreInit() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString(), "PreInit")
@@ -401,8 +401,8 @@ Friend Class AU2x4410
     End Function
 
     ''' <summary>
-    ''' When CommonTasks reports eNotReady, closing files in the working and FullTemplate
-    ''' folders is still attempted before that state is returned. Any other non-ready state is
+    ''' When CommonTasks reports None, closing files in the working and FullTemplate
+    ''' folders is still attempted before that state is returned. Any other non-Ok state is
     ''' returned straight away.
     ''' </summary>
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState

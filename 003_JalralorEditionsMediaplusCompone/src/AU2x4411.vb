@@ -66,7 +66,7 @@ Friend Class AU2x4411
 
 	        'Vérifier l'installation de l'application
 	        Dim oResult As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-	        ' Each check returns its non-Ready result at once, so the template folder is emptied
+	        ' Each check returns its non-Ok result at once, so the template folder is emptied
 	        ' only once the application is found installed, and the application settings are saved
 	        ' only after the dialog check passes.
 	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -103,7 +103,7 @@ Friend Class AU2x4411
 	        Throw oExtEx
 	    End Try
 	    TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
-	    ' On success this returns whatever the base PreInit returns, not a fixed Ready.
+	    ' On success this returns whatever the base PreInit returns, not a fixed Ok.
 	    Return MyBase.PreInit()
 	End Function
 
@@ -219,7 +219,7 @@ Friend Class AU2x4411
 	        'Code qui s'exécutera avant d'entrer dans le test
 
 	        Dim oResult As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-	        ' The checks run in this order and stop at the first non-Ready result, so SlidesOk
+	        ' The checks run in this order and stop at the first non-Ok result, so SlidesOk
 	        ' runs only on a presentation that passed the tag check.
 	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 	            TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -330,7 +330,7 @@ Friend Class AU2x4411
 	        Next
 	        ' Sortir s'il n'y a pas exactement un tableau
 	        If intNumberOfTables <> 1 Then
-	            ' A wrong answer is not an error state: Ready is still returned, and only Score
+	            ' A wrong answer is not an error state: Ok is still returned, and only Score
 	            ' and Message carry the failure.
 	            result.Score = 0
 	            result.Message = Me.Resources.GetStringValue("Html_Response_A")
@@ -443,9 +443,9 @@ Friend Class AU2x4411
 
 	        Dim oResult As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 	        If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-	            ' With ErrorWithoutCancel, files in the working and template folders are closed
+	            ' With None, files in the working and template folders are closed
 	            ' before the original result is returned; if that closing fails, its own result is
-	            ' returned instead. Other non-Ready states return without closing anything.
+	            ' returned instead. Other non-Ok states return without closing anything.
 	            If oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 	                ' Il faut fermer tous les fichiers qui se trouvent dans les répertoires gérés par jalralor (qu'on est sur d'avoir créés)
 	                oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
@@ -480,7 +480,7 @@ Friend Class AU2x4411
 	        End If
 
 
-	        ' This runs only when every earlier step returned Ready.
+	        ' This runs only when every earlier step returned Ok.
 	        My.Component.TestComplete.QuitAppForHiddenPresentation()
 
 	    Catch oEx As WindowsApplicationException

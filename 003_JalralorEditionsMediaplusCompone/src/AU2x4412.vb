@@ -468,8 +468,8 @@ Friend Class AU2x4412
             pioReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
             If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' On Aborted, the files are closed first. A failed close is returned instead of
-                ' the Aborted state.
+                ' On None, the files are closed first. A failed close is returned instead of
+                ' the None state.
                 If pioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim pioCloseReadyState As AssignedUnit.ReadyState
                     pioCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)

@@ -464,7 +464,7 @@ Friend Class AU2x4414
 
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                ' Only IncompleteWithError leads to closing the files in the working folders
+                ' Only None leads to closing the files in the working folders
                 ' before returning. Any other non-Ok state returns as it is.
                 If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
 

@@ -117,7 +117,7 @@ Friend Class AU2x4504
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
 
         ' PreInit order: PowerPoint installed, template folder emptied, dialog box closed,
-        ' common application tasks, user settings saved. Any non-Ready check returns its state
+        ' common application tasks, user settings saved. Any non-Ok check returns its state
         ' at once, so later steps, including saving pioUserParameters, do not run.
         Try
 
@@ -482,7 +482,7 @@ Friend Class AU2x4504
         ' Constante propre à la classe.
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
 
-        ' Each check runs only if the previous one returned Ready; the first non-Ready state
+        ' Each check runs only if the previous one returned Ok; the first non-Ok state
         ' is returned as is and the remaining checks are skipped.
         Try
 
@@ -636,7 +636,7 @@ Friend Class AU2x4504
         '----------------------------------------------------
         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
-        ' Reached only when all five checks returned Ready.
+        ' Reached only when all five checks returned Ok.
         Return MyBase.PreTest()
 
     End Function
@@ -663,7 +663,7 @@ Friend Class AU2x4504
         ' Scoring rule: Slide or Thumbnails view scores 0 with Html_Response_A. Slide Master
         ' and Master Thumbnails views both score 100. Every other view scores 0 with
         ' Html_Response_B, which names that view. A wrong view is a graded answer, not an
-        ' error, so every branch returns Ready.
+        ' error, so every branch returns Ok.
         Try
             'Test du mode d'affichage de la fenetre active
             'Si le mode n'est pas le bon, on renvoie un message à l'utilisateur
@@ -671,7 +671,7 @@ Friend Class AU2x4504
             '----------------------------------------------------
             If (My.Component.ApplicationManager.Application.ActiveWindow.ActivePane.ViewType = Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewSlide) _
                 Or (My.Component.ApplicationManager.Application.ActiveWindow.ActivePane.ViewType = Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewThumbnails) Then
-                ' Score 0 with Ready: the learner is told the view is wrong, and the exercise
+                ' Score 0 with Ok: the learner is told the view is wrong, and the exercise
                 ' continues normally.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
@@ -727,7 +727,7 @@ Friend Class AU2x4504
                         ' A view not listed leaves the name empty, so "#1" is replaced by
                         ' nothing and the message shows no view name.
                         Case Else
-                            ' The empty name still yields a Ready state with score 0.
+                            ' The empty name still yields an Ok state with score 0.
                             str = ""
                     End Select
                     ' Every view reaching this point scores 0, named or not.
@@ -789,7 +789,7 @@ Friend Class AU2x4504
         ' Constante propre à la classe.
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        ' Test returns its own Ready state and does not call the base Test.
+        ' Test returns its own Ok state and does not call the base Test.
         Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
@@ -815,24 +815,24 @@ Friend Class AU2x4504
             ' Executes Common Tasks
             '---------------------------------------------------------
             Dim prs As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            ' Any state other than Ready stops teardown here, before settings are restored.
+            ' Any state other than Ok stops teardown here, before settings are restored.
             If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-                ' Only the Cautious state gets cleanup: files in the destination and template
+                ' Only the None state gets cleanup: files in the destination and template
                 ' folders are closed before returning. If that close fails, its own state is
-                ' returned in place of Cautious. Any other non-Ready state returns with
+                ' returned in place of None. Any other non-Ok state returns with
                 ' nothing closed and no user settings restored.
                 If prs.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Si Hors procedure on veut la fermer tous les Fichiers
                     Dim prsARCloseAllFilesInJalralorFolders As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
-                    ' Cleanup failure is reported in place of the Cautious state.
+                    ' Cleanup failure is reported in place of the None state.
                     If prsARCloseAllFilesInJalralorFolders.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         '---------------------------------------------------------
                         ' Trace
                         ' Constante propre à la classe.
                         '---------------------------------------------------------
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        ' The cleanup failure replaces the Cautious state in what the player
+                        ' The cleanup failure replaces the None state in what the player
                         ' receives.
                         Return prsARCloseAllFilesInJalralorFolders
                     End If
@@ -843,7 +843,7 @@ Friend Class AU2x4504
                 ' Constante propre à la classe.
                 '---------------------------------------------------------
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                ' A non-Ready state other than Cautious, or Cautious after a successful
+                ' A non-Ok state other than None, or None after a successful
                 ' cleanup, is returned here.
                 Return prs
 
@@ -884,7 +884,7 @@ Friend Class AU2x4504
             ' Supprime tous les fichiers se trouvant dans le dossier Jalralor
             '---------------------------------------------------------
             prs = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
-            ' The same folder cleanup the Cautious path uses; a failure here returns before
+            ' The same folder cleanup the None path uses; a failure here returns before
             ' QuitAppForHiddenPresentation runs.
             If prs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '---------------------------------------------------------

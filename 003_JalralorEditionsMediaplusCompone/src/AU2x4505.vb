@@ -462,8 +462,8 @@ Friend Class AU2x4505
             If isReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
             Else
                 If isReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.None Then
-                    ' On Warning the Jalralor folders are closed, and this call's state
-                    ' replaces the Warning. If it is Ok, the method returns Ok without
+                    ' On None the Jalralor folders are closed, and this call's state
+                    ' replaces the None. If it is Ok, the method returns Ok without
                     ' restoring settings or quitting PowerPoint.
                     isReady = ComTestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If isReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then

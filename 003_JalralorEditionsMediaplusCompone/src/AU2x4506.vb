@@ -110,7 +110,7 @@ Friend Class AU2x4506
 
             My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
 
-            ' These settings are stored only if every earlier check returned Ready. Init and
+            ' These settings are stored only if every earlier check returned Ok. Init and
             ' TestComplete use this field, so it stays Nothing if PreInit returned early.
             pioUserParameters = My.Component.PreInit.SaveParamApplication(Resources)
 
@@ -328,7 +328,7 @@ Friend Class AU2x4506
 
     ''' <summary>
     ''' The checks run in a fixed order, and the first failure sets score 0 and a feedback
-    ''' message. Every outcome, pass or fail, returns Ready; only exceptions signal a fault.
+    ''' message. Every outcome, pass or fail, returns Ok; only exceptions signal a fault.
     ''' </summary>
     Public Overrides Function Test(ByRef result As Interfaces.AssignedUnit.Result) As Base.AssignedUnit.ReadyState
         Dim oFilePresentation As PotPres = Nothing
@@ -526,7 +526,7 @@ Friend Class AU2x4506
                 Return erTestComplete
             End If
 
-            ' This runs last, only after every close step returned Ready.
+            ' This runs last, only after every close step returned Ok.
             My.Component.TestComplete.QuitAppForHiddenPresentation()
 
 

@@ -415,7 +415,7 @@ Friend Class AU2x4507
 
             udtReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If (udtReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
-                ' Only a Ko state closes every file in the working and template folders before
+                ' Only a None state closes every file in the working and template folders before
                 ' returning; other non-Ok states return with the files left open.
                 If (udtReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None) Then
                     Dim udtOperationReadyState As Client.Plugin.Base.AssignedUnit.ReadyState

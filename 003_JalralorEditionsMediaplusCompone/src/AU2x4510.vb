@@ -398,7 +398,7 @@ Friend Class AU2x4510
 
         ' Note entre 0 et 100; : à tracer
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        ' Every outcome of Test returns Encours, so only Score and Message tell a pass from a
+        ' Every outcome of Test returns Ok, so only Score and Message tell a pass from a
         ' fail.
         Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function

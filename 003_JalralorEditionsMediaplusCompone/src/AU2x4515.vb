@@ -58,7 +58,7 @@ Friend Class AU2x4515
         Try
             'Check si Powerpoint est installé
             Dim pReadyState As ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            ' Each check stops the phase at the first non-Ready state and hands that state back
+            ' Each check stops the phase at the first non-Ok state and hands that state back
             ' unchanged.
             If pReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -298,7 +298,7 @@ Friend Class AU2x4515
         '------------------------------------------------------------------------------------------------
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
         ' result is replaced on every call. Each wrong answer sets Score to 0 with one message and
-        ' still returns Ready, since a wrong answer is a graded outcome, not an error. The first
+        ' still returns Ok, since a wrong answer is a graded outcome, not an error. The first
         ' failing check picks the message.
         result = New Client.Plugin.Interfaces.AssignedUnit.Result
         objPresentation = My.Component.ApplicationManager.Application.ActivePresentation

@@ -494,12 +494,12 @@ Friend Class AU2x4516
 
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                ' Only a Failure still triggers closing the files in the folders. Any other
+                ' Only a None still triggers closing the files in the folders. Any other
                 ' non-success state returns without cleanup.
                 If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oRS As ReadyState
                     ' If the cleanup itself fails, its state is returned in place of the
-                    ' original Failure.
+                    ' original None.
                     oRS = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")

@@ -76,7 +76,7 @@ Class AU2x4517
 
             'Si PowerPoint est installé 
             If PreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                ' The non-Ready state is returned as is, and nothing below runs: the template
+                ' The non-Ok state is returned as is, and nothing below runs: the template
                 ' folder is not emptied and the user parameters are not saved.
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Exit Function
@@ -124,7 +124,7 @@ Class AU2x4517
 
         TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 
-        ' On success the base result is returned, not the Ready state held in PreInit.
+        ' On success the base result is returned, not the Ok state held in PreInit.
         Return MyBase.PreInit
 
     End Function
@@ -269,7 +269,7 @@ Class AU2x4517
 
         Try
 
-            ' Each check runs only if the previous one returned Ready; the first non-Ready
+            ' Each check runs only if the previous one returned Ok; the first non-Ok
             ' state is returned to the caller as is.
             PreTest = My.Component.PreTest.CommonTasks(Resources)
 
@@ -513,7 +513,7 @@ Class AU2x4517
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        ' Test reports Ready on every graded outcome; pass or fail is carried only by
+        ' Test reports Ok on every graded outcome; pass or fail is carried only by
         ' result.Score and result.Message.
         Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
 
@@ -545,7 +545,7 @@ Class AU2x4517
                         Return oReadyState
                     End If
                 End If
-                ' For any non-Ready state nothing is restored and the working file stays open.
+                ' For any non-Ok state nothing is restored and the working file stays open.
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return TestComplete
             End If

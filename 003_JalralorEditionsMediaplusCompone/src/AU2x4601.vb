@@ -485,7 +485,7 @@ Friend Class AU2x4601
 
             If myReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                ' Any state other than Ok ends TestComplete here. A Warning first closes the files
+                ' Any state other than Ok ends TestComplete here. A None first closes the files
                 ' in both folders, and a failure there is returned in place of the warning.
                 If myReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     'Close all the files in the Jalralor folders

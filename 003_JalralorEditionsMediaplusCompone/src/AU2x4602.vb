@@ -54,7 +54,7 @@ Friend Class AU2x4602 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
         Try
             Dim oReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
-            ' Each check returns early with its own non-Ready state, and MyBase.PreInit is
+            ' Each check returns early with its own non-Ok state, and MyBase.PreInit is
             ' called only when all checks pass.
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -227,7 +227,7 @@ Friend Class AU2x4602 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
 
             'Vérifie que l'utilisateur a répondu aux questions dans la page HTML.
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            ' A non-Ready state here stops the phase before PowerPoint is brought forward and
+            ' A non-Ok state here stops the phase before PowerPoint is brought forward and
             ' before MyBase.PreTest runs.
             If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -279,7 +279,7 @@ Friend Class AU2x4602 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             Next i
 
             ' With no new unsaved presentation there is nothing to check. The score is 0, but
-            ' the state is still Ready, so this is a normal result and not an error.
+            ' the state is still Ok, so this is a normal result and not an error.
             If oNewList.Count = 0 Then
                 result.Score = 0
                 result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")

@@ -330,8 +330,8 @@ Friend Class AU2x4603
 
             structRS = My.Component.TestComplete.CommonTasks(Resources)
             If structRS.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' On NeedRecovery the exercise files are closed first. If that close fails, its
-                ' own state is returned instead. If it succeeds, the original NeedRecovery state
+                ' On None the exercise files are closed first. If that close fails, its
+                ' own state is returned instead. If it succeeds, the original None state
                 ' is still returned, so the steps below are skipped either way.
                 If structRS.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     structRSClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

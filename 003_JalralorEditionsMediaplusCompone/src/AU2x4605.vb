@@ -341,7 +341,7 @@ Friend Class AU2x4605 : Inherits Base.V1.AssignedUnit.Manager
 
             If objReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' A successful close of the files does not change the outcome. The original
-                ' AskUserToClose state is still returned, so the restore steps below are
+                ' None state is still returned, so the restore steps below are
                 ' skipped in this call.
                 If objReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim objResult As Base.AssignedUnit.ReadyState

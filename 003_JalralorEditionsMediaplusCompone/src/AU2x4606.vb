@@ -398,8 +398,8 @@ Class AU2x4606
             '01 Réalise les actions communes
             Dim currentReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If Not currentReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' On Restart, the files in the work and template folders are closed first. If
-                ' that fails, its state is returned instead of Restart.
+                ' On None, the files in the work and template folders are closed first. If
+                ' that fails, its state is returned instead of None.
                 If currentReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Action de Restart redimencionnée
                     Dim restart As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)

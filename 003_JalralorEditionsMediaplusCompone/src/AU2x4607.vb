@@ -387,8 +387,8 @@ Friend Class AU2x4607
             Dim oReturn As Client.Plugin.Base.AssignedUnit.ReadyState
             oReturn = My.Component.TestComplete.CommonTasks(Resources)
             If oReturn.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Cleanup of the working folders is attempted only for a KO state. If that cleanup
-                ' fails, its own state is returned in place of the KO. Any other non-Ok state is
+                ' Cleanup of the working folders is attempted only for a None state. If that cleanup
+                ' fails, its own state is returned in place of the None. Any other non-Ok state is
                 ' returned with no cleanup.
                 If oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim rTest As Client.Plugin.Base.AssignedUnit.ReadyState

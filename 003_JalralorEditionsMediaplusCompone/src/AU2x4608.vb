@@ -292,7 +292,7 @@ Friend Class AU2x4608
             pioState = pioTag.CheckPresentationShape(pioPresentation, 4, "JALRALOR1", True)
 
             ' Html_Response_B is returned when the shape tagged "JALRALOR1" is missing from
-            ' slide 4, and nothing else is checked. Every failed check returns Success with a
+            ' slide 4, and nothing else is checked. Every failed check returns Ok with a
             ' score of 0, so a wrong answer is a result, not an error.
             If pioState.ShapeFound = False Then
                 result.Score = 0
@@ -421,7 +421,7 @@ Friend Class AU2x4608
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
-            ' This runs last, after every close step has returned Success.
+            ' This runs last, after every close step has returned Ok.
             My.Component.TestComplete.QuitAppForHiddenPresentation()
 
         Catch ex As WindowsApplicationException

@@ -333,7 +333,7 @@ Friend Class AU2x4609
         AssignedUnits.Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             Dim rs As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(CType(Me.Resources, Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
-            ' Only a KO state triggers closing files in the working and template folders. Any
+            ' Only a None state triggers closing files in the working and template folders. Any
             ' other non-OK state is returned unchanged. If that close itself fails, its state
             ' is returned instead of rs.
             If Not rs.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then

@@ -283,7 +283,7 @@ Class AU2x4610
         Try
             Dim roReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If Not roReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' On CallHandler, the files in the working and template folders are closed
+                ' On None, the files in the working and template folders are closed
                 ' first. If that fails, its state is returned instead of the one from
                 ' CommonTasks.
                 If roReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then

@@ -309,12 +309,12 @@ Friend Class AU2x4611
             Dim ioReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
             If ioReadyState.ReadyState <> ReadyState.EnuReadyState.OK Then
-                ' Only a KO state closes the exercise files before returning. Any other non-OK
+                ' Only a None state closes the exercise files before returning. Any other non-OK
                 ' state is returned with files left open. If closing fails, its state is
-                ' returned instead of KO.
+                ' returned instead of None.
                 If ioReadyState.ReadyState = ReadyState.EnuReadyState.None Then
 
-                    ' The same folders are passed here as in the normal path below, so the KO
+                    ' The same folders are passed here as in the normal path below, so the None
                     ' path closes the same set of files.
                     Dim ioCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
 

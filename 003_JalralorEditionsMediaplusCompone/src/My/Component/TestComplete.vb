@@ -200,7 +200,7 @@ Namespace My.Component
         End Sub
 
         ''' <summary>
-        ''' Returns Ready when no presentation is open, or when every open one is new and unchanged.
+        ''' Returns Ok when no presentation is open, or when every open one is new and unchanged.
         ''' </summary>
         Friend Shared Function CloseOtherFiles(ByVal resources As ResourceManager) As ReadyState
             Dim mbcContent As New MessageBoxContent
@@ -411,7 +411,7 @@ Namespace My.Component
         End Sub
 
         ''' <summary>
-        ''' Empties the working folder and the template folder. Returns Ready only when both
+        ''' Empties the working folder and the template folder. Returns Ok only when both
         ''' succeed.
         ''' </summary>
         Friend Shared Function CloseAllFilesInJalralorFolders(ByVal sPathWorkingfile As String, ByVal sPathTemplateFile As String, ByVal resources As ResourceManager) As ReadyState
