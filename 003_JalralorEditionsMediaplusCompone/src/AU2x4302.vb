@@ -135,7 +135,7 @@ Friend Class AU2x4302
     ''' <summary>
     ''' PreInit method
     ''' </summary>
-    ''' <returns>ReadyState.Complete if PreInit is complete</returns>
+    ''' <returns>ReadyState.Ok if PreInit is complete</returns>
     ''' <remarks>
     ''' </remarks>
     ''' --------------------------------------------------
@@ -198,7 +198,7 @@ Friend Class AU2x4302
     ''' <summary>
     ''' Init method
     ''' </summary>
-    ''' <returns>ReadyState.Complete if Init is complete</returns>
+    ''' <returns>ReadyState.Ok if Init is complete</returns>
     ''' <remarks>
     ''' Copy of all necessary files
     ''' </remarks>
@@ -343,7 +343,7 @@ Friend Class AU2x4302
     ''' <summary>
     ''' PreTest method 
     ''' </summary>
-    ''' <returns>ReadyState.Complete if PreTest is complete</returns>
+    ''' <returns>ReadyState.Ok if PreTest is complete</returns>
     ''' <remarks>
     ''' </remarks>
     ''' --------------------------------------------------
@@ -421,7 +421,7 @@ Friend Class AU2x4302
     ''' <summary>
     ''' Test method. Verify that triangle (shape) is correct place
     ''' </summary>
-    ''' <returns>ReadyState.Complete if Test is complete</returns>
+    ''' <returns>ReadyState.Ok if Test is complete</returns>
     ''' <remarks>
     ''' </remarks>
     ''' --------------------------------------------------
@@ -554,7 +554,7 @@ Friend Class AU2x4302
     ''' <summary>
     ''' TestComplete method
     ''' </summary>
-    ''' <returns>ReadyState.Complete if TestComplete is complete</returns>
+    ''' <returns>ReadyState.Ok if TestComplete is complete</returns>
     ''' <remarks>
     ''' </remarks>
     ''' --------------------------------------------------

@@ -325,7 +325,7 @@ Friend Class AU2x4408
 		Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
 		Try
 			Dim objReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-			'Si ReadyState.enuReadyState.NoOk et ErrorCode.enuErrorCode.ActiveDialogFound alors il ne faut pas refermer les fichiers
+			'Si ReadyState.enuReadyState.None et ErrorCode.enuErrorCode.ActiveDialogFound alors il ne faut pas refermer les fichiers
 			If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
 				' Files are closed only on None. Any other non-Ok state, such as an open dialog,
 				' leaves the exercise files open for the user.
