@@ -111,7 +111,7 @@ Friend Class AU3x4106
             ' it is thrown.
             Dim DoBaseExeption As WindowsApplicationException
             DoBaseExeption = New WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType.ToString(), Exp)
-            DoBaseExeption.ErrorNumber = 2021176
+            DoBaseExeption.ErrorNumber = enuExceptionNumber.AU3x4106_PreInit_Error
             Trace.TraceError("Error : " & DoBaseExeption.ToString) 'log technique
             TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 
@@ -179,7 +179,7 @@ Friend Class AU3x4106
         Catch Exp As System.Exception
             Dim DoBaseExeption As WindowsApplicationException
             DoBaseExeption = New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString(), Exp)
-            DoBaseExeption.ErrorNumber = 2021177
+            DoBaseExeption.ErrorNumber = enuExceptionNumber.AU3x4106_Init_Error
             Trace.TraceError("Error : " & DoBaseExeption.ToString) 'log technique
             TraceHelp.FinTrace(Me.GetType.ToString, "Init")
             Throw DoBaseExeption
@@ -208,7 +208,7 @@ Friend Class AU3x4106
         Catch Exp As System.Exception
             Dim DoBaseExeption As WindowsApplicationException
             DoBaseExeption = New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString(), Exp)
-            DoBaseExeption.ErrorNumber = 2021178
+            DoBaseExeption.ErrorNumber = enuExceptionNumber.AU3x4106_InitComplete_Error
             Trace.TraceError("Error : " & DoBaseExeption.ToString) 'log technique
             TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw DoBaseExeption
@@ -281,7 +281,7 @@ Friend Class AU3x4106
         Catch Exp As System.Exception
             Dim DoBaseExeption As WindowsApplicationException
             DoBaseExeption = New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType.ToString(), Exp)
-            DoBaseExeption.ErrorNumber = 2021179
+            DoBaseExeption.ErrorNumber = enuExceptionNumber.AU3x4106_PreTest_Error
             Trace.TraceError("Error " & DoBaseExeption.ToString) 'log technique
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Throw DoBaseExeption
@@ -387,7 +387,7 @@ Friend Class AU3x4106
             'Traitement des Exceptions
             Dim DoBaseExeption As WindowsApplicationException
             DoBaseExeption = New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType.ToString(), Exp)
-            DoBaseExeption.ErrorNumber = 2021180
+            DoBaseExeption.ErrorNumber = enuExceptionNumber.AU3x4106_Test_Error
             Trace.TraceError("Error : " & DoBaseExeption.ToString) 'log technique
             TraceHelp.FinTrace(Me.GetType.ToString, "Test")
             Throw DoBaseExeption
@@ -454,7 +454,7 @@ Friend Class AU3x4106
         Catch Exp As System.Exception
             Dim DoBaseExeption As WindowsApplicationException
             DoBaseExeption = New WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType.ToString(), Exp)
-            DoBaseExeption.ErrorNumber = 2021181
+            DoBaseExeption.ErrorNumber = enuExceptionNumber.AU3x4106_TestComplete_Error
             Trace.TraceError("Error : " & DoBaseExeption.ToString)     'log technique
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Throw DoBaseExeption
