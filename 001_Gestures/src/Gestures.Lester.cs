@@ -28,18 +28,17 @@ namespace Gestures
             progress = 1;
             Globals.progress = 1;
 
-            Random random3 = new Random();
+            Random random = new Random();
             // Next(1, 3) returns 1 or 2. That gives an even split between a target placed at a
             // fixed spot (1) and a target driving a van near the player (2).
-            int r3 = random3.Next(1, 3);
+            int r3 = random.Next(1, 3);
             
             if (r3 == 1)
             {
-                Random random4 = random3;
                 // Picks one of the fixed spawn spots. Each branch below pairs a ped model hash
                 // with a world position and a heading in degrees. To add a spot, add a branch and
                 // widen this upper bound, because Next excludes its maximum.
-                int r4 = random4.Next(1, 103);
+                int r4 = random.Next(1, 103);
                 if (r4 == 1)
                 {
                     Ped1 = World.CreatePed(-685776591, new Vector3(-1191.40f, 104.8116f, 58.64133f), -112.8949f);
@@ -465,10 +464,9 @@ namespace Gestures
                         int investigateHash = Function.Call<int>(Hash.GET_HASH_KEY, "AGGRESSIVE_INVESTIGATE");
                         Function.Call(Hash.SET_PED_COMBAT_ABILITY, Ped1, investigateHash);
                         
-                        Random random5 = random3;
                         // Next(1, 3) returns 1 or 2, so guards spawn on roughly half of the
                         // fixed-spot jobs. There are never guards in the van branch.
-                        int r5 = random5.Next(1, 3);
+                        int r5 = random.Next(1, 3);
                         if (r5 == 2 | r5 == 3)
                         {
                             // All four guards spawn on the target's position and then wander
