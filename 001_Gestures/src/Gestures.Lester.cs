@@ -454,7 +454,7 @@ namespace Gestures
 
                 // Ped1 is checked before use because only a matching branch above assigns it.
                 // Exists() also guards against the game refusing to create the ped.
-                if (Ped1 != (Ped)null)
+                if (Ped1 != null)
                 {
                     if (Ped1.Exists())
                     {
@@ -647,7 +647,7 @@ namespace Gestures
                     }
                     if (Ped1.IsDead)
                     {
-                        if (Ped1.CurrentBlip != (Blip)null)
+                        if (Ped1.CurrentBlip != null)
                         {
                             if (Ped1.CurrentBlip.Exists())
                             {
@@ -675,9 +675,9 @@ namespace Gestures
                         // Cleanup order: for each entity, remove its blip and then delete it. Each
                         // step is checked for null and for existence, because guards and the van
                         // exist only in one spawn branch and may already have been removed.
-                        if (Ped1 != (Ped)null)
+                        if (Ped1 != null)
                         {
-                            if (Ped1.CurrentBlip != (Blip)null)
+                            if (Ped1.CurrentBlip != null)
                             {
                                 if (Ped1.CurrentBlip.Exists())
                                 {
@@ -689,9 +689,9 @@ namespace Gestures
                                 Ped1.Delete();
                             }
                         }
-                        if (Ped2 != (Ped)null)
+                        if (Ped2 != null)
                         {
-                            if (Ped2.CurrentBlip != (Blip)null)
+                            if (Ped2.CurrentBlip != null)
                             {
                                 if (Ped2.CurrentBlip.Exists())
                                 {
@@ -703,9 +703,9 @@ namespace Gestures
                                 Ped2.Delete();
                             }
                         }
-                        if (Ped3 != (Ped)null)
+                        if (Ped3 != null)
                         {
-                            if (Ped3.CurrentBlip != (Blip)null)
+                            if (Ped3.CurrentBlip != null)
                             {
                                 if (Ped3.CurrentBlip.Exists())
                                 {
@@ -717,9 +717,9 @@ namespace Gestures
                                 Ped3.Delete();
                             }
                         }
-                        if (Ped4 != (Ped)null)
+                        if (Ped4 != null)
                         {
-                            if (Ped4.CurrentBlip != (Blip)null)
+                            if (Ped4.CurrentBlip != null)
                             {
                                 if (Ped4.CurrentBlip.Exists())
                                 {
@@ -731,9 +731,9 @@ namespace Gestures
                                 Ped4.Delete();
                             }
                         }
-                        if (Ped5 != (Ped)null)
+                        if (Ped5 != null)
                         {
-                            if (Ped5.CurrentBlip != (Blip)null)
+                            if (Ped5.CurrentBlip != null)
                             {
                                 if (Ped5.CurrentBlip.Exists())
                                 {
@@ -746,7 +746,7 @@ namespace Gestures
                             }
                         }
 
-                        if (Van4 != (Vehicle)null)
+                        if (Van4 != null)
                         {
                             if (Van4.Exists())
                             {
@@ -785,35 +785,35 @@ namespace Gestures
                 // On every pass, the blip of any dead guard or target is removed, so killed guards
                 // drop off the map straight away. This relies on the dead ped still having a blip,
                 // as CurrentBlip is used here without a null check.
-                if (Ped1 != (Ped)null)
+                if (Ped1 != null)
                 {
                     if (Ped1.IsDead && Ped1.CurrentBlip.Exists())
                     {
                         Ped1.CurrentBlip.Remove();
                     }
                 }
-                if (Ped2 != (Ped)null)
+                if (Ped2 != null)
                 {
                     if (Ped2.IsDead && Ped2.CurrentBlip.Exists())
                     {
                         Ped2.CurrentBlip.Remove();
                     }
                 }
-                if (Ped3 != (Ped)null)
+                if (Ped3 != null)
                 {
                     if (Ped3.IsDead && Ped3.CurrentBlip.Exists())
                     {
                         Ped3.CurrentBlip.Remove();
                     }
                 }
-                if (Ped4 != (Ped)null)
+                if (Ped4 != null)
                 {
                     if (Ped4.IsDead && Ped4.CurrentBlip.Exists())
                     {
                         Ped4.CurrentBlip.Remove();
                     }
                 }
-                if (Ped5 != (Ped)null)
+                if (Ped5 != null)
                 {
                     if (Ped5.IsDead && Ped5.CurrentBlip.Exists())
                     {
