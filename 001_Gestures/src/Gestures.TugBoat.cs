@@ -133,14 +133,14 @@ namespace Gestures
                 captain.SetIntoVehicle(tugBoat, VehicleSeat.Driver);
                 // The guards are spawned at the tug's local offsets. Their z values run from 1.83
                 // to 5.09, which puts them on different decks rather than in the water.
-                Vector3 pos2 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
+                Vector3 guardPos1 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
                 {
           (InputArgument) tugBoat,
           (InputArgument) (float) 3.5039999485015869,
           (InputArgument) (float) -2.1889998912811279,
           (InputArgument) (float) 5.0883002281188965
                 });
-                Ped guard1 = World.CreatePed((Model)unchecked((PedHash)(-1176698112)), pos2);
+                Ped guard1 = World.CreatePed((Model)unchecked((PedHash)(-1176698112)), guardPos1);
                 guard1.Heading = (float)312.3239;
                 guard1.Health = 100;
                 guard1.Weapons.Give((WeaponHash)Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[1] {
@@ -601,14 +601,14 @@ namespace Gestures
           (InputArgument) hostileGroup
                 });
                 captain.SetIntoVehicle(tugBoat, VehicleSeat.Driver);
-                Vector3 pos2 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
+                Vector3 guardPos1 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
                 {
           (InputArgument) tugBoat,
           (InputArgument) (float) 3.5039999485015869,
           (InputArgument) (float) -2.1889998912811279,
           (InputArgument) (float) 5.0883002281188965
                 });
-                Ped guard1 = World.CreatePed((Model)unchecked((PedHash)(-1176698112)), pos2);
+                Ped guard1 = World.CreatePed((Model)unchecked((PedHash)(-1176698112)), guardPos1);
                 guard1.Heading = (float)312.3239;
                 guard1.Health = 100;
                 guard1.Weapons.Give((WeaponHash)Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[1] {
