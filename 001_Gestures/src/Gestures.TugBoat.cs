@@ -72,7 +72,7 @@ namespace Gestures
                 // The spawn point is z = 0, at the water surface. Both the boat and the captain
                 // are created at this same point, and the captain is then moved into the driver
                 // seat.
-                Vector3 position = new Vector3((float)-5014.888, (float)Globals.rng2, (float)0);
+                Vector3 position = new Vector3((float)-5014.888, (float)Globals.rng2, 0f);
                 // Before spawning, every ped and vehicle within 50 m of the spawn point is killed
                 // and deleted. This clears leftovers from an earlier run and any traffic that
                 // would collide with the boat.
@@ -237,7 +237,7 @@ namespace Gestures
               (InputArgument) "RH2A_STOP_TRACK"
                         });
                         Globals.progress = 0;
-                        Globals.rng2 = (double)0;
+                        Globals.rng2 = 0;
                         Globals.xy = 0;
                         black2 = false;
                         black = false;
@@ -276,7 +276,7 @@ namespace Gestures
                 (InputArgument) "RH2A_STOP_TRACK"
                             });
                             Globals.progress = 0;
-                            Globals.rng2 = (double)0;
+                            Globals.rng2 = 0;
                             Globals.xy = 0;
                             black2 = false;
                             black = false;
@@ -332,7 +332,7 @@ namespace Gestures
                     (InputArgument) "RH2A_STOP_TRACK"
                                     });
                                     Globals.progress = 0;
-                                    Globals.rng2 = (double)0;
+                                    Globals.rng2 = 0;
                                     Globals.xy = 0;
                                     black2 = false;
                                     black = false;
@@ -406,7 +406,7 @@ namespace Gestures
                         (InputArgument) "RH2A_STOP_TRACK"
                                             });
                                             Globals.progress = 0;
-                                            Globals.rng2 = (double)0;
+                                            Globals.rng2 = 0;
                                             Globals.xy = 0;
                                             black2 = false;
                                             black = false;
@@ -425,11 +425,11 @@ namespace Gestures
                                             // Deletes peds within 150 m and vehicles within 20 m
                                             // of a fixed point that is neither the spawn point nor
                                             // the drop-off, and does this before the exchange.
-                                            Ped[] nearbyPeds = World.GetNearbyPeds(new Vector3((float)3629, (float)3758, (float)28), 150f);
+                                            Ped[] nearbyPeds = World.GetNearbyPeds(new Vector3(3629f, 3758f, 28f), 150f);
                                             Random rewardRandom;
                                             for (int index = 0; index < nearbyPeds.Length; ++index)
                                                 nearbyPeds[index].Delete();
-                                            foreach (Entity entity in World.GetNearbyVehicles(new Vector3((float)3617, (float)3732, (float)28), 20f))
+                                            foreach (Entity entity in World.GetNearbyVehicles(new Vector3(3617f, 3732f, 28f), 20f))
                                                 entity.Delete();
                                             // The Exists check guards against removing the boat
                                             // blip twice, since it was already removed when the
@@ -470,12 +470,12 @@ namespace Gestures
                                             // driving flags 447.
                                             Function.Call(unchecked((Hash)(-5650329060376590909L)), new InputArgument[2] {
                         (InputArgument) dealer,
-                        (InputArgument) (float) 100
+                        (InputArgument) 100f
                                             });
                                             Function.Call((Hash)5188501456062479616L, new InputArgument[4] {
                         (InputArgument) dealer,
                         (InputArgument) dealerCar,
-                        (InputArgument) (float) 40,
+                        (InputArgument) 40f,
                         (InputArgument) 447
                                             });
                                             rewardRandom = new Random();
@@ -504,7 +504,7 @@ namespace Gestures
                                             dropOffBlip.Remove();
                                             Globals.progress = 0;
                                             Globals.xy = 0;
-                                            Globals.rng2 = (double)0;
+                                            Globals.rng2 = 0;
                                             dropOffBlip.Remove();
                                             Globals.progress = 0;
                                             // During this 30-second pause, the dealer drives off
@@ -517,9 +517,9 @@ namespace Gestures
                                             // taken it.
                                             Vector3 dealerPos = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4] {
                         (InputArgument) dealer,
-                        (InputArgument) (float) 0,
-                        (InputArgument) (float) 0,
-                        (InputArgument) (float) 0
+                        (InputArgument) 0f,
+                        (InputArgument) 0f,
+                        (InputArgument) 0f
                                             });
                                             // Everything within 50 m of the dealer except the
                                             // player and the player's last vehicle is deleted, and
@@ -558,7 +558,7 @@ namespace Gestures
             {
                 // The y coordinate comes from the same rng2 draw, so this branch differs from the
                 // first only in its x.
-                Vector3 position = new Vector3((float)6909.132, (float)Globals.rng2, (float)0);
+                Vector3 position = new Vector3((float)6909.132, (float)Globals.rng2, 0f);
                 Ped[] spawnPeds = World.GetNearbyPeds(position, 50f);
                 for (int index = 0; index < spawnPeds.Length; ++index)
                 {
@@ -687,7 +687,7 @@ namespace Gestures
                     if (died && Globals.progress == 1)
                     {
                         Globals.progress = 0;
-                        Globals.rng2 = (double)0;
+                        Globals.rng2 = 0;
                         Globals.xy = 0;
                         black2 = false;
                         black = false;
@@ -706,7 +706,7 @@ namespace Gestures
                         if (died && Globals.progress == 1)
                         {
                             Globals.progress = 0;
-                            Globals.rng2 = (double)0;
+                            Globals.rng2 = 0;
                             Globals.xy = 0;
                             black2 = false;
                             black = false;
@@ -736,7 +736,7 @@ namespace Gestures
                                 if (died && Globals.progress == 1)
                                 {
                                     Globals.progress = 0;
-                                    Globals.rng2 = (double)0;
+                                    Globals.rng2 = 0;
                                     Globals.xy = 0;
                                     black2 = false;
                                     black = false;
@@ -778,7 +778,7 @@ namespace Gestures
                                         if (died && Globals.progress == 1)
                                         {
                                             Globals.progress = 0;
-                                            Globals.rng2 = (double)0;
+                                            Globals.rng2 = 0;
                                             Globals.xy = 0;
                                             black2 = false;
                                             black = false;
@@ -796,11 +796,11 @@ namespace Gestures
                                         // was measured before the wait.
                                         if (atDealer)
                                         {
-                                            Ped[] nearbyPeds = World.GetNearbyPeds(new Vector3((float)3629, (float)3758, (float)28), 150f);
+                                            Ped[] nearbyPeds = World.GetNearbyPeds(new Vector3(3629f, 3758f, 28f), 150f);
                                             Random rewardRandom;
                                             for (int index = 0; index < nearbyPeds.Length; ++index)
                                                 nearbyPeds[index].Delete();
-                                            foreach (Entity entity in World.GetNearbyVehicles(new Vector3((float)3617, (float)3732, (float)28), 20f))
+                                            foreach (Entity entity in World.GetNearbyVehicles(new Vector3(3617f, 3732f, 28f), 20f))
                                                 entity.Delete();
                                             if (boatBlip.Exists())
                                                 boatBlip.Remove();
@@ -821,12 +821,12 @@ namespace Gestures
                                             dealer.Task.EnterVehicle(dealerCar, VehicleSeat.Driver);
                                             Function.Call(unchecked((Hash)(-5650329060376590909L)), new InputArgument[2] {
                         (InputArgument) dealer,
-                        (InputArgument) (float) 100
+                        (InputArgument) 100f
                                             });
                                             Function.Call((Hash)5188501456062479616L, new InputArgument[4] {
                         (InputArgument) dealer,
                         (InputArgument) dealerCar,
-                        (InputArgument) (float) 40,
+                        (InputArgument) 40f,
                         (InputArgument) 447
                                             });
                                             rewardRandom = new Random();
@@ -852,7 +852,7 @@ namespace Gestures
                                             dropOffBlip.Remove();
                                             Globals.progress = 0;
                                             Globals.xy = 0;
-                                            Globals.rng2 = (double)0;
+                                            Globals.rng2 = 0;
                                             dropOffBlip.Remove();
                                             Globals.progress = 0;
                                             // Blocks for 30 seconds while the dealer drives away,
@@ -862,9 +862,9 @@ namespace Gestures
                                             dealer.IsInvincible = false;
                                             Vector3 dealerPos = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4] {
                         (InputArgument) dealer,
-                        (InputArgument) (float) 0,
-                        (InputArgument) (float) 0,
-                        (InputArgument) (float) 0
+                        (InputArgument) 0f,
+                        (InputArgument) 0f,
+                        (InputArgument) 0f
                                             });
                                             Ped[] nearbyPeds1 = World.GetNearbyPeds(dealerPos, 50f);
                                             for (int index = 0; index < nearbyPeds1.Length; ++index)
