@@ -51,10 +51,9 @@ namespace Gestures
             UI.Notify("~b~Job: ~w~A Tug Boat has been spotted smuggling drugs in to Los Santos. Steal them for a reward.", false);
             // A new Random is created here, and it is seeded from the clock. Two missions started
             // within the same clock tick can therefore roll the same side and the same y.
-            Random random = new Random();
             // Next(0, 2) excludes the upper bound, so xy is only ever 0 or 1. Those are exactly
             // the two values the branches below handle.
-            Globals.xy = random.Next(0, 2);
+            Globals.xy = new Random().Next(0, 2);
             // rng2 becomes the y coordinate of the spawn point, somewhere between -4719.728 and
             // 8851.565. The x coordinate is fixed per side, so the boat lands anywhere along one
             // of two north-south lines at sea level (z = 0).
