@@ -795,23 +795,22 @@ namespace Gestures
                                         Function.Call(Hash.SET_ENTITY_ALPHA, cutscene2, 0, false);
                                         Function.Call(Hash.SET_ENTITY_ALPHA, cutscene3, 0, false);
 
-                                        Random rnd2 = new Random();
-                                        // rnd3 is 1 to 4 because the upper bound is exclusive, so
+                                        // cutsceneVariant is 1 to 4 because the upper bound is exclusive, so
                                         // one of the four cutscene variants is requested.
-                                        int rnd3 = rnd2.Next(1, 5);
-                                        if (rnd3 == 1)
+                                        int cutsceneVariant = new Random().Next(1, 5);
+                                        if (cutsceneVariant == 1)
                                         {
                                             Function.Call(Hash.REQUEST_CUTSCENE, "mp_intro_mcs_10_a2");
                                         }
-                                        if (rnd3 == 2)
+                                        if (cutsceneVariant == 2)
                                         {
                                             Function.Call(Hash.REQUEST_CUTSCENE, "mp_intro_mcs_10_a3");
                                         }
-                                        if (rnd3 == 3)
+                                        if (cutsceneVariant == 3)
                                         {
                                             Function.Call(Hash.REQUEST_CUTSCENE, "mp_intro_mcs_10_a4");
                                         }
-                                        if (rnd3 == 4)
+                                        if (cutsceneVariant == 4)
                                         {
                                             Function.Call(Hash.REQUEST_CUTSCENE, "mp_intro_mcs_10_a5");
                                         }
