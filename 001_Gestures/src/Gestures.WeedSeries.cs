@@ -652,10 +652,9 @@ namespace Gestures
                     Function.Call(Hash.TRIGGER_MUSIC_EVENT, "RAMPAGE_5_START");
                     SendPictureNotification("The Ballas have a huge shipment of weed. Steal it and bring it to Ron.", "CHAR_TREVOR", 0, 1, "Trevor", "");
                     Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "Text_Arrive_Tone", "Phone_SoundSet_Default");
-                    System.Random r1 = new System.Random();
                     // Next(1, 11) returns 1 to 10, because the upper bound is exclusive. Each
                     // value picks one fixed spawn point and heading, which is stored in Globals.
-                    int r = r1.Next(1, 11);
+                    int r = new System.Random().Next(1, 11);
                     if (r == 1)
                     {
                         Globals.xpos = 82;
