@@ -12,7 +12,7 @@ namespace Gestures
 			// component 5, and any other model is left unchanged.
 			if (Game.Player.Character.Model == PedHash.Franklin)
 			{
-				Function.Call((Hash)2750315038012726912L, new InputArgument[]
+				Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 				{
 					Game.Player.Character,
 					9,
@@ -23,7 +23,7 @@ namespace Gestures
 			}
 			if (Game.Player.Character.Model == PedHash.Michael)
 			{
-				Function.Call((Hash)2750315038012726912L, new InputArgument[]
+				Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 				{
 					Game.Player.Character,
 					9,
@@ -34,7 +34,7 @@ namespace Gestures
 			}
 			if (Game.Player.Character.Model == PedHash.Trevor)
 			{
-				Function.Call((Hash)2750315038012726912L, new InputArgument[]
+				Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 				{
 					Game.Player.Character,
 					9,
@@ -45,7 +45,7 @@ namespace Gestures
 			}
 			if (Game.Player.Character.Model == PedHash.FreemodeMale01)
 			{
-				Function.Call((Hash)2750315038012726912L, new InputArgument[]
+				Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 				{
 					Game.Player.Character,
 					5,
@@ -56,7 +56,7 @@ namespace Gestures
 			}
 			if (Game.Player.Character.Model == PedHash.FreemodeFemale01)
 			{
-				Function.Call((Hash)2750315038012726912L, new InputArgument[]
+				Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 				{
 					Game.Player.Character,
 					5,
@@ -74,62 +74,62 @@ namespace Gestures
 		/// </summary>
 		private void saveOutfit(Ped ped)
 		{
-			this.D0 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			this.D0 = Function.Call<int>(Hash.GET_PED_DRAWABLE_VARIATION, new InputArgument[]
 			{
 				ped,
 				0
 			});
-			this.D1 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			this.D1 = Function.Call<int>(Hash.GET_PED_DRAWABLE_VARIATION, new InputArgument[]
 			{
 				ped,
 				1
 			});
-			this.D2 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			this.D2 = Function.Call<int>(Hash.GET_PED_DRAWABLE_VARIATION, new InputArgument[]
 			{
 				ped,
 				2
 			});
-			this.D3 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			this.D3 = Function.Call<int>(Hash.GET_PED_DRAWABLE_VARIATION, new InputArgument[]
 			{
 				ped,
 				3
 			});
-			this.D4 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			this.D4 = Function.Call<int>(Hash.GET_PED_DRAWABLE_VARIATION, new InputArgument[]
 			{
 				ped,
 				4
 			});
-			this.D5 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			this.D5 = Function.Call<int>(Hash.GET_PED_DRAWABLE_VARIATION, new InputArgument[]
 			{
 				ped,
 				5
 			});
-			this.D6 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			this.D6 = Function.Call<int>(Hash.GET_PED_DRAWABLE_VARIATION, new InputArgument[]
 			{
 				ped,
 				6
 			});
-			this.D7 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			this.D7 = Function.Call<int>(Hash.GET_PED_DRAWABLE_VARIATION, new InputArgument[]
 			{
 				ped,
 				7
 			});
-			this.D8 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			this.D8 = Function.Call<int>(Hash.GET_PED_DRAWABLE_VARIATION, new InputArgument[]
 			{
 				ped,
 				8
 			});
-			this.D9 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			this.D9 = Function.Call<int>(Hash.GET_PED_DRAWABLE_VARIATION, new InputArgument[]
 			{
 				ped,
 				9
 			});
-			this.D10 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			this.D10 = Function.Call<int>(Hash.GET_PED_DRAWABLE_VARIATION, new InputArgument[]
 			{
 				ped,
 				10
 			});
-			this.D11 = Function.Call<int>((Hash)7490462606036423932L, new InputArgument[]
+			this.D11 = Function.Call<int>(Hash.GET_PED_DRAWABLE_VARIATION, new InputArgument[]
 			{
 				ped,
 				11
@@ -203,7 +203,7 @@ namespace Gestures
 		/// </summary>
 		private void setOutit(Ped ped)
 		{
-			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 			{
 				ped,
 				0,
@@ -211,7 +211,7 @@ namespace Gestures
 				this.T0,
 				1
 			});
-			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 			{
 				ped,
 				1,
@@ -219,7 +219,7 @@ namespace Gestures
 				this.T1,
 				1
 			});
-			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 			{
 				ped,
 				2,
@@ -227,7 +227,7 @@ namespace Gestures
 				this.T2,
 				1
 			});
-			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 			{
 				ped,
 				3,
@@ -235,7 +235,7 @@ namespace Gestures
 				this.T3,
 				1
 			});
-			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 			{
 				ped,
 				4,
@@ -243,7 +243,7 @@ namespace Gestures
 				this.T4,
 				1
 			});
-			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 			{
 				ped,
 				5,
@@ -251,7 +251,7 @@ namespace Gestures
 				this.T5,
 				1
 			});
-			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 			{
 				ped,
 				6,
@@ -259,7 +259,7 @@ namespace Gestures
 				this.T6,
 				1
 			});
-			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 			{
 				ped,
 				7,
@@ -267,7 +267,7 @@ namespace Gestures
 				this.T7,
 				1
 			});
-			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 			{
 				ped,
 				8,
@@ -275,7 +275,7 @@ namespace Gestures
 				this.T8,
 				1
 			});
-			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 			{
 				ped,
 				9,
@@ -283,7 +283,7 @@ namespace Gestures
 				this.T9,
 				1
 			});
-			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 			{
 				ped,
 				10,
@@ -291,7 +291,7 @@ namespace Gestures
 				this.T10,
 				1
 			});
-			Function.Call((Hash)2750315038012726912L, new InputArgument[]
+			Function.Call(Hash.SET_PED_COMPONENT_VARIATION, new InputArgument[]
 			{
 				ped,
 				11,
@@ -307,7 +307,7 @@ namespace Gestures
 		/// </summary>
 		private void CreateCashCartBlockingGrabbingScene(Ped ped, PosInfo pos, string type, Prop cart = null)
 		{
-			int scene = Function.Call<int>(unchecked((Hash)(-8351678148772176525L)), new InputArgument[]
+			int scene = Function.Call<int>(Hash.CREATE_SYNCHRONIZED_SCENE, new InputArgument[]
 			{
 				pos.Position.X,
 				pos.Position.Y,
@@ -317,7 +317,7 @@ namespace Gestures
 				pos.Heading,
 				2
 			});
-			Function.Call(unchecked((Hash)(-1249422255215503276L)), new InputArgument[]
+			Function.Call(Hash.TASK_SYNCHRONIZED_SCENE, new InputArgument[]
 			{
 				ped,
 				scene,
@@ -330,7 +330,7 @@ namespace Gestures
 				1148846080,
 				0
 			});
-			Function.Call(unchecked((Hash)(-4073751461268206970L)), new InputArgument[]
+			Function.Call(Hash.PLAY_SYNCHRONIZED_ENTITY_ANIM, new InputArgument[]
 			{
 				this._bagProp,
 				scene,
@@ -374,7 +374,7 @@ namespace Gestures
 					2,
 					1
 				});
-				Function.Call(unchecked((Hash)(-4073751461268206970L)), new InputArgument[]
+				Function.Call(Hash.PLAY_SYNCHRONIZED_ENTITY_ANIM, new InputArgument[]
 				{
 					cart,
 					scene,
@@ -386,7 +386,7 @@ namespace Gestures
 					1148846080
 				});
 			}
-			Function.Call((Hash)4683160558567068594L, new InputArgument[]
+			Function.Call(Hash.FORCE_ENTITY_AI_AND_ANIMATION_UPDATE, new InputArgument[]
 			{
 				this._bagProp
 			});
@@ -394,7 +394,7 @@ namespace Gestures
 			bool stalled = false;
 			// This blocks the calling script, yielding one frame per pass, until the scene phase
 			// reaches 1. It only returns once the scene finishes or the stall check below fires.
-			while (Function.Call<float>(unchecked((Hash)(-1971713855839374388L)), new InputArgument[]
+			while (Function.Call<float>(Hash.GET_SYNCHRONIZED_SCENE_PHASE, new InputArgument[]
 			{
 				scene
 			}) < 1f)
@@ -402,10 +402,10 @@ namespace Gestures
 				Script.Yield();
 				if (cart != null)
 				{
-					if (Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
+					if (Function.Call<bool>(Hash.HAS_ANIM_EVENT_FIRED, new InputArgument[]
 					{
 						Game.Player.Character,
-						Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[]
+						Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[]
 						{
 							"CASH_APPEAR"
 						})
@@ -416,10 +416,10 @@ namespace Gestures
 							this._thermiteProp.IsVisible = true;
 						}
 					}
-					if (Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
+					if (Function.Call<bool>(Hash.HAS_ANIM_EVENT_FIRED, new InputArgument[]
 					{
 						Game.Player.Character,
-						Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[]
+						Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[]
 						{
 							"RELEASE_CASH_DESTROY"
 						})
@@ -445,7 +445,7 @@ namespace Gestures
 								"HUD_FRONTEND_CUSTOM_SOUNDSET",
 								1
 							});
-							Function.Call((Hash)7477453855356397301L, new InputArgument[]
+							Function.Call(Hash.PLAY_SOUND_FRONTEND, new InputArgument[]
 							{
 								-1,
 								"ROBBERY_MONEY_TOTAL",
@@ -460,7 +460,7 @@ namespace Gestures
 				// treated as never started. When a cart was passed, the scene is then rebuilt once
 				// with a null cart, so the retry plays no cart animation, spawns no pile and adds
 				// nothing to the take.
-				if (frames > 20 && Function.Call<float>(unchecked((Hash)(-1971713855839374388L)), new InputArgument[]
+				if (frames > 20 && Function.Call<float>(Hash.GET_SYNCHRONIZED_SCENE_PHASE, new InputArgument[]
 				{
 					scene
 				}) == 0f)
@@ -485,7 +485,7 @@ namespace Gestures
 			{
 				this._thermiteProp.Delete();
 			}
-			Function.Call(unchecked((Hash)(-3630807426080101777L)), new InputArgument[]
+			Function.Call(Hash.TAKE_OWNERSHIP_OF_SYNCHRONIZED_SCENE, new InputArgument[]
 			{
 				scene
 			});
@@ -497,7 +497,7 @@ namespace Gestures
 		/// </summary>
 		private void CreateGoldBlockingGrabbingScene(Ped ped, PosInfo pos, string type, Prop cart = null)
 		{
-			int scene = Function.Call<int>(unchecked((Hash)(-8351678148772176525L)), new InputArgument[]
+			int scene = Function.Call<int>(Hash.CREATE_SYNCHRONIZED_SCENE, new InputArgument[]
 			{
 				pos.Position.X,
 				pos.Position.Y,
@@ -507,7 +507,7 @@ namespace Gestures
 				pos.Heading,
 				2
 			});
-			Function.Call(unchecked((Hash)(-1249422255215503276L)), new InputArgument[]
+			Function.Call(Hash.TASK_SYNCHRONIZED_SCENE, new InputArgument[]
 			{
 				ped,
 				scene,
@@ -520,7 +520,7 @@ namespace Gestures
 				1148846080,
 				0
 			});
-			Function.Call(unchecked((Hash)(-4073751461268206970L)), new InputArgument[]
+			Function.Call(Hash.PLAY_SYNCHRONIZED_ENTITY_ANIM, new InputArgument[]
 			{
 				this._bagProp,
 				scene,
@@ -559,7 +559,7 @@ namespace Gestures
 					2,
 					1
 				});
-				Function.Call(unchecked((Hash)(-4073751461268206970L)), new InputArgument[]
+				Function.Call(Hash.PLAY_SYNCHRONIZED_ENTITY_ANIM, new InputArgument[]
 				{
 					cart,
 					scene,
@@ -571,13 +571,13 @@ namespace Gestures
 					1148846080
 				});
 			}
-			Function.Call((Hash)4683160558567068594L, new InputArgument[]
+			Function.Call(Hash.FORCE_ENTITY_AI_AND_ANIMATION_UPDATE, new InputArgument[]
 			{
 				this._bagProp
 			});
 			int frames = 0;
 			bool stalled = false;
-			while (Function.Call<float>(unchecked((Hash)(-1971713855839374388L)), new InputArgument[]
+			while (Function.Call<float>(Hash.GET_SYNCHRONIZED_SCENE_PHASE, new InputArgument[]
 			{
 				scene
 			}) < 1f)
@@ -585,10 +585,10 @@ namespace Gestures
 				Script.Yield();
 				if (cart != null)
 				{
-					if (Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
+					if (Function.Call<bool>(Hash.HAS_ANIM_EVENT_FIRED, new InputArgument[]
 					{
 						Game.Player.Character,
-						Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[]
+						Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[]
 						{
 							"CASH_APPEAR"
 						})
@@ -599,10 +599,10 @@ namespace Gestures
 							this._thermiteProp.IsVisible = true;
 						}
 					}
-					if (Function.Call<bool>(unchecked((Hash)(-1516361093278602974L)), new InputArgument[]
+					if (Function.Call<bool>(Hash.HAS_ANIM_EVENT_FIRED, new InputArgument[]
 					{
 						Game.Player.Character,
-						Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[]
+						Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[]
 						{
 							"RELEASE_CASH_DESTROY"
 						})
@@ -622,7 +622,7 @@ namespace Gestures
 								"HUD_FRONTEND_CUSTOM_SOUNDSET",
 								1
 							});
-							Function.Call((Hash)7477453855356397301L, new InputArgument[]
+							Function.Call(Hash.PLAY_SOUND_FRONTEND, new InputArgument[]
 							{
 								-1,
 								"ROBBERY_MONEY_TOTAL",
@@ -635,7 +635,7 @@ namespace Gestures
 				frames++;
 				// This is the same stall check as the cash scene: after 20 frames at phase zero,
 				// the scene is rebuilt once with no cart.
-				if (frames > 20 && Function.Call<float>(unchecked((Hash)(-1971713855839374388L)), new InputArgument[]
+				if (frames > 20 && Function.Call<float>(Hash.GET_SYNCHRONIZED_SCENE_PHASE, new InputArgument[]
 				{
 					scene
 				}) == 0f)
@@ -656,7 +656,7 @@ namespace Gestures
 			{
 				this._thermiteProp.Delete();
 			}
-			Function.Call(unchecked((Hash)(-3630807426080101777L)), new InputArgument[]
+			Function.Call(Hash.TAKE_OWNERSHIP_OF_SYNCHRONIZED_SCENE, new InputArgument[]
 			{
 				scene
 			});
@@ -668,7 +668,7 @@ namespace Gestures
 		/// </summary>
 		private int CreateDoorMeltingScene(Ped ped, PosInfo pos)
 		{
-			int scene = Function.Call<int>(unchecked((Hash)(-8351678148772176525L)), new InputArgument[]
+			int scene = Function.Call<int>(Hash.CREATE_SYNCHRONIZED_SCENE, new InputArgument[]
 			{
 				pos.Position.X,
 				pos.Position.Y,
@@ -678,7 +678,7 @@ namespace Gestures
 				pos.Heading,
 				2
 			});
-			Function.Call(unchecked((Hash)(-1249422255215503276L)), new InputArgument[]
+			Function.Call(Hash.TASK_SYNCHRONIZED_SCENE, new InputArgument[]
 			{
 				ped,
 				scene,
@@ -691,7 +691,7 @@ namespace Gestures
 				1148846080,
 				0
 			});
-			Function.Call(unchecked((Hash)(-4073751461268206970L)), new InputArgument[]
+			Function.Call(Hash.PLAY_SYNCHRONIZED_ENTITY_ANIM, new InputArgument[]
 			{
 				this._bagProp,
 				scene,
@@ -702,7 +702,7 @@ namespace Gestures
 				0,
 				1148846080
 			});
-			Function.Call((Hash)4683160558567068594L, new InputArgument[]
+			Function.Call(Hash.FORCE_ENTITY_AI_AND_ANIMATION_UPDATE, new InputArgument[]
 			{
 				this._bagProp
 			});
