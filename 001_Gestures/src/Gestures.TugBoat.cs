@@ -20,7 +20,7 @@ namespace Gestures
             // Each one-second pause lets the previous sound or shard play before the next cue
             // starts; the three cues would overlap without them.
             Wait(1000);
-            Function.Call((Hash)7477453855356397301L, new InputArgument[4]
+            Function.Call(Hash.PLAY_SOUND_FRONTEND, new InputArgument[4]
             {
       (InputArgument) (-1),
       (InputArgument) "Out_Of_Bounds_Timer",
@@ -41,7 +41,7 @@ namespace Gestures
             {
       (InputArgument) "RH2A_MISSION_START"
             });
-            Function.Call((Hash)7477453855356397301L, new InputArgument[4]
+            Function.Call(Hash.PLAY_SOUND_FRONTEND, new InputArgument[4]
             {
       (InputArgument) (-1),
       (InputArgument) "CHALLENGE_UNLOCKED",
@@ -88,7 +88,7 @@ namespace Gestures
                 // 4.623, 1.8507) places the first package 4.623 m forward of the hull origin and
                 // about 1.85 m up. The pickup spawns at this world point once and does not move
                 // with the boat afterwards.
-                Vector3 cokePos1 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
+                Vector3 cokePos1 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[4]
                 {
           (InputArgument) tugBoat,
           (InputArgument) (float) 0.51300001144409180,
@@ -101,7 +101,7 @@ namespace Gestures
                 Pickup cokePickup1 = World.CreatePickup((PickupType)738282662, cokePos1, new Model("prop_coke_block_01"), 1000);
                 // The second package differs from the first only in its forward offset: 2.023
                 // instead of 4.623, which puts it 2.6 m further aft.
-                Vector3 cokePos2 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
+                Vector3 cokePos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[4]
                 {
           (InputArgument) tugBoat,
           (InputArgument) (float) 0.51300001144409180,
@@ -112,7 +112,7 @@ namespace Gestures
                 // This looks up a hash by name, and the same lookup is used for the weapon names
                 // below. Every crew member is then placed into the group returned for
                 // "HATES_PLAYER", which is what turns them hostile.
-                int hostileGroup = Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[1] {
+                int hostileGroup = Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[1] {
         (InputArgument) "HATES_PLAYER"
                 });
                 Ped captain = World.CreatePed((Model)unchecked((PedHash)(-1176698112)), position);
@@ -120,19 +120,19 @@ namespace Gestures
                 // All five crew are set to Health = 100, and each one gets the same pistol with
                 // 9999 rounds.
                 captain.Health = 100;
-                captain.Weapons.Give((WeaponHash)Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[1] {
+                captain.Weapons.Give((WeaponHash)Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[1] {
           (InputArgument) "weapon_heavypistol"
                 }), 9999, true, false);
                 // Places this ped into hostileGroup. It runs before SetIntoVehicle, so the captain
                 // already belongs to the group when it takes the driver seat.
-                Function.Call(unchecked((Hash)(-4032282232082276974L)), new InputArgument[2] {
+                Function.Call(Hash.SET_PED_RELATIONSHIP_GROUP_HASH, new InputArgument[2] {
           (InputArgument) captain,
           (InputArgument) hostileGroup
                 });
                 captain.SetIntoVehicle(tugBoat, VehicleSeat.Driver);
                 // The guards are spawned at the tug's local offsets. Their z values run from 1.83
                 // to 5.09, which puts them on different decks rather than in the water.
-                Vector3 guardPos1 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
+                Vector3 guardPos1 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[4]
                 {
           (InputArgument) tugBoat,
           (InputArgument) (float) 3.5039999485015869,
@@ -142,14 +142,14 @@ namespace Gestures
                 Ped guard1 = World.CreatePed((Model)unchecked((PedHash)(-1176698112)), guardPos1);
                 guard1.Heading = (float)312.3239;
                 guard1.Health = 100;
-                guard1.Weapons.Give((WeaponHash)Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[1] {
+                guard1.Weapons.Give((WeaponHash)Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[1] {
           (InputArgument) "weapon_heavypistol"
                 }), 9999, true, false);
-                Function.Call(unchecked((Hash)(-4032282232082276974L)), new InputArgument[2] {
+                Function.Call(Hash.SET_PED_RELATIONSHIP_GROUP_HASH, new InputArgument[2] {
           (InputArgument) guard1,
           (InputArgument) hostileGroup
                 });
-                Vector3 guardPos2 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
+                Vector3 guardPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[4]
                 {
           (InputArgument) tugBoat,
           (InputArgument) (float) -3.0199999809265137,
@@ -159,14 +159,14 @@ namespace Gestures
                 Ped guard2 = World.CreatePed((Model)unchecked((PedHash)(-1176698112)), guardPos2);
                 guard2.Heading = (float)312.3239;
                 guard2.Health = 100;
-                guard2.Weapons.Give((WeaponHash)Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[1] {
+                guard2.Weapons.Give((WeaponHash)Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[1] {
           (InputArgument) "weapon_heavypistol"
                 }), 9999, true, false);
-                Function.Call(unchecked((Hash)(-4032282232082276974L)), new InputArgument[2] {
+                Function.Call(Hash.SET_PED_RELATIONSHIP_GROUP_HASH, new InputArgument[2] {
           (InputArgument) guard2,
           (InputArgument) hostileGroup
                 });
-                Vector3 guardPos3 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
+                Vector3 guardPos3 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[4]
                 {
           (InputArgument) tugBoat,
           (InputArgument) (float) 2.9700000286102295,
@@ -176,14 +176,14 @@ namespace Gestures
                 Ped guard3 = World.CreatePed((Model)unchecked((PedHash)(-1176698112)), guardPos3);
                 guard3.Heading = (float)312.3239;
                 guard3.Health = 100;
-                guard3.Weapons.Give((WeaponHash)Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[1] {
+                guard3.Weapons.Give((WeaponHash)Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[1] {
           (InputArgument) "weapon_heavypistol"
                 }), 9999, true, false);
-                Function.Call(unchecked((Hash)(-4032282232082276974L)), new InputArgument[2] {
+                Function.Call(Hash.SET_PED_RELATIONSHIP_GROUP_HASH, new InputArgument[2] {
           (InputArgument) guard3,
           (InputArgument) hostileGroup
                 });
-                Vector3 guardPos4 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
+                Vector3 guardPos4 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[4]
                 {
           (InputArgument) tugBoat,
           (InputArgument) (float) 3.0859999656677246,
@@ -193,10 +193,10 @@ namespace Gestures
                 Ped guard4 = World.CreatePed((Model)unchecked((PedHash)(-1176698112)), guardPos4);
                 guard4.Heading = (float)312.3239;
                 guard4.Health = 100;
-                guard4.Weapons.Give((WeaponHash)Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[1] {
+                guard4.Weapons.Give((WeaponHash)Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[1] {
           (InputArgument) "weapon_heavypistol"
                 }), 9999, true, false);
-                Function.Call(unchecked((Hash)(-4032282232082276974L)), new InputArgument[2] {
+                Function.Call(Hash.SET_PED_RELATIONSHIP_GROUP_HASH, new InputArgument[2] {
           (InputArgument) guard4,
           (InputArgument) hostileGroup
                 });
@@ -456,7 +456,7 @@ namespace Gestures
                                             dealer.Task.PlayAnimation("mp_common", "givetake2_a", 1f, 2000, true, 1f);
                                             Game.Player.Character.Task.PlayAnimation("mp_common", "givetake2_a", 1f, 2000, true, 1f);
                                             Wait(2000);
-                                            Function.Call((Hash)7477453855356397301L, new InputArgument[4] {
+                                            Function.Call(Hash.PLAY_SOUND_FRONTEND, new InputArgument[4] {
                         (InputArgument) (-1),
                         (InputArgument) "PICKUP_WEAPON_SMOKEGRENADE",
                         (InputArgument) "HUD_FRONTEND_WEAPONS_PICKUPS_SOUNDSET",
@@ -481,7 +481,7 @@ namespace Gestures
                                             // The upper bound is exclusive, so the reward ranges
                                             // from 25000 to 49999.
                                             int reward = rewardRandom.Next(25000, 50000);
-                                            Function.Call((Hash)7477453855356397301L, new InputArgument[4] {
+                                            Function.Call(Hash.PLAY_SOUND_FRONTEND, new InputArgument[4] {
                         (InputArgument) (-1),
                         (InputArgument) "Mission_Pass_Notify",
                         (InputArgument) "DLC_HEISTS_GENERAL_FRONTEND_SOUNDS",
@@ -489,7 +489,7 @@ namespace Gestures
                                             });
                                             BigMessageThread.MessageInstance.ShowColoredShard("JOB PASSED", "", HudColor.HUD_COLOUR_BLACK, HudColor.HUD_COLOUR_YELLOW, 5000);
                                             Wait(3000);
-                                            Function.Call((Hash)7477453855356397301L, new InputArgument[4] {
+                                            Function.Call(Hash.PLAY_SOUND_FRONTEND, new InputArgument[4] {
                         (InputArgument) (-1),
                         (InputArgument) "CHALLENGE_UNLOCKED",
                         (InputArgument) "HUD_AWARDS",
@@ -514,7 +514,7 @@ namespace Gestures
                                             // An offset of (0, 0, 0) gives the dealer's current
                                             // world position, wherever the 30-second drive has
                                             // taken it.
-                                            Vector3 dealerPos = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4] {
+                                            Vector3 dealerPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[4] {
                         (InputArgument) dealer,
                         (InputArgument) 0f,
                         (InputArgument) 0f,
@@ -569,7 +569,7 @@ namespace Gestures
                 // Same tug model and heading as in the first branch. Every crew offset below is
                 // relative to this vehicle.
                 Vehicle tugBoat = World.CreateVehicle((Model)unchecked((VehicleHash)(-2100640717)), position, 40.1034f);
-                Vector3 cokePos1 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
+                Vector3 cokePos1 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[4]
                 {
           (InputArgument) tugBoat,
           (InputArgument) (float) 0.51300001144409180,
@@ -578,7 +578,7 @@ namespace Gestures
                 });
                 Blip boatBlip = tugBoat.AddBlip();
                 Pickup cokePickup1 = World.CreatePickup((PickupType)738282662, cokePos1, new Model("prop_coke_block_01"), 1000);
-                Vector3 cokePos2 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
+                Vector3 cokePos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[4]
                 {
           (InputArgument) tugBoat,
           (InputArgument) (float) 0.51300001144409180,
@@ -586,21 +586,21 @@ namespace Gestures
           (InputArgument) (float) 1.8506999015808109
                 });
                 Pickup cokePickup2 = World.CreatePickup((PickupType)738282662, cokePos2, new Model("prop_coke_block_01"), 1000);
-                int hostileGroup = Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[1] {
+                int hostileGroup = Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[1] {
         (InputArgument) "HATES_PLAYER"
                 });
                 Ped captain = World.CreatePed((Model)unchecked((PedHash)(-1176698112)), position);
                 captain.Heading = (float)312.3239;
                 captain.Health = 100;
-                captain.Weapons.Give((WeaponHash)Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[1] {
+                captain.Weapons.Give((WeaponHash)Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[1] {
           (InputArgument) "weapon_heavypistol"
                 }), 9999, true, false);
-                Function.Call(unchecked((Hash)(-4032282232082276974L)), new InputArgument[2] {
+                Function.Call(Hash.SET_PED_RELATIONSHIP_GROUP_HASH, new InputArgument[2] {
           (InputArgument) captain,
           (InputArgument) hostileGroup
                 });
                 captain.SetIntoVehicle(tugBoat, VehicleSeat.Driver);
-                Vector3 guardPos1 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
+                Vector3 guardPos1 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[4]
                 {
           (InputArgument) tugBoat,
           (InputArgument) (float) 3.5039999485015869,
@@ -610,14 +610,14 @@ namespace Gestures
                 Ped guard1 = World.CreatePed((Model)unchecked((PedHash)(-1176698112)), guardPos1);
                 guard1.Heading = (float)312.3239;
                 guard1.Health = 100;
-                guard1.Weapons.Give((WeaponHash)Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[1] {
+                guard1.Weapons.Give((WeaponHash)Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[1] {
           (InputArgument) "weapon_heavypistol"
                 }), 9999, true, false);
-                Function.Call(unchecked((Hash)(-4032282232082276974L)), new InputArgument[2] {
+                Function.Call(Hash.SET_PED_RELATIONSHIP_GROUP_HASH, new InputArgument[2] {
           (InputArgument) guard1,
           (InputArgument) hostileGroup
                 });
-                Vector3 guardPos2 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
+                Vector3 guardPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[4]
                 {
           (InputArgument) tugBoat,
           (InputArgument) (float) -3.0199999809265137,
@@ -627,14 +627,14 @@ namespace Gestures
                 Ped guard2 = World.CreatePed((Model)unchecked((PedHash)(-1176698112)), guardPos2);
                 guard2.Heading = (float)312.3239;
                 guard2.Health = 100;
-                guard2.Weapons.Give((WeaponHash)Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[1] {
+                guard2.Weapons.Give((WeaponHash)Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[1] {
           (InputArgument) "weapon_heavypistol"
                 }), 9999, true, false);
-                Function.Call(unchecked((Hash)(-4032282232082276974L)), new InputArgument[2] {
+                Function.Call(Hash.SET_PED_RELATIONSHIP_GROUP_HASH, new InputArgument[2] {
           (InputArgument) guard2,
           (InputArgument) hostileGroup
                 });
-                Vector3 guardPos3 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
+                Vector3 guardPos3 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[4]
                 {
           (InputArgument) tugBoat,
           (InputArgument) (float) 2.9700000286102295,
@@ -644,14 +644,14 @@ namespace Gestures
                 Ped guard3 = World.CreatePed((Model)unchecked((PedHash)(-1176698112)), guardPos3);
                 guard3.Heading = (float)312.3239;
                 guard3.Health = 100;
-                guard3.Weapons.Give((WeaponHash)Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[1] {
+                guard3.Weapons.Give((WeaponHash)Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[1] {
           (InputArgument) "weapon_heavypistol"
                 }), 9999, true, false);
-                Function.Call(unchecked((Hash)(-4032282232082276974L)), new InputArgument[2] {
+                Function.Call(Hash.SET_PED_RELATIONSHIP_GROUP_HASH, new InputArgument[2] {
           (InputArgument) guard3,
           (InputArgument) hostileGroup
                 });
-                Vector3 guardPos4 = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4]
+                Vector3 guardPos4 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[4]
                 {
           (InputArgument) tugBoat,
           (InputArgument) (float) 3.0859999656677246,
@@ -661,10 +661,10 @@ namespace Gestures
                 Ped guard4 = World.CreatePed((Model)unchecked((PedHash)(-1176698112)), guardPos4);
                 guard4.Heading = (float)312.3239;
                 guard4.Health = 100;
-                guard4.Weapons.Give((WeaponHash)Function.Call<int>(unchecked((Hash)(-3292914402564945716L)), new InputArgument[1] {
+                guard4.Weapons.Give((WeaponHash)Function.Call<int>(Hash.GET_HASH_KEY, new InputArgument[1] {
           (InputArgument) "weapon_heavypistol"
                 }), 9999, true, false);
-                Function.Call(unchecked((Hash)(-4032282232082276974L)), new InputArgument[2] {
+                Function.Call(Hash.SET_PED_RELATIONSHIP_GROUP_HASH, new InputArgument[2] {
           (InputArgument) guard4,
           (InputArgument) hostileGroup
                 });
@@ -810,7 +810,7 @@ namespace Gestures
                                             dealer.Task.PlayAnimation("mp_common", "givetake2_a", 1f, 2000, true, 1f);
                                             Game.Player.Character.Task.PlayAnimation("mp_common", "givetake2_a", 1f, 2000, true, 1f);
                                             Wait(2000);
-                                            Function.Call((Hash)7477453855356397301L, new InputArgument[4] {
+                                            Function.Call(Hash.PLAY_SOUND_FRONTEND, new InputArgument[4] {
                         (InputArgument) (-1),
                         (InputArgument) "PICKUP_WEAPON_SMOKEGRENADE",
                         (InputArgument) "HUD_FRONTEND_WEAPONS_PICKUPS_SOUNDSET",
@@ -832,7 +832,7 @@ namespace Gestures
                                             // The reward range is the same 25000 to 49999 as in
                                             // the first branch.
                                             int reward = rewardRandom.Next(25000, 50000);
-                                            Function.Call((Hash)7477453855356397301L, new InputArgument[4] {
+                                            Function.Call(Hash.PLAY_SOUND_FRONTEND, new InputArgument[4] {
                         (InputArgument) (-1),
                         (InputArgument) "Mission_Pass_Notify",
                         (InputArgument) "DLC_HEISTS_GENERAL_FRONTEND_SOUNDS",
@@ -840,7 +840,7 @@ namespace Gestures
                                             });
                                             BigMessageThread.MessageInstance.ShowColoredShard("JOB PASSED", "", HudColor.HUD_COLOUR_BLACK, HudColor.HUD_COLOUR_YELLOW, 5000);
                                             Wait(3000);
-                                            Function.Call((Hash)7477453855356397301L, new InputArgument[4] {
+                                            Function.Call(Hash.PLAY_SOUND_FRONTEND, new InputArgument[4] {
                         (InputArgument) (-1),
                         (InputArgument) "CHALLENGE_UNLOCKED",
                         (InputArgument) "HUD_AWARDS",
@@ -859,7 +859,7 @@ namespace Gestures
                                             // point, as on the first side.
                                             Wait(30000);
                                             dealer.IsInvincible = false;
-                                            Vector3 dealerPos = Function.Call<Vector3>((Hash)1772715284438788168L, new InputArgument[4] {
+                                            Vector3 dealerPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, new InputArgument[4] {
                         (InputArgument) dealer,
                         (InputArgument) 0f,
                         (InputArgument) 0f,
