@@ -351,7 +351,7 @@ namespace Gestures
                                 // the delivery loop until black is cleared.
                                 if (Game.Player.WantedLevel < 1)
                                 {
-                                    Model model = new Model(unchecked((VehicleHash)(-1743316013)));
+                                    Model model = new Model(VehicleHash.Burrito3);
                                     // Waits up to 10 ms for the model to load. If loading is not
                                     // finished by then, CreateVehicle can return an invalid
                                     // vehicle.
@@ -753,7 +753,7 @@ namespace Gestures
                                 // reset has just fired.
                                 if (black && Game.Player.WantedLevel < 1)
                                 {
-                                    Model model = new Model(unchecked((VehicleHash)(-1743316013)));
+                                    Model model = new Model(VehicleHash.Burrito3);
                                     model.Request(10);
                                     Vehicle dealerCar = World.CreateVehicle(model, new Vector3((float)1204.9897, (float)-1265.8969726562500, (float)35.1249), (float)204.3881);
                                     Ped dealer = World.CreatePed((Model)unchecked((PedHash)(-1427838341)), new Vector3((float)1207.3319091796875, (float)-1267.9300537109375, (float)35.2267));
