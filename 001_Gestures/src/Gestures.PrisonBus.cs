@@ -75,8 +75,8 @@ namespace Gestures
                     black = true;
                     // Every ped within 150 units of the schedule spot is deleted before the guards
                     // spawn, so only the peds created below stand around the pickup point.
-                    Vector3 playerPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, 438.8f, -995.86f, 30.69f, 0, 0, 0);
-                    Ped[] peds = World.GetNearbyPeds(playerPos, 150);
+                    Vector3 pickupPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, 438.8f, -995.86f, 30.69f, 0, 0, 0);
+                    Ped[] peds = World.GetNearbyPeds(pickupPos, 150);
                     foreach (Ped ped in peds)
                     {
                         ped.Delete();
@@ -185,8 +185,8 @@ namespace Gestures
                                 black2 = false;
                                 // The cleanup radius is centred on the first guard, so guards that
                                 // walked more than 150 units away from it survive the cleanup.
-                                Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                Ped[] peds2 = World.GetNearbyPeds(playerPos2, 150);
+                                Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
+                                Ped[] peds2 = World.GetNearbyPeds(guardPos, 150);
                                 foreach (Ped ped2 in peds2)
                                 {
                                     // Each ped is killed before it is deleted. The success path
@@ -259,8 +259,8 @@ namespace Gestures
                                         {
                                             black = false;
                                             black2 = false;
-                                            Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                            Ped[] peds2 = World.GetNearbyPeds(playerPos2, 150);
+                                            Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
+                                            Ped[] peds2 = World.GetNearbyPeds(guardPos, 150);
                                             foreach (Ped ped2 in peds2)
                                             {
                                                 ped2.Kill();
@@ -283,8 +283,8 @@ namespace Gestures
                                     // loop, and black, which is already false, ends the outer one.
                                     if (Game.Player.WantedLevel < 1) //If You Lost The Stars END!
                                     {                                        
-                                        Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                        Ped[] peds2 = World.GetNearbyPeds(playerPos2, 150);
+                                        Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
+                                        Ped[] peds2 = World.GetNearbyPeds(guardPos, 150);
                                         foreach (Ped ped2 in peds2)
                                         {
                                             ped2.Delete();
@@ -337,8 +337,8 @@ namespace Gestures
                             {
                                 black = false;
                                 black2 = false;
-                                Vector3 playerPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                Ped[] peds = World.GetNearbyPeds(playerPos, 50);
+                                Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
+                                Ped[] peds = World.GetNearbyPeds(guardPos, 50);
                                 foreach (Ped ped in peds)
                                 {
                                     ped.Kill();
@@ -400,8 +400,8 @@ namespace Gestures
                                         {
                                             black = false;
                                             black2 = false;
-                                            Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                            Ped[] peds2 = World.GetNearbyPeds(playerPos2, 50);
+                                            Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
+                                            Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
                                             foreach (Ped ped2 in peds2)
                                             {
                                                 ped2.Delete();
@@ -419,8 +419,8 @@ namespace Gestures
                                     // body and starts the bus stage with progress 2.
                                     if (Game.Player.WantedLevel < 1) //If You Lost The Stars END!
                                     {
-                                        Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                        Ped[] peds2 = World.GetNearbyPeds(playerPos2, 50);
+                                        Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
+                                        Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
                                         foreach (Ped ped2 in peds2)
                                         {
                                             ped2.Delete();
@@ -471,8 +471,8 @@ namespace Gestures
                             {
                                 black = false;
                                 black2 = false;
-                                Vector3 playerPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                Ped[] peds = World.GetNearbyPeds(playerPos, 50);
+                                Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
+                                Ped[] peds = World.GetNearbyPeds(guardPos, 50);
                                 foreach (Ped ped2 in peds)
                                 {
                                     ped2.Kill();
@@ -524,8 +524,8 @@ namespace Gestures
                                         {
                                             black = false;
                                             black2 = false;
-                                            Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                            Ped[] peds2 = World.GetNearbyPeds(playerPos2, 50);
+                                            Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
+                                            Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
                                             foreach (Ped ped2 in peds2)
                                             {
                                                 ped2.Delete();
@@ -543,8 +543,8 @@ namespace Gestures
                                     // moves to the bus stage.
                                     if (Game.Player.WantedLevel < 1) //If You Lost The Stars END!
                                     {                                        
-                                        Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                        Ped[] peds2 = World.GetNearbyPeds(playerPos2, 50);
+                                        Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
+                                        Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
                                         foreach (Ped ped2 in peds2)
                                         {
                                             ped2.Delete();
@@ -594,8 +594,8 @@ namespace Gestures
                             {
                                 black = false;
                                 black2 = false;
-                                Vector3 playerPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                Ped[] peds = World.GetNearbyPeds(playerPos, 50);
+                                Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
+                                Ped[] peds = World.GetNearbyPeds(guardPos, 50);
                                 foreach (Ped ped2 in peds)
                                 {
                                     ped2.Kill();
@@ -647,8 +647,8 @@ namespace Gestures
                                         {
                                             black = false;
                                             black2 = false;
-                                            Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                            Ped[] peds2 = World.GetNearbyPeds(playerPos2, 50);
+                                            Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
+                                            Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
                                             foreach (Ped ped2 in peds2)
                                             {
                                                 ped2.Delete();
@@ -665,8 +665,8 @@ namespace Gestures
                                     // Losing the stars hands over to the bus stage.
                                     if (Game.Player.WantedLevel < 1) //If You Lost The Stars END!
                                     {                                        
-                                        Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                        Ped[] peds2 = World.GetNearbyPeds(playerPos2, 50);
+                                        Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
+                                        Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
                                         foreach (Ped ped2 in peds2)
                                         {
                                             ped2.Delete();
@@ -717,8 +717,8 @@ namespace Gestures
                             {
                                 black = false;
                                 black2 = false;
-                                Vector3 playerPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                Ped[] peds = World.GetNearbyPeds(playerPos, 50);
+                                Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
+                                Ped[] peds = World.GetNearbyPeds(guardPos, 50);
                                 foreach (Ped ped2 in peds)
                                 {
                                     ped2.Delete();
@@ -769,8 +769,8 @@ namespace Gestures
                                         {
                                             black = false;
                                             black2 = false;
-                                            Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                            Ped[] peds2 = World.GetNearbyPeds(playerPos2, 50);
+                                            Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
+                                            Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
                                             foreach (Ped ped2 in peds2)
                                             {
                                                 ped2.Delete();
@@ -788,8 +788,8 @@ namespace Gestures
                                     // recursive call.
                                     if (Game.Player.WantedLevel < 1) //If You Lost The Stars END!
                                     {
-                                        Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                        Ped[] peds2 = World.GetNearbyPeds(playerPos2, 50);
+                                        Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
+                                        Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
                                         foreach (Ped ped2 in peds2)
                                         {
                                             ped2.Delete();
@@ -962,16 +962,16 @@ namespace Gestures
                             {
                                 black = false;
                                 black2 = false;
-                                Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, driver, 0, 0, 0);
+                                Vector3 driverPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, driver, 0, 0, 0);
                                 // The cleanup clears peds and vehicles within 40 units of the
                                 // driver, which takes in the bus and everyone in it.
-                                Ped[] peds3 = World.GetNearbyPeds(playerPos2, 40);
+                                Ped[] peds3 = World.GetNearbyPeds(driverPos, 40);
                                 foreach (Ped ped3 in peds3)
                                 {
                                     ped3.Kill();
                                     ped3.Delete();
                                 }
-                                Vehicle[] cars3 = World.GetNearbyVehicles(playerPos2, 40);
+                                Vehicle[] cars3 = World.GetNearbyVehicles(driverPos, 40);
                                 foreach (Vehicle car3 in cars3)
                                 {
                                     car3.Delete();
@@ -1001,14 +1001,14 @@ namespace Gestures
                                 {
                                     black = false;
                                     black2 = false;
-                                    Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, driver, 0, 0, 0);
-                                    Ped[] peds3 = World.GetNearbyPeds(playerPos2, 40);
+                                    Vector3 driverPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, driver, 0, 0, 0);
+                                    Ped[] peds3 = World.GetNearbyPeds(driverPos, 40);
                                     foreach (Ped ped3 in peds3)
                                     {
                                         ped3.Kill();
                                         ped3.Delete();
                                     }
-                                    Vehicle[] cars3 = World.GetNearbyVehicles(playerPos2, 40);
+                                    Vehicle[] cars3 = World.GetNearbyVehicles(driverPos, 40);
                                     foreach (Vehicle car3 in cars3)
                                     {
                                         car3.Delete();
@@ -1128,17 +1128,17 @@ namespace Gestures
                                 {
                                     black = false;
                                     black2 = false;
-                                    Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, driver, 0, 0, 0);
+                                    Vector3 driverPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, driver, 0, 0, 0);
                                     // Peds within 40 units of the driver are killed and deleted,
                                     // and nearby vehicles deleted, so the bus and prisoners do not
                                     // persist after a failure.
-                                    Ped[] peds3 = World.GetNearbyPeds(playerPos2, 40);
+                                    Ped[] peds3 = World.GetNearbyPeds(driverPos, 40);
                                     foreach (Ped ped3 in peds3)
                                     {
                                         ped3.Kill();
                                         ped3.Delete();
                                     }
-                                    Vehicle[] cars3 = World.GetNearbyVehicles(playerPos2, 40);
+                                    Vehicle[] cars3 = World.GetNearbyVehicles(driverPos, 40);
                                     foreach (Vehicle car3 in cars3)
                                     {
                                         car3.Delete();
@@ -1167,14 +1167,14 @@ namespace Gestures
                                 {
                                     black = false;
                                     black2 = false;
-                                    Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, driver, 0, 0, 0);
-                                    Ped[] peds3 = World.GetNearbyPeds(playerPos2, 40);
+                                    Vector3 driverPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, driver, 0, 0, 0);
+                                    Ped[] peds3 = World.GetNearbyPeds(driverPos, 40);
                                     foreach (Ped ped3 in peds3)
                                     {
                                         ped3.Kill();
                                         ped3.Delete();
                                     }
-                                    Vehicle[] cars3 = World.GetNearbyVehicles(playerPos2, 40);
+                                    Vehicle[] cars3 = World.GetNearbyVehicles(driverPos, 40);
                                     foreach (Vehicle car3 in cars3)
                                     {
                                         car3.Delete();
@@ -1214,15 +1214,15 @@ namespace Gestures
                                 // The final cleanup is centred on the bus, not the driver, and
                                 // uses a 50-unit radius. The prisoners have fled by now, so only
                                 // those still within 50 units of the bus are deleted.
-                                Vector3 playerPos2 = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, police, 0, 0, 0);
-                                Ped[] peds3 = World.GetNearbyPeds(playerPos2, 50);
+                                Vector3 policePos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, police, 0, 0, 0);
+                                Ped[] peds3 = World.GetNearbyPeds(policePos, 50);
                                 foreach (Ped ped3 in peds3)
                                 {
                                     ped3.Delete();
                                 }
                                 // The bus goes with the other vehicles near its own position. Both
                                 // loops see black and black2 false and stop on their next check.
-                                Vehicle[] cars3 = World.GetNearbyVehicles(playerPos2, 50);
+                                Vehicle[] cars3 = World.GetNearbyVehicles(policePos, 50);
                                 foreach (Vehicle car3 in cars3)
                                 {
                                     car3.Delete();
