@@ -186,13 +186,13 @@ namespace Gestures
                                 // The cleanup radius is centred on the first guard, so guards that
                                 // walked more than 150 units away from it survive the cleanup.
                                 Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                Ped[] peds2 = World.GetNearbyPeds(guardPos, 150);
-                                foreach (Ped ped2 in peds2)
+                                Ped[] nearbyPeds = World.GetNearbyPeds(guardPos, 150);
+                                foreach (Ped ped in nearbyPeds)
                                 {
                                     // Each ped is killed before it is deleted. The success path
                                     // further down only deletes.
-                                    ped2.Kill();
-                                    ped2.Delete();
+                                    ped.Kill();
+                                    ped.Delete();
                                 }
                                 // Leaves only this loop. black is already false here, so the outer
                                 // checks also stop.
@@ -260,11 +260,11 @@ namespace Gestures
                                             black = false;
                                             black2 = false;
                                             Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                            Ped[] peds2 = World.GetNearbyPeds(guardPos, 150);
-                                            foreach (Ped ped2 in peds2)
+                                            Ped[] nearbyPeds = World.GetNearbyPeds(guardPos, 150);
+                                            foreach (Ped ped in nearbyPeds)
                                             {
-                                                ped2.Kill();
-                                                ped2.Delete();
+                                                ped.Kill();
+                                                ped.Delete();
                                             }
                                             break;
                                         }
@@ -284,10 +284,10 @@ namespace Gestures
                                     if (Game.Player.WantedLevel < 1) //If You Lost The Stars END!
                                     {                                        
                                         Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                        Ped[] peds2 = World.GetNearbyPeds(guardPos, 150);
-                                        foreach (Ped ped2 in peds2)
+                                        Ped[] nearbyPeds = World.GetNearbyPeds(guardPos, 150);
+                                        foreach (Ped ped in nearbyPeds)
                                         {
-                                            ped2.Delete();
+                                            ped.Delete();
                                         }
                                         Globals.progress = 2;
                                         black = false;
@@ -401,10 +401,10 @@ namespace Gestures
                                             black = false;
                                             black2 = false;
                                             Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                            Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
-                                            foreach (Ped ped2 in peds2)
+                                            Ped[] nearbyPeds = World.GetNearbyPeds(guardPos, 50);
+                                            foreach (Ped ped in nearbyPeds)
                                             {
-                                                ped2.Delete();
+                                                ped.Delete();
                                             }
                                             break;
                                         }
@@ -420,10 +420,10 @@ namespace Gestures
                                     if (Game.Player.WantedLevel < 1) //If You Lost The Stars END!
                                     {
                                         Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                        Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
-                                        foreach (Ped ped2 in peds2)
+                                        Ped[] nearbyPeds = World.GetNearbyPeds(guardPos, 50);
+                                        foreach (Ped ped in nearbyPeds)
                                         {
-                                            ped2.Delete();
+                                            ped.Delete();
                                         }
                                         Globals.progress = 2;
                                         black = false;
@@ -473,10 +473,10 @@ namespace Gestures
                                 black2 = false;
                                 Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
                                 Ped[] peds = World.GetNearbyPeds(guardPos, 50);
-                                foreach (Ped ped2 in peds)
+                                foreach (Ped ped in peds)
                                 {
-                                    ped2.Kill();
-                                    ped2.Delete();
+                                    ped.Kill();
+                                    ped.Delete();
                                 }
                                 break;
                             }
@@ -525,10 +525,10 @@ namespace Gestures
                                             black = false;
                                             black2 = false;
                                             Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                            Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
-                                            foreach (Ped ped2 in peds2)
+                                            Ped[] nearbyPeds = World.GetNearbyPeds(guardPos, 50);
+                                            foreach (Ped ped in nearbyPeds)
                                             {
-                                                ped2.Delete();
+                                                ped.Delete();
                                             }
                                             break;
                                         }
@@ -544,10 +544,10 @@ namespace Gestures
                                     if (Game.Player.WantedLevel < 1) //If You Lost The Stars END!
                                     {                                        
                                         Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                        Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
-                                        foreach (Ped ped2 in peds2)
+                                        Ped[] nearbyPeds = World.GetNearbyPeds(guardPos, 50);
+                                        foreach (Ped ped in nearbyPeds)
                                         {
-                                            ped2.Delete();
+                                            ped.Delete();
                                         }
                                         Globals.progress = 2;
                                         black = false;
@@ -596,10 +596,10 @@ namespace Gestures
                                 black2 = false;
                                 Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
                                 Ped[] peds = World.GetNearbyPeds(guardPos, 50);
-                                foreach (Ped ped2 in peds)
+                                foreach (Ped ped in peds)
                                 {
-                                    ped2.Kill();
-                                    ped2.Delete();
+                                    ped.Kill();
+                                    ped.Delete();
                                 }
                                 break;
                             }
@@ -648,10 +648,10 @@ namespace Gestures
                                             black = false;
                                             black2 = false;
                                             Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                            Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
-                                            foreach (Ped ped2 in peds2)
+                                            Ped[] nearbyPeds = World.GetNearbyPeds(guardPos, 50);
+                                            foreach (Ped ped in nearbyPeds)
                                             {
-                                                ped2.Delete();
+                                                ped.Delete();
                                             }
                                             break;
                                         }
@@ -666,10 +666,10 @@ namespace Gestures
                                     if (Game.Player.WantedLevel < 1) //If You Lost The Stars END!
                                     {                                        
                                         Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                        Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
-                                        foreach (Ped ped2 in peds2)
+                                        Ped[] nearbyPeds = World.GetNearbyPeds(guardPos, 50);
+                                        foreach (Ped ped in nearbyPeds)
                                         {
-                                            ped2.Delete();
+                                            ped.Delete();
                                         }
                                         Globals.progress = 2;
                                         black = false;
@@ -719,9 +719,9 @@ namespace Gestures
                                 black2 = false;
                                 Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
                                 Ped[] peds = World.GetNearbyPeds(guardPos, 50);
-                                foreach (Ped ped2 in peds)
+                                foreach (Ped ped in peds)
                                 {
-                                    ped2.Delete();
+                                    ped.Delete();
                                 }
                                 break;
                             }
@@ -770,10 +770,10 @@ namespace Gestures
                                             black = false;
                                             black2 = false;
                                             Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                            Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
-                                            foreach (Ped ped2 in peds2)
+                                            Ped[] nearbyPeds = World.GetNearbyPeds(guardPos, 50);
+                                            foreach (Ped ped in nearbyPeds)
                                             {
-                                                ped2.Delete();
+                                                ped.Delete();
                                             }
                                             break;
                                         }
@@ -789,10 +789,10 @@ namespace Gestures
                                     if (Game.Player.WantedLevel < 1) //If You Lost The Stars END!
                                     {
                                         Vector3 guardPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, Guard, 0, 0, 0);
-                                        Ped[] peds2 = World.GetNearbyPeds(guardPos, 50);
-                                        foreach (Ped ped2 in peds2)
+                                        Ped[] nearbyPeds = World.GetNearbyPeds(guardPos, 50);
+                                        foreach (Ped ped in nearbyPeds)
                                         {
-                                            ped2.Delete();
+                                            ped.Delete();
                                         }
                                         Globals.progress = 2;
                                         black = false;
@@ -965,16 +965,16 @@ namespace Gestures
                                 Vector3 driverPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, driver, 0, 0, 0);
                                 // The cleanup clears peds and vehicles within 40 units of the
                                 // driver, which takes in the bus and everyone in it.
-                                Ped[] peds3 = World.GetNearbyPeds(driverPos, 40);
-                                foreach (Ped ped3 in peds3)
+                                Ped[] nearbyPeds = World.GetNearbyPeds(driverPos, 40);
+                                foreach (Ped ped in nearbyPeds)
                                 {
-                                    ped3.Kill();
-                                    ped3.Delete();
+                                    ped.Kill();
+                                    ped.Delete();
                                 }
-                                Vehicle[] cars3 = World.GetNearbyVehicles(driverPos, 40);
-                                foreach (Vehicle car3 in cars3)
+                                Vehicle[] nearbyCars = World.GetNearbyVehicles(driverPos, 40);
+                                foreach (Vehicle car in nearbyCars)
                                 {
-                                    car3.Delete();
+                                    car.Delete();
                                 }
                                 break;
                             }
@@ -1002,16 +1002,16 @@ namespace Gestures
                                     black = false;
                                     black2 = false;
                                     Vector3 driverPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, driver, 0, 0, 0);
-                                    Ped[] peds3 = World.GetNearbyPeds(driverPos, 40);
-                                    foreach (Ped ped3 in peds3)
+                                    Ped[] nearbyPeds = World.GetNearbyPeds(driverPos, 40);
+                                    foreach (Ped ped in nearbyPeds)
                                     {
-                                        ped3.Kill();
-                                        ped3.Delete();
+                                        ped.Kill();
+                                        ped.Delete();
                                     }
-                                    Vehicle[] cars3 = World.GetNearbyVehicles(driverPos, 40);
-                                    foreach (Vehicle car3 in cars3)
+                                    Vehicle[] nearbyCars = World.GetNearbyVehicles(driverPos, 40);
+                                    foreach (Vehicle car in nearbyCars)
                                     {
-                                        car3.Delete();
+                                        car.Delete();
                                     }
                                     break;
                                 }
@@ -1132,16 +1132,16 @@ namespace Gestures
                                     // Peds within 40 units of the driver are killed and deleted,
                                     // and nearby vehicles deleted, so the bus and prisoners do not
                                     // persist after a failure.
-                                    Ped[] peds3 = World.GetNearbyPeds(driverPos, 40);
-                                    foreach (Ped ped3 in peds3)
+                                    Ped[] nearbyPeds = World.GetNearbyPeds(driverPos, 40);
+                                    foreach (Ped ped in nearbyPeds)
                                     {
-                                        ped3.Kill();
-                                        ped3.Delete();
+                                        ped.Kill();
+                                        ped.Delete();
                                     }
-                                    Vehicle[] cars3 = World.GetNearbyVehicles(driverPos, 40);
-                                    foreach (Vehicle car3 in cars3)
+                                    Vehicle[] nearbyCars = World.GetNearbyVehicles(driverPos, 40);
+                                    foreach (Vehicle car in nearbyCars)
                                     {
-                                        car3.Delete();
+                                        car.Delete();
                                     }
                                     break;
                                 }
@@ -1168,16 +1168,16 @@ namespace Gestures
                                     black = false;
                                     black2 = false;
                                     Vector3 driverPos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, driver, 0, 0, 0);
-                                    Ped[] peds3 = World.GetNearbyPeds(driverPos, 40);
-                                    foreach (Ped ped3 in peds3)
+                                    Ped[] nearbyPeds = World.GetNearbyPeds(driverPos, 40);
+                                    foreach (Ped ped in nearbyPeds)
                                     {
-                                        ped3.Kill();
-                                        ped3.Delete();
+                                        ped.Kill();
+                                        ped.Delete();
                                     }
-                                    Vehicle[] cars3 = World.GetNearbyVehicles(driverPos, 40);
-                                    foreach (Vehicle car3 in cars3)
+                                    Vehicle[] nearbyCars = World.GetNearbyVehicles(driverPos, 40);
+                                    foreach (Vehicle car in nearbyCars)
                                     {
-                                        car3.Delete();
+                                        car.Delete();
                                     }
                                     break;
                                 }
@@ -1215,17 +1215,17 @@ namespace Gestures
                                 // uses a 50-unit radius. The prisoners have fled by now, so only
                                 // those still within 50 units of the bus are deleted.
                                 Vector3 policePos = Function.Call<Vector3>(Hash.GET_OFFSET_FROM_ENTITY_IN_WORLD_COORDS, police, 0, 0, 0);
-                                Ped[] peds3 = World.GetNearbyPeds(policePos, 50);
-                                foreach (Ped ped3 in peds3)
+                                Ped[] nearbyPeds = World.GetNearbyPeds(policePos, 50);
+                                foreach (Ped ped in nearbyPeds)
                                 {
-                                    ped3.Delete();
+                                    ped.Delete();
                                 }
                                 // The bus goes with the other vehicles near its own position. Both
                                 // loops see black and black2 false and stop on their next check.
-                                Vehicle[] cars3 = World.GetNearbyVehicles(policePos, 50);
-                                foreach (Vehicle car3 in cars3)
+                                Vehicle[] nearbyCars = World.GetNearbyVehicles(policePos, 50);
+                                foreach (Vehicle car in nearbyCars)
                                 {
-                                    car3.Delete();
+                                    car.Delete();
                                 }
                             }
                         }
