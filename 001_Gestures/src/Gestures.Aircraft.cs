@@ -699,10 +699,10 @@ namespace Gestures
                                 // Counts as taking the jet only when the player's position is
                                 // within 1 unit of the jet's origin, which in practice means
                                 // sitting in it.
-                                var Player7 = Game.Player.Character.Position.DistanceTo(Aircraft.Position) < 1;
+                                var inJet = Game.Player.Character.Position.DistanceTo(Aircraft.Position) < 1;
                                 UI.ShowSubtitle("Steal the ~b~P99 Lazer ~w~from the ~y~runway.", 5000);
 
-                                if (Player7)
+                                if (inJet)
                                 {
                                     if (heistBlip.Exists())
                                     {
@@ -817,10 +817,10 @@ namespace Gestures
                                                 // Delivery counts within 40 units of the drop-off,
                                                 // so the player can land nearby rather than exactly
                                                 // on the marker.
-                                                var Player8 = Game.Player.Character.Position.DistanceTo(new Vector3(-978.2424f, -2995.977f, 13.9451f)) < 40;
+                                                var atDropOff = Game.Player.Character.Position.DistanceTo(new Vector3(-978.2424f, -2995.977f, 13.9451f)) < 40;
                                                 Wait(5);
                                                 UI.ShowSubtitle("Deliver the ~b~P99 Lazer ~w~to the ~y~drop off.", 5000);
-                                                if (Player8)
+                                                if (atDropOff)
                                                 {
                                                     if (boardBlip.Exists())
                                                     {
