@@ -154,9 +154,9 @@ namespace Gestures {
               black = false;
               // Peds are cleared within 80 units of the spawn point and vehicles within 60. Guards
               // wander up to 75 from it.
-              Ped[] objects7 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 80);
-              for (int ag=0; ag < objects7.Length; ag++) {
-                objects7[ag].Delete();
+              Ped[] nearbyPeds = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 80);
+              for (int i=0; i < nearbyPeds.Length; i++) {
+                nearbyPeds[i].Delete();
               }
               foreach (Vehicle car in World.GetNearbyVehicles(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 60)) {
                 car.Delete();
@@ -452,9 +452,9 @@ namespace Gestures {
           Globals.progress = 0;
           black2 = false;
           black = false;
-          Ped[] objects10 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 80);
-          for (int bh=0; bh < objects10.Length; bh++) {
-            objects10[bh].Delete();
+          Ped[] nearbyPeds = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 80);
+          for (int i=0; i < nearbyPeds.Length; i++) {
+            nearbyPeds[i].Delete();
           }
           foreach (Vehicle car in World.GetNearbyVehicles(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 60)) {
             car.Delete();
@@ -787,9 +787,9 @@ namespace Gestures {
           int relationship=Function.Call<int>(Hash.GET_HASH_KEY, "HATES_PLAYER");
           // The spawn area is cleared of peds and vehicles first, so nothing blocks the van and
           // nothing stays over from before.
-          Ped[] objects13 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 60);
-          for (int bi=0; bi < objects13.Length; bi++) {
-            objects13[bi].Delete();
+          Ped[] nearbyPeds = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 60);
+          for (int i=0; i < nearbyPeds.Length; i++) {
+            nearbyPeds[i].Delete();
           }
           foreach (Vehicle car in World.GetNearbyVehicles(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 60)) {
             car.Delete();
@@ -1084,9 +1084,9 @@ namespace Gestures {
           Game.Player.Money += funds;
           // Clears the spawn area only after payout. Any guards still alive or bodies there are
           // removed within 80 units.
-          Ped[] objects15 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 80);
-          for (int bj=0; bj < objects15.Length; bj++) {
-            objects15[bj].Delete();
+          Ped[] nearbyPeds = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 80);
+          for (int i=0; i < nearbyPeds.Length; i++) {
+            nearbyPeds[i].Delete();
           }
           foreach (Vehicle car in World.GetNearbyVehicles(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 80)) {
             car.Delete();
