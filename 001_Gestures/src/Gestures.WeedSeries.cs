@@ -223,9 +223,9 @@ namespace Gestures
                         {
                             nearbyPeds[i].Delete();
                         }
-                        foreach (Vehicle item in World.GetNearbyVehicles(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), (60)))
+                        foreach (Vehicle vehicle in World.GetNearbyVehicles(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), (60)))
                         {
-                            item.Delete();
+                            vehicle.Delete();
                         }
                         progress = (0);
                         Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "CHALLENGE_UNLOCKED", "HUD_AWARDS", 1);
@@ -632,9 +632,9 @@ namespace Gestures
                     {
                         nearbyPeds[j].Delete();
                     }
-                    foreach (Vehicle item2 in World.GetNearbyVehicles(Van.Position, (60)))
+                    foreach (Vehicle vehicle in World.GetNearbyVehicles(Van.Position, (60)))
                     {
-                        item2.Delete();
+                        vehicle.Delete();
                     }
                     progress = (0);
                     break;
@@ -946,9 +946,9 @@ namespace Gestures
                     Game.FadeScreenOut((1000));
                     Wait(1000);
                     Vector3 deliveredVanPos = Van.Position;
-                    foreach (Vehicle item3 in World.GetNearbyVehicles(deliveredVanPos, (20)))
+                    foreach (Vehicle vehicle in World.GetNearbyVehicles(deliveredVanPos, (20)))
                     {
-                        item3.Delete();
+                        vehicle.Delete();
                     }
                     // Both the player's model and the extra ped model are requested with a 10
                     // second timeout, then polled until loaded. This is because the peds below are
@@ -1019,9 +1019,9 @@ namespace Gestures
                     {
                         if (nearbyPeds[k] != Game.Player.Character) nearbyPeds[k].Delete();
                     }
-                    foreach (Vehicle item4 in World.GetNearbyVehicles(deliveredVanPos, (80)))
+                    foreach (Vehicle vehicle in World.GetNearbyVehicles(deliveredVanPos, (80)))
                     {
-                        item4.Delete();
+                        vehicle.Delete();
                     }
                     black = false;
                     black2 = false;
