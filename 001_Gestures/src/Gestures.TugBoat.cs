@@ -525,16 +525,16 @@ namespace Gestures
                                             // that includes the dealer and the car. The area
                                             // around the original boat spawn is cleared
                                             // afterwards.
-                                            Ped[] nearbyPeds1 = World.GetNearbyPeds(dealerPos, 50f);
-                                            for (int index = 0; index < nearbyPeds1.Length; ++index)
-                                                if (!nearbyPeds1[index].Equals(Game.Player.Character))
-                                                    nearbyPeds1[index].Delete();
+                                            Ped[] pedsNearDealer = World.GetNearbyPeds(dealerPos, 50f);
+                                            for (int index = 0; index < pedsNearDealer.Length; ++index)
+                                                if (!pedsNearDealer[index].Equals(Game.Player.Character))
+                                                    pedsNearDealer[index].Delete();
                                             foreach (Entity entity in World.GetNearbyVehicles(dealerPos, 50f))
                                                 if (!entity.Equals(Game.Player.Character.LastVehicle))
                                                     entity.Delete();
-                                            Ped[] nearbyPeds2 = World.GetNearbyPeds(position, 50f);
-                                            for (int index = 0; index < nearbyPeds2.Length; ++index)
-                                                nearbyPeds2[index].Delete();
+                                            Ped[] pedsNearSpawn = World.GetNearbyPeds(position, 50f);
+                                            for (int index = 0; index < pedsNearSpawn.Length; ++index)
+                                                pedsNearSpawn[index].Delete();
                                             foreach (Entity entity in World.GetNearbyVehicles(position, 50f))
                                                 entity.Delete();
                                             Globals.progress = 0;
@@ -865,16 +865,16 @@ namespace Gestures
                         (InputArgument) 0f,
                         (InputArgument) 0f
                                             });
-                                            Ped[] nearbyPeds1 = World.GetNearbyPeds(dealerPos, 50f);
-                                            for (int index = 0; index < nearbyPeds1.Length; ++index)
-                                                if (!nearbyPeds1[index].Equals(Game.Player.Character))
-                                                    nearbyPeds1[index].Delete();
+                                            Ped[] pedsNearDealer = World.GetNearbyPeds(dealerPos, 50f);
+                                            for (int index = 0; index < pedsNearDealer.Length; ++index)
+                                                if (!pedsNearDealer[index].Equals(Game.Player.Character))
+                                                    pedsNearDealer[index].Delete();
                                             foreach (Entity entity in World.GetNearbyVehicles(dealerPos, 50f))
                                                 if (!entity.Equals(Game.Player.Character.LastVehicle))
                                                     entity.Delete();
-                                            Ped[] nearbyPeds2 = World.GetNearbyPeds(position, 50f);
-                                            for (int index = 0; index < nearbyPeds2.Length; ++index)
-                                                nearbyPeds2[index].Delete();
+                                            Ped[] pedsNearSpawn = World.GetNearbyPeds(position, 50f);
+                                            for (int index = 0; index < pedsNearSpawn.Length; ++index)
+                                                pedsNearSpawn[index].Delete();
                                             foreach (Entity entity in World.GetNearbyVehicles(position, 50f))
                                                 entity.Delete();
                                             Globals.progress = 0;
