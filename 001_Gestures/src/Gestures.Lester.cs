@@ -547,8 +547,8 @@ namespace Gestures
 
                         // The street name is read from the target's spawn position, so the message
                         // names where the target started, not where it wanders to later.
-                        string Street3 = World.GetStreetName(Ped1.Position);
-                        SendPictureNotification("The target is at " + Street3 + ", take them out.", "CHAR_LESTER", 0, 1, "Lester", "");
+                        string street = World.GetStreetName(Ped1.Position);
+                        SendPictureNotification("The target is at " + street + ", take them out.", "CHAR_LESTER", 0, 1, "Lester", "");
                         Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "Text_Arrive_Tone", "Phone_SoundSet_Default");
 
                         // The target is made a mission entity and persistent only after the
