@@ -107,8 +107,7 @@ namespace Gestures
         public static void PlaySound(string path, float volume)
         {
             
-            var sound = System.IO.File.Exists(path);
-            if (sound)
+            if (System.IO.File.Exists(path))
             {
                 // These frontend sounds play whenever the file exists, before the WAV starts.
                 Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "Start_Squelch", "CB_RADIO_SFX");
@@ -116,12 +115,12 @@ namespace Gestures
                 Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "ATM_WINDOW", "HUD_FRONTEND_DEFAULT_SOUNDSET");
                 Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "THERMAL_VISION_GOGGLES_ON_MASTER", 0);
                 var reader = new WaveFileReader(path);
-                var da = new DirectSoundOut();
+                var output = new DirectSoundOut();
                 // Playback always runs at half volume.
-                var wo = new WaveChannel32(reader) { Volume = 0.5f };
-                da.Init(wo);
+                var channel = new WaveChannel32(reader) { Volume = 0.5f };
+                output.Init(channel);
                 // Play returns at once and the WAV keeps playing after this method returns.
-                da.Play();
+                output.Play();
             }
         }
     }
