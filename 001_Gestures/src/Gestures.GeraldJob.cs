@@ -29,36 +29,35 @@ namespace Gestures
         Function.Call(Hash.TRIGGER_MUSIC_EVENT, "AHP1_START");
             Wait(1000);
 
-            Random msg = new Random();
-            // The upper bound is exclusive, so msg2 is 1 to 6 and each of the six messages below
+            // The upper bound is exclusive, so message is 1 to 6 and each of the six messages below
             // has an equal chance.
-            int msg2 = msg.Next(1, 7);
-            if (msg2 == 1)
+            int message = new Random().Next(1, 7);
+            if (message == 1)
             {
                 SendPictureNotification("These skanky ass slangers been on my hit list for a long time.", "CHAR_MP_GERALD", 0, 1, "Gerald", "");
                 Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "Text_Arrive_Tone", "Phone_SoundSet_Default");
             }
-            if (msg2 == 2)
+            if (message == 2)
             {
                 SendPictureNotification("You find anything interesting, bring it my way.", "CHAR_MP_GERALD", 0, 1, "Gerald", "");
                 Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "Text_Arrive_Tone", "Phone_SoundSet_Default");
             }
-            if (msg2 == 3)
+            if (message == 3)
             {
                 SendPictureNotification("These fools got a rep. But don't sweat it. They just a bunch of raggedy ass clowns.", "CHAR_MP_GERALD", 0, 1, "Gerald", "");
                 Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "Text_Arrive_Tone", "Phone_SoundSet_Default");
             }
-            if (msg2 == 4)
+            if (message == 4)
             {
                 SendPictureNotification("We settle this score right, no one steals from us again.", "CHAR_MP_GERALD", 0, 1, "Gerald", "");
                 Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "Text_Arrive_Tone", "Phone_SoundSet_Default");
             }
-            if (msg2 == 5)
+            if (message == 5)
             {
                 SendPictureNotification("We pull this off, we sipping on the sweet life. Selling off stock like its '08 baby.", "CHAR_MP_GERALD", 0, 1, "Gerald", "");
                 Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "Text_Arrive_Tone", "Phone_SoundSet_Default");
             }
-            if (msg2 == 6)
+            if (message == 6)
             {
                 SendPictureNotification("Keep your eye on the prize. Go in hard, go in sneaky, go in with a bunch of flowers, idgaf..", "CHAR_MP_GERALD", 0, 1, "Gerald", "");
                 Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "Text_Arrive_Tone", "Phone_SoundSet_Default");
