@@ -91,8 +91,8 @@ namespace Gestures
                             {
                                 ped.Delete();
                             }
-                            var bds = GTA.World.GetNearbyVehicles(Van.Position, 20);
-                            foreach (GTA.Vehicle bd in bds) { bd.Delete(); }
+                            var vehiclesNearVan = GTA.World.GetNearbyVehicles(Van.Position, 20);
+                            foreach (GTA.Vehicle vehicle in vehiclesNearVan) { vehicle.Delete(); }
 
                             // Convoy is checked for null and Exists here. The player-death branch
                             // and the payout branch use Convoy.Position without either check.
@@ -105,8 +105,8 @@ namespace Gestures
                                     {
                                         ped.Delete();
                                     }
-                                    var bdw = GTA.World.GetNearbyVehicles(Convoy.Position, 20);
-                                    foreach (GTA.Vehicle bd in bdw) { bd.Delete(); }
+                                    var vehiclesNearConvoy = GTA.World.GetNearbyVehicles(Convoy.Position, 20);
+                                    foreach (GTA.Vehicle vehicle in vehiclesNearConvoy) { vehicle.Delete(); }
                                 }
                             }
                             progress = 0;
@@ -193,16 +193,16 @@ namespace Gestures
                     {
                         ped.Delete();
                     }
-                    var bd = GTA.World.GetNearbyVehicles(Van.Position, 60);
-                    foreach (GTA.Vehicle bd1 in bd) { bd1.Delete(); }
+                    var vehiclesNearVan = GTA.World.GetNearbyVehicles(Van.Position, 60);
+                    foreach (GTA.Vehicle vehicle in vehiclesNearVan) { vehicle.Delete(); }
 
                     GTA.Ped[] nearbyPeds1 = GTA.World.GetNearbyPeds(Convoy.Position, 80);
                     foreach (GTA.Ped ped in nearbyPeds1)
                     {
                         ped.Delete();
                     }
-                    var bd2 = GTA.World.GetNearbyVehicles(Convoy.Position, 80);
-                    foreach (GTA.Vehicle bd3 in bd2) { bd3.Delete(); }
+                    var vehiclesNearConvoy = GTA.World.GetNearbyVehicles(Convoy.Position, 80);
+                    foreach (GTA.Vehicle vehicle in vehiclesNearConvoy) { vehicle.Delete(); }
 
                     progress = 0;
                     return;
@@ -644,8 +644,8 @@ namespace Gestures
                     {
                         ped.Delete();
                     }
-                    var bd = GTA.World.GetNearbyVehicles(Convoy.Position, 80);
-                    foreach (GTA.Vehicle bd1 in bd) { bd1.Delete(); }
+                    var vehiclesNearConvoy = GTA.World.GetNearbyVehicles(Convoy.Position, 80);
+                    foreach (GTA.Vehicle vehicle in vehiclesNearConvoy) { vehicle.Delete(); }
                     return;
                 }
             }
