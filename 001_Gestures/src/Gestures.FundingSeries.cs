@@ -628,11 +628,10 @@ namespace Gestures
                     Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "Mission_Pass_Notify", "DLC_HEISTS_GENERAL_FRONTEND_SOUNDS", 1);
                     BigMessageThread.MessageInstance.ShowColoredShard("HEIST PASSED", "", HudColor.HUD_COLOUR_BLACK, HudColor.HUD_COLOUR_YELLOW, 5000);
                     Script.Wait(3000);
-                    Random t = new Random();
                     // The payout is drawn from 5000..9999, since Next excludes its upper bound.
                     // The same amount is shown in the notification and added to the player's
                     // money.
-                    int reward = t.Next(5000, 10000);
+                    int reward = new Random().Next(5000, 10000);
                     Function.Call(Hash.PLAY_SOUND_FRONTEND, -1, "CHALLENGE_UNLOCKED", "HUD_AWARDS", 1);
                     GTA.UI.Notify("~w~Trevor deposited ~g~$" + reward.ToString() + " ~w~in to your account.");
                     GTA.Game.Player.Money = GTA.Game.Player.Money + reward;
