@@ -117,64 +117,64 @@ namespace Gestures
 							// Next(1, 9) returns 1 to 8. Some coordinates repeat, so those spots
 							// are weighted more heavily. The Globals position set here is not read
 							// inside this method.
-							int n = new Random().Next(1, 9);
-							if (n == 1)
+							int spot = new Random().Next(1, 9);
+							if (spot == 1)
 							{
 								Globals.xpos = 910.94f;
 								Globals.ypos = -41.78f;
 								Globals.zpos = 78.76f;
 								Globals.heading = 142.16f;
 							}
-							if (n == 2)
+							if (spot == 2)
 							{
 								Globals.xpos = 981.36f;
 								Globals.ypos = -3059.4f;
 								Globals.zpos = 5.9f;
 								Globals.heading = 83.17f;
 							}
-							if (n == 3)
+							if (spot == 3)
 							{
 								Globals.xpos = -2958.26f;
 								Globals.ypos = 492.56f;
 								Globals.zpos = 15.3f;
 								Globals.heading = 82.66f;
 							}
-							if (n == 4)
+							if (spot == 4)
 							{
 								Globals.xpos = -114.12f;
 								Globals.ypos = 6450.95f;
 								Globals.zpos = 31.39f;
 								Globals.heading = 220.16f;
 							}
-							if (n == 5)
+							if (spot == 5)
 							{
 								Globals.xpos = 1634f;
 								Globals.ypos = 3235.75f;
 								Globals.zpos = 40.41f;
 								Globals.heading = 277.98f;
 							}
-							if (n == 6)
+							if (spot == 6)
 							{
 								Globals.xpos = 1810.5f;
 								Globals.ypos = 331.47f;
 								Globals.zpos = 171.56f;
 								Globals.heading = 351.67f;
 							}
-							if (n == 7)
+							if (spot == 7)
 							{
 								Globals.xpos = 910.94f;
 								Globals.ypos = -41.78f;
 								Globals.zpos = 78.76f;
 								Globals.heading = 142.16f;
 							}
-							if (n == 8)
+							if (spot == 8)
 							{
 								Globals.xpos = 1810.5f;
 								Globals.ypos = 331.47f;
 								Globals.zpos = 171.56f;
 								Globals.heading = 351.67f;
 							}
-							if (n == 9)
+							if (spot == 9)
 							{
 								Globals.xpos = 1634f;
 								Globals.ypos = 3235.75f;
