@@ -1085,17 +1085,17 @@ namespace Gestures
 
                         // The player model and the extra ped model are requested with a 10-second
                         // limit, but the two loops below wait with no limit.
-                        var pc = Game.Player.Character.Model;
-                        pc.Request(10000);
-                        var em = new Model(-1404353274);
-                        em.Request(10000);
+                        var playerModel = Game.Player.Character.Model;
+                        playerModel.Request(10000);
+                        var extraModel = new Model(-1404353274);
+                        extraModel.Request(10000);
 
-                        while (!pc.IsLoaded)
+                        while (!playerModel.IsLoaded)
                         {
                             Wait(50);
                         }
 
-                        while (!em.IsLoaded)
+                        while (!extraModel.IsLoaded)
                         {
                             Wait(50);
                         }
