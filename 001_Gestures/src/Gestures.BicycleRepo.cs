@@ -699,17 +699,17 @@ namespace Gestures
                                         //Add beams to rental shop for player to know where to bring the car back.
                                         if ((Game.Player.Character.Position.DistanceTo(new Vector3(-1115f, -1684f, 4f))) < 20)
                                         {
-                                            Vector3 d = Game.Player.Character.Position;
+                                            Vector3 groundPos = Game.Player.Character.Position;
                                             // Taking HeightAboveGround from the player's Z gives
                                             // the ground height under the player. The marker is
                                             // drawn there so it sits on the ground rather than at
                                             // the fixed Z of 4.
-                                            d.Z = Game.Player.Character.Position.Z - Game.Player.Character.HeightAboveGround;
+                                            groundPos.Z = Game.Player.Character.Position.Z - Game.Player.Character.HeightAboveGround;
 
                                             // A blue vertical cylinder at the shop, at ground
                                             // height, shows where to stop once the player is
                                             // within 20 units.
-                                            World.DrawMarker(MarkerType.VerticalCylinder, new Vector3(-1115f, -1684f, d.Z), new Vector3(0, 0, 0), new Vector3(0f,
+                                            World.DrawMarker(MarkerType.VerticalCylinder, new Vector3(-1115f, -1684f, groundPos.Z), new Vector3(0, 0, 0), new Vector3(0f,
                                     0f, 0f), new Vector3(0.5f, 0.5f, 0.5f), Color.Blue, false, true, 2, false, "", "", false);
                                         }
 

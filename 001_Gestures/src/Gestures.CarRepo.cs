@@ -474,10 +474,10 @@ namespace Gestures
                         {
                             // Ground height is the player's Z minus their height above ground. For
                             // example, Z 27.5 with 1.5 above ground puts the marker base at 26.
-                            Vector3 v1 = Game.Player.Character.Position;
-                            v1.Z = Game.Player.Character.Position.Z - Game.Player.Character.HeightAboveGround;
+                            Vector3 groundPos = Game.Player.Character.Position;
+                            groundPos.Z = Game.Player.Character.Position.Z - Game.Player.Character.HeightAboveGround;
                             World.DrawMarker(GTA.MarkerType.VerticalCylinder,
-                            new Vector3(-27f, -1083f, v1.Z), new Vector3(0, 0, 0),
+                            new Vector3(-27f, -1083f, groundPos.Z), new Vector3(0, 0, 0),
                             new Vector3(0, 0, 0), new Vector3(0.5f, 0.5f, 0.5f), Color.Orange, false, true, 2, false, "", "", false);
                         }
                         // The drop-off follows a fixed order. It stops the music, takes the final
