@@ -634,12 +634,12 @@ namespace Gestures
                         }
                         if (Game.Player.Character.Position.DistanceTo(new Vector3(-27f, -1083f, 26f)) < 20)
                         {
-                            Vector3 playerpos = Game.Player.Character.Position;
+                            Vector3 groundPos = Game.Player.Character.Position;
                             // The player's height above ground is subtracted from the current Z to
                             // get ground level, so the marker sits on the ground rather than
                             // floating at the rider's height.
-                            playerpos.Z = Game.Player.Character.Position.Z - Game.Player.Character.HeightAboveGround;
-                            World.DrawMarker(MarkerType.VerticalCylinder, new Vector3(-27f, -1083f, playerpos.Z), new Vector3(0f, 0f, 0f), new Vector3(0f, 0f, 0f), new Vector3(.5f, .5f, .5f), Color.Yellow, false, true, 2, false, "", "", false);
+                            groundPos.Z = Game.Player.Character.Position.Z - Game.Player.Character.HeightAboveGround;
+                            World.DrawMarker(MarkerType.VerticalCylinder, new Vector3(-27f, -1083f, groundPos.Z), new Vector3(0f, 0f, 0f), new Vector3(0f, 0f, 0f), new Vector3(.5f, .5f, .5f), Color.Yellow, false, true, 2, false, "", "", false);
                         }
                         if (droplocation)
                         {
