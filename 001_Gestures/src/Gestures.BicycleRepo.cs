@@ -219,11 +219,11 @@ namespace Gestures
 
                 // Blip sprite 348 is cast from a raw number and shown in blue with a route to the
                 // bike.
-                Blip cblip0 = car.AddBlip();
-                cblip0.Sprite = (BlipSprite)348;
-                cblip0.Color = BlipColor.Blue;
-                cblip0.ShowRoute = true;
-                cblip0.Scale = 0.8f;
+                Blip bikeBlip = car.AddBlip();
+                bikeBlip.Sprite = (BlipSprite)348;
+                bikeBlip.Color = BlipColor.Blue;
+                bikeBlip.ShowRoute = true;
+                bikeBlip.Scale = 0.8f;
 
                 Ped bikethief = World.CreatePed(pedchoice, car.Position);
 
@@ -291,9 +291,9 @@ namespace Gestures
 
                         // Each entity is checked with Exists before removal. That way cleanup
                         // holds up even if the game already removed it.
-                        if (cblip0.Exists())
+                        if (bikeBlip.Exists())
                         {
-                            cblip0.Remove();
+                            bikeBlip.Remove();
                         }
 
                         if (car.Exists())
@@ -341,9 +341,9 @@ namespace Gestures
                             Function.Call(Hash.CANCEL_MUSIC_EVENT, "EXTREME1_START");
                             Function.Call(Hash.CANCEL_MUSIC_EVENT, "EXTREME1_STOP");
 
-                            if (cblip0.Exists())
+                            if (bikeBlip.Exists())
                             {
-                                cblip0.Remove();
+                                bikeBlip.Remove();
                             }
 
                             if (car.Exists())
@@ -460,9 +460,9 @@ namespace Gestures
                                                 cblip.Remove();
                                             }
 
-                                            if (cblip0.Exists())
+                                            if (bikeBlip.Exists())
                                             {
-                                                cblip0.Remove();
+                                                bikeBlip.Remove();
                                             }
 
                                             if (car.Exists())
@@ -500,9 +500,9 @@ namespace Gestures
                                             {
                                                 cblip.Remove();
                                             }
-                                            if (cblip0.Exists())
+                                            if (bikeBlip.Exists())
                                             {
-                                                cblip0.Remove();
+                                                bikeBlip.Remove();
                                             }
                                             if (car.Exists())
                                             {
@@ -595,9 +595,9 @@ namespace Gestures
                                             cblip.Remove();
                                         }
 
-                                        if (cblip0.Exists())
+                                        if (bikeBlip.Exists())
                                         {
-                                            cblip0.Remove();
+                                            bikeBlip.Remove();
                                         }
 
                                         if (car.Exists())
@@ -636,9 +636,9 @@ namespace Gestures
                             {
                                 cblip.Remove();
                             }
-                            if (cblip0.Exists())
+                            if (bikeBlip.Exists())
                             {
-                                cblip0.Remove();
+                                bikeBlip.Remove();
                             }
                             if (car.Exists())
                             {
@@ -763,9 +763,9 @@ namespace Gestures
                                             Game.FadeScreenOut(1000);
                                             Script.Wait(1000);
 
-                                            if (cblip0.Exists())
+                                            if (bikeBlip.Exists())
                                             {
-                                                cblip0.Remove();
+                                                bikeBlip.Remove();
                                             }
 
 
