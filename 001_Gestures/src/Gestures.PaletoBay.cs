@@ -227,10 +227,10 @@ namespace Gestures
                             {
                                 v.Delete();
                             }
-                            Vehicle v2 = World.CreateVehicle(VehicleHash.Dodo, new Vector3(2135, 4781, 41));
-                            v2.Heading = 34;
-                            Vehicle v3 = World.CreateVehicle(VehicleHash.GBurrito2, new Vector3(2127, 4793, 40));
-                            v3.Heading = 357;
+                            Vehicle plane = World.CreateVehicle(VehicleHash.Dodo, new Vector3(2135, 4781, 41));
+                            plane.Heading = 34;
+                            Vehicle van = World.CreateVehicle(VehicleHash.GBurrito2, new Vector3(2127, 4793, 40));
+                            van.Heading = 357;
                             // Grabbing the bag is detected when this pickup object stops existing.
                             // The loop below keys on ObjectExists, not on any event.
                             Pickup pickup = World.CreatePickup(PickupType.CustomScript, new Vector3(2127, 4789, 41), new Model("prop_cs_heist_bag_01"), 1000);
