@@ -695,7 +695,7 @@ namespace Gestures
                     new Model(VehicleHash.Buzzard2).Request();
                     while (!new Model(VehicleHash.Buzzard2).IsLoaded) Wait(50);
 
-                    var v3 = World.CreateVehicle(VehicleHash.Buzzard2, new Vector3(-2044.1f, -1031.479f, 11.8833f), 46.1092f);
+                    var heli = World.CreateVehicle(VehicleHash.Buzzard2, new Vector3(-2044.1f, -1031.479f, 11.8833f), 46.1092f);
 
                     g2 = World.CreatePed(new Model(-1872961334), new Vector3(-2043.4f, -1031.6f, 2.58f));
                     g2.Heading = 70f;
