@@ -268,17 +268,12 @@ Class AU2x4522
 
         Try
             Dim bPointerColorError As Boolean = False
-            Try
-                ' Test scores against the colour InitComplete preset, so this constant and the
-                ' one written there must stay equal or every learner gets full marks.
-                If oPresentation.SlideShowSettings.PointerColor.RGB <> POINTER_COLOR Then
-                    bPointerColorError = True
-                End If
-            Catch exCom As Runtime.InteropServices.COMException
-                ' An unreadable pointer colour is not scored. The error goes to the outer
-                ' handler below.
-                Throw
-            End Try
+            ' Test scores against the colour InitComplete preset, so this constant and the
+            ' one written there must stay equal or every learner gets full marks. An unreadable
+            ' pointer colour is not scored: the error goes to the handler below.
+            If oPresentation.SlideShowSettings.PointerColor.RGB <> POINTER_COLOR Then
+                bPointerColorError = True
+            End If
 
             ' The flag is False only when the colour still equals the preset, meaning the
             ' learner did not change it. That case scores 0. Any other colour scores 100.
