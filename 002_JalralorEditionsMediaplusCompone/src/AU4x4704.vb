@@ -573,7 +573,7 @@ Friend Class AU4x4704
                         ' For a cell in row 40, each of the first two parts must read c40=
                         ' followed by a quoted town name, compared in lower case. Either town
                         ' is accepted in either part, so the swap above does not change what
-                        ' passes.
+                        ' passes, but the second part may not repeat the first.
                         If (sFormats(i).ToLower <> ("C" & oCell.Row.ToString & "=" & """" & sVille1 & """").ToLower And sFormats(i).ToLower <> ("C" & oCell.Row.ToString & "=" & """" & sVille2 & """").ToLower) OrElse (i = 1 AndAlso sFormats(1).ToLower = sFormats(0).ToLower) Then
                             result.Score = 0
                             result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_F")
