@@ -1203,6 +1203,10 @@ namespace Gestures
                         }
                     }
                 }
+                // A case taken or gone before the loop starts leaves nothing to run above, so
+                // the outer loop yields to the game on its own.
+                TickWhile();
+                Script.Wait(5);
             }
         }
     }

@@ -972,6 +972,10 @@ namespace Gestures
                     Globals.progress = 0;
                     black = false;
                 }
+                // A package taken before the loop starts leaves nothing to run above, so the
+                // outer loop yields to the game on its own.
+                TickWhile();
+                Wait(5);
             }
         }
     }

@@ -1531,6 +1531,10 @@ namespace Gestures
                                         }
                                     }
                                 }
+                                // A bag that failed to spawn leaves nothing to run above, so the outer
+                                // loop yields to the game on its own.
+                                TickWhile();
+                                Script.Wait(5);
                             }
                         }
                     }

@@ -221,6 +221,23 @@ namespace Gestures.Tests
             }
         }
 
+        /// <summary>A pickup taken on the frame it appears, by a player standing on its spot, leaves the game its frames.</summary>
+        [Theory]
+        [InlineData("Lester: High Priority Case")]
+        [InlineData("Gerald: Last Play")]
+        public void JobKeepsTheFrameWhenItsPickupIsTakenAtOnce(string job)
+        {
+            using (var g = new Game())
+            {
+                g.Menu("Jobs & Heists", job);
+                Assert.True(g.RunUntil(() => g.R.Pickups.Any(), null, 300));
+                g.Me.Position = g.R.Pickups.First().Position;
+                g.RunUntil(() => false, null, 50);
+                Dump(g);
+                Assert.All(g.R.Scripts, s => Assert.Null(s.Error));
+            }
+        }
+
         /// <summary>
         /// The random job runs the job it draws to its end and pay, also after a casino heist the player dies in: each
         /// round fails the heist and draws again, until a Series A job (four of the sixteen) has been drawn and paid.
