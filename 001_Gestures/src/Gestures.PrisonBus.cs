@@ -254,7 +254,7 @@ namespace Gestures
                                         Function.Call(Hash.CANCEL_MUSIC_EVENT, "FHPRA_STOP");
                                         Globals.progress = 0;
                                         tblip.Remove();
-                                        float Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
+                                        float Pdistance = WaitUntilPlayerIsFartherThan(Guard, 130.0F);
                                         if (Pdistance > 130.0F)
                                         {
                                             black = false;
@@ -393,7 +393,7 @@ namespace Gestures
                                         Function.Call(Hash.CANCEL_MUSIC_EVENT, "FHPRA_STOP");
                                         Globals.progress = 0;
                                         Guard.CurrentBlip.Remove();
-                                        float Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
+                                        float Pdistance = WaitUntilPlayerIsFartherThan(Guard, 30.0F);
                                         // This inner death cleanup only deletes peds, while the
                                         // outer one above kills them before deleting.
                                         if (Pdistance > 30.0F)
@@ -519,7 +519,7 @@ namespace Gestures
                                         Function.Call(Hash.CANCEL_MUSIC_EVENT, "FHPRA_STOP");
                                         Globals.progress = 0;
                                         Guard.CurrentBlip.Remove();
-                                        float Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
+                                        float Pdistance = WaitUntilPlayerIsFartherThan(Guard, 30.0F);
                                         if (Pdistance > 30.0F)
                                         {
                                             black = false;
@@ -642,7 +642,7 @@ namespace Gestures
                                         Function.Call(Hash.CANCEL_MUSIC_EVENT, "FHPRA_STOP");
                                         Globals.progress = 0;
                                         Guard.CurrentBlip.Remove();
-                                        float Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
+                                        float Pdistance = WaitUntilPlayerIsFartherThan(Guard, 30.0F);
                                         if (Pdistance > 30.0F)
                                         {
                                             black = false;
@@ -764,7 +764,7 @@ namespace Gestures
                                         Function.Call(Hash.CANCEL_MUSIC_EVENT, "FHPRA_STOP");
                                         Globals.progress = 0;
                                         Guard.CurrentBlip.Remove();
-                                        float Pdistance = Game.Player.Character.Position.DistanceTo(Guard.Position);
+                                        float Pdistance = WaitUntilPlayerIsFartherThan(Guard, 30.0F);
                                         if (Pdistance > 30.0F)
                                         {
                                             black = false;
@@ -1162,7 +1162,7 @@ namespace Gestures
                                 Function.Call(Hash.CANCEL_MUSIC_EVENT, "FHPRA_STOP");
                                 Globals.progress = 0;
                                 policeblip.Remove();
-                                float Pdistance = Game.Player.Character.Position.DistanceTo(driver.Position);
+                                float Pdistance = WaitUntilPlayerIsFartherThan(driver, 130.0F);
                                 if (Pdistance > 130.0F)
                                 {
                                     black = false;

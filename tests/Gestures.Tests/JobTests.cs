@@ -221,6 +221,29 @@ namespace Gestures.Tests
             }
         }
 
+        /// <summary>
+        /// Free The Prisoners: a player the cops kill after the prisoners are freed is paid nothing, and the job ends, also
+        /// at eight frames a second, where the respawn falls on the frame on which the job reads the wanted level.
+        /// </summary>
+        [Fact]
+        public void PrisonBusPaysNothingWhenThePlayerDiesWanted()
+        {
+            using (var g = new Game())
+            {
+                g.R.FrameMs = 125;
+                g.Menu("Jobs & Heists", "Job: Free The Prisoners");
+                Assert.True(g.RunUntil(() => g.Shown("are fleeing"), () => g.Autopilot(loseCops: !g.Shown("from the ~y~Prison Bus")), 3000));
+                Assert.True(g.Player.WantedLevel > 0);
+                g.Me.Kill();
+                g.RunUntil(() => false, null, 100);
+                Dump(g);
+                Assert.Equal(Game.StartMoney, g.Player.Money);
+                Assert.DoesNotContain(g.R.Entities.OfType<Vehicle>(), v => v.Model == VehicleHash.PBus);
+                g.Menu("Jobs & Heists");
+                Assert.True(g.Shown("menu opened: Jobs"));
+            }
+        }
+
         /// <summary>A pickup taken on the frame it appears, by a player standing on its spot, leaves the game its frames.</summary>
         [Theory]
         [InlineData("Lester: High Priority Case")]
