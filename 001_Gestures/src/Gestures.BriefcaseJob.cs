@@ -217,8 +217,8 @@ namespace Gestures
 
             // Clears the area around the chosen spot before anything is spawned, so ambient peds
             // and parked cars inside 30 m cannot block the pickup or fight the guards. Each exit
-            // path repeats this same 30 m sweep around the same centre, which also removes the
-            // guards spawned below.
+            // path sweeps the peds within 60 m of the same centre, the farthest the guards spawned
+            // below are sent to wander, so it also removes them.
             Script.Wait(200);
             Ped[] nearbyPedsToDelete = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 30f);
             for (int i = 0; i < nearbyPedsToDelete.Length; i++)
@@ -563,7 +563,7 @@ namespace Gestures
                             black = false;
                             black2 = false;
                             black3 = false;
-                            Ped[] nearbyPedsToDelete2 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 30f);
+                            Ped[] nearbyPedsToDelete2 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 60f);
                             for (int i = 0; i < nearbyPedsToDelete2.Length; i++)
                             {
                                 nearbyPedsToDelete2[i].Delete();
@@ -689,7 +689,7 @@ namespace Gestures
                                     black = false;
                                     black2 = false;
                                     black3 = false;
-                                    Ped[] nearbyPedsToDelete2 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 30f);
+                                    Ped[] nearbyPedsToDelete2 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 60f);
                                     for (int i = 0; i < nearbyPedsToDelete2.Length; i++)
                                     {
                                         nearbyPedsToDelete2[i].Delete();
@@ -850,7 +850,7 @@ namespace Gestures
                                         black = false;
                                         black2 = false;
                                         black3 = false;
-                                        Ped[] nearbyPedsToDelete2 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 30f);
+                                        Ped[] nearbyPedsToDelete2 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 60f);
                                         for (int i = 0; i < nearbyPedsToDelete2.Length; i++)
                                         {
                                             nearbyPedsToDelete2[i].Delete();
@@ -1026,8 +1026,8 @@ namespace Gestures
                                         // The sweep is centred on the case spawn point, not on the
                                         // warehouse, so it clears the guards and any cars left
                                         // there. The player is at the warehouse at this moment,
-                                        // well outside the 30 m radius of any shown spawn point.
-                                        Ped[] nearbyPedsToDelete2 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 30f);
+                                        // well outside the 60 m radius of any shown spawn point.
+                                        Ped[] nearbyPedsToDelete2 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 60f);
                                         for (int i = 0; i < nearbyPedsToDelete2.Length; i++)
                                         {
                                             nearbyPedsToDelete2[i].Delete();
@@ -1179,7 +1179,7 @@ namespace Gestures
                                             black = false;
                                             black2 = false;
                                             black3 = false;
-                                            Ped[] nearbyPedsToDelete2 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 30f);
+                                            Ped[] nearbyPedsToDelete2 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 60f);
                                             for (int i = 0; i < nearbyPedsToDelete2.Length; i++)
                                             {
                                                 nearbyPedsToDelete2[i].Delete();

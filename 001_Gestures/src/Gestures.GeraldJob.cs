@@ -106,8 +106,8 @@ namespace Gestures
             if (randDel == 31) { Globals.xpos = 1077.072f; Globals.ypos = -687.4415f; Globals.zpos = 56.57308f; Globals.heading = 39f; }
             Wait(200);
             // The 30 unit radius around the chosen spot is cleared of every ped and vehicle before
-            // anything is spawned. Every cleanup path below clears the same radius around the same
-            // Globals point, which also removes any spawned guards still standing there.
+            // anything is spawned. Every cleanup path below clears the same Globals point, of peds
+            // within 65 units, the farthest the guards are sent to wander, so it also removes them.
             var deleteNearby = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 30);
             for (int deli = 0; deli < deleteNearby.Length; deli++)
             {
@@ -350,7 +350,7 @@ namespace Gestures
                             Globals.progress = 0;
                             black = false;
             black2 = false; black3 = false;
-            var deleteNearby2 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 30);
+            var deleteNearby2 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 65);
                             for (int deli = 0; deli < deleteNearby2.Length; deli++)
                             {
                                 deleteNearby2[deli].Delete();
@@ -450,7 +450,7 @@ namespace Gestures
                                     Globals.progress = 0;
                                     black = false;
                                     black2 = false; black3 = false;
-                                    var deleteNearby3 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 30);
+                                    var deleteNearby3 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 65);
                                     for (int deli = 0; deli < deleteNearby3.Length; deli++)
                                     {
                                         deleteNearby3[deli].Delete();
@@ -598,7 +598,7 @@ namespace Gestures
                                         Globals.progress = 0;
                                         black = false;
                                         black2 = false; black3 = false;
-                                        var deleteNearby4 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 30);
+                                        var deleteNearby4 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 65);
                                         for (int deli = 0; deli < deleteNearby4.Length; deli++)
                                         {
                                             deleteNearby4[deli].Delete();
@@ -759,7 +759,7 @@ namespace Gestures
                                         // cutscene setup happen out of sight. The Wait(1000)
                                         // afterwards lets the fade finish.
                                         GTA.Game.FadeScreenOut(1000);
-                                        var deleteNearby5 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 30);
+                                        var deleteNearby5 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 65);
                                         for (int deli = 0; deli < deleteNearby5.Length; deli++)
                                         {
                                             deleteNearby5[deli].Delete();
@@ -944,7 +944,7 @@ namespace Gestures
                                         Globals.progress = 0;
                                         black = false;
                                         black2 = false; black3 = false;
-                                        var deleteNearby6 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 30);
+                                        var deleteNearby6 = World.GetNearbyPeds(new Vector3(Globals.xpos, Globals.ypos, Globals.zpos), 65);
                                         for (int deli = 0; deli < deleteNearby6.Length; deli++)
                                         {
                                             deleteNearby6[deli].Delete();

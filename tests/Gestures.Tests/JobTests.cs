@@ -261,6 +261,25 @@ namespace Gestures.Tests
             }
         }
 
+        /// <summary>A guard that wandered 55 m off, as its 60 m wander task lets it, goes with the others when the player dies.</summary>
+        [Theory]
+        [InlineData("Lester: High Priority Case")]
+        [InlineData("Gerald: Last Play")]
+        public void GuardThatWanderedOffGoesWhenThePlayerDies(string job)
+        {
+            using (var g = new Game())
+            {
+                g.Menu("Jobs & Heists", job);
+                Assert.True(g.RunUntil(() => g.R.Blips.Count(b => b.Color == BlipColor.Red) >= 5, null, 300));
+                var guard = g.R.Blips.Where(b => b.Color == BlipColor.Red).Select(b => b.Entity).OrderBy(e => e.Handle).ElementAt(4);
+                guard.Position += new GTA.Math.Vector3(55, 0, 0);
+                g.Me.Kill();
+                Assert.True(g.RunUntil(() => !g.R.Blips.Any() && g.Me.IsAlive, null, 600));
+                Dump(g);
+                Assert.False(guard.Exists());
+            }
+        }
+
         /// <summary>
         /// The random job runs the job it draws to its end and pay, also after a casino heist the player dies in: each
         /// round fails the heist and draws again, until a Series A job (four of the sixteen) has been drawn and paid.
