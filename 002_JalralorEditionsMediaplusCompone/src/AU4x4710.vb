@@ -551,12 +551,11 @@ Friend Class AU4x4710
                         ' Compares a window of the array formula with Var_FirstCondition. The
                         ' window starts one character before the end of Var_ArrayFunction and is
                         ' as long as Var_FirstCondition. If Var_ArrayFunction has 5 characters and
-                        ' Var_FirstCondition 3, Substring(4, 3) reads characters 4 to 6, so the
-                        ' formula needs at least 7 characters. A shorter formula makes Substring
-                        ' throw ArgumentOutOfRangeException, which the generic handler below turns
-                        ' into AU4x4710_Test_Error instead of a score.
+                        ' Var_FirstCondition 3, Mid reads characters 5 to 7 (4 to 6 counted from 0).
+                        ' A shorter formula gives a shorter window, which does not match, so it
+                        ' scores 0 with Html_Response_F.
                         Return New ReadyState(ReadyState.EnuReadyState.Ok)
-                    ElseIf nrg2.Formula.ToString.Substring(Me.Resources.GetStringValue("Var_ArrayFunction").Length - 1, Me.Resources.GetStringValue("Var_FirstCondition").Length) <> Me.Resources.GetStringValue("Var_FirstCondition") Then
+                    ElseIf Mid(nrg2.Formula.ToString, Me.Resources.GetStringValue("Var_ArrayFunction").Length, Me.Resources.GetStringValue("Var_FirstCondition").Length) <> Me.Resources.GetStringValue("Var_FirstCondition") Then
                         'Le score de la réponse égale 0
                         result.Score = 0
 

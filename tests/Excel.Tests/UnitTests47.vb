@@ -69,6 +69,11 @@ Public Class UnitTests47
                                                      Sheet().Range("A7").Formula = "=SUM($B$2:$B$6)"
                                                      Sheet().Range("C9").Formula = "=MAX(B2:B6)"
                                                  End Sub)))
+        ' An array formula shorter than the checked positions.
+        Assert.Equal(0, Score(RunUnit("AU4x4710", Sub()
+                                                     Sheet().Range("A7").Formula = "=SUM($B$2:$B$6)"
+                                                     Sheet().Range("C9").FormulaArray = "=B2"
+                                                 End Sub)))
     End Sub
 
     <Fact>
