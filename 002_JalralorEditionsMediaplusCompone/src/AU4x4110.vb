@@ -498,12 +498,12 @@ Friend Class AU4x4110
                 ' returning. If that close fails, its state is returned instead. Any other non-Ok
                 ' state is returned unchanged without closing anything.
                 If quiReadyState.ReadyState = ReadyState.EnuReadyState.None Then
-                    quiReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If Not quiReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
+                    Dim quiCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+                    If Not quiCloseReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
 #End If
-                        Return quiReadyState
+                        Return quiCloseReadyState
                     End If
                 End If
 #If TRACE Then

@@ -308,12 +308,12 @@ Friend Class AU4x4123
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only NotReady gets this attempt to close the files. If the close succeeds,
-                ' oReadyState now holds Ready and is returned below, without restoring the
-                ' user settings or calling MyBase.TestComplete.
+                ' the NotReady state is returned below, without restoring the user settings
+                ' or calling MyBase.TestComplete.
                 If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
-                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                        Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oReadyState
+                    Dim oCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+                    If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                        Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oCloseReadyState
                     End If
                 End If
                 ' Any other non-Ready state from CommonTasks is returned unchanged.

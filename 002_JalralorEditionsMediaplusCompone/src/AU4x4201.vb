@@ -326,10 +326,10 @@ Friend Class AU4x4201
                 ' instead of the KO. Other non-Ok states return at once without closing
                 ' anything.
                 If loReadyState.ReadyState = MplusB.AssignedUnit.ReadyState.EnuReadyState.None Then
-                    loReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If loReadyState.ReadyState <> MplusB.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    Dim loCloseReadyState As MplusB.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
+                    If loCloseReadyState.ReadyState <> MplusB.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return loReadyState
+                        Return loCloseReadyState
                     End If
                 End If
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

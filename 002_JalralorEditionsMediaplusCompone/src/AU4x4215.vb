@@ -339,11 +339,11 @@ Friend Class AU4x4215
                 If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' On ferme tout les classeurs dans le dossier de personalfolder et templatefolder
                     ' ATTENTION A NE PAS FERMER LE DOSSIER CONTENANT LE FICHIER EN LECTURE SEULE qui est fermé par le template
-                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    Dim oCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
+                    If oCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 
-                        Return oReadyState
+                        Return oCloseReadyState
                     End If
                 End If
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

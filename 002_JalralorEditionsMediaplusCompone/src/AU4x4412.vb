@@ -308,10 +308,10 @@ Friend Class AU4x4412
             pioReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If pioReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If pioReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
-                    pioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If pioReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    Dim pioCloseReadyState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
+                    If pioCloseReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return pioReadyState
+                        Return pioCloseReadyState
                     End If
                 End If
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -600,13 +600,13 @@ dim oiReadyState as ReadyState
                     ' template folders. Any other non-Ok state is returned without closing
                     ' anything. If the close itself fails, its state is returned instead of
                     ' the Error.
-                    oiReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
+                    Dim oiCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
 
-                    If Not oiReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
+                    If Not oiCloseReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
 
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
 
-                        Return oiReadyState
+                        Return oiCloseReadyState
 
                     End If
 

@@ -483,17 +483,17 @@ Friend Class AU4x4706
             oState = My.Component.TestComplete.CommonTasks(Resources)
             If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If oState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
-                    oState = My.Component.TestComplete.CloseAllFilesInJalralorFolders _
+                    Dim oCloseState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders _
                     (Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    If oCloseState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
-                        Return oState
+                        Return oCloseState
                     End If
                 End If
 
-                ' After a Warning, oState now holds the result of the close. When the close
-                ' succeeds this returns Ok, which skips the steps below and MyBase.TestComplete.
-                ' Any other non-Ok state from CommonTasks is returned unchanged.
+                ' After a Warning whose close succeeds, the Warning is returned, which skips the
+                ' steps below and MyBase.TestComplete. Any other non-Ok state from CommonTasks
+                ' is returned unchanged.
                 Return oState
             End If
 

@@ -328,10 +328,10 @@ Friend Class AU4x4712
                 ' restores the user parameters.
                 If io_ready.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Close all other files in any folders
-                    io_ready = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If io_ready.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    Dim io_close As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
+                    If io_close.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
-                        Return io_ready
+                        Return io_close
                     End If
                 End If
                 Return io_ready
