@@ -305,10 +305,10 @@ Friend Class AU3x4312
 
                 If readyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'If Test succed, don't do Test comlete, otherwise failed in preTest
-                    readyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    Dim closeState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If closeState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
-                        Return readyState
+                        Return closeState
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")

@@ -489,10 +489,10 @@ Friend Class AU3x4506
                 ' The state returned is NoNeed, or the failing close result if that close
                 ' fails.
                 If oReadyState.ReadyState = BaseReadyState.None Then
-                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If Not oReadyState.ReadyState = BaseReadyState.Ok Then
+                    Dim oCloseReadyState As myAssignedUnitHelp.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    If Not oCloseReadyState.ReadyState = BaseReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return oReadyState
+                        Return oCloseReadyState
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

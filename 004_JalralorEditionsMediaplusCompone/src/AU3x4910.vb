@@ -355,10 +355,10 @@ Friend Class AU3x4910
        ' non-ready state returns at once.
        If oRS.ReadyState = ReadyState.EnuReadyState.None Then
 
-         oRS = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-         If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
+         Dim oCloseRS As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+         If oCloseRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
            TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-           Return oRS
+           Return oCloseRS
 
          End If
        End If

@@ -91,6 +91,18 @@ Public Class SharedRules
         Assert.Empty(Directory.GetFiles(sWorkingFolder))
     End Sub
 
+    ''' <summary>With Word closed before TestComplete, TestComplete empties the folders and still reports Word gone.</summary>
+    <Theory>
+    <InlineData("AU3x4312"), InlineData("AU3x4506"), InlineData("AU3x4910")>
+    Public Sub TestComplete_ReportsWordClosed(ByVal unit As String)
+        Using oManager = HostRunner.LoadManager(Part)
+            Dim oUnit = HostRunner.CreateUnit(oManager, unit)
+            oUnit.PreInit() : oUnit.Init() : oUnit.InitComplete()
+            Word.Quit()
+            Assert.Equal(ReadyState.EnuReadyState.None, oUnit.TestComplete().ReadyState)
+        End Using
+    End Sub
+
     ''' <summary>The runner hands Word to the learner with its screen updating again, and asks BeforeQuit when the
     ''' learner quits: with a dialog box left open in Word, the Manager refuses.</summary>
     <Fact>

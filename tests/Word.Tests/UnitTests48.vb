@@ -1,3 +1,5 @@
+Imports Jalralor.Editions.Mediaplus.Client.Host
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports MsWord = Microsoft.Office.Interop.Word
 
 ''' <summary>Units 3x48xx (long documents): the learner's work done through Word, graded by the unit's Test.</summary>
@@ -23,6 +25,20 @@ Public Class UnitTests48
                                         w.ActiveDocument.Sections(2).PageSetup.OddAndEvenPagesHeaderFooter = -1
                                         w.ActiveDocument.Sections(2).Headers(MsWord.WdHeaderFooterIndex.wdHeaderFooterEvenPages).LinkToPrevious = False
                                     End Sub), 100)
+    End Sub
+
+    ''' <summary>With a dialog box open in Word when TestComplete comes, TestComplete empties the folders but still asks
+    ''' for the box to be closed, and finishes once it is.</summary>
+    <Fact>
+    Public Sub AU3x4805_TestCompleteWaitsWhileADialogIsOpen()
+        Using oManager = HostRunner.LoadManager(Part)
+            Dim oUnit = HostRunner.CreateUnit(oManager, "AU3x4805")
+            oUnit.PreInit() : oUnit.Init() : oUnit.InitComplete()
+            Word.CommandBars.ExecuteMso("FindDialog")
+            Assert.Equal(ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, oUnit.TestComplete().ReadyState)
+            OfficeStandIn.Desktop.RemoveWindow(OfficeStandIn.Desktop.FindWindow(OfficeStandIn.Desktop.DialogClass, "Find and Replace"))
+            Assert.Equal(ReadyState.EnuReadyState.Ok, oUnit.TestComplete().ReadyState)
+        End Using
     End Sub
 
     <Fact>
