@@ -419,6 +419,13 @@ Friend Class AU3x4309
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ioTempClose
                     End If
+                    ' The steps below are skipped on a fatal state, so the original dictionaries
+                    ' saved in InitComplete are written back here.
+                    ioRegKeyCustomDicus = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Shared Tools\Proofing Tools\1.0\Custom Dictionaries", True)
+                    If Not (ioRegKeyCustomDicus Is Nothing) AndAlso Not (pioRegistryOldDictionnaries Is Nothing) Then
+                        ClearDicRegistryValues(ioRegKeyCustomDicus)
+                        RestoreDicRegistryValues(ioRegKeyCustomDicus)
+                    End If
                 End If
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioTemp

@@ -536,6 +536,12 @@ Friend Class AU3x4310
                         'End method
                         Return (CloseState)
                     End If
+                    'restore the registry dictionnaries keys saved in InitComplete here, as the steps below are skipped
+                    RegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Shared Tools\Proofing Tools\1.0\Custom Dictionaries", True)
+                    If Not RegKey Is Nothing AndAlso Not pioRegistryOldDictionnaries Is Nothing Then
+                        ClearDicRegistryValues(RegKey)
+                        RestoreDicRegistryValues(RegKey)
+                    End If
                 End If
                 'End trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")

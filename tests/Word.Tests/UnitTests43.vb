@@ -1,3 +1,5 @@
+Imports Jalralor.Editions.Mediaplus.Client.Host
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports MsWord = Microsoft.Office.Interop.Word
 
 ''' <summary>Units 3x43xx and 3x44xx: the learner's work done through Word, graded by the unit's Test.</summary>
@@ -29,6 +31,31 @@ Public Class UnitTests43
             Assert.Throws(Of Jalralor.Editions.Common.Exceptions.WindowsApplicationException)(Sub() Run("AU3x4309"))
             Using oKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(sKey)
                 Assert.Equal({"1=CUSTOM.DIC", "Mine=MINE.DIC"}, oKey.GetValueNames().OrderBy(Function(n) n).Select(Function(n) n & "=" & oKey.GetValue(n).ToString()).ToArray())
+            End Using
+        Finally
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(sKey)
+        End Try
+    End Sub
+
+    ''' <summary>With Word closed before TestComplete, TestComplete writes the user's dictionaries back as they were.</summary>
+    <Theory>
+    <InlineData("AU3x4309"), InlineData("AU3x4310")>
+    Public Sub AU3x4309_AU3x4310_WriteTheUsersDictionariesBackWhenWordWasClosed(ByVal unit As String)
+        Const sKey As String = "Software\Microsoft\Shared Tools\Proofing Tools\1.0\Custom Dictionaries"
+        Prepare()
+        Using oKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(sKey)
+            oKey.SetValue("1", "MyWords.dic")
+            oKey.SetValue("2", "CUSTOM.DIC")
+        End Using
+        Try
+            Using oManager = HostRunner.LoadManager(Part)
+                Dim oUnit = HostRunner.CreateUnit(oManager, unit)
+                oUnit.PreInit() : oUnit.Init() : oUnit.InitComplete()
+                Word.Quit()
+                Assert.Equal(ReadyState.EnuReadyState.None, oUnit.TestComplete().ReadyState)
+            End Using
+            Using oKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(sKey)
+                Assert.Equal({"1=MyWords.dic", "2=CUSTOM.DIC"}, oKey.GetValueNames().OrderBy(Function(n) n).Select(Function(n) n & "=" & oKey.GetValue(n).ToString()).ToArray())
             End Using
         Finally
             Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(sKey)
