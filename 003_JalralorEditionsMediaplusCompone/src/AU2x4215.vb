@@ -489,7 +489,6 @@ Friend Class AU2x4215
 
             'On cherche des presentations avec 2 shapes dans chaque slide 
             For i As Integer = oPresList.Count - 1 To 0 Step -1
-                bFoundWith2Shape = True
                 ' Slides is 1-based. Indexes 1 to 4 are always valid here because every entry
                 ' has exactly four slides.
                 For j As Integer = 1 To 4
@@ -497,11 +496,12 @@ Friend Class AU2x4215
                         ' A failing presentation is dropped, so the layout search below only
                         ' sees presentations that passed both earlier checks.
                         oPresList.RemoveAt(i)
-                        bFoundWith2Shape = False
                         Exit For
                     End If
                 Next
             Next
+            ' One presentation left with two shapes on each slide is enough.
+            bFoundWith2Shape = oPresList.Count > 0
 
             'On cherche des presentations avec le nouveau custom layout créé
             For Each oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation In oPresList

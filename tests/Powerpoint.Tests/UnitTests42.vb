@@ -138,14 +138,21 @@ Public Class UnitTests42
 
     <Fact>
     Public Sub AU2x4215_BuildsAFourSlidePresentationFromTheOutline()
+        Dim oBuild As Func(Of Presentation) = Function()
+                                                  Dim oNew As Presentation = App.Presentations.Add()
+                                                  For i As Integer = 1 To 4
+                                                      Dim oSlide As Slide = oNew.Slides.AddSlide(i, oNew.SlideMaster.CustomLayouts(2))
+                                                      oSlide.Shapes(1).TextFrame.TextRange.Text = "Chapter " & i
+                                                      oSlide.Shapes(2).TextFrame.TextRange.Text = "Point " & i
+                                                  Next
+                                                  Return oNew
+                                              End Function
         Assert.NotEqual(100, Score(RunUnit("AU2x4215")))
+        Assert.Equal(100, Score(RunUnit("AU2x4215", Sub() oBuild())))
+        ' A first draft with a third shape on a slide, then the right presentation: the right one counts.
         Assert.Equal(100, Score(RunUnit("AU2x4215", Sub()
-                                                         Dim oNew As Presentation = App.Presentations.Add()
-                                                         For i As Integer = 1 To 4
-                                                             Dim oSlide As Slide = oNew.Slides.AddSlide(i, oNew.SlideMaster.CustomLayouts(2))
-                                                             oSlide.Shapes(1).TextFrame.TextRange.Text = "Chapter " & i
-                                                             oSlide.Shapes(2).TextFrame.TextRange.Text = "Point " & i
-                                                         Next
+                                                         oBuild().Slides(1).Shapes.AddTextbox(MsoTextOrientation.msoTextOrientationHorizontal, 10, 10, 100, 50)
+                                                         oBuild()
                                                      End Sub)))
     End Sub
 
