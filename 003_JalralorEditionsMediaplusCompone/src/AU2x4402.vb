@@ -422,15 +422,14 @@ Class AU2x4402
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 Try
-                    ' Only a single selected shape is compared by its "Identite" tag to
-                    ' Var_TagName.
-                    If My.Component.ApplicationManager.Application.ActiveWindow.Selection.ShapeRange.Count = 1 Then
-                        If My.Component.ApplicationManager.Application.ActiveWindow.Selection.ShapeRange.Tags("Identite") <> Resources.GetStringValue("Var_TagName") Then
-                            result.Score = 0
-                            result.Message = Resources.GetStringValue("Html_Response_B")
-                            TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                            Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
-                        End If
+                    ' The selection must be one shape whose "Identite" tag is Var_TagName; the
+                    ' chart selected with other shapes fails too.
+                    If My.Component.ApplicationManager.Application.ActiveWindow.Selection.ShapeRange.Count <> 1 _
+                    OrElse My.Component.ApplicationManager.Application.ActiveWindow.Selection.ShapeRange.Tags("Identite") <> Resources.GetStringValue("Var_TagName") Then
+                        result.Score = 0
+                        result.Message = Resources.GetStringValue("Html_Response_B")
+                        TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
+                        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
                 Catch ex As ArgumentOutOfRangeException
                     ' An ArgumentOutOfRangeException from reading the selection is graded as a

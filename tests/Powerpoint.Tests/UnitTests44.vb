@@ -15,6 +15,8 @@ Public Class UnitTests44
     Public Sub AU2x4402_SelectsTheChart()
         Assert.NotEqual(100, Score(RunUnit("AU2x4402")))
         Assert.Equal(100, Score(RunUnit("AU2x4402", Sub() Deck.Slides(4).Shapes(2).Select())))
+        ' The chart selected together with the title is not the chart alone.
+        Assert.NotEqual(100, Score(RunUnit("AU2x4402", Sub() Deck.Slides(4).Shapes.Range(New Object() {1, 2}).Select())))
     End Sub
 
     <Fact>
