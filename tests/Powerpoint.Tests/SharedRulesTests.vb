@@ -78,6 +78,16 @@ Public Class SharedRulesTests
     End Sub
 
     <Fact>
+    Public Sub LayoutTagChecksFindAnUntaggedLayoutOnEveryMaster()
+        ' AU2x4506's InitComplete tags the first shape of every layout of its two masters.
+        Dim oTag As New Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.Tools.Tag
+        RunUnit("AU2x4506", Sub() Assert.True(oTag.CheckDesignLayoutSM(Deck, 2).SlideMasterOk))
+        Dim oUntagged As ReadyState = RunUnit("AU2x4506", Sub() Deck.Designs(2).SlideMaster.CustomLayouts(1).Shapes(1).Tags.Delete("Identite")).States("PreTest")
+        Assert.Equal(ReadyState.EnuReadyState.ShowDialogAndStartAgain, oUntagged.ReadyState)
+        Assert.Equal(Message("General_Message_D"), oUntagged.MessageBoxContent.Message)
+    End Sub
+
+    <Fact>
     Public Sub TestCompletePutsTheUserSettingsBackAndEmptiesTheExerciseFolder()
         OfficeStandIn.Installation.Ensure()
         Using oKey As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Microsoft\Office\12.0\Powerpoint\RecentFolderList")

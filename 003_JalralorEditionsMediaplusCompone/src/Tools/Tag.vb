@@ -569,6 +569,7 @@ Namespace Tools
         Public Function CheckDesignLayoutSM(ByRef oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation, Optional ByVal nNumMaster As Integer = 0) As SlideMasterState
             Dim oSlideMasterState As SlideMasterState
             Dim nbTag As Integer = 0
+            Dim nbLayout As Integer = 0
             Trace.WriteLine("DEBUT function CheckDesignLayoutSM")
             Trace.Indent()
             Try
@@ -596,7 +597,10 @@ Namespace Tools
                                 If CheckTag(oPresentation.Designs(nCptDesign).SlideMaster.CustomLayouts(nCptLayout).Shapes(1), "JALRALOR" & nCptLayout) Then oSlideMasterState.ValidSlide = oSlideMasterState.ValidSlide + 1
                             Next nCptLayout
 
-                            If nbTag < oPresentation.Designs(nCptDesign).SlideMaster.CustomLayouts.Count Then
+                            ' nbTag counts the tags of every design checked so far, so it is
+                            ' compared with all their layouts.
+                            nbLayout = nbLayout + oPresentation.Designs(nCptDesign).SlideMaster.CustomLayouts.Count
+                            If nbTag < nbLayout Then
                                 Trace.TraceInformation("Retour SlideMasterOk : " & False)
                                 oSlideMasterState.SlideMasterOk = False
                             End If
@@ -613,12 +617,12 @@ Namespace Tools
 
                             If CheckTag(oPresentation.Designs(nNumMaster).SlideMaster.CustomLayouts(nCptLayout).Shapes(1), "JALRALOR" & nCptLayout) Then oSlideMasterState.ValidSlide = oSlideMasterState.ValidSlide + 1
 
-                            If nbTag < oPresentation.Designs(nNumMaster).SlideMaster.CustomLayouts.Count Then
-                                Trace.TraceInformation("Retour SlideMasterOk : " & False)
-                                oSlideMasterState.SlideMasterOk = False
-                            End If
-
                         Next nCptLayout
+
+                        If nbTag < oPresentation.Designs(nNumMaster).SlideMaster.CustomLayouts.Count Then
+                            Trace.TraceInformation("Retour SlideMasterOk : " & False)
+                            oSlideMasterState.SlideMasterOk = False
+                        End If
                     End If
 
                     ' The same rule as in CheckDesignSM: any tagged first shape that is not at its
