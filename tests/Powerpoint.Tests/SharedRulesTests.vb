@@ -128,6 +128,19 @@ Public Class SharedRulesTests
     End Sub
 
     <Fact>
+    Public Sub TheUnitTakesThePresentationProgramItStartedBesideAnotherOne()
+        OfficeStandIn.Installation.Ensure()
+        Using oOther As Process = OfficeStandIn.Installation.StartProcess(Application.ProcessName)
+            Try
+                Dim oRun As UnitRun = RunUnit("AU2x4103", Sub() Assert.NotEqual(oOther.Id, Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.AssignedUnits.My.Component.ApplicationManager.getProcess.Id))
+                Assert.Equal(ReadyState.EnuReadyState.Ok, oRun.States("TestComplete").ReadyState)
+            Finally
+                oOther.Kill()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TheRunnerFocusesTheApplicationForTheLearnerAndAsksBeforeQuit()
         OfficeStandIn.Installation.Ensure()
         Dim oOutput As New StringWriter

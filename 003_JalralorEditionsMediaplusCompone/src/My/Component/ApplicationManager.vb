@@ -351,8 +351,8 @@ Namespace My.Component
         ''' Retourne l'ID du processus crée avec le nom de processus passé en paramères
         ''' </summary>
         Private Shared Function GetTotalProcessID(ByVal processName As String) As Integer
-            ' Only processes in the caller's session count, and the result is the sum of their
-            ' IDs. One process with ID 4120 gives 4120, and none gives 0.
+            ' Only processes in the caller's session count, and the result is the ID of the one
+            ' started last, which is PowerPoint's own right after it is created. None gives 0.
             TraceHelp.DebutTrace("ApplicationManager", "GetTotalProcessID")
             Dim pioProcessInstance() As Process
 
@@ -360,9 +360,10 @@ Namespace My.Component
             ' "." is the local machine.
             pioProcessInstance = Process.GetProcessesByName(processName, ".")
             Dim processList() As Process = Array.FindAll(pioProcessInstance, AddressOf findProcess)
+            Array.Sort(processList, Function(p1, p2) p1.StartTime.CompareTo(p2.StartTime))
 
             For Each oProcess As Process In processList
-                totalProcessId = totalProcessId + oProcess.Id
+                totalProcessId = oProcess.Id
             Next
             TraceHelp.FinTrace("ApplicationManager", "GetTotalProcessID")
             Return totalProcessId
