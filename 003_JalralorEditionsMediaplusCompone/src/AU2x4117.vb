@@ -481,17 +481,17 @@ Partial Friend Class AU2x4117
 
             ' Vérifie la version de Powerpoint
             Dim oResult As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(resources)
-            ' A HasChanged state first closes any files left in the work and template folders.
+            ' A None state first closes any files left in the work and template folders.
             ' That close result is returned if it is not Ok; otherwise the original state is
             ' returned.
             If oResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' Vérifie que l'exercice est fermé 
                 If oResult.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
-                    oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(resources), Paths.FullTemplatePath(resources), resources)
-                    If oResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    Dim oCloseResult As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(resources), Paths.FullTemplatePath(resources), resources)
+                    If oCloseResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return oResult
+                        Return oCloseResult
                     End If
                 End If
 

@@ -448,10 +448,10 @@ Friend Class AU2x4411
 	            ' returned instead. Other non-Ok states return without closing anything.
 	            If oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 	                ' Il faut fermer tous les fichiers qui se trouvent dans les répertoires gérés par jalralor (qu'on est sur d'avoir créés)
-	                oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-	                If Not oResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+	                Dim oCloseResult As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+	                If Not oCloseResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 	                    TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-	                    Return oResult
+	                    Return oCloseResult
 	                End If
 	            End If
 	            TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -469,15 +469,15 @@ Friend Class AU2x4414
                 If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
 
                     'S'il reste un document JalralorWord ouvert on doit le fermer sans enregistrer
-                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), _
+                    Dim oCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), _
                                                 Paths.FullTemplatePath(Resources), _
                                                 Resources)
 
-                    If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                    If oCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
 
-                        Return oReadyState
+                        Return oCloseReadyState
 
                     End If
 

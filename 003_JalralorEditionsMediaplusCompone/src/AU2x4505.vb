@@ -462,13 +462,13 @@ Friend Class AU2x4505
             If isReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
             Else
                 If isReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.None Then
-                    ' On None the Jalralor folders are closed, and this call's state
-                    ' replaces the None. If it is Ok, the method returns Ok without
-                    ' restoring settings or quitting PowerPoint.
-                    isReady = ComTestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If isReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
+                    ' On None the Jalralor folders are closed; this call's state is returned
+                    ' only when it is not Ok, else the None is, without restoring settings
+                    ' or quitting PowerPoint.
+                    Dim isCloseReady As Client.Plugin.Base.AssignedUnit.ReadyState = ComTestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If isCloseReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return isReady
+                        Return isCloseReady
                     End If
                 End If
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

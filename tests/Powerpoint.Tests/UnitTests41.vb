@@ -2,6 +2,8 @@
 ' stand-in, then the unit's grade (full score with it, less without).
 Imports Microsoft.Office.Interop.PowerPoint
 Imports Microsoft.Office.Core
+Imports Jalralor.Editions.Mediaplus.Client.Host
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 
 Public Class UnitTests41
 
@@ -145,6 +147,12 @@ Public Class UnitTests41
     Public Sub AU2x4117_ShowsTheThirdSlideInASlideShow()
         Assert.NotEqual(100, Score(RunUnit("AU2x4117")))
         Assert.Equal(100, Score(RunUnit("AU2x4117", Sub() Deck.SlideShowSettings.Run().View.GotoSlide(3))))
+        ' The learner closed PowerPoint: TestComplete reports None, not the Ok of emptying the folders.
+        Using oManager = HostRunner.LoadManager(GetType(Jalralor.Editions.Mediaplus.Components.Office.V2007.Powerpoint.Manager).Assembly)
+            Dim oUnit = HostRunner.CreateUnit(oManager, "AU2x4117")
+            HostRunner.RunPhases(oUnit, Sub() App.Quit())
+            Assert.Equal(ReadyState.EnuReadyState.None, oUnit.TestComplete().ReadyState)
+        End Using
     End Sub
 
     <Fact>
