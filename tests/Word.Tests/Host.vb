@@ -38,6 +38,16 @@ Public Module Host
         Return HostRunner.Run(Part, unit, oLearner)
     End Function
 
+    ''' <summary>Runs the unit up to InitComplete, quits Word as a learner would, and returns TestComplete's state.</summary>
+    Public Function TestCompleteAfterWordQuits(ByVal unit As String) As ReadyState
+        Using oManager = HostRunner.LoadManager(Part)
+            Dim oUnit = HostRunner.CreateUnit(oManager, unit)
+            oUnit.PreInit() : oUnit.Init() : oUnit.InitComplete()
+            Word.Quit()
+            Return oUnit.TestComplete()
+        End Using
+    End Function
+
     ''' <summary>Every phase ran and was Ok, and Test gave the score.</summary>
     Public Sub AssertScore(ByVal run As UnitRun, ByVal score As Integer)
         For Each oPhase In run.States

@@ -95,12 +95,7 @@ Public Class SharedRules
     <Theory>
     <InlineData("AU3x4312"), InlineData("AU3x4506"), InlineData("AU3x4910")>
     Public Sub TestComplete_ReportsWordClosed(ByVal unit As String)
-        Using oManager = HostRunner.LoadManager(Part)
-            Dim oUnit = HostRunner.CreateUnit(oManager, unit)
-            oUnit.PreInit() : oUnit.Init() : oUnit.InitComplete()
-            Word.Quit()
-            Assert.Equal(ReadyState.EnuReadyState.None, oUnit.TestComplete().ReadyState)
-        End Using
+        Assert.Equal(ReadyState.EnuReadyState.None, TestCompleteAfterWordQuits(unit).ReadyState)
     End Sub
 
     ''' <summary>The runner hands Word to the learner with its screen updating again, and asks BeforeQuit when the

@@ -6,6 +6,15 @@ Imports MsWord = Microsoft.Office.Interop.Word
 <Collection("Word")>
 Public Class UnitTests43
 
+    Private Const sKey As String = "Software\Microsoft\Shared Tools\Proofing Tools\1.0\Custom Dictionaries"
+
+    ''' <summary>The user's custom dictionaries as name=value, by name.</summary>
+    Private Shared Function DictionaryValues() As String()
+        Using oKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(sKey)
+            Return oKey.GetValueNames().OrderBy(Function(n) n).Select(Function(n) n & "=" & oKey.GetValue(n).ToString()).ToArray()
+        End Using
+    End Function
+
     <Fact>
     Public Sub AU3x4310_WordsAddedToANewDictionary()
         AssertScore(Run("AU3x4310", Sub(w)
@@ -21,7 +30,6 @@ Public Class UnitTests43
     ''' dictionaries are written back as they were.</summary>
     <Fact>
     Public Sub AU3x4309_KeepsTheUsersDictionariesWhenOneCannotBeRenumbered()
-        Const sKey As String = "Software\Microsoft\Shared Tools\Proofing Tools\1.0\Custom Dictionaries"
         Prepare()
         Using oKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(sKey)
             oKey.SetValue("1", "CUSTOM.DIC")
@@ -29,9 +37,7 @@ Public Class UnitTests43
         End Using
         Try
             Assert.Throws(Of Jalralor.Editions.Common.Exceptions.WindowsApplicationException)(Sub() Run("AU3x4309"))
-            Using oKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(sKey)
-                Assert.Equal({"1=CUSTOM.DIC", "Mine=MINE.DIC"}, oKey.GetValueNames().OrderBy(Function(n) n).Select(Function(n) n & "=" & oKey.GetValue(n).ToString()).ToArray())
-            End Using
+            Assert.Equal({"1=CUSTOM.DIC", "Mine=MINE.DIC"}, DictionaryValues())
         Finally
             Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(sKey)
         End Try
@@ -41,22 +47,14 @@ Public Class UnitTests43
     <Theory>
     <InlineData("AU3x4309"), InlineData("AU3x4310")>
     Public Sub AU3x4309_AU3x4310_WriteTheUsersDictionariesBackWhenWordWasClosed(ByVal unit As String)
-        Const sKey As String = "Software\Microsoft\Shared Tools\Proofing Tools\1.0\Custom Dictionaries"
         Prepare()
         Using oKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(sKey)
             oKey.SetValue("1", "MyWords.dic")
             oKey.SetValue("2", "CUSTOM.DIC")
         End Using
         Try
-            Using oManager = HostRunner.LoadManager(Part)
-                Dim oUnit = HostRunner.CreateUnit(oManager, unit)
-                oUnit.PreInit() : oUnit.Init() : oUnit.InitComplete()
-                Word.Quit()
-                Assert.Equal(ReadyState.EnuReadyState.None, oUnit.TestComplete().ReadyState)
-            End Using
-            Using oKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(sKey)
-                Assert.Equal({"1=MyWords.dic", "2=CUSTOM.DIC"}, oKey.GetValueNames().OrderBy(Function(n) n).Select(Function(n) n & "=" & oKey.GetValue(n).ToString()).ToArray())
-            End Using
+            Assert.Equal(ReadyState.EnuReadyState.None, TestCompleteAfterWordQuits(unit).ReadyState)
+            Assert.Equal({"1=MyWords.dic", "2=CUSTOM.DIC"}, DictionaryValues())
         Finally
             Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(sKey)
         End Try
